@@ -179,9 +179,9 @@ Public Class Form1
             IO.File.Create(INIFILE).Close()
         End If
 
-        Dim objDIRDetails As New MDAService.emanagement.MDAService
+        Dim objDIRDetails As New JALRIVIAService.emanagement.JALRIVIAService
         Dim objDINDetailsReply As Object
-        objDINDetailsReply = objDIRDetails.MDAGetDirectorMasterData(cmdDin, "MDA  GetMasterDIRData")
+        objDINDetailsReply = objDIRDetails.JALRIVIAGetDirectorMasterData(cmdDin, "MDA  GetMasterDIRData")
         If IO.File.Exists(INIFILE) Then
             Dim FInfo As New IO.FileInfo(INIFILE)
             IniFil.INIFileName = INIFILE

@@ -36,13 +36,13 @@ Public Class Form1
         Dim finfo As System.IO.FileInfo
         Dim fstr As System.IO.FileStream
         Dim obj As New WindowsApplication1.GenSMS.GenSMS
-        ' Any '#' in the message or time is sent as a space. This lets callers pass text with
-        ' spaces as one argument.
-        i = obj.GenSMS1(TempClient, TempUserID, TempUserPass, TempMobile, Replace(TempMess, "#", " "), Replace(Temptime, "#", " "))
         finfo = New System.IO.FileInfo(Application.StartupPath + "\TempS.ini")
         If finfo.Exists Then
             finfo.Delete()
         End If
+        ' Any '#' in the message or time is sent as a space. This lets callers pass text with
+        ' spaces as one argument.
+        i = obj.GenSMS1(TempClient, TempUserID, TempUserPass, TempMobile, Replace(TempMess, "#", " "), Replace(Temptime, "#", " "))
         ' CreateNew fails if the file exists, hence the delete above.
         fstr = New System.IO.FileStream(Application.StartupPath + "\TempS.ini", IO.FileMode.CreateNew)
         Dim SW As New System.IO.StreamWriter(fstr)

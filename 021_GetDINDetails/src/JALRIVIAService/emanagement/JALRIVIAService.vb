@@ -139,7 +139,7 @@ Namespace JALRIVIAService.emanagement
             ' Assigning through Me.Url runs the shadowed setter. At this point MyBase.Url is still
             ' unset, so that setter's local-host test on the old URL is False and credentials are
             ' left alone.
-            Me.Url = My.MySettings.Default.GetDINDetails_JALRIVIAService_emanagement_JALRIVIAService
+            Me.Url = My.MySettings.Default.GetDINDetails_MDAService_emanagement_MDAService
             ' A service on localhost at port 1024 or above gets the current Windows credentials
             ' sent automatically. Any other endpoint starts without them.
             If (Me.IsLocalFileSystemWebService(Me.Url) = true) Then
