@@ -81,7 +81,7 @@ Public Class Form1
                         JAry00 = JOB2("partB").SelectToken("sections")
                         JAr = JOB2.SelectToken("cdnr")
 
-                        If Not IsDBNull(JOB2.SelectToken("metadata")) Then
+                        If IsNothing(JOB2.SelectToken("metadata")) Then
                         Else
                             JOB1 = JOB2.SelectToken("metadata")
 
@@ -269,7 +269,6 @@ Public Class Form1
                                                             A2 &= "|" & ItemVal
                                                         Next
                                                         ArrayStart += 1
-                                                    Next
                                                     L1_CL_H2 = CType(driver0.SelectToken("heading"), String)
                                                     SecKeyL1 = CType(driver0.SelectToken("sectionKey"), String)
 
@@ -278,6 +277,7 @@ Public Class Form1
                                                     KeyHead = "partB" & "|" & L1_CL_H22 & "|" & "Sections" & "|" & SecKeyL1 & "|" & L1_CL_H2 & "|" & Name & "|" & "L2" & "|" & "columnData" & A2
 
                                                     DGV1.Rows.Add("", KeyHead, "", "", "", "", "", "")
+                                                    Next
                                                 End If
                                             End If
                                         End If
@@ -428,7 +428,7 @@ Public Class Form1
                         JAry00 = JOB2("partB").SelectToken("sections")
                         JAr = JOB2.SelectToken("cdnr")
 
-                        If Not IsDBNull(JOB2.SelectToken("metadata")) Then
+                        If IsNothing(JOB2.SelectToken("metadata")) Then
                         Else
                             JOB1 = JOB2.SelectToken("metadata")
 
@@ -561,7 +561,6 @@ Public Class Form1
                                                     Next
 
                                                     ArrayStart += 1
-                                                Next
                                                 L1_CL_H2 = CType(driver0.SelectToken("heading"), String)
                                                 SecKeyL1 = CType(driver0.SelectToken("sectionKey"), String)
 
@@ -570,6 +569,7 @@ Public Class Form1
                                                 KeyHead = "partB" & "|" & L1_CL_H22 & "|" & "Sections" & "|" & SecKeyL1 & "|" & L1_CL_H2 & "|" & Name & "|" & "L2" & "|" & "columnData" & A2
 
                                                 DGV1.Rows.Add("", KeyHead, "", "", "", "", "", "")
+                                                Next
                                             End If
                                         End If
 
@@ -712,13 +712,13 @@ Public Class Form1
         DGV1.Columns.Add("Field6", "Field6")
         DGV1.Columns.Add("Field7", "Field7")
         DGV1.ColumnHeadersDefaultCellStyle.BackColor = Color.LightSkyBlue
-        DGV1.Columns.Item(0).Width = 0
-        DGV1.Columns.Item(2).Width = 0
-        DGV1.Columns.Item(3).Width = 0
-        DGV1.Columns.Item(4).Width = 0
-        DGV1.Columns.Item(5).Width = 0
-        DGV1.Columns.Item(6).Width = 0
-        DGV1.Columns.Item(7).Width = 0
+        DGV1.Columns.Item(0).Width = 5
+        DGV1.Columns.Item(2).Width = 5
+        DGV1.Columns.Item(3).Width = 5
+        DGV1.Columns.Item(4).Width = 5
+        DGV1.Columns.Item(5).Width = 5
+        DGV1.Columns.Item(6).Width = 5
+        DGV1.Columns.Item(7).Width = 5
         ' Column 1 gets the grid width minus the other columns and 5 more, so it fills the visible
         ' area.
         DGV1.Columns.Item(1).Width = DGV1.Width - (DGV1.Columns.Item(0).Width) - DGV1.Columns.Item(2).Width - DGV1.Columns.Item(3).Width - DGV1.Columns.Item(4).Width - DGV1.Columns.Item(5).Width - DGV1.Columns.Item(6).Width - DGV1.Columns.Item(7).Width - 5

@@ -558,7 +558,7 @@ Public Class Form1
             DGV1.Rows(row).Cells(0).Style.Font = New Font("Arial", 12, FontStyle.Bold)
             row = row + 1
 
-            row1 = {"PAN", ACN, "", "", "", "", "", ""}
+            row1 = {"PAN", PAN, "", "", "", "", "", ""}
             DGV1.Rows.Add(row1)
             DGV1.Rows(row).Cells(0).Style.Font = New Font("Arial", 12, FontStyle.Bold)
             row = row + 1
@@ -647,7 +647,7 @@ Public Class Form1
             DGV1.Rows(row).Cells(0).Style.Font = New Font("Arial", 12, FontStyle.Bold)
             row = row + 1
 
-            row1 = {"Authorised Person PAN", PAN, "", "", "", "", "", ""}
+            row1 = {"Authorised Person PAN", ACN, "", "", "", "", "", ""}
             DGV1.Rows.Add(row1)
             DGV1.Rows(row).Cells(0).Style.Font = New Font("Arial", 12, FontStyle.Bold)
             row = row + 1
