@@ -59,7 +59,7 @@ Public Class Form1
         Dim XF As String
 
         Dim objIniFile As New clsIniFile
-        objIniFile.INIFileName = GLDrive & "iTAXSite.ini"
+        objIniFile.INIFileName = GLDrive & "itaxsite.ini"
 
         tempPan = objIniFile.GetValue("MDA", "PAN")
         TempPass = objIniFile.GetValue("MDA", "PASS")
@@ -96,7 +96,7 @@ Public Class Form1
         BB = CC
         AA = CC
 
-        XF = "https://incometaxindiaefiling.gov.in/e-Filing/UserLogin/LoginHome.html?nextPage=efile"
+        XF = objIniFile.GetValue("MDA", "PORTAL") & "/e-Filing/UserLogin/LoginHome.html?nextPage=efile"
 
         WB1.Navigate(XF)
     End Sub

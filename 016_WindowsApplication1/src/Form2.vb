@@ -29,6 +29,7 @@ Public Class Form2
     End Sub
 
     Private Sub Form2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        GetGlDrive()
         FirstRun = True
         Dim objInifile As New clsIniFile
         objInifile.INIFileName = GLDrive & "itaxsite.ini"
@@ -62,13 +63,13 @@ Public Class Form2
                 TanArg &= ch
             End If
         Next
-        ss = "Java -cp GetTAN-Client.jar com.tcs.dit.tanws.types.GetTANInfoPortSoap11Client " & TanArg & " " & Val(Format(Now, "yyyyddHHMM") & "") * 19.799 & ">a.txt"
+        ss = "java -cp GetTAN-Client.jar com.tcs.dit.tanws.types.GetTANInfoPortSoap11Client " & TanArg & " " & Val(Format(Now, "yyyyddHHMM") & "") * 19.799 & ">a.txt"
         s.WriteLine("@echo off")
         s.WriteLine(ss)
 
         s.Close()
         BatStream.Close()
-        System.Diagnostics.Process.Start(sTextFile)
+        System.Diagnostics.Process.Start(New ProcessStartInfo("sh", "-c """ & ss & """") With {.WorkingDirectory = Application.StartupPath})
         Me.Cursor = Cursors.WaitCursor
         ' Polls until the reply file exists and is non-empty. An error while the client still
         ' holds a.txt jumps to 30, which retries.
