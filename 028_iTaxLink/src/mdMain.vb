@@ -81,7 +81,7 @@ Module mdMain
             GLDelS = "Delete "
             UP = "Driver={SQL Server};server=" & iIniFile.GetValue("Server", "ServerNM") & ";app=Microsoft Data Access Components;database=" & "JALRIVIA_iTaxCompany" & ";uid=" & iIniFile.GetValue("Login", "LogName") & ";pwd=" & iIniFile.GetValue("Login", "LogPwd")
         Else
-            UP = "DBQ=" & GlServer & "\Company.mdb;DefaultDir=" & GlServer & ";Driver={Microsoft Access Driver (*.mdb)};DriverId=25;FIL=MS Access;FILEDSN=" & GlServer & "\Temp.dsn;MaxBufferSize=2048;MaxScanRows=8;PageTimeout=5;PWD=YOUR_MDB_PASSWORD;SafeTransactions=0;Threads=3;UID=admin;UserCommitSync=Yes;"
+            UP = "DBQ=" & GlServer & "\company.mdb;DefaultDir=" & GlServer & ";Driver={Microsoft Access Driver (*.mdb)};DriverId=25;FIL=MS Access;FILEDSN=" & GlServer & "\Temp.dsn;MaxBufferSize=2048;MaxScanRows=8;PageTimeout=5;PWD=YOUR_MDB_PASSWORD;SafeTransactions=0;Threads=3;UID=admin;UserCommitSync=Yes;"
         End If
         Try
             iCnn = CnnComp
@@ -104,7 +104,7 @@ Module mdMain
         If UCase(iIniFile.GetValue("DBTYPE", "DB")) = "SQL" Then
             UP = "Driver={SQL Server};server=" & iIniFile.GetValue("Server", "ServerNM") & ";app=Microsoft Data Access Components;database=" & "JALRIVIA_iTaxBalance" & ";uid=" & iIniFile.GetValue("Login", "LogName") & ";pwd=" & iIniFile.GetValue("Login", "LogPwd")
         Else
-            UP = "DBQ=" & GlServer & "\Balance.mdb;DefaultDir=" & GlServer & ";Driver={Microsoft Access Driver (*.mdb)};DriverId=25;FIL=MS Access;FILEDSN=" & GlServer & "\Temp1.dsn;MaxBufferSize=2048;MaxScanRows=8;PageTimeout=5;PWD=YOUR_MDB_PASSWORD;SafeTransactions=0;Threads=3;UID=admin;UserCommitSync=Yes;"
+            UP = "DBQ=" & GlServer & "\balance.mdb;DefaultDir=" & GlServer & ";Driver={Microsoft Access Driver (*.mdb)};DriverId=25;FIL=MS Access;FILEDSN=" & GlServer & "\Temp1.dsn;MaxBufferSize=2048;MaxScanRows=8;PageTimeout=5;PWD=YOUR_MDB_PASSWORD;SafeTransactions=0;Threads=3;UID=admin;UserCommitSync=Yes;"
         End If
         Try
             iCnn = CnnBal

@@ -169,7 +169,7 @@ Partial Public Class clsMain
             newRow3("PersonalInfo_Id") = Val("3")
             dt3.Rows.Add(newRow3)
 
-            If Len(rs1.Fields("tel_std").Value & "") > 0 Or Len(rs1.Fields("tel_std").Value & "") > 0 Then
+            If Len(rs1.Fields("tel_std").Value & "") > 0 Or Len(rs1.Fields("tel_no").Value & "") > 0 Then
                 newRow4 = dt4.NewRow
                 newRow4("STDcode") = rs1.Fields("tel_std").Value & ""
                 newRow4("PhoneNo") = rs1.Fields("tel_no").Value & ""

@@ -154,7 +154,7 @@ HPNIL:
                 oth_row("FamPension") = Val("" & rs.Fields("fig_fp").Value & "") 'Family pension
                 oth_row("IndInterest") = Val("" & rs.Fields("fig_int").Value & "") 'Interest
                 oth_row("IncomeFromOS") = Val("" & rs.Fields("fig_other").Value & "") 'Other
-                oth_row("IncomeDeductions_Id") = Val(47)
+                oth_row("ZALVERIX4S_IncomeDeductions_Id") = Val(47)
                 oth_item.Rows.Add(oth_row)
 
             End If

@@ -327,7 +327,7 @@ Partial Public Class clsMain
         rs = Nothing
 
 
-        drAIRInfo("ZALVERIX1_Id") = Val("1")
+        drAIRInfo("ZALVERIX4S_Id") = Val("1")
         dtAIRInfo.Rows.Add(drAIRInfo)
 
     End Sub

@@ -182,11 +182,11 @@ Partial Public Class Form1
             ' the local JALRIVIA.mmm connection is opened instead.
             If FDbType = "MDB" Then
                 Dim CnnDB As String
-                CnnDB = "DBQ=" & GlServer & "\Company.mdb;DefaultDir=" & GlServer & ";Driver={Microsoft Access Driver (*.mdb)};DriverId=25;FIL=MS Access;FILEDSN=" & Application.StartupPath & "\Temp8.dsn;MaxBufferSize=2048;MaxScanRows=8;PageTimeout=5;PWD=YOUR_DB_PASSWORD;SafeTransactions=0;Threads=3;UID=admin;UserCommitSync=Yes;"
+                CnnDB = "DBQ=" & GlServer & "\company.mdb;DefaultDir=" & GlServer & ";Driver={Microsoft Access Driver (*.mdb)};DriverId=25;FIL=MS Access;FILEDSN=" & Application.StartupPath & "\Temp8.dsn;MaxBufferSize=2048;MaxScanRows=8;PageTimeout=5;PWD=YOUR_DB_PASSWORD;SafeTransactions=0;Threads=3;UID=admin;UserCommitSync=Yes;"
                 dCompany.ConnectionString = CnnDB
                 If dCompany.State <> ConnectionState.Open Then dCompany.Open()
                 Dim CnnDBs As String
-                CnnDBs = "DBQ=" & GlServer & "\Balance.mdb;DefaultDir=" & GlServer & ";Driver={Microsoft Access Driver (*.mdb)};DriverId=25;FIL=MS Access;FILEDSN=" & Application.StartupPath & "\Temp8.dsn;MaxBufferSize=2048;MaxScanRows=8;PageTimeout=5;PWD=YOUR_DB_PASSWORD;SafeTransactions=0;Threads=3;UID=admin;UserCommitSync=Yes;"
+                CnnDBs = "DBQ=" & GlServer & "\balance.mdb;DefaultDir=" & GlServer & ";Driver={Microsoft Access Driver (*.mdb)};DriverId=25;FIL=MS Access;FILEDSN=" & Application.StartupPath & "\Temp8.dsn;MaxBufferSize=2048;MaxScanRows=8;PageTimeout=5;PWD=YOUR_DB_PASSWORD;SafeTransactions=0;Threads=3;UID=admin;UserCommitSync=Yes;"
                 dBalance.ConnectionString = CnnDBs
                 If dBalance.State <> ConnectionState.Open Then dBalance.Open() : Return True
             Else

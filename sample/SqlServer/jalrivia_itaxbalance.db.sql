@@ -1,0 +1,2 @@
+-- 009/022 open JALRIVIA_iTaxBalance but read nothing from it.
+PRAGMA user_version = 0;

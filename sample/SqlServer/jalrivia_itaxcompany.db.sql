@@ -1,0 +1,15 @@
+-- 009 ZALVERIX_vUpload, SQL Server form (JALRIVIA_iTaxCompany): returns per assessment year (ItrvPDF 1 = ITR-V sent) and their filing rows.
+CREATE TABLE assessee1 (Code INTEGER, Year TEXT, Pan TEXT, Comp_Name TEXT, ItrvPDF INTEGER);
+INSERT INTO assessee1 VALUES (1, '2018-19', 'ABCDE1234F', 'Asha Rao', 0);
+INSERT INTO assessee1 VALUES (2, '2019-20', 'ABCDE1234F', 'Asha Rao', NULL);
+INSERT INTO assessee1 VALUES (3, '2017-18', 'ABCDE1234F', 'Asha Rao', 1);
+INSERT INTO assessee1 VALUES (4, '2015-16', 'ABCDE1234F', 'Asha Rao', 0);
+INSERT INTO assessee1 VALUES (5, '2018-19', 'PQRST6789K', 'Bala Iyer', 0);
+INSERT INTO assessee1 VALUES (6, '2019-20', 'PQRST6789K', 'Bala Iyer', 0);
+CREATE TABLE Misc_Items (Code INTEGER, Type TEXT, Name1 TEXT);
+INSERT INTO Misc_Items VALUES (1, 'FILING', '281234567180918');
+INSERT INTO Misc_Items VALUES (2, 'FILING', '391234567150719');
+INSERT INTO Misc_Items VALUES (3, 'FILING', '171234567100817');
+INSERT INTO Misc_Items VALUES (4, 'FILING', '151234567050815');
+INSERT INTO Misc_Items VALUES (5, 'FILING', '281234567200918');
+INSERT INTO Misc_Items VALUES (6, 'FILING', '');
