@@ -371,7 +371,7 @@ Public Class Form1
                         Dim DirInfo() As String = rFilenm.Split("\"c)
                         Dim Fnm As String = DirInfo(UBound(DirInfo))
                         Fnm = rS.Rows(i).Item("PAN").ToString + "_" & rS.Rows(i).Item("Year") & "_ITRV.pdf"
-                        My.Computer.Network.UploadFile(rFilenm, "ftp://backup.example/" + ClCode + "/" + Fnm, "FTP_USER_PLACEHOLDER", "FTP_PASSWORD_PLACEHOLDER")
+                        My.Computer.Network.UploadFile(rFilenm, FtpUri("ftp://backup.example/" + ClCode + "/" + Fnm), "FTP_USER_PLACEHOLDER", "FTP_PASSWORD_PLACEHOLDER")
 
                         ExecuteSQL("Update assessee1 Set ItrvPDF=1 Where Code='" + Replace(rS.Rows(i).Item("Code").ToString, "'", "''") + "'", dCompany)
 
@@ -384,9 +384,14 @@ Public Class Form1
         End If
         End
     End Sub
+    ' Settings.ini [FTP] Host, where set, takes the place of the FTP host (e.g. 127.0.0.1:2121, a server on this machine).
+    Private Function FtpUri(ByVal Uri As String) As String
+        Dim h As String = New clsIniFile With {.INIFileName = Application.StartupPath & "\Settings.ini"}.GetValue("FTP", "Host")
+        Return If(h = "", Uri, Replace(Uri, "backup.example", h))
+    End Function
     Private Function CreateFTPDirectory(ByVal DFnm As String)
         On Error GoTo Err1
-        Dim rUri As String = "ftp://backup.example/"
+        Dim rUri As String = FtpUri("ftp://backup.example/")
         Dim rFile As String = DFnm + "/"
         Dim rUser1 As String = "FTP_USER_PLACEHOLDER"
         Dim rPass1 As String = "FTP_PASSWORD_PLACEHOLDER"

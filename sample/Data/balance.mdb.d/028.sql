@@ -1,0 +1,5 @@
+-- 028 iTaxLink: the imported AM figures (NEWTA/NEWBAL/NEWPL) and income-tax fixed assets (type P).
+CREATE TABLE IF NOT EXISTS JALRIVIAGeneral (code TEXT, type TEXT, name7 TEXT, name8 TEXT, amt1 NUMERIC, amt2 NUMERIC, amt10 NUMERIC);
+CREATE TABLE IF NOT EXISTS fAssets (Code TEXT, Type TEXT, Sno NUMERIC, F_Name TEXT, F_OpBal NUMERIC, F_Pur1 NUMERIC, F_Pur2 NUMERIC,
+  F_Sales NUMERIC, F_Dep NUMERIC, F_CLBal NUMERIC, F_DepRate NUMERIC, F_Sales1 NUMERIC, F_Sales2 NUMERIC, F_Dep1 NUMERIC, F_Dep2 NUMERIC,
+  F_Add1 NUMERIC, F_Add2 NUMERIC, F_Block INTEGER);
