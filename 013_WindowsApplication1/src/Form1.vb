@@ -1,6 +1,9 @@
 Imports System.IO
 
 Public Class Form1
+    ' Settings.ini [MDA] Browser: a program under the program's folder that opens pages and files where the
+    ' system gives Process.Start no default program (Mono); empty: the default program.
+    Dim Browser As String
 
     ''' <summary>
     ''' Expects two arguments: the page path with its query, then the file whose appearance means
@@ -9,7 +12,8 @@ Public Class Form1
     ''' </summary>
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim ini As New clsIniFile
-        ini.INIFileName = Application.StartupPath & "\settings.ini"
+        ini.INIFileName = Application.StartupPath & "\Settings.ini"
+        Browser = ini.GetValue("MDA", "Browser")
         If ini.GetValue("MDA", "IIS") = "1" Then
             Telvitix_EVATIIS(My.Application.CommandLineArgs(0), My.Application.CommandLineArgs(1))
         Else
@@ -34,7 +38,7 @@ Public Class Form1
         TempText = Replace(TempText, "#", "&")
         TempText = Replace(TempText, "HASSH", "%23")
         Dim ServerURL = "" & RootURL & "/" & TempText
-        Dim X = System.Diagnostics.Process.Start(ServerURL)
+        Dim X = Open(ServerURL)
         Dim st As DateTime = Now()
         TempX = Nothing
         Dim TempFileX As New System.IO.FileInfo(TempFile)
@@ -49,7 +53,7 @@ Public Class Form1
         Loop
         ' Only the receipt page's output is opened with its default program.
         If InStr(TempText, "ITRVRcpt.aspx", CompareMethod.Text) Then
-            System.Diagnostics.Process.Start(TempFile)
+            Open(TempFile)
         End If
         MsgBox("File Downloaded Successfully...., Please close the Browser")
         TempFileX = Nothing
@@ -89,9 +93,9 @@ Public Class Form1
         TempText = Replace(TempText, "HASSH", "%23")
         Dim ServerURL = "" & Application.StartupPath & "\eReturn\Online\" & TempText & ""
         Dim CommandText2 As String = "iisexpress /path:" & Application.StartupPath & "\eReturn\Online  /port:8084"
-        TempBatch = New System.IO.FileInfo(Application.StartupPath & "\ereturn\Temp.bat")
+        TempBatch = New System.IO.FileInfo(Application.StartupPath & "\eReturn\Temp.bat")
         If TempBatch.Exists Then TempBatch.Delete()
-        Dim TempFileStream As FileStream = New FileStream(Application.StartupPath & "\ereturn\Temp.bat", FileMode.CreateNew)
+        Dim TempFileStream As FileStream = New FileStream(Application.StartupPath & "\eReturn\Temp.bat", FileMode.CreateNew)
         Dim objsw As StreamWriter = New StreamWriter(TempFileStream)
         Dim CmdText As String = ""
         objsw.WriteLine("@Echo off")
@@ -101,10 +105,10 @@ Public Class Form1
         objsw.Close()
         TempFileStream.Close()
         Dim objProcess1 As Process
-        objProcess1 = System.Diagnostics.Process.Start(Application.StartupPath & "\ereturn\Temp.bat")
+        objProcess1 = Open(Application.StartupPath & "\eReturn\Temp.bat")
         Dim ServerURL1 = "http://localhost:8084/" & TempText
         Dim objProcess As Process
-        objProcess = System.Diagnostics.Process.Start(ServerURL1)
+        objProcess = Open(ServerURL1)
 
         Dim st As DateTime = Now()
         TempFileX = New System.IO.FileInfo(TempFile)
@@ -123,5 +127,9 @@ Public Class Form1
         If objProcess1.HasExited = False Then objProcess1.Kill()
         End
     End Sub
+    Function Open(ByVal Target As String) As Process
+        If Browser = "" Then Return System.Diagnostics.Process.Start(Target)
+        Return System.Diagnostics.Process.Start(Application.StartupPath & "\" & Browser, """" & Target & """")
+    End Function
 
 End Class
