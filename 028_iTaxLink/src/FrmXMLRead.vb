@@ -50,15 +50,11 @@ Public Class FrmXMLRead
         CnnTemp.Open()
         Dim strDBpath As String
         strDBpath = "Provider=Microsoft.jet.oledb.4.0;Data Source=" & Application.StartupPath & "\data\TempXML.mdb"
-        Dim objADOdb As New OleDbConnection
-        Dim objR As OleDbDataReader
-        objADOdb.ConnectionString = strDBpath
-        objADOdb.Open()
-        Dim tbl As System.Data.DataTable = objADOdb.GetOleDbSchemaTable(OleDbSchemaGuid.Tables, _
-        New Object() {Nothing, Nothing, Nothing, "TABLE"})
+        Dim tbl As New System.Data.DataTable
+        Dim objADOdb As New OdbcDataAdapter("SELECT Name AS Table_Name FROM MSysObjects WHERE Type=1 AND Flags=0", CnnTemp)
+        objADOdb.Fill(tbl)
 
         DataGrid1.DataSource = tbl
-        objADOdb.Close()
 
         For i = 0 To DataGrid1.Rows.Count - 1
             strDBpath = "Drop Table " & QuoteName(CStr(DataGrid1.Rows(i).Cells("Table_Name").Value))

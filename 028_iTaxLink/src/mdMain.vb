@@ -9,7 +9,7 @@ Module mdMain
     Public GlDrive As String
     Public SpInc As Double
     Private arr_cap() As Double
-    Private rs_AM As New VallavexTable
+    Private rs_AM As New JALRIVIATable
 
     Public Sub ExecuteReader(Qry As String, ByRef dReader As OdbcDataReader, Cnn As OdbcConnection)
         Dim iCmd As New OdbcCommand(Qry, Cnn)
@@ -56,7 +56,6 @@ Module mdMain
         Dim iCnn As OdbcConnection
         UP = "DBQ=" & GlDrive & "iTaxAM.mdb;DefaultDir=" & GlDrive & ";Driver={Microsoft Access Driver (*.mdb)};DriverId=25;FIL=MS Access;FILEDSN=" & GlDrive & "Temp.dsn;MaxBufferSize=2048;MaxScanRows=8;PageTimeout=5;PWD=YOUR_MDB_PASSWORD;SafeTransactions=0;Threads=3;UID=admin;UserCommitSync=Yes;"
 
-        UP = "DBQ=D:\Softwares\Itax Linking\Form3CDXmlRead\Form3CDXmlRead\bin\Debug\Data\TempXML.mdb;DefaultDir=" & Application.StartupPath & ";Driver={Microsoft Access Driver (*.mdb)};DriverId=25;FIL=MS Access;FILEDSN=" & Application.StartupPath & "\Temp.dsn;MaxBufferSize=2048;MaxScanRows=8;PageTimeout=5;SafeTransactions=0;Threads=3;UID=admin;UserCommitSync=Yes;"
         Try
             iCnn = CnnTemp
             iCnn.ConnectionString = UP
@@ -213,7 +212,7 @@ Module mdMain
     End Sub
 
     Public Function CheckLinking() As Boolean
-        Dim rsT As New VallavexTable
+        Dim rsT As New JALRIVIATable
         ' A link exists when misc_items has an AMLNK row for this company name and SpInc in
         ' Am3.
         rsT.OpenTable("Select name1 from misc_items where Type='AMLNK' and name2='" & SqlStr(Trim(Glcompany)) & "' and Am3=" & Val(SpInc), CnnComp)
@@ -227,8 +226,8 @@ Module mdMain
 
 
     Public Function GetAM_GLCode(Qry As String) As String
-        Dim RST As New VallavexTable
-        Dim RSTX As New VallavexTable
+        Dim RST As New JALRIVIATable
+        Dim RSTX As New JALRIVIATable
         RST.OpenTable(Qry, CnnComp)
         If RST.Rows.Count > 0 Then
             ' Glyear's first four characters must equal Ass_Yr's first four, and Glyear from
@@ -252,7 +251,7 @@ Module mdMain
     End Sub
 
     Public Function GetBalances(fldName As String, AID As Double, AType As String, AMCode As String) As Double
-        Dim RST As New VallavexTable
+        Dim RST As New JALRIVIATable
         RST.OpenTable("SELECT " & fldName & " from " & Temp_Account & " where code='" & SqlStr(Trim(AMCode)) & "' and T_Type='ACCOUNT' and A_ID=" & Val(AID) & " and A_Type='" & SqlStr(Trim(AType)) & "'", CnnSQL)
         If RST.Rows.Count > 0 Then
             Return Val(RST.Value(0, fldName) & "")
@@ -261,7 +260,7 @@ Module mdMain
     End Function
 
     Public Sub Process_PL(AMCode As String)
-        Dim rst As New VallavexTable
+        Dim rst As New JALRIVIATable
         rst.OpenTable("SELECT * from U_Capital where code='" & SqlStr(Trim(AMCode)) & "' ", CnnSQL)
         If rst.Rows.Count > 0 Then
             ' flg_Cap is module-level and is never reset here. Once set in a run, it stays
@@ -286,7 +285,7 @@ Module mdMain
     End Sub
 
     Public Sub UNDO_PL(AMCode As String)
-        Dim rst As New VallavexTable
+        Dim rst As New JALRIVIATable
         rst.OpenTable("SELECT * from U_Capital where code='" & SqlStr(Trim(AMCode)) & "'", CnnSQL)
         If rst.Rows.Count > 0 Then
             For kk As Integer = 0 To rst.Rows.Count - 1
@@ -301,7 +300,7 @@ Module mdMain
 
 
     Private Function GetMax(fldname As String, tblname As String, d_type As String, Optional cond As String = "") As Double
-        Dim RST As New VallavexTable
+        Dim RST As New JALRIVIATable
         RST.OpenTable("SELECT max(" & fldname & ") as DMAX from " & tblname & " where T_Type='" & d_type & "'" & cond, CnnSQL)
         If RST.Rows.Count > 0 Then
             ' Returns the next free value, max + 1.
@@ -312,15 +311,15 @@ Module mdMain
 
 
     Public Sub ProcessPL_ClosingAcc_Inv(AMCode As String)
-        Dim RST As New VallavexTable
-        Dim RST_Det As VallavexTable, RST_Det1 As VallavexTable
+        Dim RST As New JALRIVIATable
+        Dim RST_Det As JALRIVIATable, RST_Det1 As JALRIVIATable
         Dim DexpYear As Double = 0, tKey As String = ""
         Dim lngMax As Double = 0, Tport As String = ""
         RST.OpenTable("SELECT * FROM U_MDAGENERAL WHERE Code='" & SqlStr(Trim(AMCode)) & "' AND t_Type='CLOSINGSTOCK' order by G_TEXT1 ; ", CnnSQL)
         If RST.Rows.Count <= 0 Then RST.Dispose() : Exit Sub
 
-        RST_Det1 = New VallavexTable()
-        RST_Det = New VallavexTable()
+        RST_Det1 = New JALRIVIATable()
+        RST_Det = New JALRIVIATable()
 
         lngMax = 0 : DexpYear = 0 : tKey = ""
         ' u_misc TRANSFER_CL names the target account: M_F1 is its A_Type and M_Id its A_Id.
@@ -377,14 +376,14 @@ Module mdMain
     End Sub
 
     Public Sub UndoPL_ClosingAcc_Inv(AMCode As String)
-        Dim RST As New VallavexTable
-        Dim RST_Det As VallavexTable, RST_Det1 As VallavexTable
+        Dim RST As New JALRIVIATable
+        Dim RST_Det As JALRIVIATable, RST_Det1 As JALRIVIATable
         Dim tPort As String = "", Tkey As String = ""
         RST.OpenTable("SELECT * FROM U_MDAGENERAL WHERE Code='" & SqlStr(Trim(AMCode)) & "' AND t_Type='CLOSINGSTOCK' order by G_TEXT1 ; ", CnnSQL)
         If RST.Rows.Count <= 0 Then RST.Dispose() : Exit Sub
 
-        RST_Det = New VallavexTable()
-        RST_Det1 = New VallavexTable()
+        RST_Det = New JALRIVIATable()
+        RST_Det1 = New JALRIVIATable()
 
         Tkey = ""
         RST_Det1.OpenTable("SELECT M_Id,M_F1 FROM u_misc WHERE Code ='" & SqlStr(Trim(AMCode)) & "' AND T_Type='TRANSFER_CL' ", CnnSQL)
@@ -410,16 +409,16 @@ Module mdMain
     End Sub
 
     Public Sub ProcessPL_ClosingAcc(AMCode As String)
-        Dim RST As New VallavexTable
-        Dim RST_Det As VallavexTable, RST_Det1 As VallavexTable, RST_Det2 As VallavexTable
+        Dim RST As New JALRIVIATable
+        Dim RST_Det As JALRIVIATable, RST_Det1 As JALRIVIATable, RST_Det2 As JALRIVIATable
         Dim DexpYear As Double = 0, tKey As String = ""
         Dim lngMax As Double = 0, lnginvcode As String = ""
         RST.OpenTable("SELECT * FROM U_MDAGENERAL WHERE Code='" & SqlStr(Trim(AMCode)) & "' AND t_Type='CLOSINGSTOCK' order by G_TEXT1 ; ", CnnSQL)
         If RST.Rows.Count <= 0 Then RST.Dispose() : Exit Sub
 
-        RST_Det1 = New VallavexTable()
-        RST_Det2 = New VallavexTable()
-        RST_Det = New VallavexTable()
+        RST_Det1 = New JALRIVIATable()
+        RST_Det2 = New JALRIVIATable()
+        RST_Det = New JALRIVIATable()
         Dim sclp As Boolean = False
         ' S_CL picks the layout. When True, one summed "Closing Stock" line is written and the
         ' group has a_exp=0. When False, there is one line per stock item and the group has
@@ -495,13 +494,13 @@ Module mdMain
     End Sub
 
     Public Sub UndoPL_ClosingAcc(AMCode As String)
-        Dim RST As New VallavexTable
-        Dim RST_Det1 As VallavexTable
+        Dim RST As New JALRIVIATable
+        Dim RST_Det1 As JALRIVIATable
         Dim lngmax As String = ""
         RST.OpenTable("SELECT * FROM U_MDAGENERAL WHERE Code='" & SqlStr(Trim(AMCode)) & "' AND t_Type='CLOSINGSTOCK' order by G_TEXT1 ; ", CnnSQL)
         If RST.Rows.Count <= 0 Then RST.Dispose() : Exit Sub
 
-        RST_Det1 = New VallavexTable()
+        RST_Det1 = New JALRIVIATable()
         lngmax = ""
         RST.OpenTable("SELECT a_key from " & Temp_Account & " where code='" & SqlStr(AMCode) & "' and a_type='Income' and A_Id=1", CnnSQL)
         If RST.Rows.Count > 0 Then
@@ -547,14 +546,14 @@ Module mdMain
                 ' amt1 carries iTaxNo, name8 the value text, amt2 SpInc and name7 Glstatus.
                 ExecuteSQL("INSERT into JALRIVIAGeneral(code,type,name8,amt1,amt2,name7,amt10) values('" & SqlStr(Trim(Glcode)) & "','" & SqlStr(Trim(tType)) & "','" & SqlStr(Dt.Rows(x).Item("iTaxValue")) & "'," & Val(Dt.Rows(x).Item("iTaxNo")) & "," & Val(SpInc) & ",'" & SqlStr(Glstatus) & "',0)", CnnBal)
             Next
-            Dim RST As VallavexTable
+            Dim RST As JALRIVIATable
             Do
-                RST = New VallavexTable
+                RST = New JALRIVIATable
                 RST.OpenTable("SELECT * from JALRIVIAGeneral where amt2=" & Val(SpInc) & " and code='" & SqlStr(Trim(Glcode)) & "' and type='" & SqlStr(Trim(tType)) & "'", CnnBal)
                 If RST.Rows.Count > 0 Then
                     Exit Do
                 Else
-                    RST = Nothing
+                    Exit Do
                 End If
             Loop
         Else
@@ -618,14 +617,14 @@ Module mdMain
                     CA.Save(CnnComp)
                 End If
             Next
-            Dim RST As VallavexTable
+            Dim RST As JALRIVIATable
             Do
-                RST = New VallavexTable
+                RST = New JALRIVIATable
                 RST.OpenTable("SELECT * from fAssets where sno=" & Val(SpInc) & " and code='" & SqlStr(Trim(Glcode)) & "' and type='P'", CnnBal)
                 If RST.Rows.Count > 0 Then
                     Exit Do
                 Else
-                    RST = Nothing
+                    Exit Do
                 End If
             Loop
         Else
@@ -634,7 +633,7 @@ Module mdMain
     End Sub
 
     Public Function GetBalances_AM(AMcode As String, AID As Double, AType As String) As Double
-        Dim RST As New VallavexTable
+        Dim RST As New JALRIVIATable
         RST.OpenTable("SELECT a_bal,a_pbal,a_deb from " & Temp_Account & " where code='" & SqlStr(Trim(AMcode)) & "' and T_Type='ACCOUNT' and a_id=" & Val(AID) & " and a_type='" & SqlStr(Trim(AType)) & "'", CnnSQL)
         If RST.Rows.Count > 0 Then
             ' Returns balances in their natural sign. Assets and Expenditure are positive when
@@ -658,7 +657,7 @@ Module mdMain
     End Function
 
     Private Function Process_FA(AMCOde As String) As String
-        Dim RSTx As New VallavexTable, DbPart As String = ""
+        Dim RSTx As New JALRIVIATable, DbPart As String = ""
         DbPart = " sum(f_gross) As fGross, sum(f_dep) As fDep, sum(f_net) As fNet, sum(f_pgross) As fpGross, sum(f_pdep) As fpDep, sum(f_pnet) As fPNet  "
         RSTx.OpenTable("SELECT " & DbPart & " FROM U_ComAssets WHERE Code='" & SqlStr(Trim(AMCOde)) & "'", CnnSQL)
         If RSTx.Rows.Count > 0 Then
@@ -684,31 +683,30 @@ Module mdMain
     End Sub
 
     Public Sub UpDateAccounts(Qry As String, AMCode As String)
-        Dim RST As New VallavexTable
-        Dim RSTx As New VallavexTable
+        Dim RST As New JALRIVIATable
+        Dim RSTx As New JALRIVIATable
         RST.OpenTable(Qry, CnnSQL)
         If RST.Rows.Count > 0 Then
             For kk As Integer = 0 To RST.Rows.Count - 1
-                ' Only the first account returned for each slno is marked A_Used=1.
                 Qry = "SELECT U_AMLink.A_ID, U_AMLink.A_Type," & Temp_Account & ".A_Deb,dbo." & Temp_Account & ".A_Bal, dbo." & Temp_Account & ".A_pBal FROM " & Temp_Account & " INNER JOIN U_AMLink ON " & Temp_Account & ".A_Id = U_AMLink.A_ID and " & Temp_Account & ".A_type = U_AMLink.A_type where " & Temp_Account & ".T_Type='ACCOUNT' and slno=" & Val(RST.Value(kk, "slno") & "") & " and U_AMLink.code='" & SqlStr(Trim(AMCode)) & "' and " & Temp_Account & ".code='" & SqlStr(Trim(AMCode)) & "'"
                 RSTx.OpenTable(Qry, CnnSQL)
-                If RSTx.Rows.Count > 0 Then
-                    ExecuteSQL("UPDATE " & Temp_Account & " set A_Used=1 where T_Type='ACCOUNT' and a_id=" & Val(RSTx.Value(0, "A_ID") & "") & " and a_type='" & SqlStr(Trim(RSTx.Value(0, "A_type") & "")) & "' and code='" & SqlStr(Trim(AMCode)) & "'", CnnSQL)
-                End If
+                For i As Integer = 0 To RSTx.Rows.Count - 1
+                    ExecuteSQL("UPDATE " & Temp_Account & " set A_Used=1 where T_Type='ACCOUNT' and a_id=" & Val(RSTx.Value(i, "A_ID") & "") & " and a_type='" & SqlStr(Trim(RSTx.Value(i, "A_type") & "")) & "' and code='" & SqlStr(Trim(AMCode)) & "'", CnnSQL)
+                Next
             Next
         End If
         RST = Nothing
     End Sub
 
     Public Function Check_AMAccount(AMCode As String, Atype As String) As Boolean
-        Dim StrWhere As String = "", RSTX As New VallavexTable
+        Dim StrWhere As String = "", RSTX As New JALRIVIATable
         ' "1" selects balance-sheet types and "2" selects profit-and-loss types.
         If Atype = "1" Then
             StrWhere = " (A_Type='Assets' or A_Type='Liabilities') "
         ElseIf Atype = "2" Then
             StrWhere = " (A_Type='Income' or A_Type='Expenditure') "
         End If
-        RSTX.OpenTable("SELECT count(a_used) as aCount from " & Temp_Account & " where " & StrWhere & " and code='" & SqlStr(Trim(Glcode)) & "' and T_Type='ACCOUNT' and a_bal<>0 and a_group=0 and a_merge=0 and a_used IS NULL", CnnSQL)
+        RSTX.OpenTable("SELECT count(*) as aCount from " & Temp_Account & " where " & StrWhere & " and code='" & SqlStr(Trim(AMCode)) & "' and T_Type='ACCOUNT' and a_bal<>0 and a_group=0 and a_merge=0 and a_used IS NULL", CnnSQL)
         If RSTX.Rows.Count > 0 Then
             If Val(RSTX.Value(0, "aCount") & "") > 0 Then
                 Return False
@@ -722,7 +720,7 @@ Module mdMain
 
     Public Sub GenerateXML_TABLE(DBName As String, TblName As String, Qry As String, FileName As String, AMCode As String)
         CreateXSD_Tree()
-        Dim RST As New VallavexTable, RSTx As New VallavexTable
+        Dim RST As New JALRIVIATable, RSTx As New JALRIVIATable
         Dim Ra() As String, Dr As DataRow, ts As String
         Dim amL As Double = 0.0, amR As Double = 0.0, PandL As Double
         RST.OpenTable(Qry, CnnSQL)
@@ -942,7 +940,7 @@ Module mdMain
     Public Sub Create_Temp_Account(TempCode As String)
         Dim TempFormData As String = "TEMP"
         Dim TempCNT As Double = 0
-        Dim RST As New VallavexTable
+        Dim RST As New JALRIVIATable
         Do
             ' Tries TEMP, TEMP1, TEMP2 and so on until a name with no user table is found. If
             ' TEMP and TEMP1 exist, TEMP2 is used.

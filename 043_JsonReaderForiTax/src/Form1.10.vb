@@ -6,7 +6,7 @@ Partial Public Class Form1
     Public Sub XML6_1()
         Dim SH, SA As JObject
         Dim CD, AD, DE As JObject
-        Dim TR2 As New VallavexTable
+        Dim TR2 As New JALRIVIATable
         Dim PA, ANE, ANA, PRPF, AOI, OI, MIT As String
         Dim ITP, RES, PUL, PLS, DIV, EEI, DRA, TAD As String
         Dim WRP, IEI, WRR, LBF, PSI, OTH, PPL As String
@@ -106,7 +106,7 @@ Partial Public Class Form1
     End Sub
     Public Sub Schedule_MATc()
         Dim JU As JObject
-        Dim TR3 As New VallavexTable
+        Dim TR3 As New JALRIVIATable
         Dim MN, MO As String
         Dim MQ As String
         Dim MV As String
@@ -130,7 +130,7 @@ Partial Public Class Form1
 
     Public Sub Schedule_112A()
         Dim RH As JObject
-        Dim TR3 As New VallavexTable
+        Dim TR3 As New JALRIVIATable
         Dim II As String
         Dim OP As String, NJ As String
         Dim FH As String

@@ -11,8 +11,8 @@ Partial Public Class Form1
     Public Sub Schedule_DPM()
 
 
-        Dim RSPM As New VallavexTable
-        Dim RSCount1 As New VallavexTable
+        Dim RSPM As New JALRIVIATable
+        Dim RSCount1 As New JALRIVIATable
         ' Stays 1 when neither lookup below finds a positive Sno.
         Dim VallavexSNO As Double = 1
         ' Set only when a summary row for this code already exists. It suppresses the business
@@ -60,7 +60,7 @@ Partial Public Class Form1
         ' one.
         RSCount1.OpenTable("Select Max(Sno) as [MSno] from business where code='" & GlCode & "' and Type=1", dCompany)
         If RSCount1.Rows.Count > 0 Then
-            If RSCount1.Rows(0).Item("MSno") > 0 Then
+            If Val(RSCount1.Rows(0).Item("MSno") & "") > 0 Then
                 VallavexSNO = Val(RSCount1.Rows(0).Item("MSno") & "")
                 DoUpdate = True
             End If

@@ -15,7 +15,7 @@ Partial Public Class Form1
     ''' removed, so a second call for the same GlCode adds every row again.
     ''' </summary>
     Public Sub Schedule_CFL()
-        Dim T As New VallavexTable
+        Dim T As New JALRIVIATable
         ' A return without ScheduleCFL adds no rows. The token is assigned to a JObject, so a
         ' ScheduleCFL that is present but is not a JSON object stops with a cast error instead of
         ' being skipped.

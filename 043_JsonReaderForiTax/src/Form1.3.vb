@@ -13,7 +13,7 @@ Partial Public Class Form1
     ''' </summary>
     Public Sub Schedule_PARTA_OI()
 
-        Dim Rst As New VallavexTable
+        Dim Rst As New JALRIVIATable
         Dim VallavexID As Double = 0
         ' The next batch number is taken from the highest Amt2 already stored for this code and
         ' type. Each run therefore adds a new batch beside the earlier ones rather than replacing

@@ -11,7 +11,7 @@ Partial Public Class Form1
     ''' are skipped without error.
     ''' </summary>
     Sub Schedule_PARTA_PL()
-        Dim RsSrNo As New VallavexTable
+        Dim RsSrNo As New JALRIVIATable
         ' The next batch number comes from the Business table in dCompany, but every row is
         ' written to dBalance. The two connections must be set up before this runs.
         RsSrNo.OpenTable("Select Max(Sno) as [MSNo] from Business", dCompany)

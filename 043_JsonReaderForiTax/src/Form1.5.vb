@@ -10,7 +10,7 @@ Partial Public Class Form1
 
         Dim Srno As Integer = 1, BSNO As String = "", mJobj As JObject
 
-        Dim RsBalance As New VallavexTable
+        Dim RsBalance As New JALRIVIATable
 
         RsBalance.OpenTable("select max(amt2) as [MAXX] from mdageneral " & _
                             "where code = '" & Trim(GlCode) & "' and type = 'NEWBAL'", dBalance)
@@ -626,7 +626,7 @@ Partial Public Class Form1
                     Dim AmtValue As String = Val(Amt & "").ToString(System.Globalization.CultureInfo.InvariantCulture)
                     Dim DateDeposited As String = "31-Mar-" & Mid(GLYear, 1, 4)
                     Dim AdvSelf As String = ""
-                    If DateDep < DateDeposited Then
+                    If CDate(DateDep) < CDate(DateDeposited) Then
                         AdvSelf = "ADVTAX"
                     Else
                         AdvSelf = "SELFTAX"
@@ -639,7 +639,7 @@ Partial Public Class Form1
                     If GlPackage Then
                         ExecuteSQL("Insert Into Misc_Items(Code,Type,Name1,Name4,Date1,Sno,Amt1) " & _
                                  "VALUES ('" & GlCode & "','" & AdvSelf & "','" & BName.Replace("'", "''") & "','" & _
-                                 (BSRCode & "").Replace("'", "''") & "','" & (Format(DateDep, "dd-MMM-yyyy") & "").Replace("'", "''") & "','" & _
+                                 (BSRCode & "").Replace("'", "''") & "','" & (Format(CDate(DateDep), "dd-MMM-yyyy") & "").Replace("'", "''") & "','" & _
                                  (SrlNoOfChaln & "").Replace("'", "''") & "'," & AmtValue & ")", dCompany)
 
                     Else
@@ -663,7 +663,6 @@ Partial Public Class Form1
         Schedule_PartB_TTI()
         Schedule_PartA_GEN2_CashReceipt44AB()
         Schedule_PPartA_GEN1_SeventhProviso()
-        Schedule_TCS()
         XMLSchBP4_ScheduleBP()
         XMLSection80c()
         NewXML4_5_6()

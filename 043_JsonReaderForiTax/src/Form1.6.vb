@@ -5,7 +5,7 @@ Partial Public Class Form1
 
     Sub Schedule_PartA_GEN2_NatureOfBuss()
 
-        Dim rs As New VallavexTable
+        Dim rs As New JALRIVIATable
         Dim LName, LCode, Lstatus As String
 
         Dim getNatureOfBusiness As JObject
@@ -48,11 +48,7 @@ Partial Public Class Form1
         End If
 
 
-        ' PartA_GEN2For6 is preferred. PartA_GEN2 is read only when that key is absent.
         getNatureOfBusinessForS6C = FITR.SelectToken("PartA_GEN2For6")
-        If getNatureOfBusinessForS6C Is Nothing Then
-            getNatureOfBusinessForS6C = FITR.SelectToken("PartA_GEN2")
-        End If
 
         If getNatureOfBusinessForS6C IsNot Nothing Then
             Dim getScheduleSalaries As JObject = getNatureOfBusinessForS6C.SelectToken("NatOfBus")
@@ -148,7 +144,7 @@ Partial Public Class Form1
 
     Sub Schedule_PartA_GEN2_PartnerOrMemberInfo()
 
-        Dim rs As New VallavexTable
+        Dim rs As New JALRIVIATable
         Dim LName, LAdd, LCity, LState, LPin As String
         Dim LPanCode, LArea, lCode As String
 

@@ -40,12 +40,12 @@ Partial Public Class Form1
         Dim BFScheduleHP1 As JObject
         Dim BFPropertyDetails As JArray
         Dim PC As Integer
-        Dim tx As VallavexTable
-        tx = New VallavexTable
+        Dim tx As JALRIVIATable
+        tx = New JALRIVIATable
 
         BFScheduleHP1 = FITR.SelectToken("ScheduleHP")
         If Not BFScheduleHP1 Is Nothing Then
-            BFPropertyDetails = FITR.SelectToken("PropertyDetails")
+            BFPropertyDetails = BFScheduleHP1.SelectToken("PropertyDetails")
 
             If Not BFPropertyDetails Is Nothing Then
 

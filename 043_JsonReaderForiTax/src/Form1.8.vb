@@ -9,7 +9,7 @@ Partial Public Class Form1
     ''' </summary>
     Public Sub XMLSchBP4_ScheduleBP()
         '________________________________________
-        Dim oTable As New VallavexTable
+        Dim oTable As New JALRIVIATable
         Dim Fitra As JObject = FITR.SelectToken("CorpScheduleBP")
         If Not Fitra Is Nothing Then
             ' When CorpScheduleBP is present, BusinessIncOthThanSpec must be too, since every read

@@ -11,7 +11,7 @@ Partial Public Class Form1
     ''' or DeductUndChapVIA is absent, no rows are written.
     ''' </summary>
     Public Sub XMLSection80c()
-        Dim t As New VallavexTable()
+        Dim t As New JALRIVIATable()
         Dim ScheduleVIA As Newtonsoft.Json.Linq.JObject = FITR.SelectToken("ScheduleVIA")
         If ScheduleVIA IsNot Nothing Then
             Dim DeductUndChapVIA As Newtonsoft.Json.Linq.JObject = ScheduleVIA.SelectToken("DeductUndChapVIA")

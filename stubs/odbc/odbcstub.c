@@ -6,7 +6,7 @@
  *   DbFolder being set in odbcinst.ini; server/uid/pwd are ignored, so no address is called.
  * - SQLExecDirect/SQLPrepare: the Jet and T-SQL forms the suite's SQL uses become SQLite's.
  * - sqlite3_extension_init: loaded by the SQLite driver (LoadExt=) into each connection, adds the
- *   Jet/T-SQL functions that SQL calls and a sysobjects view. */
+ *   Jet/T-SQL functions that SQL calls and the sysobjects and MSysObjects views. */
 #define _GNU_SOURCE
 #include <dlfcn.h>
 #include <dirent.h>
@@ -419,5 +419,6 @@ int sqlite3_extension_init(sqlite3 *db, char **err, const sqlite3_api_routines *
     for (size_t i = 0; i < sizeof fs / sizeof *fs; i++)
         sqlite3_create_function(db, fs[i].name, fs[i].n, SQLITE_UTF8 | SQLITE_DETERMINISTIC * (fs[i].f != f_getdate), NULL, fs[i].f, NULL, NULL);
     sqlite3_exec(db, "CREATE TEMP VIEW IF NOT EXISTS sysobjects AS SELECT name, 'U' AS xtype FROM main.sqlite_master WHERE type='table'", NULL, NULL, NULL);
+    sqlite3_exec(db, "CREATE TEMP VIEW IF NOT EXISTS MSysObjects AS SELECT name AS Name, 1 AS Type, 0 AS Flags FROM main.sqlite_master WHERE type='table'", NULL, NULL, NULL);
     return SQLITE_OK;
 }

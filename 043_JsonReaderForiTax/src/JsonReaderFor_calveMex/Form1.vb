@@ -1,11 +1,9 @@
 Imports JsonReaderFor_iTax
 Imports Newtonsoft.Json.Linq
 
-Namespace Global.JsonReaderFor_calveMex
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Dim FITR
     Sub Schedule_TCS()
         Dim GEN As JObject = FITR.SelectToken("ScheduleTCS")
         If GEN IsNot Nothing Then
@@ -128,4 +126,3 @@ Partial Public Class Form1
         End If
     End Sub
 End Class
-End Namespace
