@@ -267,6 +267,6 @@ Partial Public Class CustInfo
     End Sub
 
     Private Sub CombCType_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CombCType.SelectedIndexChanged
-
+        CombCType_Click(sender, e)
     End Sub
 End Class

@@ -207,8 +207,7 @@ Partial Public Class frmZALVERIX1
         Dim fsource As System.IO.FileInfo
         Dim fdest As System.IO.FileInfo
         Dim p As Boolean
-        ' "_dup" and "_Dup" name the same file because Windows paths ignore case.
-        fsource = New System.IO.FileInfo(ClientPath & "_dup")
+        fsource = New System.IO.FileInfo(ClientPath & "_Dup")
         fdest = fsource.CopyTo(ClientPath, True)
         fsource.Delete()
     End Sub
@@ -236,7 +235,7 @@ Partial Public Class frmZALVERIX1
         Dim fsource As System.IO.FileInfo
         Dim fdest As System.IO.FileInfo
         Dim p As Boolean
-        fsource = New System.IO.FileInfo(ClientPath & "_dup")
+        fsource = New System.IO.FileInfo(ClientPath & "_Dup")
         fdest = fsource.CopyTo(ClientPath, True)
         fsource.Delete()
     End Sub
@@ -263,7 +262,7 @@ Partial Public Class frmZALVERIX1
         Dim fsource As System.IO.FileInfo
         Dim fdest As System.IO.FileInfo
         Dim p As Boolean
-        fsource = New System.IO.FileInfo(ClientPath & "_dup")
+        fsource = New System.IO.FileInfo(ClientPath & "_Dup")
         fdest = fsource.CopyTo(ClientPath, True)
         fsource.Delete()
     End Sub
@@ -322,7 +321,7 @@ Partial Public Class frmZALVERIX1
         Dim fsource As System.IO.FileInfo
         Dim fdest As System.IO.FileInfo
         Dim p As Boolean
-        fsource = New System.IO.FileInfo(ClientPath & "_dup")
+        fsource = New System.IO.FileInfo(ClientPath & "_Dup")
         fdest = fsource.CopyTo(ClientPath, True)
         fsource.Delete()
     End Sub

@@ -308,7 +308,7 @@ Partial Public Class frmZALVERIX1
         sw.Close()
 
 
-        Dim phycll As New System.IO.FileInfo(ClientPath & "_dup")
+        Dim phycll As New System.IO.FileInfo(ClientPath & "_Dup")
         Dim phycll1 As System.IO.FileInfo
         ' Replaces the original with the rewritten file, then removes the temporary one.
         phycll1 = phycll.CopyTo(ClientPath, True)

@@ -213,8 +213,7 @@ Partial Public Class frmZALVERIX1
         ' Both streams must be closed before the copy, because they still hold the files open.
         sr.Close()
         sw.Close()
-        ' On Windows the lower-case "_dup" names the same file the writer created.
-        Dim sourceFile As New System.IO.FileInfo(ClientPath + "_dup")
+        Dim sourceFile As New System.IO.FileInfo(ClientPath + "_Dup")
         Dim destinationFile As System.IO.FileInfo
         destinationFile = sourceFile.CopyTo(ClientPath, True)
         sourceFile.Delete()
@@ -268,7 +267,7 @@ Partial Public Class frmZALVERIX1
 
         sr.Close()
         sw.Close()
-        Dim sourceFile As New System.IO.FileInfo(ClientPath + "_dup")
+        Dim sourceFile As New System.IO.FileInfo(ClientPath + "_Dup")
         Dim destinationFile As System.IO.FileInfo
         destinationFile = sourceFile.CopyTo(ClientPath, True)
         sourceFile.Delete()
@@ -302,7 +301,7 @@ Partial Public Class frmZALVERIX1
 
         sr.Close()
         sw.Close()
-        Dim sourceFile As New System.IO.FileInfo(ClientPath + "_dup")
+        Dim sourceFile As New System.IO.FileInfo(ClientPath + "_Dup")
         Dim destinationFile As System.IO.FileInfo
         destinationFile = sourceFile.CopyTo(ClientPath, True)
         sourceFile.Delete()

@@ -12,7 +12,7 @@ Partial Public Class frmZALVERIX1
         Dim fi2 As System.IO.FileInfo
         Dim Line As String
         ' Append mode: if a temp file is left over from an earlier run, the new output goes after
-        ' its old content. On Windows "_Dup" and "_dup" name the same file.
+        ' its old content.
         Dim fs1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
         Dim sw As New System.IO.StreamWriter(fs1)
         Dim sr As System.IO.StreamReader
@@ -34,7 +34,7 @@ Partial Public Class frmZALVERIX1
         End While
         sr.Close()
         sw.Close()
-        fi1 = New System.IO.FileInfo(ClientPath & "_dup")
+        fi1 = New System.IO.FileInfo(ClientPath & "_Dup")
         ' The temp file overwrites the source, then is removed.
         fi2 = fi1.CopyTo(ClientPath, True)
         fi1.Delete()
@@ -65,7 +65,7 @@ Partial Public Class frmZALVERIX1
         End While
         sr.Close()
         sw.Close()
-        fi1 = New System.IO.FileInfo(ClientPath & "_dup")
+        fi1 = New System.IO.FileInfo(ClientPath & "_Dup")
         fi2 = fi1.CopyTo(ClientPath, True)
         fi1.Delete()
     End Sub
@@ -93,7 +93,7 @@ Partial Public Class frmZALVERIX1
         End While
         sr.Close()
         sw.Close()
-        fi1 = New System.IO.FileInfo(ClientPath & "_dup")
+        fi1 = New System.IO.FileInfo(ClientPath & "_Dup")
         fi2 = fi1.CopyTo(ClientPath, True)
         fi1.Delete()
     End Sub
@@ -104,7 +104,7 @@ Partial Public Class frmZALVERIX1
     Private Sub RemoveRows_Xml()
         Dim fi1 As System.IO.FileInfo
         Dim fs As New System.IO.FileStream(ClientPath, IO.FileMode.Open)
-        fi1 = New System.IO.FileInfo(ClientPath & "_dup")
+        fi1 = New System.IO.FileInfo(ClientPath & "_Dup")
         ' CreateNew below fails if the temp file exists, so any leftover is deleted first.
         If fi1.Exists Then : fi1.Delete() : End If
         Dim fs1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.CreateNew)
@@ -148,7 +148,7 @@ L2:     End While
     ''' </summary>
     Private Sub EditXmlFile()
         fs = New System.IO.FileStream(ClientPath, System.IO.FileMode.Open)
-        Dim fi1 As New System.IO.FileInfo(ClientPath & "_dup")
+        Dim fi1 As New System.IO.FileInfo(ClientPath & "_Dup")
         Dim fs1 As System.IO.FileStream
         Dim sr As System.IO.StreamReader
         Dim Line As String

@@ -165,7 +165,7 @@ j1:
         sr.Close()
         sw.Close()
         If flg = True Then
-            Dim f As New IO.FileInfo(ClientPath & "_dup")
+            Dim f As New IO.FileInfo(ClientPath & "_Dup")
             Dim n As IO.FileInfo = f.CopyTo(ClientPath, True)
             f.Delete()
         End If

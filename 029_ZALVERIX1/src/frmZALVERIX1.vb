@@ -347,9 +347,7 @@ Partial Public Class frmZALVERIX1
                 myReader.Close()
 
                 myStream.Close()
-                ' "_dup" and "_Dup" name the same file on the case-insensitive Windows file
-                ' system.
-                Dim fileInfo1 As New FileInfo(ClientPath & "_dup")
+                Dim fileInfo1 As New FileInfo(ClientPath & "_Dup")
                 Dim fi1 = fileInfo1.CopyTo(ClientPath, True)
                 fileInfo1.Delete()
 

@@ -464,6 +464,17 @@ Public Class clsMain
             NRow = tb.NewRow
             NRow("IncomeFromSal") = Val(rsTemp1.Fields("fig_sal").Value & "")
 
+            If Val(Mid(GlYear, 1, 4)) >= 2019 Then
+                NRow("Salary") = 0
+                NRow("grossSalary") = 0
+                NRow("NetSalary") = 0
+                NRow("DeductionUs16ia") = 0
+                NRow("EntertainmentAlw16ii") = 0
+                NRow("ProfessionalTaxUs16iii") = 0
+                NRow("PerquisitesValue") = 0
+                NRow("ProfitsInSalary") = 0
+                NRow("DeductionUs16") = 0
+            End If
             If Val(Mid(GlYear, 1, 4)) >= 2018 Then
                 rsTemp2.Open("Select * from ret_sal where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rsTemp2.RecordCount > 0 Then
@@ -507,17 +518,6 @@ Public Class clsMain
                 End If
                 rsTemp2.Close()
 
-            ElseIf Val(Mid(GlYear, 1, 4)) >= 2019 Then
-
-                NRow("Salary") = 0
-                NRow("grossSalary") = 0
-                NRow("NetSalary") = 0
-                NRow("DeductionUs16ia") = 0
-                NRow("EntertainmentAlw16ii") = 0
-                NRow("ProfessionalTaxUs16iii") = 0
-                NRow("PerquisitesValue") = 0
-                NRow("ProfitsInSalary") = 0
-                NRow("DeductionUs16") = 0
             End If
 
 
@@ -548,10 +548,10 @@ Public Class clsMain
                             If rsTemp2.RecordCount > 0 Then
                                 ' Rent received and local taxes are written only when the property
                                 ' type is not "S".
-                                If NRow("TypeofHP") <> "S" Then
+                                If NRow("TypeofHP") & "" <> "S" Then
                                     NRow("GrossRentReceived") = Val(rsTemp2.Fields("fig_3_h1").Value & "")
                                 End If
-                                If NRow("TypeofHP") <> "S" Then
+                                If NRow("TypeofHP") & "" <> "S" Then
                                     NRow("TaxPaidlocalAuth") = Val(rsTemp2.Fields("fig_5_h1").Value & "")
                                 End If
                                 NRow("AnnualValue") = Val(rsTemp2.Fields("fig_7_h1").Value & "")

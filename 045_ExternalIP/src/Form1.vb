@@ -36,7 +36,7 @@ Public Class Form1
             End If
 
             Dim IniFile As New clsIniFile
-            IniFile.INIFileName = Application.StartupPath & "\update\JALRIVIA.INI"
+            IniFile.INIFileName = Application.StartupPath & "\update\JALRIVIA.ini"
 
             Dim ClientID As String = ""
             Dim ClientP As String = ""
@@ -116,7 +116,7 @@ Public Class Form1
                     Select Case UCase(Rst.Value(I, "OPTI").ToString())
                         Case "CUST_DET"
                             If New System.IO.FileInfo(Application.StartupPath & "\customerinfo.exe").Exists() Then
-                                System.Diagnostics.Process.Start(Application.StartupPath & "\customerinfo.exe")
+                                System.Diagnostics.Process.Start(Application.StartupPath & "/customerinfo.exe")
                             End If
                         Case "ITAX_APP"
                             ShowITAXAPP(Rst.Value(I, "Showtt"))
@@ -158,7 +158,7 @@ Ext1:
 
             Dim fi1 As New System.IO.FileInfo(Application.StartupPath & "\itax_app.mht")
             If fi1.Exists() Then
-                System.Diagnostics.Process.Start(Application.StartupPath & "\itax_app.mht")
+                Try : System.Diagnostics.Process.Start(Application.StartupPath & "\itax_app.mht") : Catch : End Try
             End If
             fi1 = Nothing
         End If
