@@ -8,7 +8,7 @@ Partial Public Class clsMain
     ''' Unknown names return "0". Names are trimmed and upper-cased before matching, and two
     ''' spellings are accepted for West Bengal and Uttarakhand.
     ''' </summary>
-    Private Function GetStateCode(ByVal stName As String) As String
+    Public Function GetStateCode(ByVal stName As String) As String
         Select Case VB.Trim(UCase(stName))
             Case "ANDAMAN AND NICOBAR ISLANDS"
                 Return "01"

@@ -427,9 +427,7 @@ Partial Public Class frmZALVERIX7
                 ' close, and the reader releases ClientPath so it can be overwritten.
                 sReader.Close()
                 sWriter.Close()
-                ' "_dup" and "_Dup" refer to the same file, because Windows file names are not
-                ' case-sensitive.
-                Dim oldFile As New FileInfo(ClientPath & "_dup")
+                Dim oldFile As New FileInfo(ClientPath & "_Dup")
                 Dim newFile As FileInfo
                 ' Overwrite is set to true so that the copy replaces the original return at
                 ' ClientPath. After that, the temporary file is deleted.

@@ -287,10 +287,8 @@ Partial Public Class frmZALVERIX7
 				sWriterDup.Close()
 
 
-
-				' The file names differ only in case, which Windows treats as one file. The copy
-				' over ClientPath and the delete leave no _Dup file behind.
-				Dim filInfo2 As FileInfo = New FileInfo(ClientPath & "_dup")
+				' The copy over ClientPath and the delete leave no _Dup file behind.
+				Dim filInfo2 As FileInfo = New FileInfo(ClientPath & "_Dup")
 				Dim copyInfo As FileInfo
 				copyInfo = filInfo2.CopyTo(ClientPath, True)
 				filInfo2.Delete()

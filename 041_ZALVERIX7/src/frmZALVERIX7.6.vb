@@ -206,8 +206,7 @@ Partial Public Class frmZALVERIX7
 				sw2.WriteLine("Notes: " & Trim(Rs.Fields("Notes").Value & "") & "-->")
 				sr.Close()
 				sw2.Close()
-				' "_dup" and "_Dup" name the same file because Windows file names ignore case.
-				Dim fii As New FileInfo(ClientPath & "_dup")
+				Dim fii As New FileInfo(ClientPath & "_Dup")
 				Dim fi As FileInfo
 				' Overwrite replaces ClientPath with the rebuilt copy before the temporary file is
 				' deleted.
@@ -236,7 +235,7 @@ Partial Public Class frmZALVERIX7
 		Loop
 		sr.Close()
 		sw2.Close()
-		fii = New FileInfo(ClientPath & "_dup")
+		fii = New FileInfo(ClientPath & "_Dup")
 		fi = fii.CopyTo(ClientPath, True)
 		fii.Delete()
 	End Sub
@@ -285,7 +284,7 @@ Partial Public Class frmZALVERIX7
 		Loop
 		sr.Close()
 		sw2.Close()
-		fii = New FileInfo(ClientPath & "_dup")
+		fii = New FileInfo(ClientPath & "_Dup")
 		fi = fii.CopyTo(ClientPath, True)
 		fii.Delete()
 	End Sub
@@ -346,7 +345,7 @@ ReadNext:
 		Loop
 		sr.Close()
 		sw2.Close()
-		fii = New FileInfo(ClientPath & "_dup")
+		fii = New FileInfo(ClientPath & "_Dup")
 		fi = fii.CopyTo(ClientPath, True)
 		fii.Delete()
 	End Sub
@@ -398,7 +397,7 @@ ReadNext:
 		Loop
 		sr.Close()
 		sw2.Close()
-		fii = New FileInfo(ClientPath & "_dup")
+		fii = New FileInfo(ClientPath & "_Dup")
 		fi = fii.CopyTo(ClientPath, True)
 		fii.Delete()
 	End Sub

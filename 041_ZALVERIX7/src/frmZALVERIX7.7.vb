@@ -10,7 +10,7 @@ Partial Public Class frmZALVERIX7
 
   Private Sub RemoveRows_Xml()
     Dim fs As New System.IO.FileStream(ClientPath, IO.FileMode.Open)
-    Dim filedel As New System.IO.FileInfo(ClientPath & "_dup")
+    Dim filedel As New System.IO.FileInfo(ClientPath & "_Dup")
     If filedel.Exists Then
       filedel.Delete() ' Ensure that the target does not exist.
     End If
@@ -59,7 +59,6 @@ Partial Public Class frmZALVERIX7
     ' copied over it.
     fp.Close()
     sw.Close()
-    ' "_dup" and "_Dup" name the same file because Windows paths ignore case.
     Dim newFile2 As FileInfo = filedel.CopyTo(ClientPath, True)
     filedel.Delete()
 
@@ -68,7 +67,7 @@ Partial Public Class frmZALVERIX7
   Private Sub EditXmlFile()
     fs = New FileStream(ClientPath, FileMode.Open)
 
-    Dim filedel As New System.IO.FileInfo(ClientPath & "_dup")
+    Dim filedel As New System.IO.FileInfo(ClientPath & "_Dup")
     Dim fc As FileStream
     If filedel.Exists Then
       filedel.Delete() ' Ensure that the target does not exist.
@@ -156,7 +155,7 @@ Line4:
 
     ' Only a call with flg True replaces the original with the working file.
     If flg = True Then
-      Dim newFile As New System.IO.FileInfo(ClientPath & "_dup")
+      Dim newFile As New System.IO.FileInfo(ClientPath & "_Dup")
       Dim newFile2 As System.IO.FileInfo
       newFile2 = newFile.CopyTo(ClientPath, True)
 

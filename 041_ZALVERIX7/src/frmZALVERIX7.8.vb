@@ -185,7 +185,7 @@ Partial Public Class frmZALVERIX7
         ' The accumulated file overwrites the original, so every wanted section must already have
         ' been appended by this call.
         If flg Then
-            Dim fi As System.IO.FileInfo = New System.IO.FileInfo(ClientPath & "_dup")
+            Dim fi As System.IO.FileInfo = New System.IO.FileInfo(ClientPath & "_Dup")
             Dim fs2 As System.IO.FileInfo = fi.CopyTo(ClientPath, True)
             fi.Delete()
         End If

@@ -213,6 +213,7 @@ Partial Public Class frmZALVERIX7
             Exit Sub
         End If
 
+        ClientPath = Trim(txtXML.Text) : GetDatabasePath() : GetGlDrive() : GetGlCode()
         Me.Cursor = Cursors.WaitCursor
         LoadData()
         TempFile = ClientPath

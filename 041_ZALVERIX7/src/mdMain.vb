@@ -49,6 +49,8 @@ Module mdMain
     '***************************************************
 
     Public GLRetType As String = ""
+    Public GLSEC As String = "" ' joined from 042 (ComputeZALVERIX_2014-2015.vb:348/351), used by its JSON writer
+    Public GLName As String = ""
     Public GLTI2018 As Double = 0
     Public GLSec12 As Boolean = False
     Public GLPGBP As Boolean = False

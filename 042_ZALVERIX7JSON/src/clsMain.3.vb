@@ -262,9 +262,6 @@ Partial Public Class clsMain
             End If
             FRDeclaration("Verification_Id") = Val("13")
             FDeclaration.Rows.Add(FRDeclaration)
-            ' GLPAN is set here, blank when ver_pan is empty; when there is no ret_1 row it keeps
-            ' its previous value.
-            GLPAN = Left(Rs.Fields("ver_pan").Value & "", 25)
         End If
         Rs.Close()
         Rs = Nothing

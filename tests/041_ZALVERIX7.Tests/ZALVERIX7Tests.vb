@@ -1,0 +1,151 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Threading
+Imports System.Xml.Linq
+Imports Xunit
+
+' ZALVERIX7.exe (ITR-7 generator) on the sample MDATempN.mdb (clients Z7T2018-19, Z7T2019-20, Z7T2021-22):
+' the form is worked with xdotool as a user would (Browse, Save As, Generate, the upload dialog Form2).
+' The JSON writer has no way in from the form, so its test calls the program's own driver.
+Public Class ZALVERIX7Tests
+    Private Shared Function Xdo(ParamArray a() As String) As String
+        Dim psi As New ProcessStartInfo("xdotool", String.Join(" ", a)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p = Process.Start(psi)
+            Dim o = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return o.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).FirstOrDefault()
+        End Using
+    End Function
+
+    Private Shared Function Win(title As String) As String
+        For i = 1 To 120
+            Dim w = Xdo("search", "--name", "'^" & title & "$'")
+            If w IsNot Nothing Then Thread.Sleep(1000) : Return w
+            Thread.Sleep(500)
+        Next
+        Throw New TimeoutException(title)
+    End Function
+
+    ' Clicks the control whose window has this text (the form is scaled to the font, so no fixed offsets).
+    Private Shared Sub Press(text As String)
+        Xdo("mousemove", "--window", Win(text), "5", "5", "click", "1")
+    End Sub
+
+    ' Runs the program for the client code, Browse (a typed path or the proposed one), Generate, then in
+    ' Form2 clicks No, or Yes and the given button (With DSC / Without DSC). Returns the exit code.
+    Private Shared Function Generate(code As String, typed As String, Optional xmlDir As String = "", Optional upload As String = "") As Integer
+        Dim dir = NewFolder()
+        File.WriteAllText(Path.Combine(dir, "itax.net"), code & vbCrLf)
+        File.WriteAllText(Path.Combine(Install, "Drive.txt"), dir & vbCrLf)
+        ' Settings.ini is shared: only [DBTYPE] XML is set, the other keys stay.
+        Dim ini = Path.Combine(Install, "Settings.ini")
+        Dim lines = File.ReadAllLines(ini).Where(Function(l) Not l.StartsWith("XML=")).ToList()
+        If Not lines.Contains("[DBTYPE]") Then lines.Add("[DBTYPE]")
+        lines.Insert(lines.IndexOf("[DBTYPE]") + 1, "XML=" & xmlDir)
+        File.WriteAllLines(ini, lines)
+        Dim run = Tasks.Task.Run(Function() RunProgram("ZALVERIX7.exe", 120))
+        Win("ZALVERIX-7")
+        Press("Browse")
+        Dim d = Win("Save As")
+        If typed <> "" Then Xdo("type", "--window", d, typed)
+        Xdo("key", "--window", d, "Return")
+        Thread.Sleep(1000)
+        Press("Generate")
+        Win("JALRIVIA iTAX eReturn Confirmation")
+        If upload = "" Then
+            Press("No")
+        Else
+            Press("Yes")
+            Press(upload)
+        End If
+        Return run.Result
+    End Function
+
+    Private Shared Function Table1(code As String) As String
+        Dim psi As New ProcessStartInfo("sqlite3", Path.Combine(Install, "Data", "MDATempN.mdb") & " ""select filename from Table1 where code = '" & code & "'""") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p = Process.Start(psi)
+            Return p.StandardOutput.ReadToEnd().Trim()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub BrowseMakesTheClientFolderUnderTheXmlFolderAndProposesThePanFile()
+        Dim xmlDir = NewFolder()
+        Assert.Equal(0, Generate("Z7T2018-19", "", xmlDir))
+        Assert.True(File.Exists(Path.Combine(xmlDir, "2018-19", "AAATZ7001A_ZALVERIX7.xml")))
+    End Sub
+
+    <Theory>
+    <InlineData("Z7T2018-19", "AAATZ7001A")>
+    <InlineData("Z7T2019-20", "AAATZ7002B")>
+    Public Sub GeneratesTheXmlReturnWithDigestAndOneTable1Row(code As String, pan As String)
+        Dim xml = Path.Combine(NewFolder(), "r.xml")
+        Assert.Equal(0, Generate(code, xml))
+        Dim text = File.ReadAllText(xml)
+        Assert.StartsWith("<ITRETURN:ZALVERIX ", text.Split({vbLf}, StringSplitOptions.None)(1))
+        Dim x = XDocument.Parse(text)
+        Dim cm As XNamespace = "http://incometaxindiaefiling.gov.in/Corpmaster"
+        Assert.Equal("ZALVERIX7", x.Root.Elements().Single().Name.LocalName)
+        Assert.Equal(pan, x.Descendants(cm + "PAN").First().Value)
+        Dim digest = x.Descendants(cm + "Digest").Single().Value
+        Assert.NotEqual("-", digest)
+        Assert.NotEqual("", digest)
+        Assert.False(File.Exists(xml & "_Dup"))
+        Assert.Equal(xml, Table1(code))
+    End Sub
+
+    <Fact>
+    Public Sub WritesTheJsonReturnThatParses()
+        Environment.SetEnvironmentVariable("ODBCSYSINI", Install)
+        ' The globals LoadData sets before a return is written (mdMain is Friend, so through reflection).
+        Dim md = GetType(ZALVERIX_7.Zalverix7Form).Assembly.GetType("ZALVERIX_7.mdMain")
+        md.GetField("Glcode").SetValue(Nothing, "Z7T2021-22")
+        md.GetField("GlYear").SetValue(Nothing, "2021-22")
+        Dim con = CType(md.GetField("con").GetValue(Nothing), ADODB.Connection)
+        con.Open("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & Path.Combine(Install, "Data", "MDATempN.mdb") & ";")
+        Dim json = Path.Combine(NewFolder(), "r.json")
+        Call New ZALVERIX_7.Zalverix7Form().CreateForm7JSON(json)
+        con.Close()
+        Using r = Runtime.Serialization.Json.JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(json), Xml.XmlDictionaryReaderQuotas.Max)
+            Dim x = XElement.Load(r)
+            Dim z = x.Element("ZALVERIX").Element("ZALVERIX7")
+            Assert.Equal("AAATZ7003C", z.Element("PartA_GEN1").Element("OrgFirmInfo").Element("PAN").Value)
+            Assert.Equal("139-4A", z.Element("PartA_GEN1").Element("FilingStatus").Element("ReturnFileSec").Element("ReturnFurnishedSec").Value)
+            Assert.Equal("50000", z.Element("PartB_TI").Element("VoluntaryContributions").Element("TotIncFromVC").Value)
+        End Using
+    End Sub
+
+    ' Yes, then With DSC (Y) or Without DSC (N): pjtonline1.exe is started with the login of the assessee.
+    ' Form2 shows the two buttons only after its Activated event, which Mono raises through a window
+    ' manager; the bare Xvfb display has none.
+    <Theory(Skip:="needs a window manager on the X display (Form2.Activated)")>
+    <InlineData("With DSC", "Y")>
+    <InlineData("Without DSC", "N")>
+    Public Sub UploadStartsTheUploaderWithTheAssesseeLogin(button As String, dsc As String)
+        Dim xml = Path.Combine(NewFolder(), "r.xml")
+        Dim before = Uploaders()
+        Assert.Equal(0, Generate("Z7T2018-19", xml, "", button))
+        Dim args As String = Nothing
+        For i = 1 To 20
+            args = Uploaders().Except(before).Select(Function(p) File.ReadAllText("/proc/" & p & "/cmdline").Replace(vbNullChar, " ")).FirstOrDefault()
+            If args IsNot Nothing Then Exit For
+            Thread.Sleep(500)
+        Next
+        For Each p In Uploaders().Except(before)
+            Process.GetProcessById(p).Kill()
+        Next
+        Assert.Contains("ItaxMainLogin.aspx?U=AAATZ7001A#P=SevaHAXH1ampercent2#D=01/04/1990#AY=2018#", args)
+        Assert.Contains("#FType=ZALVERIX-7#Audit_44AB=N#DSC=" & dsc & "#", args)
+    End Sub
+
+    Private Shared Function Uploaders() As List(Of Integer)
+        Return Directory.GetDirectories("/proc").Select(Function(d) Path.GetFileName(d)).Where(Function(n) n.All(AddressOf Char.IsDigit)).
+            Where(Function(n)
+                      Try
+                          Return File.ReadAllText("/proc/" & n & "/cmdline").Contains("pjtonline1.exe")
+                      Catch
+                          Return False
+                      End Try
+                  End Function).Select(Function(n) CInt(n)).ToList()
+    End Function
+End Class
