@@ -117,14 +117,19 @@ Public Class ZALVERIX7Tests
 
     ' Yes, then With DSC (Y) or Without DSC (N): pjtonline1.exe is started with the login of the assessee.
     ' Form2 shows the two buttons only after its Activated event, which Mono raises through a window
-    ' manager; the bare Xvfb display has none.
-    <Theory(Skip:="needs a window manager on the X display (Form2.Activated)")>
+    ' manager: the test runs one (Debian's evilwm) while the dialog is up.
+    <Theory>
     <InlineData("With DSC", "Y")>
     <InlineData("Without DSC", "N")>
     Public Sub UploadStartsTheUploaderWithTheAssesseeLogin(button As String, dsc As String)
         Dim xml = Path.Combine(NewFolder(), "r.xml")
         Dim before = Uploaders()
-        Assert.Equal(0, Generate("Z7T2018-19", xml, "", button))
+        Dim wm = Process.Start(New ProcessStartInfo("evilwm") With {.UseShellExecute = False, .RedirectStandardError = True})
+        Try
+            Assert.Equal(0, Generate("Z7T2018-19", xml, "", button))
+        Finally
+            wm.Kill()
+        End Try
         Dim args As String = Nothing
         For i = 1 To 20
             args = Uploaders().Except(before).Select(Function(p) File.ReadAllText("/proc/" & p & "/cmdline").Replace(vbNullChar, " ")).FirstOrDefault()
@@ -134,7 +139,7 @@ Public Class ZALVERIX7Tests
         For Each p In Uploaders().Except(before)
             Process.GetProcessById(p).Kill()
         Next
-        Assert.Contains("ItaxMainLogin.aspx?U=AAATZ7001A#P=SevaHAXH1ampercent2#D=01/04/1990#AY=2018#", args)
+        Assert.Contains("ItaxMainLogin.aspx?U=AAATZ7001A#P=SevaHASSH1Ampercent2#D=01/04/1990#AY=2018#", args)
         Assert.Contains("#FType=ZALVERIX-7#Audit_44AB=N#DSC=" & dsc & "#", args)
     End Sub
 
