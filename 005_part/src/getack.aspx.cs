@@ -134,7 +134,7 @@ public partial class getack : System.Web.UI.Page
                 }
 
                 System.IO.MemoryStream ms = new System.IO.MemoryStream();
-                ms.Write(myData, 0, offset);
+                ms.Write(myData, 0, offset); stResponse.CopyTo(ms);
                 stResponse.Close();
                 byte[] b = ms.ToArray();
                 ms.Close();

@@ -124,7 +124,7 @@ public class get26as : System.Web.UI.Page, System.Web.SessionState.IRequiresSess
                     BufferSize -= i;
                 }
                 MemoryStream stmMemory = new MemoryStream();
-                stmMemory.Write(buffer, 0, read);
+                stmMemory.Write(buffer, 0, read); ResStream.CopyTo(stmMemory);
                 ResStream.Close();
                 byte[] someBytes = stmMemory.ToArray();
                 stmMemory.Close();
@@ -140,7 +140,7 @@ public class get26as : System.Web.UI.Page, System.Web.SessionState.IRequiresSess
                     Directory.CreateDirectory(sPath);
                 }
                 string sFilename = sPath + @"//" + sZipName;
-                FileStream sFilDest = new FileStream(sFilename, FileMode.OpenOrCreate, FileAccess.Write);
+                FileStream sFilDest = new FileStream(sFilename, FileMode.Create, FileAccess.Write);
                 sFilDest.Write(someBytes, 0, someBytes.Length);
                 sFilDest.Close();
                 string sFilename2 = ObjM.UnZipFiles(sFilename, sPath, sDOB.Trim().Replace("/", ""), true);

@@ -302,6 +302,9 @@ public partial class itax_eFiling : System.Web.UI.Page
                 
 
                 ID = ObjM.GETUPLOADCode(sOutput);
+                var tmpStr = hdnPan.Value.Trim() + "#" + hdnAY.Value.Trim() + "#" + ID + "#" + sUrl.Trim();
+                Session["Cc"] = C;
+                Session["ZALVERIX_Inputs"] = tmpStr;
 
                 if (hdn_EvcOption.Value == "DSC")
                 {
@@ -317,9 +320,6 @@ public partial class itax_eFiling : System.Web.UI.Page
                 }
                 else
                 {
-                    var tmpStr = hdnPan.Value.Trim() + "#" + hdnAY.Value.Trim() + "#" + ID + "#" + sUrl.Trim();
-                    Session["Cc"] = C;
-                    Session["ZALVERIX_Inputs"] = tmpStr;
 
                     sOutput = "<h3 class=\"bold\">Your Return has been uploaded <span class=\"f-green\">successfully !</span></h3><p class=\"color-s\">Now you have to e-Verify the return or send ZALVERIX-V to Bangalore CPC</p><div id='spAck'><br/>Getting Acknowledgement Number<br/><br/><img src=\"IMG/lg1.gif\" class=\"center-block img-responsive\" /></div>";
 

@@ -247,8 +247,8 @@ public partial class ITRVRcpt : System.Web.UI.Page
                 startPosition += readSize;
                 size -= readSize;
             }
-            FileStream fstrm = new FileStream(strFilePath, FileMode.OpenOrCreate, FileAccess.Write);
-            fstrm.Write(buf, 0, startPosition);
+            FileStream fstrm = new FileStream(strFilePath, FileMode.Create, FileAccess.Write);
+            fstrm.Write(buf, 0, startPosition); responseStream.CopyTo(fstrm);
             responseStream.Close();
             fstrm.Close();
 

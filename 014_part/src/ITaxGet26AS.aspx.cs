@@ -253,6 +253,7 @@ public partial class ITaxGet26AS : System.Web.UI.Page
 
 
                     string strDirPath = aTPath.Trim();
+                    Directory.CreateDirectory(strDirPath);
                     string strFilePath = strDirPath + aFileNameZip.Trim();
 
                     Stream responseStream = response.GetResponseStream();
@@ -269,8 +270,8 @@ public partial class ITaxGet26AS : System.Web.UI.Page
                         startPosition += readSize;
                         size -= readSize;
                     }
-                    FileStream fstrm = new FileStream(strFilePath, FileMode.OpenOrCreate, FileAccess.Write);
-                    fstrm.Write(buf, 0, startPosition);
+                    FileStream fstrm = new FileStream(strFilePath, FileMode.Create, FileAccess.Write);
+                    fstrm.Write(buf, 0, startPosition); responseStream.CopyTo(fstrm);
                     responseStream.Close();
                     fstrm.Close();
 
@@ -294,8 +295,9 @@ public partial class ITaxGet26AS : System.Web.UI.Page
                     ShowOutput("<center><b><span class=\"clsBlue\">" + "Your 26AS File Path -->> " + aFileNameTxt.Trim() + "</span></b><br /><br /><input type=\"button\" value=\"Close\" onClick=\"window.close();\" /></center>");
                     
                 }
-
+                else throw new Exception();
             }
+            else throw new Exception();
         }
         catch (Exception ex)
         {

@@ -91,6 +91,19 @@ Namespace Microsoft.VisualStudio.WebHost
             Return If(i < 0, "", c.Request.RawUrl.Substring(i + 1))
         End Function
 
+        ' The whole path is the page: no path info, so files in sub-folders (IMG/…) are found.
+        Public Overrides Function GetUriPath() As String
+            Return Uri.UnescapeDataString(c.Request.RawUrl.Split("?"c)(0))
+        End Function
+        Public Overrides Function GetFilePath() As String
+            Return GetUriPath()
+        End Function
+        Public Overrides Function GetPathInfo() As String
+            Return ""
+        End Function
+        Public Overrides Function GetFilePathTranslated() As String
+            Return Path.Combine(GetAppPathTranslated(), GetUriPath().Substring(Math.Min(GetUriPath().Length, GetAppPath().TrimEnd("/"c).Length + 1)))
+        End Function
         Public Overrides Function GetHttpVerbName() As String
             Return c.Request.HttpMethod
         End Function

@@ -1,0 +1,7 @@
+// Controls of getack.aspx (eReturn/Online), as the designer declares them for the page's markup.
+public partial class getack
+{
+    protected global::System.Web.UI.HtmlControls.HtmlGenericControl spnInfo;
+    protected global::System.Web.UI.HtmlControls.HtmlGenericControl dvResult;
+    protected global::System.Web.UI.WebControls.Button btnLoad;
+}
