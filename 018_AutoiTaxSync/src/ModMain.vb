@@ -666,7 +666,7 @@ ErrNew:
                     cmd.ExecuteNonQuery()
 
 
-                    Tsql = "Update Misc_Items Set SYN=1 where  type='" & ds.Tables("b1b").Rows(J).Item("Type") & "' and  date1='" & ds.Tables("b1b").Rows(J).Item("Date1") & "' and name1='" & ds.Tables("b1b").Rows(J).Item("name1") & "'  and name2='" & ds.Tables("b1b").Rows(J).Item("name2") & "'  and name3='" & ds.Tables("b1b").Rows(J).Item("name3") & "'"
+                    Tsql = "Update Misc_Items Set SYN=1 where  type='" & ds.Tables("b1b").Rows(J).Item("Type") & "' and  date1='" & TempDDD(ds.Tables("b1b").Rows(J).Item("Date1")) & "' and name1='" & ds.Tables("b1b").Rows(J).Item("name1") & "'  and name2='" & ds.Tables("b1b").Rows(J).Item("name2") & "'  and name3='" & ds.Tables("b1b").Rows(J).Item("name3") & "'"
                     cmd.Connection = dBalance
                     cmd.CommandText = Tsql
                     cmd.ExecuteNonQuery()
@@ -715,7 +715,7 @@ ErrNew:
         daOld.Fill(ds.Tables("b"))
         If ds.Tables("b").Rows.Count > 0 Then
             For J = 0 To ds.Tables("b").Rows.Count - 1
-                Tsql = "Insert into Misc_Items (Code,Type,Name1,Name2,Name3,Name4) VALUES ('" & ds.Tables("b").Rows(J).Item("CustCode") & "','REQU','" & ds.Tables("b").Rows(J).Item("Return") & "','" & ds.Tables("b").Rows(J).Item("ID") & "','" & ds.Tables("b").Rows(J).Item("CustName") & "')"
+                Tsql = "Insert into Misc_Items (Code,Type,Name1,Name2,Name3) VALUES ('" & ds.Tables("b").Rows(J).Item("CustCode") & "','REQU','" & ds.Tables("b").Rows(J).Item("Return") & "','" & ds.Tables("b").Rows(J).Item("ID") & "','" & ds.Tables("b").Rows(J).Item("CustName") & "')"
                 cmd.Connection = dBalance
                 cmd.CommandText = Tsql
                 cmd.ExecuteNonQuery()

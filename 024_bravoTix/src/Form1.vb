@@ -4,7 +4,7 @@ Imports Newtonsoft.Json.Linq
 Imports System.Data.OleDb
 Public Class Form1
     Public JSONSs As JsonSerializerSettings
-    Dim conn As New OleDb.OleDbConnection
+    Dim conn As New Odbc.OdbcConnection
     ''' <summary>
     ''' One command object serves CreatTables and the import. Its Connection must be set to an open
     ''' CnnTemp before CreatTables runs, because every statement there goes through Cmd1.
@@ -181,16 +181,16 @@ Public Class Form1
         Dim Dt As New DataTable
         Dim ConnStr As String
         Try
-            ' Jet 4.0 is tried first, with ACE 12.0 as the fallback when Jet cannot open the file.
-            ' If the ACE Open also fails, the exception leaves this function before any table is
+            ' Jet 4.0 is tried first, with the Access ODBC driver as the fallback when Jet cannot open the file.
+            ' If the fallback Open also fails, the exception leaves this function before any table is
             ' created or cleared.
-            ConnStr = "Provider=Microsoft.jet.oledb.4.0;Data Source=" & Application.StartupPath & "\data\TempXML.mdb"
+            ConnStr = "Provider=Microsoft.jet.oledb.4.0;Data Source=" & Application.StartupPath & "\Data\TempXML.mdb"
             conn.ConnectionString = ConnStr
             conn.Open()
 
         Catch ex As Exception
 
-            ConnStr = "Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & Application.StartupPath & "\data\TempXML.mdb"
+            ConnStr = "Driver={Microsoft Access Driver (*.mdb)};DBQ=" & Application.StartupPath & "\Data\TempXML.mdb"
             conn.ConnectionString = ConnStr
             conn.Open()
 
@@ -372,7 +372,7 @@ Public Class Form1
                                     Particulars = ourList(Idx).SelectToken("Particulars")
                                     Amount = ourList(Idx).SelectToken("Amount")
                                     OtherAmount = ourList(Idx).SelectToken("OtherAmount")
-                                    Cmd1.CommandText = "Insert Into Form3cdInadm (ParticularType,Particulars,Amount,OtherAmount) values ('" & SqlText(ParticularType) & "','" & SqlText(Particulars) & "','" & SqlText(Amount) & "','" & SqlText(OtherAmount) & " ')"
+                                    Cmd1.CommandText = "Insert Into Form3cdInadm (ParticularType,Particulars,Amount,OtherAmount) values ('" & SqlText(ParticularType) & "','" & SqlText(Particulars) & "','" & SqlText(Amount) & "','" & SqlText(OtherAmount) & "')"
                                     Cmd1.ExecuteNonQuery()
                                 Next
                             End If
@@ -615,7 +615,7 @@ Public Class Form1
                                     ' or before its due date is skipped. A date CDate cannot parse
                                     ' throws and ends the import with that message.
                                     If CDate(ourList(Idx).SelectToken("DueDate")) < CDate(ourList(Idx).SelectToken("ActualDate")) Then
-                                        Cmd1.CommandText = "Insert Into Form3cdEmpPfSuperann (NatureOfFund,Amount,DueDate,ActualAmount,ActualDate) values ('" & SqlText(NatureOfFundCA) & "','" & SqlText(ActAmountCA) & "','" & SqlText(DueDateCA) & "','" & SqlText(AmountCA) & "','" & SqlText(ActDateCA) & "')"
+                                        Cmd1.CommandText = "Insert Into Form3cdEmpPfSuperann (NatureOfFund,Amount,DueDate,ActualAmount,ActualDate) values ('" & SqlText(NatureOfFundCA) & "','" & SqlText(AmountCA) & "','" & SqlText(DueDateCA) & "','" & SqlText(ActAmountCA) & "','" & SqlText(ActDateCA) & "')"
 
                                         Cmd1.ExecuteNonQuery()
                                     End If
@@ -784,7 +784,7 @@ GG1:
 
     End Function
     ''' <summary>
-    ''' Builds eight columns and hides all but column 1 by giving them zero width. Column 1 takes
+    ''' Builds eight columns and hides all but column 1 by giving them the least width (5). Column 1 takes
     ''' the rest of the grid less 5 pixels, so text wraps within the visible width.
     ''' </summary>
     Public Sub Fill_DGV1()
@@ -800,14 +800,14 @@ GG1:
         DGV1.Columns.Add("Field7", "Field7")
         DGV1.ColumnHeadersDefaultCellStyle.BackColor = Color.LightSkyBlue
 
-        ' Zero width keeps these columns out of view while the grid keeps eight columns.
-        DGV1.Columns(0).Width = 0
-        DGV1.Columns(2).Width = 0
-        DGV1.Columns(3).Width = 0
-        DGV1.Columns(4).Width = 0
-        DGV1.Columns(5).Width = 0
-        DGV1.Columns(6).Width = 0
-        DGV1.Columns(7).Width = 0
+        ' The least width a column takes (5) keeps these columns out of view while the grid keeps eight columns.
+        DGV1.Columns(0).Width = 5
+        DGV1.Columns(2).Width = 5
+        DGV1.Columns(3).Width = 5
+        DGV1.Columns(4).Width = 5
+        DGV1.Columns(5).Width = 5
+        DGV1.Columns(6).Width = 5
+        DGV1.Columns(7).Width = 5
         DGV1.Columns(1).Width = DGV1.Width - DGV1.Columns(0).Width - DGV1.Columns(2).Width - _
                 DGV1.Columns(3).Width - DGV1.Columns(4).Width - _
                 DGV1.Columns(5).Width - DGV1.Columns(6).Width - DGV1.Columns(7).Width - 5
@@ -836,7 +836,7 @@ GG1:
             Dim Obj As New ClsDBA
             Obj.MDB_Connection()
         Catch ex As Exception
-            CnnTemp.ConnectionString = "DBQ=" & Application.StartupPath & "\data\TempXML.mdb;" & _
+            CnnTemp.ConnectionString = "DBQ=" & Application.StartupPath & "\Data\TempXML.mdb;" & _
                               "DefaultDir=" & Application.StartupPath & ";" & _
                               "Driver={Microsoft Access Driver (*.mdb, *.accdb)};" & _
                               "DriverId=25;" & _
@@ -858,7 +858,7 @@ GG1:
             TxtPath.Text = My.Application.CommandLineArgs(0)
             TempFileNm = (My.Application.CommandLineArgs(1))
             Me.Visible = False
-            Fill_DGV1()
+            Form3CDReadiJsonDetail(TxtPath.Text)
             End
         Else
             TempFileNm = "Test"

@@ -8,7 +8,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
     Public Sub MDAXlsImport_DayBook_New()
         Dim PartyGstin As String
         Dim m_id As Double, ObjRs As OdbcDataReader, OwNer As Object, PaRty As String, lsql As String
-        Dim i As Integer, j As Integer, mDate As Object, vRs As VallavexTable, rsVno As VallavexTable
+        Dim i As Integer, j As Integer, mDate As Object, vRs As JALRIVIATable, rsVno As JALRIVIATable
         Dim excel As Object = CreateObject("Excel.Application")
         excel.Workbooks.Open(TxtPath1.Text)
         Dim wb As Object = excel.ActiveWorkbook
@@ -19,7 +19,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         Dim NaRR As String, descrip As String, V_type As String, vNo As String, col2 As String, col5 As String
         Dim lamnt As Double, Vn As Double
 
-        vRs = New VallavexTable
+        vRs = New JALRIVIATable
         vRs.OpenTable("SELECT top 1 * FROM TRVCHR WHERE rtrim(code) = '" & Trim(GlCode) & "'", CnnSQL)
         If vRs.Rows.Count > 0 Then
             If MsgBox("Do you want to clear Daybook first.", vbQuestion + vbYesNo, GLMDATitle & " - Question") = vbYes Then
@@ -33,7 +33,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         Loop
         ObjRs.Close() : ObjRs = Nothing
         Vn = 0
-        rsVno = New VallavexTable
+        rsVno = New JALRIVIATable
         rsVno.OpenTable("SELECT isnull(max(vno)+1,1) as vno FROM TRVCHR WHERE rtrim(code) = '" & Trim(GlCode) & "' ", CnnSQL)
         If rsVno.Rows.Count > 0 Then
             Vn = Val(rsVno.Value(0, "vno") & "")

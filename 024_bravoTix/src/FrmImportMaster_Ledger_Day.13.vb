@@ -9,7 +9,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
     Private Sub CmdOk_Click(sender As Object, e As System.EventArgs) Handles CmdOk.Click
         Dim chk As Boolean
-        Dim RsTrvchr As New VallavexTable, RsTrvchrName As New VallavexTable
+        Dim RsTrvchr As New JALRIVIATable, RsTrvchrName As New JALRIVIATable
         If FImpTy = "MDATATXT" Then
             If TxtPath1.Text = "" Then
                 MsgBox("Please Select MDA Tally Txt File...")
@@ -308,7 +308,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
                 chk = True
             End If
 
-            Dim Rs As New VallavexTable
+            Dim Rs As New JALRIVIATable
             If chk = True Then
                 ExecuteSQL("Delete from ProcessTable Where Proc_Comp='" & GlCode & "'", CnnSQL)
                 ExecuteSQL("Delete from Maacct22 Where Code='" & GlCode & "'", CnnSQL)

@@ -3,7 +3,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
     Inherits System.Windows.Forms.Form
 
     Private Sub ProcessDaybook(ByVal rPath As String)
-        Dim objra As New VallavexTable
+        Dim objra As New JALRIVIATable
         objra.OpenTable("SELECT top 1 * FROM TRVCHR WHERE rtrim(code) = '" & Trim(GlCode) & "'", CnnSQL)
         If (objra.Rows.Count > 0) Then
             If (MsgBox("Do you want to clear Daybook first.", MsgBoxStyle.YesNo + MsgBoxStyle.Question, GLMDATitle & " - Question")) = MsgBoxResult.Yes Then
@@ -16,7 +16,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
     End Sub
 
     Function GetAccID(ByVal Na As String) As String
-        Dim objra As New VallavexTable
+        Dim objra As New JALRIVIATable
         GetAccID = ""
         objra.OpenTable("Select *from MAACCT Where Name='" & Replace(Na & "", "'", "''") & "' and code = '" & Trim(GlCode) & "'", CnnSQL)
         If objra.Rows.Count > 0 Then
@@ -122,7 +122,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         Dim AmtMethod As Short
         Dim id As Double, DbO As Double, CRO As Double, tICount As Integer
         Dim lDr As OdbcDataReader
-        Dim objRa As VallavexTable
+        Dim objRa As JALRIVIATable
 
         lSet.ReadXml(rPath)
         lT = lSet.Tables("DSPACCNAME")
@@ -148,7 +148,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         PB3.Maximum = lT.Rows.Count
         PB3.Step = 1
         PB3.Visible = True
-        objRa = New VallavexTable
+        objRa = New JALRIVIATable
         For lEsi = 0 To lT.Rows.Count - 1
             Try
                 CRO = Val(llT.Rows(lEsi)("DSPOPDRAMTA"))
@@ -171,9 +171,9 @@ Partial Public Class FrmImportMaster_Ledger_Day
                 Ustr = Ustr & "Update MAACCT Set Amount=" & (lCrOp * (-1)) & " where code='" & GlCode & "' and Name='" & Replace(Replace(Trim(Lstr), "'", ""), "|", "\") & "'" & vbCrLf
             End If
             If Lstr = "Opening Stock" Then
-                Dim rHD As VallavexTable
+                Dim rHD As JALRIVIATable
 
-                rHD = New VallavexTable
+                rHD = New JALRIVIATable
                 rHD.OpenTable("Select * from Maacct Where Code='" & GlCode & "' and Name='" & Lstr & "'", CnnSQL)
                 If (rHD.Rows.Count = 0) Then
                     objRa.OpenTable("Select isnull(max(M_id)+1,1) as [Mx] from Maacct Where Code='" & GlCode & "'", CnnSQL)

@@ -18,7 +18,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         Dim strSql As String
         Dim blnFlag As Boolean
         Dim pos, LenV, fPos, lPos As Object
-        Dim OpenTblSQL As VallavexTable
+        Dim OpenTblSQL As JALRIVIATable
 
         Dim i As Integer
         Dim PrvDet As String
@@ -29,9 +29,9 @@ Partial Public Class FrmImportMaster_Ledger_Day
         ExecuteSQL("DELETE from MAACCT2 where code='" & GlCode & "'")
 
         'Declare a varible for SQL
-        Dim OpenTbl As VallavexTable
+        Dim OpenTbl As JALRIVIATable
 
-        OpenTbl = New VallavexTable
+        OpenTbl = New JALRIVIATable
         OpenTbl.OpenTable("SELECT isnull(max(pos)+1,1) as mID FROM MAACCT2 WHERE rtrim(code) = '" & Trim(GlCode) & "' ", CnnSQL)
 
         If OpenTbl.Rows.Count > 0 Then k = Val(OpenTbl.Value(0, "mID") & "")
@@ -248,9 +248,9 @@ Partial Public Class FrmImportMaster_Ledger_Day
             End If
 
             If MExist = 1 And cr = 1 Then
-                Dim OpenTbl As New VallavexTable
-                Dim OpenTbl1 As New VallavexTable
-                Dim OpenTbl4 As New VallavexTable
+                Dim OpenTbl As New JALRIVIATable
+                Dim OpenTbl1 As New JALRIVIATable
+                Dim OpenTbl4 As New JALRIVIATable
                 OpenTbl.OpenTable("SELECT M_id from MAACCT where code='" & GlCode & "' and upper(rtrim(Name))='" & Replace(UCase(Trim(vval)), "'", "''") & "'", CnnSQL)
                 If OpenTbl.Rows.Count > 0 Then
                     If Trim(Parent) = "" Then

@@ -25,7 +25,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         MaxRecords = 0
         ExecuteSQL("DELETE from MAACCT where code='" & GlCode & "'")
 
-        Dim rdr As New VallavexTable
+        Dim rdr As New JALRIVIATable
         rdr.OpenTable("SELECT isnull(max(M_id)+1,1) as MID FROM MAACCT WHERE rtrim(code) = '" & Trim(GlCode) & "' ", CnnSQL)
         If rdr.Rows.Count > 0 Then
             mID = Val(rdr.Value(0, "MID") & "")
@@ -96,13 +96,13 @@ Partial Public Class FrmImportMaster_Ledger_Day
             End If
             If Added = 1 And BFAdded = 1 Then
 
-                Dim rd As New VallavexTable
-                Dim rdc As New VallavexTable
+                Dim rd As New JALRIVIATable
+                Dim rdc As New JALRIVIATable
                 If UCase(Trim(AcParent)) = "" Then
                     Acc = Acc & "(" & Val(mID) & ",'" & GlCode & "','" & Replace(Replace(Trim(Acname), "'", ""), "|", "\") & "',1,0," & Val(maxID) & ",'" & Replace(gstin, "'", "''") & "'),"
                 Else
                     ParentIdx = Array.IndexOf(TAcc, Trim(AcParent))
-                    If ParentIdx > 0 Then
+                    If ParentIdx >= 0 Then
                         Acc = Acc & "(" & Val(mID) & ",'" & GlCode & "','" & Replace(Replace(Trim(Acname), "'", ""), "|", "\") & "',1,0," & Val(TAccPos(ParentIdx)) & ",'" & Replace(gstin, "'", "''") & "'),"
                     Else
                         Acc = Acc & "(" & Val(mID) & ",'" & GlCode & "','" & Replace(Replace(Trim(Acname), "'", ""), "|", "\") & "',1,0," & Val(maxID) & ",'" & Replace(gstin, "'", "''") & "'),"
@@ -160,11 +160,11 @@ Partial Public Class FrmImportMaster_Ledger_Day
         System.Windows.Forms.Application.DoEvents()
         CmdCloseBalance.Refresh()
         System.Windows.Forms.Application.DoEvents()
-        Dim table As New VallavexTable
+        Dim table As New JALRIVIATable
         ExecuteSQL("UPDATE trvchr_" & GlCode & "  SET VTypeMstr = t.V_Mstr " & _
                    " FROM  trvchr_" & GlCode & "  c INNER JOIN VoucherTypeLink t ON c.V_Type  = t.V_Tran  AND c.code=t.code  WHERE c.code ='" & GlCode & "'" & _
                    " and t.code='" & GlCode & "'", CnnSQL)
-        Dim j As New VallavexTable
+        Dim j As New JALRIVIATable
         Dim VNO As String
         VNO = ""
         j.OpenTable("Select distinct Vno From Trvchr_" & GlCode & " Where Code='" & GlCode & "' and (VtypeMstr='Job Work In Order' or VtypeMstr='Job Work Out Order' " _
@@ -186,12 +186,12 @@ Partial Public Class FrmImportMaster_Ledger_Day
             VNO = VNO & "0"
             ExecuteSQL("Delete From Trvchr_" & GlCode & " Where Code='" & GlCode & "' and Vno in ( " & VNO & ")", CnnSQL)
         End If
-        Dim t1 As New VallavexTable
+        Dim t1 As New JALRIVIATable
 
         t1.OpenTable("SELECT distinct Code,Name FROM trvchr_" & GlCode & " WHERE code ='" & GlCode & "' " & _
                    " AND name <>'' AND name NOT IN (SELECT name FROM maacct_" & _
                           GlCode & " WHERE code ='" & GlCode & "')", CnnSQL)
-        Dim t As New VallavexTable
+        Dim t As New JALRIVIATable
         Dim VBS_Slno As Double
         If t1.Rows.Count > 0 Then
             t.OpenTable("Select Max(M_ID)+1 as [MaxID] from Maacct_" & GlCode & " Where Code='" & GlCode & "'", CnnSQL)

@@ -6,7 +6,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
     Public Sub Update_ClosingBalance_Old()
         Dim mSQL As String
-        Dim RS As New VallavexTable
+        Dim RS As New JALRIVIATable
         Dim I As Integer, J As Integer
 
         CmdCloseBalance.Refresh()
@@ -23,7 +23,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
                     "ON c.V_Type  = t.V_Tran  AND c.code=t.code " & _
                     " WHERE c.code ='" & GlCode & "' and t.code='" & GlCode & "'", CnnSQL)
 
-        Dim RS3 As New VallavexTable
+        Dim RS3 As New JALRIVIATable
         mSQL = ""
         ' A voucher number is deleted in full, with every line sharing that Vno, if any of its
         ' lines has one of these order, note or memorandum types.
@@ -100,7 +100,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
     Public Sub Update_ClosingBalance_New()
 
-        Dim RS1 As New VallavexTable, rsTOT As New VallavexTable
+        Dim RS1 As New JALRIVIATable, rsTOT As New JALRIVIATable
         Dim mOAmt As Double, mOCRDR As Double
 
         Dim I As Integer
@@ -176,7 +176,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         FilDBFlg = False
 
         Dim FlName As String = "", LFname As String = ""
-        Dim RSDB As New VallavexTable
+        Dim RSDB As New JALRIVIATable
         RSDB.OpenTable("SELECT filename from sysdatabases where name='MASTER'", cnnTemp)
         If RSDB.Rows.Count > 0 Then
             FlName = Trim(RSDB.Value(0, "filename") & "")
@@ -226,7 +226,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
                 oldCnnTemp.ConnectionString = ConTmp
                 If Not oldCnnTemp.State = ConnectionState.Open Then
                     oldCnnTemp.Open()
-                    Dim RS As New VallavexTable
+                    Dim RS As New JALRIVIATable
                     Dim SQLStr As String = "SELECT * FROM master..sysdatabases WHERE Name = 'MDA_Audit'"
                     RS.OpenTable(SQLStr, oldCnnTemp)
                     If RS.Rows.Count > 0 Then

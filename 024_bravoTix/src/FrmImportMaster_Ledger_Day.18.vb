@@ -5,8 +5,8 @@ Partial Public Class FrmImportMaster_Ledger_Day
     Inherits System.Windows.Forms.Form
 
     Sub SetAcSettings_TDL()
-        Dim Rt As New VallavexTable
-        Dim Rt2 As New VallavexTable
+        Dim Rt As New JALRIVIATable
+        Dim Rt2 As New JALRIVIATable
         Rt.OpenTable("Select * From Maacct22 Where Code='" & GlCode & "'", CnnSQL)
         If Rt.Rows.Count = 0 Then
             Rt2.OpenTable("Select * from Maacct2 Where Code='" & GlCode & "' and Parent Like ('%Unsecured Loan%')", CnnSQL)
@@ -79,8 +79,8 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
 
     Sub SetAcSettings()
-        Dim Rt As New VallavexTable
-        Dim Rt2 As New VallavexTable
+        Dim Rt As New JALRIVIATable
+        Dim Rt2 As New JALRIVIATable
         Rt.OpenTable("Select * From Maacct22 Where Code='" & GlCode & "'", CnnSQL)
         If Rt.Rows.Count = 0 Then
             Rt2.OpenTable("Select * from Maacct2 Where Code='" & GlCode & "' and Name Like ('%Unsecured Loan%')", CnnSQL)
@@ -206,7 +206,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
     Sub SetSettingWithSubGrps(Ty As String, Grp As String)
         SetDGV1()
         SetDGV2()
-        Dim Rt As New VallavexTable
+        Dim Rt As New JALRIVIATable
 
         Rt.OpenTable("Select * from Maacct2 Where Code='" & GlCode & "' and Parent='" & Replace(Grp, "'", "''") & "'", CnnSQL)
         If Rt.Rows.Count > 0 Then
@@ -224,7 +224,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
     End Sub
 
     Sub Sub1_SetSettingWithSubGrps(Ty As String, Grp As String)
-        Dim Rt As New VallavexTable
+        Dim Rt As New JALRIVIATable
 
 beginx:
         For i = LPos To DGV1.Rows.Count - 1

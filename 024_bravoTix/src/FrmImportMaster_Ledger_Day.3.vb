@@ -137,10 +137,10 @@ Partial Public Class FrmImportMaster_Ledger_Day
         Next
 
 
-        Dim dtPurChq As VallavexTable
-        dtPurChq = New VallavexTable
-        Dim DtNew As VallavexTable
-        DtNew = New VallavexTable
+        Dim dtPurChq As JALRIVIATable
+        dtPurChq = New JALRIVIATable
+        Dim DtNew As JALRIVIATable
+        DtNew = New JALRIVIATable
 
         Dim PCount As Double = 0
 
@@ -203,8 +203,8 @@ Partial Public Class FrmImportMaster_Ledger_Day
                     Op = Val(DGV4.Rows(Idx).Cells(2).Value & "")
                     Dr = Val(DGV4.Rows(Idx).Cells(3).Value & "") * -1
 
-                    ' Subtracting the negated value adds column 3, e.g. 500 and 200 give 700.
-                    Cr = Op - Dr
+                    ' Adding the negated value subtracts column 3, e.g. 500 and 200 give 300.
+                    Cr = Op + Dr
 
                     'EXECUTE SQL(SECOND QUERY OF MATCHED ENTRY ) WITH BROUGHT FORWARD 
                     ExecuteSQL("Insert Into Maacct (M_Id,Name,POS,Code,Amount) VALUES ( " & Mcount & "," & "'" & SqlText(DGV4.Rows(Idx).Cells(1).Value) & "'," & "" & dtPurChq.Rows(0)("POS") & "," & "'" & GlCode & "'," & "" & Cr & ")", CnnSQL)

@@ -27,8 +27,8 @@ Partial Public Class FrmImportMaster_Ledger_Day
             PB2.Maximum = XLSh.UsedRange.Rows.Count
             PB2.Minimum = 11
             PB2.Visible = True
-            Dim RtRtPrty As New VallavexTable
-            Dim RtRtPrty1 As New VallavexTable
+            Dim RtRtPrty As New JALRIVIATable
+            Dim RtRtPrty1 As New JALRIVIATable
             Dim ClsRRw As Double
             ClsRRw = 0
             RtRtPrty1.OpenTable("Select isnull(Max(POS),0) + 1  as [POS] from Maacct2 Where Code='" & GlCode & "'", CnnSQL)
@@ -119,7 +119,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
                 Else
                     If XLSh.Range("A" & Cnt).IndentLevel < XLSh.Range("A" & (Cnt + 1)).IndentLevel Then
                     Else
-                        Dim RtLdg As New VallavexTable
+                        Dim RtLdg As New JALRIVIATable
                         RtLdg.OpenTable("Select * from Maacct Where Code='" & GlCode & "' and Name='" & Replace(XLSh.cells(Cnt, 1).value, "'", "''") & "'", CnnSQL)
                         If RtLdg.Rows.Count = 0 Then
                             Dim Amt As Double

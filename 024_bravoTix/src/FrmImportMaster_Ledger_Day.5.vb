@@ -8,7 +8,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
     Public Sub Create_DateWiseCashBankAc_New()
 
-        Dim Rs As New VallavexTable, rs1 As New VallavexTable, rs2 As New VallavexTable
+        Dim Rs As New JALRIVIATable, rs1 As New JALRIVIATable, rs2 As New JALRIVIATable
         Dim dt As Date
         Dim i As Integer, loop1 As Integer
         Dim dtf As String
@@ -30,7 +30,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
                 LblWorkProc.Refresh()
                 dt = "01-Apr-" & Mid(GLYear, 1, 4) - 1
                 dtf = ""
-                For i = 1 To 365
+                For i = 1 To DateDiff("d", dt, DateAdd("yyyy", 1, dt))
                     dts = Format(dt, "dd-MMM-yyyy")
 
                     dtf = dtf & "('" & GlCode & "'," & Val(Rs.Rows(loop1)("M_ID").ToString() & "") & ",'" & dts & "') ,"
@@ -85,18 +85,18 @@ Partial Public Class FrmImportMaster_Ledger_Day
         UpdateImpDataTime()
     End Sub
     Public Sub UpdateImpDataTime()
-        Dim rs As New VallavexTable
+        Dim rs As New JALRIVIATable
         rs.OpenTable("Select * from U_Misc Where Code='" & GlCode & "' and T_Type='DATAIMP'", CnnSQL)
         If rs.Rows.Count = 0 Then
-            ExecuteSQL("Insert Into U_Misc (Code,T_Type, M_D1,M_ID,M_F1,M_F2,M_Desc) VALUES ('" & GlCode & "','DATAIMP',GetDate(),DateDiff(mi,'01/01/2015',GetDate()),1,'TxtEXE','" & TDLVer & "')")
+            ExecuteSQL("Insert Into U_Misc (Code,T_Type, M_D1,M_ID,M_F1,M_F2,M_Desc) VALUES ('" & GlCode & "','DATAIMP',GetDate(),DateDiff(mi,'01/01/2015',GetDate()),1,'TxtEXE','" & GLUpLoadedTDLVer & "')")
         Else
-            ExecuteSQL("Update U_Misc Set M_Desc='" & TDLVer & "', M_D1=GetDate() ,M_ID=DateDiff(mi,'01/01/2015',GetDate()), M_F1=convert(Float,M_F1)+1, M_F2='TxtEXE' Where Code='" & GlCode & "' and T_Type='DATAIMP'")
+            ExecuteSQL("Update U_Misc Set M_Desc='" & GLUpLoadedTDLVer & "', M_D1=GetDate() ,M_ID=DateDiff(mi,'01/01/2015',GetDate()), M_F1=convert(Float,M_F1)+1, M_F2='TxtEXE' Where Code='" & GlCode & "' and T_Type='DATAIMP'")
         End If
     End Sub
 
     Public Sub Create_DateWiseCashBankAc()
 
-        Dim Rs As New VallavexTable, rs1 As New VallavexTable, rs2 As New VallavexTable
+        Dim Rs As New JALRIVIATable, rs1 As New JALRIVIATable, rs2 As New JALRIVIATable
         Dim dt As Date
         Dim i As Integer, loop1 As Integer
         Dim dtf As String

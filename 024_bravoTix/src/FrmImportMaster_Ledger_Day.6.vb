@@ -34,8 +34,8 @@ Partial Public Class FrmImportMaster_Ledger_Day
         PB2.Minimum = 11
         PB2.Visible = True
 
-        Dim objRec As New VallavexTable
-        Dim ObjSStock As New VallavexTable
+        Dim objRec As New JALRIVIATable
+        Dim ObjSStock As New JALRIVIATable
 
         Dim M_Id As Double
         Dim opnBal As Double

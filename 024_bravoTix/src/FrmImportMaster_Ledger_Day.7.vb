@@ -15,7 +15,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
         ws = wb.Worksheets.Item(1)
 
-        Dim t2 As New VallavexTable
+        Dim t2 As New JALRIVIATable
         t2.OpenTable("SELECT top 1 * FROM TRVCHR WHERE rtrim(code) = '" & Trim(GlCode) & "'", CnnSQL)
         If t2.Rows.Count > 0 Then
             Dim ans As Boolean
@@ -36,10 +36,10 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
         Rst = Nothing
 
-        Dim Rstvno As VallavexTable
+        Dim Rstvno As JALRIVIATable
         Dim Vno As Double
         Vno = 0
-        Rstvno = New VallavexTable
+        Rstvno = New JALRIVIATable
         Rstvno.OpenTable("SELECT isnull(max(vno)+1,1) as vno FROM TRVCHR WHERE rtrim(code) = '" & Trim(GlCode) & "' ", CnnSQL)
         If Rstvno.Rows.Count > 0 Then
             Vno = Val(Rstvno.Value(0, "vno") & "")

@@ -39,8 +39,8 @@ Partial Public Class FrmImportMaster_Ledger_Day
         PB2.Minimum = 11
         PB2.Visible = True
 
-        Dim RsMaAcct As New VallavexTable
-        Dim RsTemp As New VallavexTable
+        Dim RsMaAcct As New JALRIVIATable
+        Dim RsTemp As New JALRIVIATable
 
         Pos_Last_Id = 0
 

@@ -20,7 +20,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         Sheet1 = ObjWb1.ActiveSheet
         Sheet1 = ObjWb1.Worksheets.Item(1)
 
-        Dim Rt1 As New VallavexTable
+        Dim Rt1 As New JALRIVIATable
         Rt1.OpenTable("SELECT top 1 * FROM TRVCHR WHERE rtrim(code) = '" & Trim(GlCode) & "'", CnnSQL)
 
         If Rt1.Rows.Count > 0 Then
@@ -38,7 +38,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         rDr = Nothing
 
         Rno = 0
-        Dim Rt2 As New VallavexTable
+        Dim Rt2 As New JALRIVIATable
         Rt2.OpenTable("SELECT isnull(max(vno)+1,1) as vno FROM TRVCHR WHERE rtrim(code) = '" & Trim(GlCode) & "' ", CnnSQL)
         If Rt2.Rows.Count > 0 Then Rno = Val(Rt2.Value(0, "vno") & "")
         Rt2 = Nothing

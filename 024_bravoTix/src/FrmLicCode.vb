@@ -48,7 +48,7 @@ Public Class FrmLicCode
         GetConnect()
         GLLicCode = Trim(TxtCode.Text)
         Dim My_Code As Double = Val(Mid(TxtCode.Text, 1, 4)) - 1000
-        Dim Tmp As New VallavexTable
+        Dim Tmp As New JALRIVIATable
 
         Tmp.OpenTable("Select * from Misc Where Type='TDLVersion'", CnnSQL)
         If Tmp.Rows.Count > 0 Then
@@ -77,7 +77,7 @@ Public Class FrmLicCode
 
         GlCode = "C"
         Dim GL_Comp_ID As String = Val(Mid(TxtCode.Text, 5, 4)) - 1000
-        Dim T_Comp As New VallavexTable
+        Dim T_Comp As New JALRIVIATable
         T_Comp.OpenTable("Select * from U_Company Where C_id=" & GL_Comp_ID, CnnSQL)
         If T_Comp.Rows.Count > 0 Then
             GlCode = GlCode & T_Comp.Rows(0).Item("C_id")
@@ -87,7 +87,7 @@ Public Class FrmLicCode
         End If
 
         Dim GL_Ass_Yr As String = Mid(TxtCode.Text, 9, 4)
-        Dim T_Year As New VallavexTable
+        Dim T_Year As New JALRIVIATable
         T_Year.OpenTable("Select * from U_Ass_Year Where T_Type='ASS_YEAR' and C_id=" & GL_Comp_ID & " and substring(Ass_Yr,1,4)='" & Replace(GL_Ass_Yr, "'", "''") & "'", CnnSQL)
         If T_Year.Rows.Count > 0 Then
             GlCode = T_Year.Rows(0).Item("Code")

@@ -12,13 +12,13 @@ Partial Public Class FrmImportMaster_Ledger_Day
         DGV4.Columns.Add("Text4", "Text4")
         DGV4.Columns.Add("Text5", "Amt")
 
-        DGV4.Columns(0).Width = 0
+        DGV4.Columns(0).Width = 5
         DGV4.Columns(0).Visible = False
         DGV4.Columns(2).Width = 120
         DGV4.Columns(3).Width = 120
         DGV4.Columns(4).Width = 100
-        DGV4.Columns(5).Width = 0
-        DGV4.Columns(6).Width = 0
+        DGV4.Columns(5).Width = 5
+        DGV4.Columns(6).Width = 5
         DGV4.Columns(1).Width = DGV4.Width - DGV4.Columns(0).Width - DGV4.Columns(2).Width - DGV4.Columns(3).Width - DGV4.Columns(4).Width - DGV4.Columns(5).Width - DGV4.Columns(6).Width - 12
 
         DGV4.AllowUserToAddRows = False
@@ -31,7 +31,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         DGV5.Columns.Add("Text1", "Text1")
         DGV5.Columns.Add("Text2", "Text2")
         DGV5.Columns.Add("Text3", "Text3")
-        DGV5.Columns(0).Width = 0
+        DGV5.Columns(0).Width = 5
         DGV5.Columns(0).Visible = False
         DGV5.Columns(2).Width = 120
         DGV5.Columns(3).Width = 120
@@ -142,8 +142,8 @@ Partial Public Class FrmImportMaster_Ledger_Day
             Next T4
         Next T5
 
-        Dim R1 As New VallavexTable
-        Dim R2 As New VallavexTable
+        Dim R1 As New JALRIVIATable
+        Dim R2 As New JALRIVIATable
         Dim Mid, Pos As Double
         Pos = 0
         R2.OpenTable("Select isnull(Max(POS),0) + 1  as [POS] from Maacct2 Where Code='" & GlCode & "'", CnnSQL)

@@ -22,7 +22,7 @@ Public Class FrmImport
 
         o = New clsIniFile()
 
-        Dim tt = ModMain.Glserver & "\Intimations\raw\" & CD.SafeFileName
+        Dim tt = ModMain.Glserver & "\Intimations\Raw\" & CD.SafeFileName
         ' A file with the same name already in the raw folder is overwritten.
         System.IO.File.Copy(file, tt, True)
         MsgBox("Intimation Imported...")

@@ -58,7 +58,7 @@ Public Class FrmMain
 
         Dim fecthedstr As String
         Dim mTableTemp() As String
-        Dim MTABLE3 As MDATable
+        Dim MTABLE3 As JALRIVIATable
         Dim GLDONE As Boolean = False
         Dim GLFirst As Boolean = False
 
@@ -104,7 +104,7 @@ KK:
 
                 mTableTemp = Split(fecthedstr, "#@@#", , CompareMethod.Binary)
 
-                MTABLE3 = New MDATable
+                MTABLE3 = New JALRIVIATable
                 Dim strname2, strname3, stradd1, stradd2 As String
 
                 For i1 As Integer = 0 To mTableTemp.Length - 1

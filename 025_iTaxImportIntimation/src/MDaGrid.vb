@@ -273,12 +273,12 @@ Friend Class MDAGrid
     End Sub
     Public Sub Fill(ByVal Qry As String, ByVal CNN As System.Data.Odbc.OdbcConnection)
         ' The table is disposed after filling, and the grid keeps only text copies of the values.
-        Dim rS As New MDATable
+        Dim rS As New JALRIVIATable
         rS.OpenTable(Qry, CNN)
         Fill(rS)
         rS.Dispose()
     End Sub
-    Public Sub Fill(ByRef rS As MDATable)
+    Public Sub Fill(ByRef rS As JALRIVIATable)
         '----------------------------------------------------------------------------- clear matrix
         Dim Col, Row As Integer, Value As String
         ' An empty result leaves the grid with no data rows.

@@ -92,11 +92,10 @@ Partial Module ModMain
 
 
                 i = 1
-                TempLink = "" & rsTemp.Tables("b").Rows(KK).Item("linking") & " "
+                TempLink = "" & rsTemp.Tables("b").Rows(KK).Item("linking")
                 ' Moves i past each backslash in turn, so it ends just after the last one. For
-                ' "\2023\ABC.pdf" plus the added space, i ends at 7 and the file name is "ABC.pdf"
-                ' with that trailing space. With no backslash, i stays 1 and the whole value is
-                ' kept.
+                ' "\2023\ABC.pdf", i ends at 7 and the file name is "ABC.pdf". With no backslash,
+                ' i stays 1 and the whole value is kept.
                 Do While InStr(i, TempLink, "\", vbTextCompare) <> 0
                     i = InStr(i, TempLink, "\", vbTextCompare) + 1
                 Loop
@@ -189,7 +188,7 @@ Partial Module ModMain
                 Splchar = Split(Tempreason, "^")
 
                 i = 1
-                TempLink = "" & rsTemp.Tables("b").Rows(KK).Item("linking") & " "
+                TempLink = "" & rsTemp.Tables("b").Rows(KK).Item("linking")
                 Do While InStr(i, TempLink, "\", vbTextCompare) <> 0
                     i = InStr(i, TempLink, "\", vbTextCompare) + 1
                 Loop
@@ -228,7 +227,7 @@ Partial Module ModMain
     Private Sub FillMailDet(ByVal TempAttachOld As String, ByVal TempAttachNew As String, ByVal tempPAN As String, ByVal TempCompany As Double)
         Dim TempAttach1 As String
         TempAttach1 = Replace(TempAttachOld, ".zip", ".pdf")
-        Dim rsTemp As New MDATable
+        Dim rsTemp As New JALRIVIATable
         With rsTemp
             ' Records are on dBalance, while the intimation rows above are on dCompany.
             .OpenTable("select * from misc_items where (name7+name8+name9='" & SqlText(TempAttachOld) & "' or name7+name8+name9='" & SqlText(TempAttach1) & "') and type = 'M_Recd'", dBalance)
@@ -249,7 +248,7 @@ Partial Module ModMain
     Private Sub FillMailDet1(ByVal TempAttach As String, ByVal tempType As String, ByVal TempYear As String, Optional ByVal TempRemark As String = "")
         Dim TempAttach1 As String
         TempAttach1 = Replace(TempAttach, ".pdf", ".zip")
-        Dim rsTemp As New MDATable
+        Dim rsTemp As New JALRIVIATable
         With rsTemp
             .OpenTable("select * from misc_items where (name7+name8+name9='" & SqlText(TempAttach) & "' or name7+name8+name9='" & SqlText(TempAttach1) & "') and type = 'M_Recd'", dBalance)
             If rsTemp.Rows.Count > 0 Then
@@ -266,7 +265,7 @@ Partial Module ModMain
     Private Sub FillMailDet2(ByVal TempAttach As String, Optional ByVal TempRemark As String = "")
         Dim TempAttach1 As String
         TempAttach1 = Replace(TempAttach, ".pdf", ".zip")
-        Dim rsTemp As New MDATable
+        Dim rsTemp As New JALRIVIATable
         With rsTemp
             .OpenTable("select * from misc_items where (name7+name8+name9='" & SqlText(TempAttach) & "' or name7+name8+name9='" & SqlText(TempAttach1) & "') and type = 'M_Recd'", dBalance)
             If rsTemp.Rows.Count > 0 Then

@@ -45,16 +45,16 @@ Partial Module ModMain
         Dim LstrExtractedname16 As String
         '*************
         Dim LstrExtractedname2 As String
-        Dim LMdaTable As MDATable, LstrQry As String
+        Dim LMdaTable As JALRIVIATable, LstrQry As String
         '*************
-        Dim LMdaTable1 As MDATable, LstrQry1 As String
+        Dim LMdaTable1 As JALRIVIATable, LstrQry1 As String
         Dim LintItem As Integer
 
         ' GetFiles returns a snapshot. PDFs extracted into Raw during this loop are not added
         ' to Dirs; they are handled through Lstrpdf in the same iteration.
         Dim Dirs() As String = System.IO.Directory.GetFiles(Glserver & "\Intimations\Raw\")
         For i As Integer = 0 To Dirs.Length - 1
-            LstrFile = Dirs(i)
+            LstrFile = Dirs(i).Replace("\/", "\")
             LARR = Split(LstrFile, "\")
 
             ' The PAN is read from the file name after the first "_", or the first "-" if
@@ -105,8 +105,8 @@ Partial Module ModMain
                     End If
                     LblnChk143 = False
                     ' The extracted PDF is looked for under the archive's path with .zip
-                    ' replaced by .pdf. The uppercasing does not matter to Windows paths.
-                    Lstrpdf = Replace(UCase(Lstrpdf), UCase(".zip"), ".pdf")
+                    ' (any letter case) replaced by .pdf.
+                    Lstrpdf = Replace(Lstrpdf, ".zip", ".pdf", Compare:=CompareMethod.Text)
                 End If
                 LstrExtractedname = LRsAssessee.Tables("b").Rows(0)("PAN")
                 ' PAN and company always come from the same row as the password being tried,
@@ -149,7 +149,7 @@ Partial Module ModMain
         ' every later run reads it again.
         Dim fn1() As String = System.IO.Directory.GetFiles(Glserver & "\Intimations\Final\")
 
-        For Each s As String In fn1
+        For Each s As String In fn1.Select(Function(f) f.Replace("\/", "\"))
             LstrFailPDF = s
 
             PDFreader = New iTextSharp.text.pdf.PdfReader(LstrFailPDF)
@@ -183,7 +183,7 @@ Partial Module ModMain
 
                 LstrFile = s.ToString
 
-                Fdir = Glserver & "\Intimations\final\F143_1"
+                Fdir = Glserver & "\Intimations\Final\F143_1"
 
                 If Not System.IO.Directory.Exists(Fdir) Then
                     System.IO.Directory.CreateDirectory(Fdir)
@@ -283,7 +283,7 @@ Partial Module ModMain
                 If InStr(LstrPdfTitle, "154") > 0 Then
                     LstrFile = s.ToString
 
-                    Fdir = Glserver & "\Intimations\final\F154"
+                    Fdir = Glserver & "\Intimations\Final\F154"
 
                     If Not System.IO.Directory.Exists(Fdir) Then
                         System.IO.Directory.CreateDirectory(Fdir)
@@ -346,7 +346,7 @@ Partial Module ModMain
                     If InStr(LstrPdfTitle, "CPC cannot process Rectification Application - Communication") > 0 Then
                         LstrFile = s.ToString
 
-                        Fdir = Glserver & "\Intimations\final\RectReje"
+                        Fdir = Glserver & "\Intimations\Final\RectReje"
 
                         If Not System.IO.Directory.Exists(Fdir) Then
                             System.IO.Directory.CreateDirectory(Fdir)
@@ -414,7 +414,7 @@ Partial Module ModMain
                         If InStr(LstrFType, "245") > 0 Then
                             LstrFile = s.ToString
 
-                            Fdir = Glserver & "\Intimations\final\F245"
+                            Fdir = Glserver & "\Intimations\Final\F245"
 
                             If Not System.IO.Directory.Exists(Fdir) Then
                                 System.IO.Directory.CreateDirectory(Fdir)
@@ -479,7 +479,7 @@ Partial Module ModMain
                              InStr(LstrFType, "ZALVERIX V received at CPC – Bangalore") > 0 Then
                                 LstrFile = s.ToString
 
-                                Fdir = Glserver & "\Intimations\final\ITRVRECD"
+                                Fdir = Glserver & "\Intimations\Final\ITRVRECD"
 
                                 If Not System.IO.Directory.Exists(Fdir) Then
                                     System.IO.Directory.CreateDirectory(Fdir)
@@ -524,7 +524,7 @@ Partial Module ModMain
                                     LstrItemID = Mid(LstrPAN, LintItem) & ""
                                 End If
 
-                                LMdaTable = New MDATable
+                                LMdaTable = New JALRIVIATable
                                 LstrQry = ""
                                 LMdaTable.OpenTable("select * from misc_items where code = '" & EscapeSqlText(LstrCode2) & "' and type = 'DIGIT'", dCompany)
                                 ' The first notice for a Code inserts the DIGIT row, with
@@ -557,7 +557,7 @@ Partial Module ModMain
                                 If InStr(LstrFType, "Non-Receipt of ZALVERIX V for PAN") > 0 Then         'Non-Receipt of ZALVERIX V
                                     LstrFile = s.ToString
 
-                                    Fdir = Glserver & "\Intimations\final\ITRVNOT"
+                                    Fdir = Glserver & "\Intimations\Final\ITRVNOT"
 
                                     If Not System.IO.Directory.Exists(Fdir) Then
                                         System.IO.Directory.CreateDirectory(Fdir)
@@ -593,7 +593,7 @@ Partial Module ModMain
                                     LRsAssessee.Tables.Remove("b")
 
                                     LstrQry1 = ""
-                                    LMdaTable1 = New MDATable
+                                    LMdaTable1 = New JALRIVIATable
                                     LMdaTable1.OpenTable("select * from misc_items where code = '" & EscapeSqlText(LstrCode2) & "' and type = 'DIGIT'", dCompany)
                                     ' A non-receipt notice creates a DIGIT row only when none
                                     ' exists. An existing row, including one written by a
@@ -615,7 +615,7 @@ Partial Module ModMain
                                     If InStr(LstrFType, "Notice under section 139(9)") > 0 Then
                                         LstrFile = s.ToString
 
-                                        Fdir = Glserver & "\Intimations\final\F139_9"
+                                        Fdir = Glserver & "\Intimations\Final\F139_9"
 
                                         If Not System.IO.Directory.Exists(Fdir) Then
                                             System.IO.Directory.CreateDirectory(Fdir)

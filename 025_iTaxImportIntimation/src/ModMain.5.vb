@@ -16,7 +16,7 @@ Partial Module ModMain
     ''' (name4) and TempRDate is given. If no MDA_STAT row exists, nothing is written.
     ''' </summary>
     Private Sub FillMDA_STAT(ByVal TempCode As String, ByVal tempACK As String, ByVal TempDate As String, ByVal TempRDate As String, ByVal TempZALVERIX As String, Optional ByVal TempRCTNo As String = "")
-        Dim vTable As New MDATable
+        Dim vTable As New JALRIVIATable
         If tempACK <> "" Then
             vTable.OpenTable("select * from misc_items where code = '" & EscapeSqlText(TempCode) & "' and type = 'MDA_STAT' and (name1 = '' or name1 is null)", dCompany)
             If vTable.Rows.Count > 0 Then GoTo SaveStatus
@@ -72,7 +72,7 @@ SaveStatus:
 
             Dim transact As Odbc.OdbcTransaction
             Dim INSERTSQL As String
-            Dim vTable As New MDATable
+            Dim vTable As New JALRIVIATable
 
             ' Column mapping for MDA_STAT1: name4 holds the year label, amt2 holds ACK_Done,
             ' linking holds the ZALVERIX text, add1 holds "date,name1" from FILING, and add2 holds
@@ -166,7 +166,7 @@ SaveStatus:
     ''' "2011-12".
     ''' </summary>
     Private Sub RepairData(ByVal i As Double)
-        Dim vTable As New MDATable
+        Dim vTable As New JALRIVIATable
         Dim StrSQL As String
         Dim DelStr As String
         Dim j As Integer

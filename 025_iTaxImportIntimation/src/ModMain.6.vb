@@ -12,8 +12,8 @@ Partial Module ModMain
 
     Private Sub FillACK(ByVal TempCode As String, ByVal TempYear As String, ByVal TempACK As String, ByVal TempDate As String, ByVal tempRDate As String, ByVal TempZALVERIX As String, Optional ByVal TempRCtNo As String = "")
         Dim SqlStr As String = ""
-        Dim assd As New MDATable
-        Dim Assd1 As New MDATable
+        Dim assd As New JALRIVIATable
+        Dim Assd1 As New JALRIVIATable
         ' A FILING row with a non-empty name1 means an acknowledgement is already recorded, so
         ' nothing is written and the existing one is kept.
         assd.OpenTable("select * from misc_items where code = '" & Replace(TempCode, "'", "''") & "' and type = 'FILING' and name1 <>''", dCompany)

@@ -618,8 +618,7 @@ Partial Public Class frmZALVERIX2
                 ' flushes the side file. Both must happen before the copy over ClientPath.
                 objRead.Close()
                 objSW.Close()
-                ' Windows paths are case-insensitive, so "_dup" names the file written as "_Dup".
-                Dim A_FileObj As New FileInfo(ClientPath & "_dup")
+                Dim A_FileObj As New FileInfo(ClientPath & "_Dup")
                 ' Overwrite is True, so the rewritten copy replaces the original return file.
                 Dim A_FileCopy As FileInfo = A_FileObj.CopyTo(ClientPath, True)
                 A_FileObj.Delete()

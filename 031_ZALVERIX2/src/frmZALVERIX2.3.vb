@@ -188,9 +188,8 @@ Partial Public Class frmZALVERIX2
         Loop
         r_reader1.Close()
         w_writer.Close()
-        ' Windows paths are case-insensitive, so "_dup" names the same file as "_Dup". The work
-        ' file overwrites the client file and is then deleted.
-        Dim f = New IO.FileInfo(ClientPath & "_dup")
+        ' The work file overwrites the client file and is then deleted.
+        Dim f = New IO.FileInfo(ClientPath & "_Dup")
         Dim f2 = f.CopyTo(ClientPath, True)
         f.Delete()
     End Sub
@@ -224,7 +223,7 @@ Partial Public Class frmZALVERIX2
         Loop
         r_reader1.Close()
         w_writer.Close()
-        Dim f = New IO.FileInfo(ClientPath & "_dup")
+        Dim f = New IO.FileInfo(ClientPath & "_Dup")
         Dim f2 = f.CopyTo(ClientPath, True)
         f.Delete()
     End Sub
@@ -252,7 +251,7 @@ Partial Public Class frmZALVERIX2
         Loop
         r_reader1.Close()
         w_writer.Close()
-        Dim f = New IO.FileInfo(ClientPath & "_dup")
+        Dim f = New IO.FileInfo(ClientPath & "_Dup")
         Dim f2 = f.CopyTo(ClientPath, True)
         f.Delete()
 
@@ -284,7 +283,7 @@ Partial Public Class frmZALVERIX2
         Loop
         r_reader1.Close()
         w_writer.Close()
-        Dim f = New IO.FileInfo(ClientPath & "_dup")
+        Dim f = New IO.FileInfo(ClientPath & "_Dup")
         Dim f2 = f.CopyTo(ClientPath, True)
         f.Delete()
 
@@ -316,7 +315,7 @@ Partial Public Class frmZALVERIX2
         Loop
         r_reader1.Close()
         w_writer.Close()
-        Dim f = New IO.FileInfo(ClientPath & "_dup")
+        Dim f = New IO.FileInfo(ClientPath & "_Dup")
         Dim f2 = f.CopyTo(ClientPath, True)
         f.Delete()
 
@@ -393,7 +392,7 @@ nm2:
         Loop
         r_reader1.Close()
         w_writer.Close()
-        Dim f = New IO.FileInfo(ClientPath & "_dup")
+        Dim f = New IO.FileInfo(ClientPath & "_Dup")
         Dim f2 = f.CopyTo(ClientPath, True)
         f.Delete()
 
@@ -457,7 +456,7 @@ nm2:
         Loop
         r_reader1.Close()
         w_writer.Close()
-        Dim f = New IO.FileInfo(ClientPath & "_dup")
+        Dim f = New IO.FileInfo(ClientPath & "_Dup")
         Dim f2 = f.CopyTo(ClientPath, True)
         f.Delete()
 
@@ -489,7 +488,7 @@ nm2:
         Loop
         r_reader1.Close()
         w_writer.Close()
-        Dim f = New IO.FileInfo(ClientPath & "_dup")
+        Dim f = New IO.FileInfo(ClientPath & "_Dup")
         Dim f2 = f.CopyTo(ClientPath, True)
         f.Delete()
 
@@ -518,7 +517,7 @@ nm2:
         Loop
         r_reader1.Close()
         w_writer.Close()
-        Dim f = New IO.FileInfo(ClientPath & "_dup")
+        Dim f = New IO.FileInfo(ClientPath & "_Dup")
         Dim f2 = f.CopyTo(ClientPath, True)
         f.Delete()
 

@@ -9,10 +9,9 @@ Partial Public Class frmZALVERIX2
         ' The file is opened with FileMode.Open, so it must already exist, and any earlier reader
         ' of it must be closed.
         Dim asd As New FileStream(ClientPath, FileMode.Open)
-        Dim file As New FileInfo(ClientPath & "_dup")
+        Dim file As New FileInfo(ClientPath & "_Dup")
         Dim filess As FileInfo
-        ' FileMode.CreateNew throws if the copy exists, so a leftover is removed first. Windows
-        ' paths ignore case, so "_dup" and "_Dup" name the same file.
+        ' FileMode.CreateNew throws if the copy exists, so a leftover is removed first.
         If file.Exists Then
             file.Delete()
         End If
@@ -31,28 +30,28 @@ Partial Public Class frmZALVERIX2
         Do While sr.Peek() > -1
             Dim curstr As String
             curstr = sr.ReadLine()
-            ' Compare mode 1 is text comparison, so tag matches ignore case.
-            If InStr(curstr, "NewDataSet", 1) <> 0 Then
+            ' vbTextCompare is text comparison, so tag matches ignore case.
+            If InStr(curstr, "NewDataSet", vbTextCompare) <> 0 Then
                 curstr = Replace(curstr, "NewDataSet", "ZALVERIX")
             End If
             If curstr <> "<NewDataSet>" And curstr <> "</NewDataSet>" Then
-                If InStr(curstr, srrep, 1) <> 0 Then
+                If InStr(curstr, srrep, vbTextCompare) <> 0 Then
                     curstr = Replace(curstr, srrep, "")
                 End If
 
-                If InStr(curstr, srrep2, 1) <> 0 Then
+                If InStr(curstr, srrep2, vbTextCompare) <> 0 Then
                     curstr = Replace(curstr, srrep2, "")
                 End If
 
-                If InStr(curstr, "NewDataSet", 1) <> 0 Then
+                If InStr(curstr, "NewDataSet", vbTextCompare) <> 0 Then
                     curstr = Replace(curstr, "NewDataSet ", "ITRETURN:ZALVERIX")
                 End If
 
                 ' This trims only the first time part on the line, from "T00:" up to the next "<",
                 ' so any zone offset goes too. For example, "<DOB>1980-01-01T00:00:00+05:30</DOB>"
                 ' becomes "<DOB>1980-01-01</DOB>".
-                If InStr(curstr, "T00:00:00", 1) <> 0 Then
-                    StartVar = InStr(curstr, "T00:", 1)
+                If InStr(curstr, "T00:00:00", vbTextCompare) <> 0 Then
+                    StartVar = InStr(curstr, "T00:", vbTextCompare)
                     EndVar = InStr(StartVar, curstr, "<", 1)
                     Dim newstar As String
                     newstar = Mid(curstr, 1, StartVar - 1) & Mid(curstr, EndVar)
@@ -81,7 +80,7 @@ Partial Public Class frmZALVERIX2
         Dim StartVar As Integer
         Dim Str As String
         fs = New FileStream(ClientPath, FileMode.Open)
-        Dim file As New FileInfo(ClientPath & "_dup")
+        Dim file As New FileInfo(ClientPath & "_Dup")
         Dim filess As FileInfo
         If file.Exists Then
             file.Delete()
@@ -92,7 +91,7 @@ Partial Public Class frmZALVERIX2
         Dim CurStr As String
         Do While sr.Peek() > -1
             CurStr = sr.ReadLine()
-            If InStr(CurStr, "<PersonalInfo>", 1) <> 0 Then
+            If InStr(CurStr, "<PersonalInfo>", vbTextCompare) <> 0 Then
                 strm.WriteLine(CurStr)
                 Exit Do
             Else
@@ -124,25 +123,25 @@ Partial Public Class frmZALVERIX2
             Dim curstr As String
             curstr = sr.ReadLine()
             If i = 1 Then
-            ElseIf InStr(curstr, StartStr, 1) = 0 Then
+            ElseIf InStr(curstr, StartStr, vbTextCompare) = 0 Then
                 GoTo A1
             End If
 
             ' When a record has already supplied a ReturnType (a is True), the file's own
             ' ReturnType line inside FilingStatus is skipped so that the element is not written
             ' twice.
-            If a And StartStr = "<FilingStatus>" And InStr(curstr, "<ReturnType>", 1) <> 0 Then GoTo A2
+            If a And StartStr = "<FilingStatus>" And InStr(curstr, "<ReturnType>", vbTextCompare) <> 0 Then GoTo A2
 
             strm.WriteLine(curstr)
 
-            If InStr(curstr, EndStr, 1) <> 0 Then GoTo ex
+            If InStr(curstr, EndStr, vbTextCompare) <> 0 Then GoTo ex
 
             i = 1
 A1:
             ' GlYear's first four characters give the year, so "2013-14" gives 2013. Val yields 0
             ' for a non-numeric year, and then neither insertion runs. For 2012 and 2013, the
             ' notice fields go right after the </ReturnFileSec> line, which was already copied.
-            If Val(Mid(GlYear, 1, 4)) >= 2012 And Val(Mid(GlYear, 1, 4)) < 2014 And StartStr = "<FilingStatus>" And InStr(curstr, "</ReturnFileSec>", 1) <> 0 Then
+            If Val(Mid(GlYear, 1, 4)) >= 2012 And Val(Mid(GlYear, 1, 4)) < 2014 And StartStr = "<FilingStatus>" And InStr(curstr, "</ReturnFileSec>", vbTextCompare) <> 0 Then
                 ' Quotes in Glcode are doubled so the value stays one SQL string literal.
                 MyRecordset.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If MyRecordset.RecordCount > 0 Then
@@ -158,7 +157,7 @@ A1:
             ' For 2014 and later, an original-return block is inserted right after
             ' </ReturnFileSec>, but only when txt1 in the DATE9 row is non-empty. NoticeNo comes
             ' from txt2, ReturnType from txt3, ReceiptNo from txt1 and the date from date3.
-            If Val(Mid(GlYear, 1, 4)) >= 2014 And StartStr = "<FilingStatus>" And InStr(curstr, "</ReturnFileSec>", 1) <> 0 Then
+            If Val(Mid(GlYear, 1, 4)) >= 2014 And StartStr = "<FilingStatus>" And InStr(curstr, "</ReturnFileSec>", vbTextCompare) <> 0 Then
                 MyRecordset.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If MyRecordset.RecordCount > 0 Then
                     If MyRecordset.Fields("txt1").Value & "" <> "" Then
@@ -179,7 +178,7 @@ ex:
         strm.Close()
         If flg = True Then
             Dim filess As FileInfo
-            Dim file As New FileInfo(ClientPath & "_dup")
+            Dim file As New FileInfo(ClientPath & "_Dup")
             filess = file.CopyTo(ClientPath, True)
             file.Delete()
         End If
@@ -211,7 +210,7 @@ ex:
             Dim curstr As String
             curstr = sr.ReadLine
             If i = 1 Then
-            ElseIf InStr(curstr, StartStr, 1) = 0 Then
+            ElseIf InStr(curstr, StartStr, vbTextCompare) = 0 Then
                 GoTo A1
             End If
             strm.WriteLine(curstr)
@@ -219,9 +218,9 @@ ex:
             ' The next line is read ahead. If it starts another StartStr block, copying goes on,
             ' so back-to-back repeated blocks are all kept. Any other line ends the copy without
             ' being written.
-            If InStr(curstr, EndStr, 1) <> 0 Then
+            If InStr(curstr, EndStr, vbTextCompare) <> 0 Then
                 curstr = sr.ReadLine
-                If InStr(curstr, StartStr, 1) <> 0 Then
+                If InStr(curstr, StartStr, vbTextCompare) <> 0 Then
                     strm.WriteLine(curstr)
                 Else
                     GoTo ex
@@ -236,7 +235,7 @@ ex:
         strm.Close()
         If flg = True Then
             Dim filess As FileInfo
-            Dim file As New FileInfo(ClientPath & "_dup")
+            Dim file As New FileInfo(ClientPath & "_Dup")
             filess = file.CopyTo(ClientPath, True)
             file.Delete()
         End If
@@ -267,7 +266,7 @@ ex:
             If (CurStr = "    </ScheduleHP>") Then
                 Exit Do
             End If
-            If InStr(CurStr, StartStr, 1) <> 0 Then
+            If InStr(CurStr, StartStr, vbTextCompare) <> 0 Then
                 pvtCorspPincode = ""
                 pvtCorspTalukCode = ""
                 pvtCorspvillagecode = "" : ptyy = "" : rentdetails = "" : AdressDetail = ""
@@ -297,7 +296,7 @@ ex:
                 If Trim(pvtCorspPincode) <> "" Then strm.WriteLine(pvtCorspPincode)
                 ' A </AddressDetail> line is required before end of file. Otherwise ReadLine
                 ' returns Nothing, InStr stays 0, and this loop does not end.
-                Do While InStr(CurStr, "</AddressDetail>", 1) = 0
+                Do While InStr(CurStr, "</AddressDetail>", vbTextCompare) = 0
                     If Trim(CurStr) = "<AddressDetail>" And flg = True Then strm.WriteLine(CurStr)
                     CurStr = sr.ReadLine
                     strm.WriteLine(CurStr)
@@ -305,7 +304,7 @@ ex:
                 If Trim(pvtCorspTalukCode) <> "" Then strm.WriteLine(pvtCorspTalukCode)
                 If Trim(pvtCorspvillagecode) <> "" Then strm.WriteLine(pvtCorspvillagecode)
                 CurStr = sr.ReadLine
-                Do While InStr(CurStr, "<Rentdetails>", 1) = 0
+                Do While InStr(CurStr, "<Rentdetails>", vbTextCompare) = 0
 
                     ' Empty PAN_CoOwner elements are dropped from the output.
                     If Trim(CurStr) <> "<PAN_CoOwner />" Then
@@ -319,7 +318,7 @@ ex:
                 If Trim(ptyy) <> "" Then strm.WriteLine(ptyy)
                 If Trim(rentdetails) <> "" Then strm.WriteLine(rentdetails)
                 If Trim(AdressDetail) <> "" Then strm.WriteLine(AdressDetail)
-                Do While InStr(CurStr, "</Rentdetails>", 1) = 0
+                Do While InStr(CurStr, "</Rentdetails>", vbTextCompare) = 0
                     strm.WriteLine(CurStr)
                     CurStr = sr.ReadLine
                 Loop
@@ -329,7 +328,7 @@ ex:
                 ' The line after </Rentdetails> is kept only when it holds EndStr; any other line
                 ' there is consumed and lost.
                 CurStr = sr.ReadLine
-                If InStr(CurStr, EndStr, 1) <> 0 Then
+                If InStr(CurStr, EndStr, vbTextCompare) <> 0 Then
                     strm.WriteLine(CurStr)
                 End If
 
@@ -363,7 +362,7 @@ ex:
             If Trim(CurStr) = Trim("    </ScheduleHP>") Then
                 Exit Do
             End If
-            If InStr(CurStr, StartStr, 1) <> 0 Then
+            If InStr(CurStr, StartStr, vbTextCompare) <> 0 Then
                 pvtCorspPincode = ""
                 pvtCorspTalukCode = ""
                 pvtCorspvillagecode = "" : ptyy = "" : rentdetails = "" : AdressDetail = ""
@@ -385,7 +384,7 @@ ex:
                 End If
 
                 If Trim(pvtCorspPincode) <> "" Then strm.WriteLine(pvtCorspPincode)
-                Do While InStr(CurStr, "</AddressDetail>", 1) = 0
+                Do While InStr(CurStr, "</AddressDetail>", vbTextCompare) = 0
                     If Trim(CurStr) = "<AddressDetail>" And flg = True Then strm.WriteLine(CurStr)
                     CurStr = sr.ReadLine
                     strm.WriteLine(CurStr)
@@ -399,7 +398,7 @@ ex:
                     strm.WriteLine(ptyy)
                     ptyy = ""
                 End If
-                Do While InStr(CurStr, "<Rentdetails>", 1) = 0
+                Do While InStr(CurStr, "<Rentdetails>", vbTextCompare) = 0
 
                     If Trim(CurStr) <> "<PAN_CoOwner />" Then
                         strm.WriteLine(CurStr)
@@ -414,14 +413,14 @@ ex:
                 If Trim(ptyy) <> "" Then strm.WriteLine(ptyy)
                 If Trim(rentdetails) <> "" Then strm.WriteLine(rentdetails)
                 If Trim(AdressDetail) <> "" Then strm.WriteLine(AdressDetail)
-                Do While InStr(CurStr, "</Rentdetails>", 1) = 0
+                Do While InStr(CurStr, "</Rentdetails>", vbTextCompare) = 0
                     strm.WriteLine(CurStr)
                     CurStr = sr.ReadLine
                 Loop
                 strm.WriteLine(CurStr)
 
                 CurStr = sr.ReadLine
-                If InStr(CurStr, EndStr, 1) <> 0 Then
+                If InStr(CurStr, EndStr, vbTextCompare) <> 0 Then
                     strm.WriteLine(CurStr)
                 End If
 
@@ -452,7 +451,7 @@ ex:
             If (CurStr = "    </ScheduleHP>") Then
                 Exit Do
             End If
-            If InStr(CurStr, StartStr, 1) <> 0 Then
+            If InStr(CurStr, StartStr, vbTextCompare) <> 0 Then
                 pvtCorspPincode = ""
                 pvtCorspTalukCode = ""
                 pvtCorspvillagecode = ""
@@ -469,7 +468,7 @@ ex:
                     pvtCorspvillagecode = CurStr
                 End If
 
-                Do While InStr(CurStr, "</AddressDetail>", 1) = 0
+                Do While InStr(CurStr, "</AddressDetail>", vbTextCompare) = 0
                     If Trim(CurStr) = "<AddressDetail>" And flg = True Then strm.WriteLine(CurStr)
                     CurStr = sr.ReadLine
                     strm.WriteLine(CurStr)
@@ -479,13 +478,13 @@ ex:
                 If Trim(pvtCorspPincode) <> "" Then strm.WriteLine(pvtCorspPincode)
                 If Trim(pvtCorspTalukCode) <> "" Then strm.WriteLine(pvtCorspTalukCode)
                 If Trim(pvtCorspvillagecode) <> "" Then strm.WriteLine(pvtCorspvillagecode)
-                Do While InStr(CurStr, "</Rentdetails>", 1) = 0
+                Do While InStr(CurStr, "</Rentdetails>", vbTextCompare) = 0
                     CurStr = sr.ReadLine
                     strm.WriteLine(CurStr)
                 Loop
 
                 CurStr = sr.ReadLine
-                If InStr(CurStr, EndStr, 1) <> 0 Then
+                If InStr(CurStr, EndStr, vbTextCompare) <> 0 Then
                     strm.WriteLine(CurStr)
                 End If
                 i = 1
@@ -513,7 +512,7 @@ ex:
                 Exit Do
             End If
 
-            If InStr(CurStr, StartStr, 1) <> 0 Then
+            If InStr(CurStr, StartStr, vbTextCompare) <> 0 Then
                 strm.WriteLine(CurStr)
                 CurStr = sr.ReadLine
                 IFSCCode = CurStr
@@ -527,7 +526,7 @@ ex:
                 ' the four held lines follow them. From 2011 the four lines are written back in
                 ' their original order.
                 If Val(Mid(GlYear, 1, 4)) < 2011 Then
-                    Do While (InStr(CurStr, "</NameOfBankAndBranch>", 1) <> 0) = False
+                    Do While (InStr(CurStr, "</NameOfBankAndBranch>", vbTextCompare) <> 0) = False
                         CurStr = sr.ReadLine
                         strm.WriteLine(CurStr)
                     Loop
@@ -538,7 +537,7 @@ ex:
                 strm.WriteLine(AccountNo)
 
                 CurStr = sr.ReadLine
-                If InStr(CurStr, EndStr, 1) <> 0 Then
+                If InStr(CurStr, EndStr, vbTextCompare) <> 0 Then
                     strm.WriteLine(CurStr)
                 End If
             End If
@@ -560,7 +559,7 @@ ex:
             ' nothing is copied.
             If Trim(CurStr) = "<Deductions>" Or Trim(CurStr) = "<IncChargblSplRateOS>" Then GoTo EXX
             If i = True Then
-            ElseIf InStr(CurStr, StartStr, 1) = 0 Then
+            ElseIf InStr(CurStr, StartStr, vbTextCompare) = 0 Then
                 GoTo A3
             End If
             strm.WriteLine(CurStr)

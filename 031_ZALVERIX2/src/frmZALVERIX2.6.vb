@@ -202,8 +202,7 @@ Partial Public Class frmZALVERIX2
     End Sub
     ''' <summary>
     ''' Copies only the first line containing FindStr. With flg set, the accumulated copy replaces
-    ''' ClientPath and is deleted. "_dup" and "_Dup" name the same file because Windows paths ignore
-    ''' case.
+    ''' ClientPath and is deleted.
     ''' </summary>
     Private Sub edfunGeneral_1(ByVal FindStr As String, Optional ByVal flg As Boolean = False)
         fs = New System.IO.FileStream(ClientPath, FileMode.Open)
@@ -222,7 +221,7 @@ Partial Public Class frmZALVERIX2
         srr.Close()
         SAWriter.Close()
         If flg Then
-            Dim source As New System.IO.FileInfo(ClientPath & "_dup")
+            Dim source As New System.IO.FileInfo(ClientPath & "_Dup")
             Dim target As System.IO.FileInfo = source.CopyTo(ClientPath, True)
             source.Delete()
         End If
@@ -297,7 +296,7 @@ Partial Public Class frmZALVERIX2
                 SAWriter.WriteLine("Notes: " & Trim(rs.Fields("Notes").Value & "") & "-->")
                 srr.Close()
                 SAWriter.Close()
-                Dim source As New System.IO.FileInfo(ClientPath & "_dup")
+                Dim source As New System.IO.FileInfo(ClientPath & "_Dup")
                 Dim target As System.IO.FileInfo = source.CopyTo(ClientPath, True)
                 source.Delete()
             End If

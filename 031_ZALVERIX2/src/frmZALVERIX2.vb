@@ -235,25 +235,25 @@ Partial Public Class frmZALVERIX2
         If GlYear = "2007-08" Then
             ' Left(dataPath, Len(dataPath) - 5) drops the last 5 characters of dataPath, so
             ' "C:\App\Data" becomes "C:\App" and the schema is read from "C:\App\eReturn\".
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX2s.xsd")
+            ds.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX2s.xsd")
         ElseIf GlYear = "2008-09" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX2s08.xsd")
+            ds.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX2s08.xsd")
         ElseIf GlYear = "2009-10" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX2s09.xsd")
+            ds.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX2s09.xsd")
         ElseIf GlYear = "2010-11" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX2s10.xsd")
+            ds.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX2s10.xsd")
         ElseIf GlYear = "2011-12" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX2s11.xsd")
+            ds.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX2s11.xsd")
         ElseIf GlYear = "2012-13" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX2s12.xsd")
+            ds.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX2s12.xsd")
         ElseIf GlYear = "2013-14" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX2s13.xsd")
+            ds.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX2s13.xsd")
         ElseIf GlYear = "2014-15" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-2_2014.xsd")
+            ds.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-2_2014.xsd")
         ElseIf GlYear = "2015-16" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-2_2015.xsd")
+            ds.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-2_2015.xsd")
         Else
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-2_2016.xsd")
+            ds.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-2_2016.xsd")
         End If
         FormZALVERIX2 = ds.Tables("ZALVERIX2")
         ' Adds the single ZALVERIX2 row, with ZALVERIX2_Id 1, before FillMainForm runs.

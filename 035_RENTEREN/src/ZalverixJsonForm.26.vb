@@ -115,33 +115,33 @@ Partial Public Class ZalverixJsonForm
         If GlYear = "2007-08" Then
             ' This drops the last five characters of dataPath, so "C:\App\Data" becomes "C:\App"
             ' and the schema is read from "C:\App\eReturn\ZALVERIX4s.xsd".
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX4s.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX4s.xsd")
         ElseIf GlYear = "2008-09" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX4s08.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX4s08.xsd")
         ElseIf GlYear = "2009-10" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX4s09.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX4s09.xsd")
         ElseIf GlYear = "2010-11" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX4s10.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX4s10.xsd")
         ElseIf GlYear = "2011-12" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX4s11.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX4s11.xsd")
         ElseIf GlYear = "2012-13" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX4s12.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX4s12.xsd")
         ElseIf GlYear = "2013-14" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX4s13.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX4s13.xsd")
         ElseIf GlYear = "2014-15" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-4_2014.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-4_2014.xsd")
         ElseIf GlYear = "2015-16" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-4_2015.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-4_2015.xsd")
         ElseIf GlYear = "2016-17" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-4_2016.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-4_2016.xsd")
         ElseIf GlYear = "2017-18" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-3_2017.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-3_2017.xsd")
         ElseIf GlYear = "2018-19" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-3_2018.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-3_2018.xsd")
         ElseIf GlYear = "2019-20" Then
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-3_2019.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-3_2019.xsd")
         Else
-            ds.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-3_2020.xsd")
+            ds.ReadXmlSchema(VB.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-3_2020.xsd")
         End If
         ' From 2017 on the schema's table is ZALVERIX3. ITRNO also prefixes the Id column name, as in
         ' "ZALVERIX3_Id".

@@ -826,9 +826,7 @@ Partial Public Class ZalverixJsonForm
                 ' reader still holds the original file open.
                 sr.Close()
                 sw.Close()
-                ' Windows file names ignore case, so "_dup" names the same file written above as
-                ' "_Dup".
-                Dim mess As New System.IO.FileInfo(ClientPath & "_dup")
+                Dim mess As New System.IO.FileInfo(ClientPath & "_Dup")
                 ' Overwrites the original return with the copy that carries the digest, then
                 ' removes the copy.
                 Dim s As System.IO.FileInfo = mess.CopyTo(ClientPath, True)

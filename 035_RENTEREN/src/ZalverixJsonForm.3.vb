@@ -67,7 +67,7 @@ Partial Public Class ZalverixJsonForm
                 ' CRLF. For example, "Bank A" CRLF "Street 1" CRLF "Town" gives "Bank A" and
                 ' "Street 1Town". Without a CRLF, the whole text is the name and the address is
                 ' empty.
-                i = InStr(rs.Fields("notes").Value & "", vbCrLf, 1)
+                i = InStr(rs.Fields("notes").Value & "", vbCrLf, CompareMethod.Text)
                 If i <> 0 Then
                     CyCode = Mid(rs.Fields("notes").Value & "", 1, i - 1)
                     CyDesc = Replace(Mid(rs.Fields("notes").Value & "", i + 2), vbCrLf, "")
@@ -127,7 +127,7 @@ Partial Public Class ZalverixJsonForm
                     WriteJSON("""CountryCode"":""" & rs.Fields("sno_chal").Value & "" & """" & ",")
                 End If
 
-                i = InStr(rs.Fields("notes").Value & "", vbCrLf, 1)
+                i = InStr(rs.Fields("notes").Value & "", vbCrLf, CompareMethod.Text)
                 If i <> 0 Then
                     CyCode = Mid(rs.Fields("notes").Value & "", 1, i - 1)
                     CyDesc = Replace(Mid(rs.Fields("notes").Value & "", i + 2), vbCrLf, "")
@@ -250,7 +250,7 @@ Partial Public Class ZalverixJsonForm
                     WriteJSON("""CountryCode"":""" & rs.Fields("sno_chal").Value & "" & """" & ",")
                 End If
 
-                i = InStr(rs.Fields("notes").Value & "", vbCrLf, 1)
+                i = InStr(rs.Fields("notes").Value & "", vbCrLf, CompareMethod.Text)
                 If i <> 0 Then
                     CyCode = Mid(rs.Fields("notes").Value & "", 1, i - 1)
                     CyDesc = Replace(Mid(rs.Fields("notes").Value & "", i + 2), vbCrLf, "")
@@ -423,7 +423,7 @@ Partial Public Class ZalverixJsonForm
                 ' The values are cleared before each split so that a name or address from the
                 ' previous column cannot carry over.
                 CyCode = "" : CyDesc = ""
-                i = InStr(rs.Fields("notes").Value & "", vbCrLf, 1)
+                i = InStr(rs.Fields("notes").Value & "", vbCrLf, CompareMethod.Text)
                 If i <> 0 Then
                     CyCode = Mid(rs.Fields("notes").Value & "", 1, i - 1)
                     CyDesc = Replace(Mid(rs.Fields("notes").Value & "", i + 2), vbCrLf, "")
@@ -438,7 +438,7 @@ Partial Public Class ZalverixJsonForm
                 CyCode = "" : CyDesc = ""
                 ' In FA6, state, bank_amt and add_bank1 hold name and address text, split at the
                 ' first CRLF in the same way as notes.
-                i = InStr(rs.Fields("state").Value & "", vbCrLf, 1)
+                i = InStr(rs.Fields("state").Value & "", vbCrLf, CompareMethod.Text)
                 If i <> 0 Then
                     CyCode = Mid(rs.Fields("state").Value & "", 1, i - 1)
                     CyDesc = Replace(Mid(rs.Fields("state").Value & "", i + 2), vbCrLf, "")
@@ -451,7 +451,7 @@ Partial Public Class ZalverixJsonForm
                 WriteJSON("""AddressOfOtherTrustees"":""" & CyDesc & """" & ",")
 
                 CyCode = "" : CyDesc = ""
-                i = InStr(rs.Fields("bank_amt").Value & "", vbCrLf, 1)
+                i = InStr(rs.Fields("bank_amt").Value & "", vbCrLf, CompareMethod.Text)
                 If i <> 0 Then
                     CyCode = Mid(rs.Fields("bank_amt").Value & "", 1, i - 1)
                     CyDesc = Replace(Mid(rs.Fields("bank_amt").Value & "", i + 2), vbCrLf, "")
@@ -465,7 +465,7 @@ Partial Public Class ZalverixJsonForm
 
 
                 CyCode = "" : CyDesc = ""
-                i = InStr(rs.Fields("add_bank1").Value & "", vbCrLf, 1)
+                i = InStr(rs.Fields("add_bank1").Value & "", vbCrLf, CompareMethod.Text)
                 If i <> 0 Then
                     CyCode = Mid(rs.Fields("add_bank1").Value & "", 1, i - 1)
                     CyDesc = Replace(Mid(rs.Fields("add_bank1").Value & "", i + 2), vbCrLf, "")
@@ -526,7 +526,7 @@ Partial Public Class ZalverixJsonForm
                 WriteJSON("""ZipCode"":""" & rs.Fields("utn").Value & "" & """" & ",")
 
                 CyCode = "" : CyDesc = ""
-                i = InStr(rs.Fields("notes").Value & "", vbCrLf, 1)
+                i = InStr(rs.Fields("notes").Value & "", vbCrLf, CompareMethod.Text)
                 If i <> 0 Then
                     CyCode = Mid(rs.Fields("notes").Value & "", 1, i - 1)
                     CyDesc = Replace(Mid(rs.Fields("notes").Value & "", i + 2), vbCrLf, "")

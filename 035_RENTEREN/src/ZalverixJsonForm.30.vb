@@ -555,9 +555,7 @@ Partial Public Class ZalverixJsonForm
                 sr.Close()
                 sw.Close()
 
-                ' Windows file names ignore case, so "_dup" opens the same file that was written
-                ' as "_Dup".
-                Dim fi As New System.IO.FileInfo(ClientPath & "_dup")
+                Dim fi As New System.IO.FileInfo(ClientPath & "_Dup")
                 ' Overwrite is True, so the signed copy replaces the generated return, and the
                 ' temporary file is removed afterwards.
                 Dim fi2 As System.IO.FileInfo = fi.CopyTo(ClientPath, True)

@@ -83,8 +83,7 @@ Partial Public Class ZalverixJsonForm
         Dim FileCopy As FileInfo
         Dim FileTemp As FileInfo
 
-        ' "_dup" names the same file as "_Dup" above, since Windows file names ignore case.
-        FileCopy = New FileInfo(ClientPath & "_dup")
+        FileCopy = New FileInfo(ClientPath & "_Dup")
         FileTemp = FileCopy.CopyTo(ClientPath, True)
         FileCopy.Delete()
 
@@ -225,7 +224,7 @@ Partial Public Class ZalverixJsonForm
         Dim FileCopy As FileInfo
         Dim FileTemp As FileInfo
 
-        FileCopy = New FileInfo(ClientPath & "_dup")
+        FileCopy = New FileInfo(ClientPath & "_Dup")
         FileTemp = FileCopy.CopyTo(ClientPath, True)
         FileCopy.Delete()
 
@@ -307,7 +306,7 @@ Partial Public Class ZalverixJsonForm
         Dim FileCopy As FileInfo
         Dim FileTemp As FileInfo
 
-        FileCopy = New FileInfo(ClientPath & "_dup")
+        FileCopy = New FileInfo(ClientPath & "_Dup")
         FileTemp = FileCopy.CopyTo(ClientPath, True)
         FileCopy.Delete()
 
@@ -345,7 +344,7 @@ Partial Public Class ZalverixJsonForm
         Dim FileCopy As FileInfo
         Dim FileTemp As FileInfo
 
-        FileCopy = New FileInfo(ClientPath & "_dup")
+        FileCopy = New FileInfo(ClientPath & "_Dup")
         FileTemp = FileCopy.CopyTo(ClientPath, True)
         FileCopy.Delete()
 
@@ -381,7 +380,7 @@ Partial Public Class ZalverixJsonForm
         Dim FileCopy As FileInfo
         Dim FileTemp As FileInfo
 
-        FileCopy = New FileInfo(ClientPath & "_dup")
+        FileCopy = New FileInfo(ClientPath & "_Dup")
         FileTemp = FileCopy.CopyTo(ClientPath, True)
         FileCopy.Delete()
 
@@ -419,7 +418,7 @@ Partial Public Class ZalverixJsonForm
         Dim FileCopy As FileInfo
         Dim FileTemp As FileInfo
 
-        FileCopy = New FileInfo(ClientPath & "_dup")
+        FileCopy = New FileInfo(ClientPath & "_Dup")
         FileTemp = FileCopy.CopyTo(ClientPath, True)
         FileCopy.Delete()
 
@@ -457,7 +456,7 @@ Partial Public Class ZalverixJsonForm
         Dim FileCopy As FileInfo
         Dim FileTemp As FileInfo
 
-        FileCopy = New FileInfo(ClientPath & "_dup")
+        FileCopy = New FileInfo(ClientPath & "_Dup")
         FileTemp = FileCopy.CopyTo(ClientPath, True)
         FileCopy.Delete()
 

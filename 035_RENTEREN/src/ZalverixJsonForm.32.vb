@@ -178,9 +178,7 @@ Partial Public Class ZalverixJsonForm
 
         ObjR.Close()
         ObjW.Close()
-        ' On Windows "_dup" and "_Dup" name the same file. Its content replaces ClientPath,
-        ' then it is removed.
-        Dim ObjNewFile As New FileInfo(ClientPath & "_dup")
+        Dim ObjNewFile As New FileInfo(ClientPath & "_Dup")
         Dim flg1 As FileInfo = ObjNewFile.CopyTo(ClientPath, True)
         ObjNewFile.Delete()
     End Sub
@@ -226,7 +224,7 @@ Partial Public Class ZalverixJsonForm
         End While
         ObjR.Close()
         ObjW.Close()
-        Dim ObjNewFile As New FileInfo(ClientPath + "_dup")
+        Dim ObjNewFile As New FileInfo(ClientPath + "_Dup")
         Dim flg1 As FileInfo = ObjNewFile.CopyTo(ClientPath, True)
         ObjNewFile.Delete()
     End Sub
@@ -250,7 +248,7 @@ Partial Public Class ZalverixJsonForm
         End While
         ObjR.Close()
         ObjW.Close()
-        Dim ObjNewFile As New FileInfo(ClientPath + "_dup")
+        Dim ObjNewFile As New FileInfo(ClientPath + "_Dup")
         Dim flg1 As FileInfo = ObjNewFile.CopyTo(ClientPath, True)
         ObjNewFile.Delete()
     End Sub
@@ -273,14 +271,14 @@ Partial Public Class ZalverixJsonForm
         End While
         ObjR.Close()
         ObjW.Close()
-        Dim ObjNewFile As New FileInfo(ClientPath + "_dup")
+        Dim ObjNewFile As New FileInfo(ClientPath + "_Dup")
         Dim flg1 As FileInfo = ObjNewFile.CopyTo(ClientPath, True)
         ObjNewFile.Delete()
     End Sub
 
     Private Sub RemoveRows_Xml()
         Dim fs As New FileStream(ClientPath, FileMode.Open)
-        Dim objNewFileInfo As New FileInfo(ClientPath & "_dup")
+        Dim objNewFileInfo As New FileInfo(ClientPath & "_Dup")
         ' CreateNew throws if the file exists, so any leftover copy is removed first.
         If objNewFileInfo.Exists Then
             objNewFileInfo.Delete()
@@ -340,7 +338,7 @@ Partial Public Class ZalverixJsonForm
     ''' </summary>
     Private Sub EditXmlFile()
         _sourceStream = New FileStream(ClientPath, FileMode.Open)
-        Dim grdobjNewFileInfo As New FileInfo(ClientPath & "_dup")
+        Dim grdobjNewFileInfo As New FileInfo(ClientPath & "_Dup")
         If grdobjNewFileInfo.Exists Then
             grdobjNewFileInfo.Delete()
         End If
@@ -407,7 +405,7 @@ Partial Public Class ZalverixJsonForm
         ObjR.Close()
         ObjW.Close()
         If flg Then
-            Dim ObjNewFile As New FileInfo(ClientPath + "_dup")
+            Dim ObjNewFile As New FileInfo(ClientPath + "_Dup")
             Dim flg1 As FileInfo = ObjNewFile.CopyTo(ClientPath, True)
             ObjNewFile.Delete()
         End If

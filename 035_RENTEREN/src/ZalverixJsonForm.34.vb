@@ -378,7 +378,7 @@ csr:
         readstream.Close()
         writestream1.Close()
         If flg = True Then
-            Dim pathDel As New IO.FileInfo(ClientPath & "_dup")
+            Dim pathDel As New IO.FileInfo(ClientPath & "_Dup")
             Dim pathDeleted As IO.FileInfo = pathDel.CopyTo(ClientPath, True)
             pathDel.Delete()
 

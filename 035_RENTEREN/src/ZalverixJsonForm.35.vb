@@ -43,9 +43,7 @@ a1:
         sr.Close()
         sw.Close()
         If flg = True Then
-            ' "_dup" and "_Dup" name the same file, because Windows file names are
-            ' case-insensitive.
-            Dim fileInf As New System.IO.FileInfo(ClientPath & "_dup")
+            Dim fileInf As New System.IO.FileInfo(ClientPath & "_Dup")
             Dim fileInf1 As IO.FileInfo
             ' Only a call with flg = True replaces the source with everything appended to _Dup so
             ' far, then deletes _Dup.
@@ -116,7 +114,7 @@ b1:
         sr.Close()
         sw.Close()
         If flg = True Then
-            Dim fileInf As New System.IO.FileInfo(ClientPath & "_dup")
+            Dim fileInf As New System.IO.FileInfo(ClientPath & "_Dup")
             Dim fileInf1 As IO.FileInfo
             fileInf1 = fileInf.CopyTo(ClientPath, True)
             fileInf.Delete()

@@ -302,7 +302,7 @@ Exit_Sub:
         ' When flg is set, the accumulated output replaces the source file and is then deleted, so
         ' later appends start a new output file.
         If flg Then
-            Dim sFileName As New FileInfo(ClientPath & "_dup")
+            Dim sFileName As New FileInfo(ClientPath & "_Dup")
             Dim copy As FileInfo = sFileName.CopyTo(ClientPath, True)
 
             sFileName.Delete()

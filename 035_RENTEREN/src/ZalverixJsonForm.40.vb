@@ -29,13 +29,8 @@ Partial Public Class ZalverixJsonForm
         ' rs_head. Fields read after an extra move in the loop come from the next row.
         Dim rs As ADODB.Recordset = rs_head
 
-        ' Swaps pslno 227 and 228 of this client's PL_4 rows, parking 228 at 1000228 so the second
-        ' update does not catch it. This runs on every call, whatever TempType, so each call flips
-        ' the pair again and two calls restore the stored order. A row already at 1000228 for this
-        ' code would end up at 227.
-        con.Execute("update ret_taxauditnew set pslno=1000228 where pslno = 228 and d_type = 'PL_4' and code = '" & Replace(Trim(Glcode), "'", "''") & "'")
-        con.Execute("update ret_taxauditnew set pslno=228 where pslno = 227 and d_type = 'PL_4' and code = '" & Replace(Trim(Glcode), "'", "''") & "'")
-        con.Execute("update ret_taxauditnew set pslno=227 where pslno = 1000228 and d_type = 'PL_4' and code = '" & Replace(Trim(Glcode), "'", "''") & "'")
+        ' Moves pslno 228 of this client's PL_4 rows before 227, once.
+        con.Execute("update ret_taxauditnew set pslno=226.5 where pslno = 228 and d_type = 'PL_4' and code = '" & Replace(Trim(Glcode), "'", "''") & "'")
 
         ' Only BAL, PL and OI select rows, and OI also drops rows without an xmlhead.
         If TempType = "BAL" Then

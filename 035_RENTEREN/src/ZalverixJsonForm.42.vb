@@ -160,7 +160,7 @@ Partial Public Class ZalverixJsonForm
                 writer.WriteLine("Notes: " & Trim(rs.Fields("Notes").Value & "") & "-->")
                 reader.Close()
                 writer.Close()
-                Dim existingFile As New IO.FileInfo(ClientPath & "_dup")
+                Dim existingFile As New IO.FileInfo(ClientPath & "_Dup")
                 ' The rebuilt file overwrites ClientPath, and then the copy is deleted.
                 Dim newFile As IO.FileInfo = existingFile.CopyTo(ClientPath, True)
                 existingFile.Delete()

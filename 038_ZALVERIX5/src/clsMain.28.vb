@@ -164,7 +164,7 @@ Partial Public Class clsMain
 
     End Sub
 
-    Private Function ChkSecCode(ByVal TempSec As String, ByVal TempRate As Double) As String
+    Public Function ChkSecCode(ByVal TempSec As String, ByVal TempRate As Double) As String
         ' "1A" is the fallback. Any section not listed, and 112 at a rate other than 20 or 10,
         ' returns "1A".
         ChkSecCode = "1A"

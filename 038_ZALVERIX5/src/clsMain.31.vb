@@ -148,8 +148,8 @@ Partial Public Class clsMain
                     ElseIf Val(rs.Fields("Fig_aop").Value & "") <> 0 Then
                         If MsgBox("Please call JALRIVIA for this return generation as this return has exempt share from AOP in case of ZALVERIX-5" & vbCrLf & _
                         "Do you still want to create return ?", MsgBoxStyle.YesNo, "iTAX - Confirmation") = MsgBoxResult.Yes Then
-                        Else
                             tbrowScheduleEI("TotalShareIncAOP") = Val(rs.Fields("Fig_aop").Value & "")
+                        Else
                             End
                         End If
 

@@ -5,7 +5,7 @@ Partial Public Class clsMain
     ''' Matching ignores case and surrounding spaces. Any unlisted name returns the one-digit "0"
     ''' rather than a two-digit code.
     ''' </summary>
-    Private Function GetStateCode(ByVal stName As String) As String
+    Public Function GetStateCode(ByVal stName As String) As String
         Select Case Trim(UCase(stName))
             Case "ANDAMAN AND NICOBAR ISLANDS" : Return "01"
             Case "ANDHRA PRADESH" : Return "02"

@@ -5,8 +5,8 @@ Partial Public Class frmZALVERIX5
         Dim fs As New System.IO.FileStream(ClientPath, System.IO.FileMode.Open)
         Dim ftemp As System.IO.FileInfo
         ' Any leftover working copy is removed first, because FileMode.CreateNew below throws if
-        ' the file already exists. On Windows "_dup" and "_Dup" name the same file.
-        ftemp = New System.IO.FileInfo(ClientPath & "_dup")
+        ' the file already exists.
+        ftemp = New System.IO.FileInfo(ClientPath & "_Dup")
         If ftemp.Exists = True Then ftemp.Delete()
         Dim fs1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.CreateNew)
         Dim sw As New System.IO.StreamWriter(fs1)
@@ -60,7 +60,7 @@ Partial Public Class frmZALVERIX5
     Private Sub EditXmlFile()
         fs = New System.IO.FileStream(ClientPath, IO.FileMode.Open)
         Dim ftemp As System.IO.FileInfo
-        ftemp = New System.IO.FileInfo(ClientPath & "_dup")
+        ftemp = New System.IO.FileInfo(ClientPath & "_Dup")
         If ftemp.Exists = True Then ftemp.Delete()
         Dim fs1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.CreateNew)
         Dim sw As New System.IO.StreamWriter(fs1)

@@ -314,7 +314,7 @@ FormSw:
         ' Only a call with flg True replaces ClientPath with the accumulated copy and deletes the
         ' copy.
         If flg Then
-            Dim FileInfor As FileInfo = New FileInfo(ClientPath & "_dup")
+            Dim FileInfor As FileInfo = New FileInfo(ClientPath & "_Dup")
             Dim FileInf As FileInfo
             FileInf = FileInfor.CopyTo(ClientPath, True)
             'delete the file DupFile
@@ -433,7 +433,7 @@ FormSw:
         sw.Close()
 
         If flg Then
-            Dim FileInfor As FileInfo = New FileInfo(ClientPath & "_dup")
+            Dim FileInfor As FileInfo = New FileInfo(ClientPath & "_Dup")
             Dim FileInf As FileInfo
             FileInf = FileInfor.CopyTo(ClientPath, True)
             'delete the file DupFile

@@ -3,7 +3,6 @@ Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Imports ADODB
 Imports System.IO
-Imports System.String
 Imports System.Security.Cryptography
 Partial Public Class frmZALVERIX5
     Inherits System.Windows.Forms.Form

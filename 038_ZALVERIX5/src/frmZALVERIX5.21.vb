@@ -66,8 +66,7 @@ L:
                 cy.WriteLine("Notes: " & Trim(rs_XML.Fields("Notes").Value & "") & "-->")
                 XMLReader.Close()
                 cy.Close()
-                ' Windows file names ignore case, so "_dup" names the same file written above.
-                Dim SourceFile As New FileInfo(ClientPath & "_dup")
+                Dim SourceFile As New FileInfo(ClientPath & "_Dup")
                 Dim nFile As FileInfo = SourceFile.CopyTo(ClientPath, True)
                 SourceFile.Delete()
             End If

@@ -199,7 +199,7 @@ Partial Public Class frmZALVERIX5
         End While
         sr.Close()
         sw.Close()
-        Dim objfiles As New System.IO.FileInfo(ClientPath & "_dup")
+        Dim objfiles As New System.IO.FileInfo(ClientPath & "_Dup")
         Dim returnedfiles As System.IO.FileInfo = objfiles.CopyTo(ClientPath, True)
         objfiles.Delete()
 
@@ -237,7 +237,7 @@ Partial Public Class frmZALVERIX5
         End While
         sr.Close()
         sw.Close()
-        Dim objfiles As New System.IO.FileInfo(ClientPath & "_dup")
+        Dim objfiles As New System.IO.FileInfo(ClientPath & "_Dup")
         Dim returnedfiles As System.IO.FileInfo = objfiles.CopyTo(ClientPath, True)
         objfiles.Delete()
     End Sub

@@ -7,7 +7,6 @@ Imports System
 Imports System.Data.SqlClient
 Imports System.Windows.Forms
 Imports System.Math
-Imports System.String
 
 Partial Public Class frmZALVERIX5
     Inherits System.Windows.Forms.Form

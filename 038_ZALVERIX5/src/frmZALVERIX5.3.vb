@@ -749,7 +749,7 @@ Partial Public Class frmZALVERIX5
                 sw.Close()
 
                 ' For File Copy after writing File
-                FI2 = New FileInfo(ClientPath & "_dup")
+                FI2 = New FileInfo(ClientPath & "_Dup")
                 ' The copy overwrites ClientPath, and then the temporary file is removed.
                 FI3 = FI2.CopyTo(ClientPath, True)
                 FI2.Delete()

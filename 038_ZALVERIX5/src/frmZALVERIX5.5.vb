@@ -594,8 +594,7 @@ Partial Public Class frmZALVERIX5
 				End While
 				sr.Close()
 				sw.Close()
-				' "_dup" and "_Dup" name the same file, because Windows paths ignore case.
-				Dim FI1 As System.IO.FileInfo = New FileInfo(ClientPath & "_dup")
+				Dim FI1 As System.IO.FileInfo = New FileInfo(ClientPath & "_Dup")
 				' The original is overwritten with the edited copy, and then the temporary file is
 				' removed.
 				Dim fi2 As FileInfo = FI1.CopyTo(ClientPath, True)

@@ -289,9 +289,9 @@ Partial Public Class frmZALVERIX5
 		End While
 		sFile.Close()
 		sFile1.Close()
-		' Windows file names ignore case, so "_dup" is the same file as "_Dup". Copying it over
+		' Copying "_Dup" over
 		' ClientPath and then deleting it leaves only the rewritten file.
-		SourceFile = New IO.FileInfo(ClientPath & "_dup")
+		SourceFile = New IO.FileInfo(ClientPath & "_Dup")
 		FileCopied = SourceFile.CopyTo(ClientPath, True)
 		SourceFile.Delete()
 		Exit Sub

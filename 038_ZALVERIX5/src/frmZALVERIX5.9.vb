@@ -67,9 +67,8 @@ Partial Public Class frmZALVERIX5
         ' CopyTo overwrites ClientPath.
         sr.Close()
         sw.Close()
-        ' This opens the file written as "_Dup" and relies on Windows file names ignoring case.
         ' The copy replaces the source, then the temporary file is deleted.
-        Dim FL As New System.IO.FileInfo(ClientPath & "_dup")
+        Dim FL As New System.IO.FileInfo(ClientPath & "_Dup")
         Dim Flag As System.IO.FileInfo = FL.CopyTo(ClientPath, True)
         FL.Delete()
     End Sub
@@ -110,7 +109,7 @@ Partial Public Class frmZALVERIX5
         Loop
         sr.Close()
         sw.Close()
-        Dim FL As New System.IO.FileInfo(ClientPath & "_dup")
+        Dim FL As New System.IO.FileInfo(ClientPath & "_Dup")
         Dim Flag As System.IO.FileInfo = FL.CopyTo(ClientPath, True)
         FL.Delete()
     End Sub
@@ -140,7 +139,7 @@ Partial Public Class frmZALVERIX5
         Loop
         sr.Close()
         sw.Close()
-        Dim FL As New System.IO.FileInfo(ClientPath & "_dup")
+        Dim FL As New System.IO.FileInfo(ClientPath & "_Dup")
         Dim Flag As System.IO.FileInfo = FL.CopyTo(ClientPath, True)
         FL.Delete()
     End Sub
@@ -171,7 +170,7 @@ Partial Public Class frmZALVERIX5
         Loop
         sr.Close()
         sw.Close()
-        Dim FL As New System.IO.FileInfo(ClientPath & "_dup")
+        Dim FL As New System.IO.FileInfo(ClientPath & "_Dup")
         Dim Flag As System.IO.FileInfo = FL.CopyTo(ClientPath, True)
         FL.Delete()
     End Sub
@@ -204,7 +203,7 @@ Partial Public Class frmZALVERIX5
         Loop
         sr.Close()
         sw.Close()
-        Dim FL As New System.IO.FileInfo(ClientPath & "_dup")
+        Dim FL As New System.IO.FileInfo(ClientPath & "_Dup")
         Dim Flag As System.IO.FileInfo = FL.CopyTo(ClientPath, True)
         FL.Delete()
     End Sub
@@ -236,7 +235,7 @@ Partial Public Class frmZALVERIX5
         Loop
         sr.Close()
         sw.Close()
-        Dim FL As New System.IO.FileInfo(ClientPath & "_dup")
+        Dim FL As New System.IO.FileInfo(ClientPath & "_Dup")
         Dim Flag As System.IO.FileInfo = FL.CopyTo(ClientPath, True)
         FL.Delete()
     End Sub
@@ -302,7 +301,7 @@ Partial Public Class frmZALVERIX5
         Loop
         sr.Close()
         sw.Close()
-        Dim FL As New System.IO.FileInfo(ClientPath & "_dup")
+        Dim FL As New System.IO.FileInfo(ClientPath & "_Dup")
         Dim Flag As System.IO.FileInfo = FL.CopyTo(ClientPath, True)
         FL.Delete()
     End Sub
@@ -379,7 +378,7 @@ Partial Public Class frmZALVERIX5
         Loop
         sr.Close()
         sw.Close()
-        Dim FL As New System.IO.FileInfo(ClientPath & "_dup")
+        Dim FL As New System.IO.FileInfo(ClientPath & "_Dup")
         Dim Flag As System.IO.FileInfo = FL.CopyTo(ClientPath, True)
         FL.Delete()
     End Sub
@@ -464,7 +463,7 @@ Partial Public Class frmZALVERIX5
         Loop
         sr.Close()
         sw.Close()
-        Dim FL As New System.IO.FileInfo(ClientPath & "_dup")
+        Dim FL As New System.IO.FileInfo(ClientPath & "_Dup")
         Dim Flag As System.IO.FileInfo = FL.CopyTo(ClientPath, True)
         FL.Delete()
     End Sub
@@ -497,7 +496,7 @@ Partial Public Class frmZALVERIX5
         Loop
         sr.Close()
         sw.Close()
-        Dim FL As New System.IO.FileInfo(ClientPath & "_dup")
+        Dim FL As New System.IO.FileInfo(ClientPath & "_Dup")
         Dim Flag As System.IO.FileInfo = FL.CopyTo(ClientPath, True)
         FL.Delete()
     End Sub

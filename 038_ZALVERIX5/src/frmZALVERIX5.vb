@@ -137,8 +137,7 @@ Partial Public Class frmZALVERIX5
         write_op.Close()
 
         Dim fs1 As FileInfo
-        ' This is the same file as "_Dup", since Windows file names ignore case.
-        fs1 = New FileInfo(ClientPath & "_dup")
+        fs1 = New FileInfo(ClientPath & "_Dup")
         Dim fi As FileInfo
         ' The copy overwrites the original, and only then is the temporary copy removed.
         fi = fs1.CopyTo(ClientPath, True)
@@ -202,7 +201,7 @@ Partial Public Class frmZALVERIX5
         write_op.Close()
 
         Dim fs1 As FileInfo
-        fs1 = New FileInfo(ClientPath & "_dup")
+        fs1 = New FileInfo(ClientPath & "_Dup")
         Dim fi As FileInfo
         fi = fs1.CopyTo(ClientPath, True)
         fs1.Delete()
@@ -215,6 +214,7 @@ Partial Public Class frmZALVERIX5
             txtXML.Focus()
             Exit Sub
         End If
+        ClientPath = Trim(txtXML.Text) : GetDatabasePath() : GetGlDrive() : GetGlCode()
         Me.Cursor = Cursors.WaitCursor
         LoadData()
         TempFile = ClientPath

@@ -2,7 +2,7 @@ Option Strict Off
 Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Imports ADODB
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
 	Inherits System.Windows.Forms.Form
     Private Sub FillOIJSON()
         Dim schOIRs As ADODB.Recordset = New ADODB.Recordset

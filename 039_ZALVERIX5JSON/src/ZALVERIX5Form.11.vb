@@ -1,5 +1,5 @@
 Imports Microsoft.VisualBasic.ApplicationServices
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
     Inherits System.Windows.Forms.Form
 
 

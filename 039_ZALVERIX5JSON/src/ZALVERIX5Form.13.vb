@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 Imports ADODB
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
 	Inherits System.Windows.Forms.Form
 	
 	Sub SchSIJSON()

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports ADODB
 
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
     Inherits System.Windows.Forms.Form
 
 #Region "Schedule SI"

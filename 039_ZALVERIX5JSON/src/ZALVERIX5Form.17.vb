@@ -1,5 +1,5 @@
 Imports ADODB
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
     Inherits System.Windows.Forms.Form
 
     ''' <summary>

@@ -1,6 +1,6 @@
 Imports ADODB
 Imports System.Data.OleDb
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
     Inherits Form
 
     ''' <summary>

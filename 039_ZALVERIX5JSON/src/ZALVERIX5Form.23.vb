@@ -2,7 +2,7 @@ Imports System.Math
 Imports System.Data.OleDb
 Imports System.Security.Cryptography
 
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
     Inherits System.Windows.Forms.Form
 
     ''' <summary>

@@ -4,7 +4,7 @@ Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Imports ADODB
 
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
     Inherits System.Windows.Forms.Form
 
     ''' <summary>

@@ -2,12 +2,14 @@ Imports System.Data.OleDb
 Imports System.IO
 Imports System.Data.SqlClient
 
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
     Inherits System.Windows.Forms.Form
+#If ZALVERIX5_REPEAT Then ' repeats a member of 038's frmZALVERIX5, which is built
     Dim FormZALVERIX5 As DataTable
     Dim FormZALVERIX5_ROW As DataRow
     Dim ClientPath As String
     Dim ds As DataSet
+#End If
     Dim _sourceStream As FileStream
 
     Private Sub CreateForm5JSON()
@@ -70,8 +72,7 @@ Partial Public Class ZALVERIX5Form
             Loop
             sr.Close()
             swd.Close()
-            ' Windows file names ignore case, so "_dup" is the same file as "_Dup" written above.
-            Dim fila As FileInfo = New FileInfo(ClientPath + "_dup")
+            Dim fila As FileInfo = New FileInfo(ClientPath + "_Dup")
             Dim filb As FileInfo = fila.CopyTo(ClientPath, True)
             fila.Delete()
 
@@ -99,11 +100,12 @@ Partial Public Class ZALVERIX5Form
         Loop
         sr.Close()
         swd.Close()
-        Dim fila As FileInfo = New FileInfo(ClientPath + "_dup")
+        Dim fila As FileInfo = New FileInfo(ClientPath + "_Dup")
         Dim filb As FileInfo = fila.CopyTo(ClientPath, True)
         fila.Delete()
     End Sub
 
+#If ZALVERIX5_REPEAT Then ' repeats a member of 038's frmZALVERIX5, which is built
     Private Sub CreateForm2Xml()
         'Load the schema of the assessment year
         If mdMain.GlYear = "2007-08" Then
@@ -151,6 +153,7 @@ Partial Public Class ZALVERIX5Form
             FillMainForm2019()
         End If
     End Sub
+#End If
     ''' <summary>
     ''' Valid only while CreateForm5JSON has the writer open, that is, during
     ''' ReadDataFromTableForJSON.

@@ -2,7 +2,7 @@ Imports System.Xml.Serialization
 Imports System.Convert
 Imports ZALVERIX_5JSON.mdMain
 
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
     Inherits System.Windows.Forms.Form
 
     Public Sub PartA_QD_JSON()

@@ -3,7 +3,7 @@ Option Explicit On
 
 Imports System.IO
 
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
     Inherits System.Windows.Forms.Form
 
     Private Sub FillSchPTI()

@@ -6,7 +6,7 @@ Imports System.IO
 Imports System.Security.Cryptography.X509Certificates
 Imports System.Security.Cryptography
 Imports Microsoft.Win32
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
 	Inherits System.Windows.Forms.Form
     ''' <summary>
     ''' Appends one FSI block per ret_taxes REB90 row for Glcode to the "_Dup" file. Nothing is
@@ -234,15 +234,14 @@ Partial Public Class ZALVERIX5Form
 		' CopyTo overwrites it.
 		sr.Close()
 		sw.Close()
-		' This names the same file as the "_Dup" written above, because Windows file names ignore
-		' case.
-		Dim paths As String = ClientPath & "_dup"
+		Dim paths As String = ClientPath & "_Dup"
 		Dim fileinfo1 As FileInfo = New FileInfo(paths)
 		' The temp file is opened in Append mode, so anything left in it from earlier is copied
 		' into ClientPath ahead of the rewritten lines.
 		Dim fileinfo2 As FileInfo = fileinfo1.CopyTo(ClientPath, True)
 		fileinfo1.Delete()
 	End Sub
+#If ZALVERIX5_REPEAT Then ' repeats a member of 038's frmZALVERIX5, which is built
 	Private Sub edfunGeneral_PIN()
 		Dim st As String
 		_sourceStream = New FileStream(ClientPath, FileMode.Open)
@@ -306,4 +305,5 @@ Partial Public Class ZALVERIX5Form
 		Dim fileinfo2 As FileInfo = fileinfo1.CopyTo(ClientPath, True)
 		fileinfo1.Delete()
 	End Sub
+#End If
 End Class

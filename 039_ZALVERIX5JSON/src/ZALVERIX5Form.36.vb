@@ -1,6 +1,6 @@
 Imports System.IO
 Imports ADODB
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
@@ -241,6 +241,7 @@ Partial Public Class ZALVERIX5Form
         End If
     End Sub
 
+#If ZALVERIX5_REPEAT Then ' repeats a member of 038's frmZALVERIX5, which is built
     ''' <summary>
     ''' Copies a carried-forward loss section, inserting the Loss lines and trimming the 8th year
     ''' block. Whitespace-only lines are dropped.
@@ -332,6 +333,7 @@ Partial Public Class ZALVERIX5Form
             FlPath.Delete()
         End If
     End Sub
+#End If
 
     ''' <summary>
     ''' Appends one NoticeDateUnderSec line to the copy at its current end. Nothing is written if no
@@ -383,7 +385,7 @@ Partial Public Class ZALVERIX5Form
         sr.Close()
         sw.Close()
         If flg = True Then
-            Dim FlPath As System.IO.FileInfo = New System.IO.FileInfo(ClientPath & "_dup")
+            Dim FlPath As System.IO.FileInfo = New System.IO.FileInfo(ClientPath & "_Dup")
             Dim FlMain As System.IO.FileInfo = FlPath.CopyTo(ClientPath, True)
             FlPath.Delete()
         End If

@@ -2,7 +2,7 @@ Imports System.Data.SqlClient
 Imports System.IO
 Imports System.Security.Permissions
 Imports VB = Microsoft.VisualBasic
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
     Inherits System.Windows.Forms.Form
 
     ''' <summary>
@@ -675,6 +675,7 @@ Partial Public Class ZALVERIX5Form
         re.Close()
         sw.Close()
     End Sub
+#If ZALVERIX5_REPEAT Then ' repeats a member of 038's frmZALVERIX5, which is built
     Private Sub edfunGeneral_IT(ByVal StartStr As String, ByVal EndStr As String)
 
         Dim flgDone As Boolean
@@ -754,6 +755,8 @@ Partial Public Class ZALVERIX5Form
         re.Close()
         sw.Close()
     End Sub
+#End If
+#If ZALVERIX5_REPEAT Then ' repeats a member of 038's frmZALVERIX5, which is built
     ''' <summary>
     ''' Same as edfunGeneral_IT, but the four held lines are always moved after
     ''' &lt;/NameOfBankAndBranch&gt;, and there is no total line.
@@ -815,6 +818,8 @@ Partial Public Class ZALVERIX5Form
         re.Close()
         sw.Close()
     End Sub
+#End If
+#If ZALVERIX5_REPEAT Then ' repeats a member of 038's frmZALVERIX5, which is built
 
     ''' <summary>
     ''' The two lines after the opener move after &lt;/EmployerOrDeductorOrCollectDetl&gt;. When
@@ -879,4 +884,5 @@ Partial Public Class ZALVERIX5Form
         re.Close()
         sw.Close()
     End Sub
+#End If
 End Class

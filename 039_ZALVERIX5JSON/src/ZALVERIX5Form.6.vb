@@ -4,7 +4,7 @@ Imports ADODB
 Imports System.Math
 Imports System.IO
 Imports System.Security.Cryptography
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
     Inherits Form
 
     Private _jsonWriter As StreamWriter

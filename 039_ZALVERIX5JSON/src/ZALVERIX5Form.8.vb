@@ -5,7 +5,7 @@ Imports System.Linq
 Imports ADODB
 
 
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
     Inherits System.Windows.Forms.Form
 
 

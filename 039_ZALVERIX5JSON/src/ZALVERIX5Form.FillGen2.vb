@@ -1,4 +1,4 @@
-Partial Public Class ZALVERIX5Form
+Partial Public Class frmZALVERIX5
     Inherits Form
 
     Private Sub FillGen2()

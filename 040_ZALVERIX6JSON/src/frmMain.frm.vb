@@ -420,8 +420,7 @@ Partial Public Class frmZALVERIX6
         myStreamReader.Close()
         fsWriter.Close()
         If flg Then
-            ' Windows file names ignore case, so "_dup" names the "_Dup" file written above.
-            Dim fileCopy As New FileInfo(ClientPath & "_dup")
+            Dim fileCopy As New FileInfo(ClientPath & "_Dup")
 
             Dim fileMain As FileInfo = fileCopy.CopyTo(ClientPath, True)
             fileCopy.Delete()

@@ -373,8 +373,8 @@ Partial Public Class frmZALVERIX6
                 Jsw.WriteLine("""CapgainonAssetsForExcess"":" & Val(rs.Fields("txt2").Value & "") - Val(rs.Fields("txt1").Value & "") - Val(rs.Fields("txt3").Value & "") & ",")
                 ' Tax at 20% and 10% of the net gain, formatted with "###0" to a whole number. A
                 ' net gain of 12340 gives 2468 and 1234. A net loss gives negative figures.
-                Jsw.WriteLine("""Tax_S1121_20"":" & Format(((Val(rs.Fields("txt2").Value & "") - Val(rs.Fields("txt1").Value & "") - Val(rs.Fields("txt3").Value & "")) * 20) / 100, "###0") & ",")
-                Jsw.WriteLine("""Tax_S1121P_10"":" & Format(((Val(rs.Fields("txt2").Value & "") - Val(rs.Fields("txt1").Value & "") - Val(rs.Fields("txt3").Value & "")) * 10) / 100, "###0") & ",")
+                Jsw.WriteLine("""Tax_S1121_20"":" & Strings.Format(((Val(rs.Fields("txt2").Value & "") - Val(rs.Fields("txt1").Value & "") - Val(rs.Fields("txt3").Value & "")) * 20) / 100, "###0") & ",")
+                Jsw.WriteLine("""Tax_S1121P_10"":" & Strings.Format(((Val(rs.Fields("txt2").Value & "") - Val(rs.Fields("txt1").Value & "") - Val(rs.Fields("txt3").Value & "")) * 10) / 100, "###0") & ",")
                 Jsw.WriteLine("""ExcessTax"":0")
                 WriteJSON("},")
             Else

@@ -864,9 +864,8 @@ Partial Public Class frmZALVERIX6
                 ' because an open handle on either one makes CopyTo or Delete fail.
                 fsreader.Close()
                 fswriter.Close()
-                ' "_dup" and "_Dup" name the same file, because Windows file names ignore case.
                 ' The copy overwrites ClientPath, and the temporary file is then removed.
-                objfiinfo = New FileInfo(ClientPath & "_dup")
+                objfiinfo = New FileInfo(ClientPath & "_Dup")
                 objfiinfodup = objfiinfo.CopyTo(ClientPath, True)
                 objfiinfo.Delete()
             Else

@@ -715,7 +715,7 @@ Partial Public Class frmZALVERIX6
 
                 t1.Close()
                 Dim fiXML1 As System.IO.FileInfo
-                fiXML1 = New System.IO.FileInfo(ClientPath & "_dup")
+                fiXML1 = New System.IO.FileInfo(ClientPath & "_Dup")
                 Dim fiXML2 As System.IO.FileInfo
                 fiXML2 = fiXML1.CopyTo(ClientPath, True)
 

@@ -36,7 +36,7 @@ Partial Public Class frmZALVERIX6
         RsYearly.CursorLocation = CursorLocationEnum.adUseClient
         fs = New FileStream(ClientPath, FileMode.Open)
         ' FileMode.Append adds to any temp file already present, so "_Dup" must not exist when
-        ' this starts. On Windows "_Dup" and "_dup" below name the same file.
+        ' this starts.
         Dim fs1 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
         Dim Sw As StreamWriter = New StreamWriter(CType(fs1, Stream))
         Dim sr As StreamReader = New StreamReader(CType(fs, Stream))
@@ -142,7 +142,7 @@ Partial Public Class frmZALVERIX6
         ' the reader frees the original so CopyTo can overwrite it.
         sr.Close()
         Sw.Close()
-        Dim DriveFileInfo As New FileInfo(ClientPath & "_dup")
+        Dim DriveFileInfo As New FileInfo(ClientPath & "_Dup")
         Dim CopyFileInfo As FileInfo = DriveFileInfo.CopyTo(ClientPath, True)
         DriveFileInfo.Delete()
     End Sub
@@ -188,7 +188,7 @@ Partial Public Class frmZALVERIX6
         End While
         sr.Close()
         Sw.Close()
-        Dim DriveFileInfo As New FileInfo(ClientPath & "_dup")
+        Dim DriveFileInfo As New FileInfo(ClientPath & "_Dup")
         Dim CopyFileInfo As FileInfo = DriveFileInfo.CopyTo(ClientPath, True)
         DriveFileInfo.Delete()
     End Sub
@@ -214,7 +214,7 @@ Partial Public Class frmZALVERIX6
                 Sw.WriteLine("Notes: " & Trim(Adoremark.Fields("Notes").Value & "") & "-->")
                 sr.Close()
                 Sw.Close()
-                Dim DriveFileInfo As New FileInfo(ClientPath & "_dup")
+                Dim DriveFileInfo As New FileInfo(ClientPath & "_Dup")
                 Dim CopyFileInfo As FileInfo = DriveFileInfo.CopyTo(ClientPath, True)
                 DriveFileInfo.Delete()
             End If
@@ -244,7 +244,7 @@ Partial Public Class frmZALVERIX6
         End While
         sr.Close()
         Sw.Close()
-        Dim DriveFileInfo As New FileInfo(ClientPath & "_dup")
+        Dim DriveFileInfo As New FileInfo(ClientPath & "_Dup")
         Dim CopyFileInfo As FileInfo = DriveFileInfo.CopyTo(ClientPath, True)
         DriveFileInfo.Delete()
 
@@ -303,7 +303,7 @@ Partial Public Class frmZALVERIX6
         End While
         sr.Close()
         Sw.Close()
-        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_dup")
+        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_Dup")
         Dim CopyFileInfo As FileInfo = DriveFileInfo.CopyTo(ClientPath, True)
         DriveFileInfo.Delete()
     End Sub
@@ -341,7 +341,7 @@ Partial Public Class frmZALVERIX6
         End While
         sr.Close()
         Sw.Close()
-        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_dup")
+        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_Dup")
         Dim CopyFileInfo As FileInfo = DriveFileInfo.CopyTo(ClientPath, True)
         DriveFileInfo.Delete()
     End Sub
@@ -370,7 +370,7 @@ Partial Public Class frmZALVERIX6
         End While
         sr.Close()
         Sw.Close()
-        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_dup")
+        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_Dup")
         Dim CopyFileInfo As FileInfo = DriveFileInfo.CopyTo(ClientPath, True)
         DriveFileInfo.Delete()
     End Sub
@@ -399,7 +399,7 @@ Partial Public Class frmZALVERIX6
         End While
         sr.Close()
         Sw.Close()
-        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_dup")
+        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_Dup")
         Dim CopyFileInfo As FileInfo = DriveFileInfo.CopyTo(ClientPath, True)
         DriveFileInfo.Delete()
     End Sub
@@ -430,7 +430,7 @@ Partial Public Class frmZALVERIX6
         End While
         sr.Close()
         Sw.Close()
-        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_dup")
+        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_Dup")
         Dim CopyFileInfo As FileInfo = DriveFileInfo.CopyTo(ClientPath, True)
         DriveFileInfo.Delete()
     End Sub
@@ -460,7 +460,7 @@ Partial Public Class frmZALVERIX6
         End While
         sr.Close()
         Sw.Close()
-        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_dup")
+        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_Dup")
         Dim CopyFileInfo As FileInfo = DriveFileInfo.CopyTo(ClientPath, True)
         DriveFileInfo.Delete()
     End Sub
@@ -491,7 +491,7 @@ Partial Public Class frmZALVERIX6
         End While
         sr.Close()
         Sw.Close()
-        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_dup")
+        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_Dup")
         Dim CopyFileInfo As FileInfo = DriveFileInfo.CopyTo(ClientPath, True)
         DriveFileInfo.Delete()
     End Sub
@@ -552,7 +552,7 @@ ReadNextLine:
         End While
         sr.Close()
         Sw.Close()
-        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_dup")
+        Dim DriveFileInfo As FileInfo = New FileInfo(ClientPath & "_Dup")
         Dim CopyFileInfo As FileInfo = DriveFileInfo.CopyTo(ClientPath, True)
         DriveFileInfo.Delete()
 

@@ -68,7 +68,7 @@ Partial Public Class frmZALVERIX6
                     ' A row with fig false, or any total or derived head, becomes one complete tag
                     ' with its value. Every other row only opens a group, and its closing tag is
                     ' kept for later.
-                    If !fig & "" = False Or UCase(Left(Trim((!xmlhead) & ""), 3)) = "TOT" Or
+                    If !fig & "" = False Or UCase(Strings.Left(Trim((!xmlhead) & ""), 3)) = "TOT" Or
                         UCase(Trim((!xmlhead) & "")) = "NETBLOCK" Or UCase(Trim((!xmlhead) & "")) = "PBT" Or
                         UCase(Trim((!xmlhead) & "")) = "PBIDTA" Or
                         UCase(Trim((!xmlhead) & "")) = "PROFITAFTERTAX" Or

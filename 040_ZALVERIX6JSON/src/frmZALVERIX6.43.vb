@@ -165,7 +165,7 @@ Partial Public Class frmZALVERIX6
 
                 Else
 
-                    ' This replaces the stored MethodOfAcct row with two OI_5 rows (slno below 3,
+                    ' This replaces the stored MethodOfAcct row with two OI_6 rows (slno below 3,
                     ' in slno order). In the first, "Cash System" gives CASH, while anything else,
                     ' null or no rows gives MERC. In the second, "Yes" gives Y and anything else
                     ' gives N.
@@ -173,7 +173,7 @@ Partial Public Class frmZALVERIX6
 
                         Dim RsForMeAcc As Recordset
                         RsForMeAcc = New Recordset
-                        RsForMeAcc.Open("select * from ret_taxauditnew where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'OI_5' and slno < 3 order by slno", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+                        RsForMeAcc.Open("select * from ret_taxauditnew where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'OI_6' and slno < 3 order by slno", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                         If RsForMeAcc.RecordCount > 0 Then
                             RsForMeAcc.MoveFirst()
                             If Not IsDBNull(RsForMeAcc.Fields("Figure").Value) = True Then
@@ -202,7 +202,7 @@ Partial Public Class frmZALVERIX6
 
                         RsForMeAcc.Close()
                         RsForMeAcc = Nothing
-                        ' Both tags come from OI_5 rows, so the OI_6 cursor moves here as well as
+                        ' Both tags come from OI_6 rows, so the cursor moves here as well as
                         ' at the loop end. This skips the row after MethodOfAcct, and the
                         ' headbreak test below reads that skipped row's fields.
                         RsForSummary.MoveNext()

@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.String
 Imports System.Enum
 Imports System.Object
 Imports System.DBNull

@@ -4,7 +4,9 @@
  * - SQLDriverConnect: DBQ=<file.mdb> opens that file ('\' read as '/', letter case resolved against
  *   the file system) as a SQLite database; database=<Name> (SQL Server) opens <DbFolder>/<lower name>.db,
  *   DbFolder being set in odbcinst.ini; server/uid/pwd are ignored, so no address is called.
- * - SQLExecDirect/SQLPrepare: the Jet and T-SQL forms the suite's SQL uses become SQLite's.
+ * - SQLExecDirect/SQLPrepare: the Jet and T-SQL forms the suite's SQL uses become SQLite's; a batch of
+ *   statements on lines of their own runs one by one; 'dd-MMM-yyyy' dates, in the text and in text
+ *   parameters (noted by SQLBindParameter), become 'yyyy-mm-dd'.
  * - sqlite3_extension_init: loaded by the SQLite driver (LoadExt=) into each connection, adds the
  *   Jet/T-SQL functions that SQL calls and the sysobjects and MSysObjects views. */
 #define _GNU_SOURCE
@@ -145,6 +147,90 @@ static int datelit(const char *s, Buf *o) {
     return (int)(e - s + 1);
 }
 
+/* 'dd-MMM-yyyy' (a date as VB's Format writes it and SQL Server reads it) -> 'yyyy-mm-dd', which the
+ * SQLite driver reads back as a date and which sorts and compares as one */
+static int mmmdate(const char *s, size_t n, Buf *o) {
+    static const char mon[] = "janfebmaraprmayjunjulaugsepoctnovdec";
+    int d, y, k = 0; char m[4], out[16];
+    if (*s != '\'' || n < 12 || n > 13 || sscanf(s + 1, "%2d-%3[A-Za-z]-%4d'%n", &d, m, &y, &k) != 3 || k != (int)n - 1 || strlen(m) != 3 || y < 1000) return 0;
+    for (char *c = m; *c; c++) *c = tolower((unsigned char)*c);
+    const char *f = strstr(mon, m);
+    if (!f || (f - mon) % 3 || d < 1 || d > 31) return 0;
+    snprintf(out, sizeof out, "'%04d-%02d-%02d'", y, (int)(f - mon) / 3 + 1, d);
+    puts_(o, out);
+    return 1;
+}
+
+/* After a '+': more "+ column" and then = or <> and a quoted text: the columns are texts joined
+ * (name7+name8+name9='x'), so '+' is '||'. */
+static int joinedtext(const char *p) {
+    for (;;) {
+        p = skipws(p);
+        if (!isid(*p)) return 0;
+        while (isid(*p) || *p == '.') p++;
+        p = skipws(p);
+        if (*p != '+') break;
+        p++;
+    }
+    if (*p == '=') p++; else if (p[0] == '<' && p[1] == '>') p += 2; else return 0;
+    return *skipws(p) == '\'';
+}
+
+static int kw(const char *p, const char *w) { size_t n = strlen(w); return !strncasecmp(p, w, n) && !isid(p[n]); }
+
+/* T-SQL UPDATE t SET ... FROM t [[AS] a] [INNER JOIN u [v] ON c] [WHERE w]: the t named again in FROM is the
+ * row updated -> UPDATE t [AS a] SET ... [FROM u [v]] WHERE (c) AND (w). SET t.col = loses its "t.".
+ * Takes s (freed when rewritten). */
+static char *updfrom(char *s) {
+    const char *t = skipws(s);
+    if (!kw(t, "update")) return s;
+    const char *tn = skipws(t + 6), *te = tn;
+    while (isid(*te)) te++;
+    long set = findkw(te, "set"), from = set < 0 ? -1 : findkw(te + set + 3, "from");
+    if (from < 0) return s;
+    const char *sv = te + set + 3, *se = sv + from, *fv = se + 4;
+    long where = findkw(fv, "where");
+    const char *fe = where < 0 ? fv + strlen(fv) : fv + where;
+    const char *n1 = skipws(fv), *n1e = n1, *al = NULL, *ale = NULL, *jt = NULL, *jte = NULL, *on = NULL;
+    while (isid(*n1e)) n1e++;
+    int same = n1e - n1 == te - tn && !strncasecmp(n1, tn, te - tn);
+    if (same) {
+        const char *x = skipws(n1e);
+        if (kw(x, "as")) x = skipws(x + 2);
+        if (x < fe && isid(*x) && !kw(x, "inner") && !kw(x, "join")) { al = ale = x; while (isid(*ale)) ale++; x = skipws(ale); }
+        if (kw(x, "inner")) x = skipws(x + 5);
+        if (x < fe) {
+            long o;
+            if (!kw(x, "join") || (o = findkw(jt = skipws(x + 4), "on")) < 0 || jt + o > fe) return s;
+            jte = jt + o; on = jte + 2;
+        }
+    }
+    Buf b = {0};
+    puts_(&b, "UPDATE "); put(&b, tn, te - tn);
+    if (al) { puts_(&b, " AS "); put(&b, al, ale - al); }
+    puts_(&b, " SET");
+    for (const char *p = sv; p < se;) { /* each "col = value", the column without its table */
+        const char *c = skipws(p), *q = c;
+        while (isid(*q)) q++;
+        if (q > c && *q == '.') { put(&b, p, c - p); p = q + 1; }
+        for (int d = 0; p < se;) {
+            char ch = *p;
+            if (ch == '\'' || ch == '"') { const char *e = strchr(p + 1, ch); if (!e || e >= se) e = se - 1; put(&b, p, e - p + 1); p = e + 1; continue; }
+            d += (ch == '(') - (ch == ')');
+            put(&b, p++, 1);
+            if (ch == ',' && !d) break;
+        }
+    }
+    if (!same) { puts_(&b, "FROM"); put(&b, fv, fe - fv); }
+    else if (jt) { puts_(&b, "FROM "); put(&b, jt, jte - jt); }
+    if (on) {
+        puts_(&b, " WHERE ("); put(&b, on, fe - on); puts_(&b, ")");
+        if (where >= 0) { puts_(&b, " AND ("); puts_(&b, fe + 5); puts_(&b, ")"); }
+    } else if (where >= 0) { puts_(&b, " "); puts_(&b, fe); }
+    free(s);
+    return b.p;
+}
+
 static char *translate(const char *s) {
     Buf o = {0};
     int depth = 0, limit[64] = {0};
@@ -157,7 +243,8 @@ static char *translate(const char *s) {
             const char *q = p + 1;
             while (*q && !(*q == *p && q[1] != *p)) q += (*q == *p) ? 2 : 1;
             if (*q) q++;
-            put(&o, p, q - p); p = q; strcpy(prev, "'");
+            if (!mmmdate(p, q - p, &o)) put(&o, p, q - p);
+            p = q; strcpy(prev, "'");
         } else if (*p == '[') {
             const char *q = strchr(p, ']');
             if (!q) { put(&o, p++, 1); continue; }
@@ -169,7 +256,7 @@ static char *translate(const char *s) {
         } else if (*p == '&') {
             puts_(&o, "||"); p++;
         } else if (*p == '+') {
-            puts_(&o, strcmp(prev, "'") == 0 || *skipws(p + 1) == '\'' ? "||" : "+"); p++; strcpy(prev, "+");
+            puts_(&o, strcmp(prev, "'") == 0 || *skipws(p + 1) == '\'' || joinedtext(p + 1) ? "||" : "+"); p++; strcpy(prev, "+");
         } else if (*p == '(') {
             if (depth < 63) limit[++depth] = 0;
             put(&o, p++, 1); strcpy(prev, "(");
@@ -236,22 +323,86 @@ static char *translate(const char *s) {
         puts_(&b, "DROP TABLE IF EXISTS "); puts_(&b, skipws(skipws(body) + 10));
     } else puts_(&b, body);
     free(r);
-    return b.p;
+    return updfrom(b.p);
 }
 
-#define WRAP(NAME)                                                                   \
+/* Text parameters: the driver's bindings are noted, and at SQLExecDirect a bound text 'dd-MMM-yyyy' of
+ * that statement's ? becomes yyyy-mm-dd in its buffer, as such a literal does (SQL Server reads both as dates). */
+static struct { SQLHSTMT st; SQLUSMALLINT n; SQLSMALLINT c; SQLPOINTER buf; SQLLEN *ind; } binds[256];
+static unsigned nbinds;
+SQLRETURN SQL_API SQLBindParameter(SQLHSTMT st, SQLUSMALLINT n, SQLSMALLINT io, SQLSMALLINT c, SQLSMALLINT type, SQLULEN size,
+                                   SQLSMALLINT scale, SQLPOINTER buf, SQLLEN max, SQLLEN *ind) {
+    static SQLRETURN (*f)(SQLHSTMT, SQLUSMALLINT, SQLSMALLINT, SQLSMALLINT, SQLSMALLINT, SQLULEN, SQLSMALLINT, SQLPOINTER, SQLLEN, SQLLEN *);
+    if (!f) f = real("SQLBindParameter");
+    unsigned i = 0;
+    while (i < 256 && !(binds[i].st == st && binds[i].n == n)) i++;
+    if (i == 256) i = nbinds++ % 256;
+    binds[i].st = st; binds[i].n = n; binds[i].c = c; binds[i].buf = buf; binds[i].ind = ind;
+    return f(st, n, io, c, type, size, scale, buf, max, ind);
+}
+static void textdates(SQLHSTMT st, const char *sql) {
+    int np = 0;
+    for (const char *p = sql; *p; p++)
+        if (*p == '\'' || *p == '"') { char q = *p; while (*++p && *p != q); if (!*p) break; }
+        else np += *p == '?';
+    for (unsigned i = 0; np && i < 256; i++) {
+        int w = binds[i].c == SQL_C_WCHAR;
+        if (binds[i].st != st || binds[i].n > np || !binds[i].buf || (!w && binds[i].c != SQL_C_CHAR)) continue;
+        SQLLEN len = binds[i].ind && *binds[i].ind >= 0 ? *binds[i].ind >> w : -1;
+        char in[16] = "'"; Buf o = {0};
+        int k = 0;
+        for (; k < 12 && (len < 0 || k < len); k++) {
+            unsigned ch = w ? ((SQLWCHAR *)binds[i].buf)[k] : ((unsigned char *)binds[i].buf)[k];
+            if (!ch || ch > 127) break;
+            in[k + 1] = ch;
+        }
+        in[k + 1] = '\'';
+        if ((len >= 0 && k != len) || !mmmdate(in, k + 2, &o)) { free(o.p); continue; }
+        for (int j = 0; j <= 10; j++) /* 10 characters and the 0 after them, in place of 11 */
+            if (w) ((SQLWCHAR *)binds[i].buf)[j] = j < 10 ? o.p[j + 1] : 0; else ((char *)binds[i].buf)[j] = j < 10 ? o.p[j + 1] : 0;
+        if (binds[i].ind && *binds[i].ind >= 0) *binds[i].ind = 10 << w;
+        free(o.p);
+    }
+}
+
+/* Where a line of a batch starts an UPDATE, INSERT or DELETE (outside quotes and parentheses), the
+ * start of that next statement; else NULL. SQLite's driver takes one statement a call. */
+static char *nextstmt(char *s) {
+    int depth = 0;
+    if (kw(skipws(s), "create")) return NULL;
+    for (char *p = s; *p; p++) {
+        if (*p == '\'' || *p == '"' || *p == '[') { char q = *p == '[' ? ']' : *p; while (*++p && *p != q); if (!*p) break; }
+        else if (*p == '(') depth++;
+        else if (*p == ')') depth--;
+        else if (!depth && (*p == '\n' || *p == '\r')) {
+            char *w = (char *)skipws(p);
+            if (kw(w, "update") || kw(w, "insert") || kw(w, "delete")) return w;
+        }
+    }
+    return NULL;
+}
+
+#define WRAP(NAME, BATCH)                                                            \
     SQLRETURN SQL_API NAME(SQLHSTMT stmt, SQLCHAR *sql, SQLINTEGER len) {            \
         static SQLRETURN (*f)(SQLHSTMT, SQLCHAR *, SQLINTEGER);                      \
         if (!f) f = real(#NAME);                                                     \
         char *s = len == SQL_NTS ? strdup((char *)sql) : strndup((char *)sql, len);  \
-        char *t = translate(s);                                                      \
-        if (getenv("ODBCSTUB_TRACE")) fprintf(stderr, "odbcstub: %s\n", t);          \
-        SQLRETURN r = f(stmt, (SQLCHAR *)t, SQL_NTS);                                \
-        free(s); free(t);                                                            \
+        SQLRETURN r;                                                                 \
+        if (BATCH) textdates(stmt, s);                                               \
+        for (char *p = s, *e;; p = e) { /* a batch: each statement in turn */        \
+            if ((e = BATCH ? nextstmt(p) : NULL)) e[-1] = 0;                         \
+            char *t = translate(p);                                                  \
+            if (getenv("ODBCSTUB_TRACE")) fprintf(stderr, "odbcstub: %s\n", t);      \
+            r = f(stmt, (SQLCHAR *)t, SQL_NTS);                                      \
+            free(t);                                                                 \
+            if (!e || !SQL_SUCCEEDED(r)) break;                                      \
+            ((SQLRETURN (*)(SQLHSTMT, SQLUSMALLINT))real("SQLFreeStmt"))(stmt, SQL_CLOSE); \
+        }                                                                            \
+        free(s);                                                                     \
         return r;                                                                    \
     }
-WRAP(SQLExecDirect)
-WRAP(SQLPrepare)
+WRAP(SQLExecDirect, 1)
+WRAP(SQLPrepare, 0)
 
 /* ---------- SQL functions (the SQLite extension) ---------- */
 

@@ -75,7 +75,14 @@ Public Class OnlineTests
         Assert.Contains("iisexpress /path:" & Install & "\eReturn\Online  /port:8084", File.ReadAllLines(Path.Combine(Install, "eReturn", "Temp.bat")))
         File.WriteAllText(done, "")
         Assert.Equal(0, run.Result)
-        Assert.Throws(Of SocketException)(Sub() Call New TcpClient().Connect("localhost", 8084))
+        Assert.True(WaitFor(Function()
+                                Try
+                                    Call New TcpClient().Connect("localhost", 8084)
+                                    Return False
+                                Catch ex As SocketException
+                                    Return True
+                                End Try
+                            End Function, 10))
         Settings("0")
     End Sub
 

@@ -24,7 +24,16 @@ Public Module Suite
         psi.UseShellExecute = False
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         psi.EnvironmentVariables("ODBCSYSINI") = Install
+        ' A home of its own: Mono's file dialogs would otherwise open where an earlier run left them.
+        psi.EnvironmentVariables("HOME") = NewFolder()
         Using p = Process.Start(psi)
+            ' A test that fails before the program ends leaves no window behind for the next one.
+            AddHandler AppDomain.CurrentDomain.ProcessExit, Sub()
+                                                                Try
+                                                                    p.Kill()
+                                                                Catch
+                                                                End Try
+                                                            End Sub
             If Not p.WaitForExit(timeoutSeconds * 1000) Then
                 p.Kill()
                 Return -1

@@ -1,0 +1,75 @@
+-- 038 ZALVERIX5 (ITR-5 generator): firms Z5A2019-20 (XML, AY 2019-20), Z5B2016-17 (XML, AY 2016-17, with
+-- advance tax, TDS and TDS on property sale), Z5C2021-22 (JSON). Only the tables and columns its code reads.
+CREATE TABLE IF NOT EXISTS table1 (code TEXT, filename TEXT);
+CREATE TABLE IF NOT EXISTS ret_fassets (code TEXT);
+CREATE TABLE IF NOT EXISTS ret_cfloss (code TEXT);
+CREATE TABLE IF NOT EXISTS ret_prevloss (code TEXT);
+CREATE TABLE IF NOT EXISTS ret_fbt (code TEXT);
+CREATE TABLE IF NOT EXISTS ret_eret (code TEXT);
+CREATE TABLE IF NOT EXISTS zalverix_firm (code TEXT);
+ALTER TABLE ret_taxes ADD COLUMN nat_payment TEXT;
+ALTER TABLE ret_taxes ADD COLUMN circle TEXT;
+ALTER TABLE ret_1 ADD COLUMN area1 TEXT;
+INSERT INTO ret_1 (code, assyr, pan, dob, status, q_rep, ass_name, add1, add5, add6, pincode, mobile, email, ward, r_sec, ori_rev, q_resident, ver_place, ver_date, ver_name, ver_capa) VALUES
+ ('Z5A2019-20', '2019-20', 'AAFZA5001A', '01/04/2001', '2', '2', 'Zenith Associates', '12 Mall Road', 'Shimla', 'HIMACHAL PRADESH', '171001', '9816000001', 'zenith@example.com', 'Ward 1', '11', '1', '1', 'Shimla', '30/09/2019', 'Asha Verma', 'PARTNER'),
+ ('Z5B2016-17', '2016-17', 'AAFZB5002B', '15/06/2005', '2', '2', 'Bluebell Traders', '4 Lake View', 'Bhopal', 'MADHYA PRADESH', '462001', '9826000002', 'bluebell@example.com', 'Ward 2', '11', '1', '1', 'Bhopal', '30/09/2016', 'Ravi Sen', 'PARTNER'),
+ ('Z5C2021-22', '2021-22', 'AAFZC5003C', '10/10/2010', '2', '2', 'Cedar Partners', '9 Hill Street', 'Ooty', 'TAMILNADU', '643001', '9843000003', 'cedar@example.com', 'Ward 3', '11', '1', '1', 'Ooty', '30/09/2021', 'Mala Iyer', 'PARTNER');
+INSERT INTO efile (code, type, pass) VALUES ('Z5A2019-20', 'USER', 'z5a-pass'), ('Z5B2016-17', 'USER', 'z5b-pass');
+INSERT INTO ret_taxes (code, d_type, srno, bsr_bank, date_dep, sno_chal, bank_amt) VALUES ('Z5B2016-17', 'ADVTAX', 1, '0240001', '15/12/2015', '00417', '25000');
+INSERT INTO ret_taxes (code, d_type, srno, bank_amt, last_amt, circle, tan, utn, name_bank, year, nat_payment) VALUES
+ ('Z5B2016-17', 'TDS', 2, '3000', '3000', '0', 'BPLB01234C', 'UT0001', 'Lake Bank', '2015', 'Interest'),
+ ('Z5B2016-17', 'TDS', 3, '20000', '20000', '0', 'AAAPB5678Q', 'UT0002', 'Property Buyer', '2015', 'Sale of Property');
+ALTER TABLE ret_1 ADD COLUMN area2 TEXT;
+ALTER TABLE ret_1 ADD COLUMN area3 TEXT;
+ALTER TABLE ret_1 ADD COLUMN area4 TEXT;
+ALTER TABLE ret_1 ADD COLUMN r_secfbt TEXT;
+ALTER TABLE ret_1 ADD COLUMN q_44aa TEXT;
+ALTER TABLE ret_1 ADD COLUMN q_92e TEXT;
+ALTER TABLE ret_1 ADD COLUMN nat_oth TEXT;
+INSERT INTO zalverix_1 (code, fig_pgbp, fig_hp, fig_other, fig_gti, fig_ti, fig_ded, fig_tax3, fig_cess, fig_totaltax, fig_bal_tax, fig_totaltax_intt, fig_taxpayable, fig_adv, fig_tds, fig_taxpaid, fig_refund, bank_acc_no, bank_micr, bank_acc_type) VALUES
+ ('Z5A2019-20', '0', '0', '400000', '400000', '400000', '0', '120000', '4800', '124800', '124800', '124800', '0', '100000', '24800', '124800', '0', '501001234567', 'HDFC0000123', '1'),
+ ('Z5B2016-17', '0', '0', '300000', '300000', '300000', '0', '90000', '2700', '92700', '92700', '92700', '44700', '25000', '23000', '48000', '0', '601007654321', 'SBIN0000456', '1'),
+ ('Z5C2021-22', '0', '0', '200000', '200000', '200000', '0', '60000', '2400', '62400', '62400', '62400', '62400', '0', '0', '0', '0', '701001112223', 'ICIC0000789', '1');
+ALTER TABLE zalverix_1 ADD COLUMN fig_88e TEXT;
+ALTER TABLE zalverix_1 ADD COLUMN fig_after88e TEXT;
+ALTER TABLE zalverix_1 ADD COLUMN fig_bal_loss TEXT;
+ALTER TABLE zalverix_1 ADD COLUMN fig_bf_loss_set TEXT;
+ALTER TABLE zalverix_1 ADD COLUMN fig_cf_loss TEXT;
+ALTER TABLE zalverix_1 ADD COLUMN fig_fbt_refund TEXT;
+ALTER TABLE zalverix_1 ADD COLUMN fig_fbt_tax_paid TEXT;
+ALTER TABLE zalverix_1 ADD COLUMN fig_mat1 TEXT;
+ALTER TABLE zalverix_1 ADD COLUMN fig_mat2 TEXT;
+ALTER TABLE zalverix_1 ADD COLUMN fig_other_other TEXT;
+ALTER TABLE zalverix_1 ADD COLUMN fig_other_race TEXT;
+ALTER TABLE ret_1 ADD COLUMN date1 TEXT;
+ALTER TABLE efile ADD COLUMN a2 TEXT;
+ALTER TABLE efile ADD COLUMN a3 TEXT;
+ALTER TABLE efile ADD COLUMN new3 TEXT;
+ALTER TABLE efile ADD COLUMN new4 TEXT;
+ALTER TABLE efile ADD COLUMN new5 TEXT;
+ALTER TABLE efile ADD COLUMN new6 TEXT;
+ALTER TABLE efile ADD COLUMN tottxt2 TEXT;
+ALTER TABLE efile ADD COLUMN ttt TEXT;
+ALTER TABLE efile ADD COLUMN txt15 TEXT;
+ALTER TABLE efile ADD COLUMN txt16 TEXT;
+ALTER TABLE efile ADD COLUMN txt17 TEXT;
+ALTER TABLE efile ADD COLUMN txt18 TEXT;
+ALTER TABLE efile ADD COLUMN txt19 TEXT;
+ALTER TABLE efile ADD COLUMN txt20 TEXT;
+ALTER TABLE ret_fassets ADD COLUMN "desc" TEXT;
+ALTER TABLE ret_taxauditnew ADD COLUMN pslno REAL;
+ALTER TABLE ret_taxauditnew ADD COLUMN fig TEXT;
+ALTER TABLE ret_taxauditnew ADD COLUMN xmlhead TEXT;
+ALTER TABLE ret_taxauditnew ADD COLUMN headbreak TEXT;
+INSERT INTO ret_cgain (code) VALUES ('Z5A2019-20'), ('Z5B2016-17'), ('Z5C2021-22');
+
+INSERT INTO efile (code, type, num1, num8) VALUES ('Z5C2021-22', 'Cap2014_3', '0', '0');
+INSERT INTO ret_dep1 (code, d_type, name, "add", city, state, pin, descr, fig_1, fig_11) VALUES
+ ('Z5C2021-22', 'PART', 'Mala Iyer', '9 Hill Street', 'Ooty', 'TAMILNADU', '643001', 'AAAPI1111M', '60', ''),
+ ('Z5C2021-22', 'PART', 'Kiran Rao', '2 Lake Road', 'Ooty', 'TAMILNADU', '643001', 'AAAPR2222K', '40', '');
+
+
+
+INSERT INTO ret_misc (code) VALUES ('Z5A2019-20'), ('Z5B2016-17'), ('Z5C2021-22');
+
+UPDATE ret_cgain SET fig_l1 = '0', fig_l1_1 = '0', fig_l1_2 = '0', fig_l1_3 = '0', fig_l1_4 = '0', fig_l1_5 = '0', fig_l1_c = '0', fig_l2 = '0', fig_l3 = '0', fig_l4 = '0', fig_s1 = '0', fig_s1_1 = '0', fig_s1_2 = '0', fig_s1_3 = '0', fig_s1_4 = '0', fig_s1_5 = '0', fig_s1_c = '0', fig_s2 = '0', fig_s3 = '0', fig_s4 = '0' WHERE code LIKE 'Z5%';

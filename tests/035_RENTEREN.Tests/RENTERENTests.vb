@@ -1,0 +1,86 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Threading
+Imports System.Xml.Linq
+Imports Xunit
+
+' Each test starts RENTEREN.exe for a client of the sample MDATempN.mdb (itax.net in a new folder named by
+' Drive.txt) and works its form as a user would (xdotool): Browse, a path typed into Save As, Generate.
+Public Class RENTERENTests
+    Private Shared Function Xdo(ParamArray a() As String) As String
+        Dim psi As New ProcessStartInfo("xdotool", String.Join(" ", a)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p = Process.Start(psi)
+            Dim o = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return o.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).FirstOrDefault()
+        End Using
+    End Function
+
+    Private Shared Function Win(title As String) As String
+        For i = 1 To 60
+            Dim w = Xdo("search", "--name", "'^" & title & "$'")
+            If w IsNot Nothing Then Thread.Sleep(1000) : Return w
+            Thread.Sleep(500)
+        Next
+        Throw New TimeoutException(title)
+    End Function
+
+    ' Writes the return of the client code to a new file with the extension given; gives its text.
+    Private Shared Function Generate(code As String, ext As String) As String
+        Dim dir = NewFolder()
+        File.WriteAllText(Path.Combine(dir, "itax.net"), code & vbCrLf)
+        File.WriteAllText(Path.Combine(Install, "Drive.txt"), dir & vbCrLf)
+        Dim out = Path.Combine(dir, "r" & ext)
+        Dim run = Tasks.Task.Run(Function() RunProgram("RENTEREN.exe", 120))
+        Dim w = Win(If(Val(Mid(code, 5, 4)) >= 2017, "ZALVERIX-3", "ZALVERIX-4"))
+        Xdo("mousemove", "--window", w, "461", "26", "click", "1")
+        Dim d = Win("Save As")
+        Xdo("type", "--window", d, out)
+        Xdo("key", "--window", d, "Return")
+        Thread.Sleep(1000)
+        File.WriteAllText(Path.Combine(Install, "Drive.txt"), dir & vbCrLf) ' read again by Generate
+        Xdo("mousemove", "--window", w, "461", "58", "click", "1")
+        Assert.Equal(0, run.Result)
+        Assert.False(File.Exists(out & "_Dup"))
+        Return File.ReadAllText(out)
+    End Function
+
+    ' FillMainForm: ITR-4 up to AY 2016-17, ITR-3 from 2017-18 (other root, BP and UD tables, passes).
+    <Theory>
+    <InlineData("R35A2016-17", "ZALVERIX4FORM:ZALVERIX4")>
+    <InlineData("R35B2018-19", "ZALVERIX3FORM:ZALVERIX3")>
+    Public Sub GeneratesTheXmlReturnBefore2019(code As String, root As String)
+        Dim x = Generate(code, ".xml")
+        Assert.Contains("<ITRETURN:ZALVERIX ", x)
+        Assert.Contains("<" & root & ">", x)
+        Assert.Contains("<ZALVERIXForm:Code>09028</ZALVERIXForm:Code>", x) ' PartA_GEN2 nature of business
+        Assert.Contains("<ZALVERIXForm:TotalIncome>809000</ZALVERIXForm:TotalIncome>", x) ' PartB-TI
+        Assert.Contains("<ZALVERIXForm:NameOfEmployer>Lakshmi Software Ltd</ZALVERIXForm:NameOfEmployer>", x) ' ScheduleS
+        Assert.Contains("<ZALVERIXForm:AnnualLetableValue>150000</ZALVERIXForm:AnnualLetableValue>", x) ' ScheduleHP
+        Assert.Contains("<ZALVERIXForm:Section80C>150000</ZALVERIXForm:Section80C>", x) ' ScheduleVIA
+        Assert.Contains("<ZALVERIXForm:SpecifiedPersonName>Asha Rentala</ZALVERIXForm:SpecifiedPersonName>", x) ' ScheduleSPI
+        Assert.Matches("<ZALVERIXForm:Digest>[A-Za-z0-9+/=]{20,}</ZALVERIXForm:Digest>", x)
+    End Sub
+
+    <Fact>
+    Public Sub GeneratesTheAy2019Itr3XmlReturn()
+        Dim x = Generate("R35C2019-20", ".xml")
+        Assert.Contains("<ZALVERIX3FORM:ZALVERIX3>", x)
+        Assert.Contains("<ZALVERIXForm:NameOfEmployer>Lakshmi Software Ltd</ZALVERIXForm:NameOfEmployer>", x)
+        Assert.Contains("<ZALVERIXForm:TotalIncome>809000</ZALVERIXForm:TotalIncome>", x)
+        Assert.Matches("<ZALVERIXForm:Digest>[A-Za-z0-9+/=]{20,}</ZALVERIXForm:Digest>", x)
+    End Sub
+
+    <Fact>
+    Public Sub GeneratesTheItr3JsonReturn()
+        Dim j = Generate("R35D2024-25", ".json")
+        Dim x As XDocument
+        Using r = Runtime.Serialization.Json.JsonReaderWriterFactory.CreateJsonReader(Text.Encoding.UTF8.GetBytes(j), New Xml.XmlDictionaryReaderQuotas())
+            x = XDocument.Load(r) ' throws unless the file is JSON
+        End Using
+        Dim itr3 = x.Root.Element("ITR").Element("ITR3")
+        Assert.Equal("09028", itr3.Element("PartA_GEN2").Descendants("NatureOfBusiness").Descendants("Code").First().Value)
+        Assert.NotNull(itr3.Element("PartB-TI"))
+        Assert.Equal("Asha Rentala", itr3.Element("ScheduleSPI").Descendants("SpecifiedPersonName").FirstOrDefault()?.Value)
+    End Sub
+End Class

@@ -1,0 +1,139 @@
+Imports System.Diagnostics
+Imports System.IO
+Imports System.Reflection
+Imports System.Threading
+Imports System.Xml.Linq
+Imports Xunit
+
+' ZALVERIX5.exe (ITR-5 generator) on the sample MDATempN.mdb (sample/Data/MDATempN.mdb.d/038.sql: firms
+' Z5A2019-20, Z5B2016-17, Z5C2021-22). The form is worked with xdotool as a user would: Browse, Save As,
+' Generate, then No in the upload dialog Form2. No handler calls the JSON writer; its test calls the
+' program's own top writer.
+Public Class ZALVERIX5Tests
+    Private Shared Function Xdo(ParamArray a() As String) As String
+        Dim psi As New ProcessStartInfo("xdotool", String.Join(" ", a)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p = Process.Start(psi)
+            Dim o = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return o.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).FirstOrDefault()
+        End Using
+    End Function
+
+    Private Shared Function Win(title As String) As String
+        For i = 1 To 120
+            Dim w = Xdo("search", "--name", "'^" & title & "$'")
+            If w IsNot Nothing Then Thread.Sleep(1000) : Return w
+            Thread.Sleep(500)
+        Next
+        Throw New TimeoutException(title)
+    End Function
+
+    Private Shared Sub Press(text As String)
+        Xdo("mousemove", "--window", Win(text), "5", "5", "click", "1")
+    End Sub
+
+    ' Runs the program for the client code with Settings.ini [DBTYPE] XML = xmlDir: Browse, keeps the
+    ' offered file, then Generate (and No in Form2) or Cancel. Returns the exit code.
+    Private Shared Function Run(code As String, xmlDir As String, generate As Boolean) As Integer
+        Dim dir = NewFolder()
+        File.WriteAllText(Path.Combine(dir, "itax.net"), code & vbCrLf)
+        File.WriteAllText(Path.Combine(Install, "Drive.txt"), dir & vbCrLf)
+        Dim ini = Path.Combine(Install, "Settings.ini")
+        Dim old = File.ReadAllText(ini)
+        File.WriteAllText(ini, "[DBTYPE]" & vbCrLf & "XML=" & xmlDir & vbCrLf & vbCrLf & old)
+        Try
+            Dim task = Tasks.Task.Run(Function() RunProgram("ZALVERIX5.exe", 180))
+            Win("ZALVERIX-5")
+            Press("Browse")
+            Xdo("key", "--window", Win("Save As"), "Return")
+            Thread.Sleep(1000)
+            If generate Then
+                Press("Generate")
+                Win("JALRIVIA iTAX eReturn Confirmation")
+                Press("No")
+            Else
+                Press("Cancel")
+            End If
+            Return task.Result
+        Finally
+            File.WriteAllText(ini, old)
+        End Try
+    End Function
+
+    Private Shared Function Table1(code As String) As String
+        Dim psi As New ProcessStartInfo("sqlite3", Path.Combine(Install, "Data", "MDATempN.mdb") & " ""select filename from Table1 where code = '" & code & "'""") With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using p = Process.Start(psi)
+            Return p.StandardOutput.ReadToEnd().Trim()
+        End Using
+    End Function
+
+    ' The generated return: root, sections in the passes' order, a digest from the stand-in, no
+    ' work file left, the Table1 row.
+    Private Shared Function Generated(code As String, pan As String) As String
+        Dim xmlDir = NewFolder()
+        Assert.Equal(0, Run(code, xmlDir, True))
+        Dim xml = Path.Combine(xmlDir, code.Substring(code.Length - 7), pan & "_ZALVERIX5.xml")
+        Dim t = File.ReadAllText(xml)
+        Assert.StartsWith("<ITRETURN:ZALVERIX ", t.Split({vbLf}, StringSplitOptions.None)(1))
+        Assert.Contains("<ZALVERIX5FORM:ZALVERIX5>", t)
+        Assert.DoesNotContain("<ZALVERIXForm:Digest>-<", t)
+        Assert.Contains("<ZALVERIXForm:Digest>", t)
+        Assert.True(t.IndexOf("<ZALVERIXForm:PartA_GEN1") < t.IndexOf("<ZALVERIXForm:PartB_TTI") AndAlso t.IndexOf("<ZALVERIXForm:PartB_TTI") < t.IndexOf("<ZALVERIXForm:Verification"))
+        Assert.Contains("<ZALVERIXForm:PAN>" & pan & "</ZALVERIXForm:PAN>", t)
+        Assert.Equal({xml}, Directory.GetFiles(Path.GetDirectoryName(xml)))
+        Assert.Equal(xml, Table1(code))
+        Return t
+    End Function
+
+    <Fact>
+    Public Sub BrowseMakesTheCodeFolderAndOffersThePanFile()
+        Dim xmlDir = NewFolder()
+        Assert.Equal(0, Run("Z5A2019-20", xmlDir, False))
+        Assert.True(Directory.Exists(Path.Combine(xmlDir, "2019-20")))
+        Assert.Empty(Directory.GetFiles(Path.Combine(xmlDir, "2019-20")))
+    End Sub
+
+    <Fact>
+    Public Sub GeneratesTheAy2019Return()
+        Dim t = Generated("Z5A2019-20", "AAFZA5001A")
+        Assert.Contains("<ZALVERIXForm:TotalIncome>400000</ZALVERIXForm:TotalIncome>", t)
+    End Sub
+
+    <Fact>
+    Public Sub GeneratesTheAy2016ReturnWithTaxPaymentsAndTds()
+        Dim t = Generated("Z5B2016-17", "AAFZB5002B")
+        For Each s In {"<ZALVERIXForm:BSRCode>0240001</ZALVERIXForm:BSRCode>", "<ZALVERIXForm:TAN>BPLB01234C</ZALVERIXForm:TAN>",
+                       "<ZALVERIXForm:PAN>AAAPB5678Q</ZALVERIXForm:PAN>", "<ZALVERIXForm:TotalTDSonOthThanSals>3000</ZALVERIXForm:TotalTDSonOthThanSals>"}
+            Assert.Contains(s, t)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub WritesTheJsonReturnThatParses()
+        Environment.SetEnvironmentVariable("ODBCSYSINI", Install)
+        Dim md = GetType(ZALVERIX_5.frmZALVERIX5).Assembly.GetType("ZALVERIX_5.mdMain")
+        md.GetField("Glcode").SetValue(Nothing, "Z5C2021-22")
+        md.GetField("GlYear").SetValue(Nothing, "2021-22")
+        md.GetField("dataPath").SetValue(Nothing, Path.Combine(Install, "Data"))
+        Dim con = CType(md.GetField("con").GetValue(Nothing), ADODB.Connection)
+        con.Open("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & Path.Combine(Install, "Data", "MDATempN.mdb") & ";")
+        Dim json = Path.Combine(NewFolder(), "r.json")
+        ' CreateForm5JSON opens the writer on the file, calls the top writer and closes it; the digest
+        ' step after it looks for the stand-in beside the entry program, which here is the test host.
+        Dim f As New ZALVERIX_5.frmZALVERIX5()
+        Dim t = GetType(ZALVERIX_5.frmZALVERIX5)
+        Using w As New StreamWriter(json)
+            t.GetField("_jsonWriter", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(f, w)
+            t.GetMethod("ReadDataFromTableForJSON", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, Nothing)
+        End Using
+        con.Close()
+        Dim text = File.ReadAllText(json)
+        Assert.Contains(vbLf & """Digest"":""-"",", text)
+        Using r = Runtime.Serialization.Json.JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(json), Xml.XmlDictionaryReaderQuotas.Max)
+            Dim z = XElement.Load(r).Element("ZALVERIX").Element("ZALVERIX5")
+            Assert.Equal("AAFZC5003C", z.Element("PartA_GEN1").Element("OrgFirmInfo").Element("PAN").Value)
+            Assert.Equal("ZALVERIX-5", z.Element("Form_ZALVERIX5").Element("FormName").Value)
+            Assert.NotNull(z.Element("PartB-TI"))
+        End Using
+    End Sub
+End Class

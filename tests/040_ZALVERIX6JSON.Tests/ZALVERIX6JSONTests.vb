@@ -1,0 +1,87 @@
+Imports System.IO
+Imports System.Security.Cryptography
+Imports System.Threading
+Imports System.Xml.Linq
+Imports Xunit
+
+' ZALVERIX6JSON.exe (ITR-6 JSON generator) on the sample MDATempN.mdb (clients Z6J2024-25, Z6T2023-24),
+' worked with xdotool as a user would: Browse, Save As with a typed path, Generate, No in Form2.
+Public Class ZALVERIX6JSONTests
+    Private Shared Function Xdo(ParamArray a() As String) As String
+        Using p = Process.Start(New ProcessStartInfo("xdotool", String.Join(" ", a)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim o = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return o.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).FirstOrDefault()
+        End Using
+    End Function
+
+    Private Shared Function Win(title As String) As String
+        For i = 1 To 120
+            Dim w = Xdo("search", "--name", "'^" & title & "$'")
+            If w IsNot Nothing Then Thread.Sleep(1000) : Return w
+            Thread.Sleep(500)
+        Next
+        Throw New TimeoutException(title)
+    End Function
+
+    Private Shared Sub Press(text As String)
+        Xdo("mousemove", "--window", Win(text), "5", "5", "click", "1")
+    End Sub
+
+    ' Generates the return of the client into a new file; returns it parsed (ZALVERIX6 element) and its text.
+    Private Shared Function Generate(code As String, ByRef text As String) As XElement
+        Dim dir = NewFolder(), json = Path.Combine(dir, "r.json")
+        File.WriteAllText(Path.Combine(dir, "itax.net"), code & vbCrLf)
+        File.WriteAllText(Path.Combine(Install, "Drive.txt"), dir & vbCrLf)
+        ' Browse's folder (Settings.ini [DBTYPE] XML, the first section wins) is left empty: the path is typed.
+        Dim ini = Path.Combine(Install, "Settings.ini"), old = File.ReadAllText(ini)
+        File.WriteAllText(ini, "[DBTYPE]" & vbCrLf & "XML=" & vbCrLf & vbCrLf & old)
+        Dim run = Tasks.Task.Run(Function() RunProgram("ZALVERIX6JSON.exe", 120))
+        Win("ZALVERIX-6")
+        Press("Browse")
+        Dim d = Win("Save As")
+        Xdo("type", "--window", d, json)
+        Xdo("key", "--window", d, "Return")
+        Thread.Sleep(1000)
+        Press("Generate")
+        Win("JALRIVIA iTAX eReturn Confirmation")
+        Press("No")
+        Dim rc = run.Result
+        File.WriteAllText(ini, old)
+        Assert.Equal(0, rc)
+        text = File.ReadAllText(json)
+        Assert.False(File.Exists(json & "_Dup"))
+        Using r = Runtime.Serialization.Json.JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(json), Xml.XmlDictionaryReaderQuotas.Max)
+            Return XElement.Load(r).Element("ZALVERIX").Element("ZALVERIX6")
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub WritesTheAy2024ReturnWithIndAsSheetsShareholdingAssetsAndDigest()
+        Dim text = ""
+        Dim z = Generate("Z6J2024-25", text)
+        Assert.Equal("AAACZ6001F", z.Element("PartA_GEN1").Element("OrgFirmInfo").Element("PAN").Value)
+        Dim gen2 = z.Element("PartA_GEN2For6")
+        Assert.Equal("MD", gen2.Element("KeyPersons").Elements().Single().Element("Designation").Value)
+        Assert.Equal("60", gen2.Element("ShareHolderInfo").Elements().Single().Element("PercentageOfShare").Value)
+        Assert.Equal("5000000", z.Element("PARTA_BSIndAS").Element("EquityAndLiablities").Element("Equity").Element("EquityShareCapital").Value)
+        Assert.Equal("1300000", z.Element("PARTA_PLIndAS").Element("TaxProvAppr").Element("ProfitAfterTax").Value)
+        Assert.Equal("300000", z.Element("ScheduleSH").Descendants("NumberOfSharesHeld").Single().Value)
+        Assert.Equal("Office", z.Element("ScheduleAL").Descendants("PurposeOfHolding").Single().Value)
+        ' VI-A 80G 50000 (ret_misc fig_242) is part B of the deduction.
+        Assert.Equal("50000", z.Element("PartB-TI").Element("DeductionsUndSchVIADtl").Element("PartBchapterVIA").Value)
+        ' The digest the stand-in gave is the Base64 SHA-256 of the file as it was with Digest "-".
+        Dim dg = z.Element("CreationInfo").Element("Digest").Value
+        Dim before = System.Text.Encoding.UTF8.GetBytes(text.Replace("""Digest"":""" & dg & """", """Digest"":""-"""))
+        Assert.Equal(Convert.ToBase64String(SHA256.Create().ComputeHash(before)), dg)
+    End Sub
+
+    <Fact>
+    Public Sub WritesTheIndAsTemplatesWhenTheClientHasNoIndAsRows()
+        Dim text = ""
+        Dim z = Generate("Z6T2023-24", text)
+        Assert.Equal("0", z.Element("PARTA_BSIndAS").Element("EquityAndLiablities").Element("Equity").Element("EquityShareCapital").Element("Authorised").Value)
+        Assert.NotNull(z.Element("TradingAccountIndAS"))
+        Assert.NotNull(z.Element("PARTA_PLIndAS").Element("CreditsToPL"))
+    End Sub
+End Class
