@@ -25,7 +25,7 @@ Public Class RENTERENTests
         Throw New TimeoutException(title)
     End Function
 
-    ' Writes the return of the client code to a new file with the extension given; gives its text.
+    ' Writes the return of the client code to a new file with the extension given (an XML return must parse); gives its text.
     Private Shared Function Generate(code As String, ext As String) As String
         Dim dir = NewFolder()
         File.WriteAllText(Path.Combine(dir, "itax.net"), code & vbCrLf)
@@ -42,6 +42,7 @@ Public Class RENTERENTests
         Xdo("mousemove", "--window", w, "461", "58", "click", "1")
         Assert.Equal(0, run.Result)
         Assert.False(File.Exists(out & "_Dup"))
+        If ext = ".xml" Then XDocument.Load(out) ' throws unless the return is well-formed XML
         Return File.ReadAllText(out)
     End Function
 
