@@ -33,7 +33,10 @@ Public Class Form1
         Dim ieObject As New InternetExplorerClass()
         Dim win As IWebBrowserApp = DirectCast(ieObject, IWebBrowserApp)
         Dim win1 As IWebBrowserApp = DirectCast(ieObject, IWebBrowserApp)
-        Dim x As String = "https://incometaxindiaefiling.gov.in/e-Filing/UserLogin/LoginHome.html?nextPage=efile"
+        ' The portal's address: itaxsite.ini [MDA] PORTAL beside the exe (stubs/portal on loopback here).
+        Dim ini As New clsIniFile
+        ini.INIFileName = Application.StartupPath & "\itaxsite.ini"
+        Dim x As String = ini.GetValue("MDA", "PORTAL") & "/e-Filing/UserLogin/LoginHome.html?nextPage=efile"
         Browser.Navigate(x)
     End Sub
 

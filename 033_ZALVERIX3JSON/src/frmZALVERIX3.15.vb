@@ -13,33 +13,33 @@ Partial Public Class frmZALVERIX3
         If Glyear = "2007-08" Then
             ' Left(..., Len - 5) drops the last five characters of dataPath before the eReturn
             ' folder is appended.
-            _dataSet.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX3s.xsd")
+            _dataSet.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX3s.xsd")
         ElseIf Glyear = "2008-09" Then
-            _dataSet.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX3s08.xsd")
+            _dataSet.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX3s08.xsd")
         ElseIf Glyear = "2009-10" Then
-            _dataSet.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX3s09.xsd")
+            _dataSet.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX3s09.xsd")
         ElseIf Glyear = "2010-11" Then
-            _dataSet.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX3s10.xsd")
+            _dataSet.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX3s10.xsd")
         ElseIf Glyear = "2011-12" Then
-            _dataSet.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX3s11.xsd")
+            _dataSet.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX3s11.xsd")
         ElseIf Glyear = "2012-13" Then
-            _dataSet.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX3s12.xsd")
+            _dataSet.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX3s12.xsd")
         ElseIf Glyear = "2013-14" Then
-            _dataSet.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX3s13.xsd")
+            _dataSet.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX3s13.xsd")
         ElseIf Glyear = "2014-15" Then
-            _dataSet.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-3_2014.xsd")
+            _dataSet.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-3_2014.xsd")
         ElseIf Glyear = "2015-16" Then
-            _dataSet.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-3_2015.xsd")
+            _dataSet.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-3_2015.xsd")
         ElseIf Glyear = "2016-17" Then
-            _dataSet.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-3_2016.xsd")
+            _dataSet.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-3_2016.xsd")
         ElseIf Glyear = "2017-18" Then
-            _dataSet.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-2_2017.xsd")
+            _dataSet.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-2_2017.xsd")
         ElseIf Glyear = "2018-19" Then
-            _dataSet.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-2_2018.xsd")
+            _dataSet.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-2_2018.xsd")
         ElseIf Glyear = "2019-20" Then
-            _dataSet.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-2_2019.xsd")
+            _dataSet.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-2_2019.xsd")
         Else
-            _dataSet.ReadXmlSchema(Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-2_2020.xsd")
+            _dataSet.ReadXmlSchema(Strings.Left(dataPath, Len(dataPath) - 5) & "\eReturn\ZALVERIX-2_2020.xsd")
         End If
 
         ' Val reads the leading four digits, so "2017-18" gives 2017; from that year the loaded

@@ -500,9 +500,7 @@ Partial Public Class frmZALVERIX3
                 sr1.Close()
                 st1.Close()
 
-                ' Windows paths are case-insensitive, so "_dup" names the same file written as
-                ' "_Dup" above.
-                Dim objInfo As New IO.FileInfo(ClientPath & "_dup")
+                Dim objInfo As New IO.FileInfo(ClientPath & "_Dup")
                 Dim objfileinfo12 As IO.FileInfo
 
                 ' ClientPath is replaced by the copy that carries the digest. The temporary file

@@ -384,10 +384,9 @@ Partial Public Class frmZALVERIX3
                 End While
                 srnew.Close()
                 swnew.Close()
-                ' "_dup" and "_Dup" name the same file because Windows file names are
-                ' case-insensitive. The copy overwrites ClientPath, and then the temporary file is
+                ' The copy overwrites ClientPath, and then the temporary file is
                 ' deleted.
-                Dim ipFile As New FileInfo(ClientPath & "_dup")
+                Dim ipFile As New FileInfo(ClientPath & "_Dup")
                 Dim opFile As FileInfo = ipFile.CopyTo(ClientPath, True)
                 ipFile.Delete()
             Else

@@ -143,7 +143,7 @@ Partial Public Class frmZALVERIX3
         Freader.Close()
         fwriter.Close()
 
-        Dim f1 As New System.IO.FileInfo(Me.ClientPath & "_dup")
+        Dim f1 As New System.IO.FileInfo(Me.ClientPath & "_Dup")
         Dim f2 As System.IO.FileInfo
         f2 = f1.CopyTo(Me.ClientPath, True)
         f1.Delete()
@@ -174,7 +174,7 @@ Partial Public Class frmZALVERIX3
         Freader.Close()
         fwriter.Close()
 
-        Dim f1 As New System.IO.FileInfo(Me.ClientPath & "_dup")
+        Dim f1 As New System.IO.FileInfo(Me.ClientPath & "_Dup")
         Dim f2 As System.IO.FileInfo
         f2 = f1.CopyTo(Me.ClientPath, True)
         f1.Delete()
@@ -206,7 +206,7 @@ Partial Public Class frmZALVERIX3
         Freader.Close()
         fwriter.Close()
 
-        Dim f1 As New System.IO.FileInfo(Me.ClientPath & "_dup")
+        Dim f1 As New System.IO.FileInfo(Me.ClientPath & "_Dup")
         Dim f2 As System.IO.FileInfo
         f2 = f1.CopyTo(Me.ClientPath, True)
         f1.Delete()
@@ -237,7 +237,7 @@ Partial Public Class frmZALVERIX3
         Freader.Close()
         fwriter.Close()
 
-        Dim f1 As New System.IO.FileInfo(Me.ClientPath & "_dup")
+        Dim f1 As New System.IO.FileInfo(Me.ClientPath & "_Dup")
         Dim f2 As System.IO.FileInfo
         f2 = f1.CopyTo(Me.ClientPath, True)
         f1.Delete()
@@ -268,7 +268,7 @@ Partial Public Class frmZALVERIX3
         Freader.Close()
         fwriter.Close()
 
-        Dim f1 As New System.IO.FileInfo(Me.ClientPath & "_dup")
+        Dim f1 As New System.IO.FileInfo(Me.ClientPath & "_Dup")
         Dim f2 As System.IO.FileInfo
         f2 = f1.CopyTo(Me.ClientPath, True)
         f1.Delete()
@@ -457,9 +457,9 @@ Label11:
 
         Freader.Close()
         fwriter.Close()
-        ' "_dup" and "_Dup" name the same file on Windows. The rewritten file overwrites the
+        ' The rewritten file overwrites the
         ' original and the temporary file is then removed.
-        Dim f1 As New System.IO.FileInfo(Me.ClientPath & "_dup")
+        Dim f1 As New System.IO.FileInfo(Me.ClientPath & "_Dup")
         Dim f2 As System.IO.FileInfo
         f2 = f1.CopyTo(Me.ClientPath, True)
         f1.Delete()

@@ -68,9 +68,8 @@ sx:
         sw.Close()
         Dim fi As FileInfo
         Dim fnew As FileInfo
-        ' Windows file names ignore case, so "_dup" here names the "_Dup" file written above. The
-        ' copy overwrites the original, then the temporary file is removed.
-        fi = New FileInfo(ClientPath & "_dup")
+        ' The copy overwrites the original, then the temporary file is removed.
+        fi = New FileInfo(ClientPath & "_Dup")
         fnew = fi.CopyTo(ClientPath, True)
         fi.Delete()
     End Sub
@@ -104,7 +103,7 @@ sx:
 
         Dim fi As FileInfo
         Dim fnew As FileInfo
-        fi = New FileInfo(ClientPath & "_dup")
+        fi = New FileInfo(ClientPath & "_Dup")
         fnew = fi.CopyTo(ClientPath, True)
         fi.Delete()
     End Sub
@@ -137,7 +136,7 @@ sx:
 
         Dim fi As FileInfo
         Dim fnew As FileInfo
-        fi = New FileInfo(ClientPath & "_dup")
+        fi = New FileInfo(ClientPath & "_Dup")
         fnew = fi.CopyTo(ClientPath, True)
         fi.Delete()
     End Sub
@@ -145,7 +144,7 @@ sx:
 
         Dim fs As FileStream = New FileStream(ClientPath, FileMode.Open)
         Dim fidel As FileInfo
-        fidel = New FileInfo(ClientPath & "_dup")
+        fidel = New FileInfo(ClientPath & "_Dup")
         ' CreateNew below fails if the file already exists, so any leftover copy is removed first.
         If fidel.Exists = True Then
             fidel.Delete()
@@ -220,7 +219,7 @@ sx:
     Private Sub EditXmlFile()
         _sourceStream = New FileStream(ClientPath, FileMode.Open)
         Dim fi As FileInfo
-        fi = New FileInfo(ClientPath & "_dup")
+        fi = New FileInfo(ClientPath & "_Dup")
         If fi.Exists = True Then
             fi.Delete()
         End If
@@ -446,7 +445,7 @@ OutOfLoop:
             'SAve
             Dim fi As FileInfo
             Dim fnew As FileInfo
-            fi = New FileInfo(ClientPath & "_dup")
+            fi = New FileInfo(ClientPath & "_Dup")
             fnew = fi.CopyTo(ClientPath, True)
             fi.Delete()
         End If

@@ -253,8 +253,7 @@ CheckFiling:
         sw.Close()
 
         If flg = True Then
-            ' Windows file names ignore case, so "_dup" names the "_Dup" file written above.
-            Dim FInfo As System.IO.FileInfo = New IO.FileInfo(ClientPath & "_dup")
+            Dim FInfo As System.IO.FileInfo = New IO.FileInfo(ClientPath & "_Dup")
 
             ' The merged output replaces the source and the copy is deleted. The next call then
             ' reads the merged file and starts a fresh _Dup.

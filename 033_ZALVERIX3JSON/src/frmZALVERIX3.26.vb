@@ -100,7 +100,7 @@ Partial Public Class frmZALVERIX3
     ''' <summary>
     ''' Appends only the first line containing FindStr to the _Dup file. With flg set, _Dup replaces
     ''' ClientPath and is deleted, so the next call reads the rebuilt file and appends to a fresh
-    ''' _Dup. "_dup" and "_Dup" name the same file on a default Windows file system.
+    ''' _Dup.
     ''' </summary>
     Private Sub edfunGeneral_1(ByVal FindStr As String, Optional ByVal flg As Boolean = False)
         _sourceStream = New FileStream(ClientPath, FileMode.Open)
@@ -119,7 +119,7 @@ Partial Public Class frmZALVERIX3
         Reader.Close()
         Writer.Close()
         If flg = True Then
-            Dim srcDir As New System.IO.FileInfo(ClientPath & "_dup")
+            Dim srcDir As New System.IO.FileInfo(ClientPath & "_Dup")
             Dim destdir As System.IO.FileInfo
             destdir = srcDir.CopyTo(ClientPath, True)
             srcDir.Delete()
@@ -162,7 +162,7 @@ Partial Public Class frmZALVERIX3
         Reader.Close()
         Writer.Close()
         If flg = True Then
-            Dim srcDir As New System.IO.FileInfo(ClientPath & "_dup")
+            Dim srcDir As New System.IO.FileInfo(ClientPath & "_Dup")
             Dim destdir As System.IO.FileInfo
             destdir = srcDir.CopyTo(ClientPath, True)
             srcDir.Delete()
@@ -339,7 +339,7 @@ Partial Public Class frmZALVERIX3
                 Writer.WriteLine("Notes: " & Trim(rsRet.Fields("Notes").Value & "") & "-->")
                 Reader.Close()
                 Writer.Close()
-                Dim srcDir As New System.IO.FileInfo(ClientPath & "_dup")
+                Dim srcDir As New System.IO.FileInfo(ClientPath & "_Dup")
                 Dim destdir As System.IO.FileInfo
                 destdir = srcDir.CopyTo(ClientPath, True)
                 srcDir.Delete()

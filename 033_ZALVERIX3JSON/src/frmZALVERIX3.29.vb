@@ -575,7 +575,7 @@ Partial Public Class frmZALVERIX3
 
     End Sub
 
-    Private Sub frmZALVERIX3_Load(sender As Object, e As EventArgs)
+    Private Sub frmZALVERIX3_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         GetGlDrive()
         GetGlCode()
         Me.Text = TempZALVERIX

@@ -1,0 +1,150 @@
+Imports System.IO
+Imports System.Runtime.Serialization.Json
+Imports System.Security.Cryptography
+Imports System.Threading
+Imports System.Threading.Tasks
+Imports Xunit
+
+' ZALVERIX3JSON.exe takes no arguments: each test starts it as a user would and works its form with
+' xdotool (under Mono every control's X window is named after its text). After Generate the program
+' shows the upload form Form1, whose WebBrowser has no engine under Mono: the test ends the program there.
+' Clients of sample/Data/MDATempN.mdb.d/033.sql: Z3012019-20 (CCCPN3301K, ITR-2 XML), Z3022016-17
+' (DDDPV3302L, ITR-3 XML), Z3032024-25 (EEEPR3303M, ITR-2 JSON).
+Public Class GeneratorTests
+    Implements IDisposable
+
+    Private ReadOnly Data As String = NewFolder()
+    Private ReadOnly Settings As String = Path.Combine(Install, "Settings.ini")
+    Private ReadOnly OldSettings As String = File.ReadAllText(Settings)
+
+    Public Sub New()
+        ' Browse's default folder: Settings.ini [DBTYPE] XML (put first: the first [DBTYPE] wins).
+        File.WriteAllText(Settings, "[DBTYPE]" & vbCrLf & "XML=" & Path.Combine(Data, "xml") & vbCrLf & vbCrLf & OldSettings)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        File.WriteAllText(Settings, OldSettings)
+    End Sub
+
+    Private Shared Function Xdo(args As String) As String
+        Using p = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+            Dim o = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return o.Trim()
+        End Using
+    End Function
+
+    ' The first visible window whose name matches the pattern (waits up to 90 s).
+    Private Shared Function Find(pattern As String) As String
+        For i = 1 To 180
+            Dim w = Xdo("search --onlyvisible --name """ & pattern & """")
+            If w <> "" Then Return w.Split(ControlChars.Lf)(0)
+            Thread.Sleep(500)
+        Next
+        Throw New TimeoutException(pattern)
+    End Function
+
+    ' itax.net names the client; Browse, take the offered file, Generate; once the upload form is up,
+    ' end the program. Returns the file written (the only file in the AY folder).
+    Private Function Run(code As String, title As String) As String
+        File.WriteAllText(Path.Combine(Data, "itax.net"), code & vbCrLf)
+        File.WriteAllText(Path.Combine(Install, "Drive.txt"), Data & vbLf)
+        Dim prog = Task.Run(Function() RunProgram("ZALVERIX3JSON.exe", 180))
+        Dim form = Find("^" & title & "$")
+        Xdo("mousemove --window " & form & " 461 25 click 1")
+        Dim dialog = Find("^Save As$")
+        Xdo("key --window " & dialog & " Return")
+        While Xdo("search --onlyvisible --name ""^Save As$""") <> ""
+            Thread.Sleep(200)
+        End While
+        Xdo("mousemove --window " & form & " 394 57 click 1")
+        Find("^JALRIVIA ZALVERIX Uploading$")
+        ' The program Mono runs for this test (a child of the test process; its windows carry no pid).
+        For Each d In Directory.GetDirectories("/proc")
+            Try
+                Dim stat = File.ReadAllText(d & "/stat")
+                If stat.Substring(stat.LastIndexOf(")"c) + 2).Split(" "c)(1) = Process.GetCurrentProcess().Id.ToString() AndAlso
+                   File.ReadAllText(d & "/cmdline").Contains("ZALVERIX3JSON.exe") Then Process.GetProcessById(CInt(Path.GetFileName(d))).Kill()
+            Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException
+            End Try
+        Next
+        prog.Wait()
+        Dim files = Directory.GetFiles(Path.Combine(Data, "xml", code.Substring(code.Length - 7)))
+        Assert.Single(files)
+        Return files(0)
+    End Function
+
+    ' The digest the stand-in gave must be the Base64 SHA-256 of the file as it was with "-".
+    Private Shared Sub AssertDigest(file As String, open As String, close As String)
+        Dim text = IO.File.ReadAllText(file)
+        Dim a = text.IndexOf(open) + open.Length
+        Dim d = text.Substring(a, text.IndexOf(close, a) - a)
+        Dim before = System.Text.Encoding.UTF8.GetBytes(text.Replace(open & d & close, open & "-" & close))
+        Assert.Equal(Convert.ToBase64String(SHA256.Create().ComputeHash(before)), d)
+    End Sub
+
+    ' The tags in the order given, each found after the one before.
+    Private Shared Sub AssertInOrder(text As String, ParamArray tags() As String)
+        Dim at = 0
+        For Each t In tags
+            Dim i = text.IndexOf(t, at)
+            Assert.True(i >= 0, t)
+            at = i
+        Next
+    End Sub
+
+    Private Shared Function Table1(code As String) As String
+        Using p = Process.Start(New ProcessStartInfo("sqlite3", """" & Path.Combine(Install, "Data", "MDATempN.mdb") & """ ""select filename from table1 where code = '" & code & "'""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Dim o = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return o.Trim()
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub Generates2019Itr2XmlWithSalaryHouseDigestAndTable1Row()
+        Dim xml = Run("Z3012019-20", "ZALVERIX-2")
+        Assert.Equal("CCCPN3301K_ZALVERIX2.xml", Path.GetFileName(xml))
+        Dim t = File.ReadAllText(xml)
+        XDocument.Load(xml)
+        Assert.StartsWith("<?xml version=""1.0"" encoding=""UTF-8"" standalone=""no"" ?>" & Environment.NewLine & "<ITRETURN:ZALVERIX ", t)
+        AssertInOrder(t, "<ZALVERIX2FORM:ZALVERIX2>", "<ZALVERIXForm:PartA_GEN1>", "<ZALVERIXForm:ScheduleS >", "<ZALVERIXForm:ScheduleHP >",
+                      "<ZALVERIXForm:ScheduleCGFor23>", "<ZALVERIXForm:ScheduleOS >", "<ZALVERIXForm:ScheduleVIA >", "<ZALVERIXForm:ScheduleAMT>",
+                      "<ZALVERIXForm:ScheduleSI >", "<ZALVERIXForm:PartB-TI >", "<ZALVERIXForm:PartB_TTI >", "<ZALVERIXForm:Verification >")
+        For Each s In {"<ZALVERIXForm:TANofEmployer>BLRK01234A</ZALVERIXForm:TANofEmployer>", "<ZALVERIXForm:TotalGrossSalary>960000</ZALVERIXForm:TotalGrossSalary>",
+                       "<ZALVERIXForm:NameofTenant>Meera Rao</ZALVERIXForm:NameofTenant>", "<ZALVERIXForm:IncomeOfHP>70000</ZALVERIXForm:IncomeOfHP>"}
+            Assert.Contains(s, t)
+        Next
+        AssertDigest(xml, "<ZALVERIXForm:Digest>", "</ZALVERIXForm:Digest>")
+        Assert.Equal(xml, Table1("Z3012019-20"))
+    End Sub
+
+    <Fact>
+    Public Sub Generates2016Itr3XmlWithDigest()
+        Dim xml = Run("Z3022016-17", "ZALVERIX-3")
+        Dim t = File.ReadAllText(xml)
+        XDocument.Load(xml)
+        AssertInOrder(t, "<ITRETURN:ZALVERIX ", "<ZALVERIX3FORM:ZALVERIX3>", "<ZALVERIXForm:PartB-TI >", "<ZALVERIXForm:ScheduleS >", "<ZALVERIXForm:ScheduleHP >", "</ZALVERIX3FORM:ZALVERIX3>")
+        For Each s In {"<ZALVERIXForm:PANofEmployer>TVMT05678B</ZALVERIXForm:PANofEmployer>", "<ZALVERIXForm:AddrDetail>8 Green Park</ZALVERIXForm:AddrDetail>",
+                       "<ZALVERIXForm:IncomeOfHP>-150000</ZALVERIXForm:IncomeOfHP>"}
+            Assert.Contains(s, t)
+        Next
+        AssertDigest(xml, "<ZALVERIXForm:Digest>", "</ZALVERIXForm:Digest>")
+    End Sub
+
+    <Fact>
+    Public Sub Generates2024Itr2JsonThatParsesWithDigest()
+        Dim json = Run("Z3032024-25", "ZALVERIX-2")
+        Assert.Equal("EEEPR3303M_ZALVERIX2.json", Path.GetFileName(json))
+        Dim doc As XDocument
+        Using r = JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(json), New Xml.XmlDictionaryReaderQuotas())
+            doc = XDocument.Load(r)
+        End Using
+        Dim ret = doc.Root.Element("ZALVERIX").Element("ZALVERIX2")
+        Assert.Equal("60000", ret.Element("AllwncExemptUs10").Descendants("SalOthAmount").Single().Value)
+        For Each k In {"ScheduleCGFor23", "ScheduleOS", "ScheduleAMT", "ScheduleSI", "PartB-TI"}
+            Assert.NotNull(ret.Elements().SingleOrDefault(Function(e) e.Attribute("item")?.Value = k OrElse e.Name.LocalName = k))
+        Next
+        AssertDigest(json, """Digest"":""", """")
+    End Sub
+End Class
