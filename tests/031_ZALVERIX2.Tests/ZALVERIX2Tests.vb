@@ -100,13 +100,13 @@ Public Class ZALVERIX2Tests
         Assert.Equal(xml, Table1("Z2012016-17"))
     End Sub
 
-    ' AY 2013-14: the 2013 header, ScheduleCGFor23 and the FSI of the data set, no digest. (The long-term
-    ' block of ScheduleCGFor23 comes out out of order; see the part's README section.)
+    ' AY 2013-14: the 2013 header, ScheduleCGFor23 and the FSI of the data set, no digest.
     <Fact>
     Public Sub Generates2013ReturnWithOldHeaderCapitalGainsAndFsiWithoutDigest()
         Dim xml = Path.Combine(Data, "xml", "2013-14", "DDDPZ2013F_ZALVERIX2.xml")
         Assert.Equal(0, Run("Z2022013-14", "", "Generate", "No"))
         Dim t = File.ReadAllText(xml)
+        XDocument.Load(xml)
         Assert.StartsWith("<?xml version=""1.0"" encoding=""ISO-8859-1"" ?>" & Environment.NewLine & "<ITRETURN:ZALVERIX xsi:schemaLocation=""http://incometaxindiaefiling.gov.in/main ZALVERIXMain13.xsd""", t)
         For Each s In {"<ZALVERIXForm:ScheduleCGFor23 >", "<ZALVERIXForm:BalCG>30000</ZALVERIXForm:BalCG>", "<ZALVERIXForm:TotScheduleCGFor23>30000</ZALVERIXForm:TotScheduleCGFor23>",
                        "<ZALVERIXForm:ZALVERIXScheduleFSI >", "<ZALVERIXForm:IncOthSrc>1500</ZALVERIXForm:IncOthSrc>", "<ZALVERIXForm:OthersGrossDtls>"}
