@@ -288,7 +288,7 @@ Partial Public Class frmZALVERIX5
                             End If
                             sw.WriteLine(Replace(ComboBox1.Items.Item(kk1), "UsrDeductUndChapVIA", "DeductUndChapVIA"))
                         Next
-                        Exit Do
+                        Line = "" : Exit Do
                     End If
                     sw.WriteLine(Line)
                     ComboBox1.Items.Add(Line)
@@ -353,7 +353,7 @@ Partial Public Class frmZALVERIX5
                         For kk1 = 0 To ComboBox1.Items.Count - 1
                             sw.WriteLine(Replace(ComboBox1.Items.Item(kk1), "UsrDeductUndChapVIA", "DeductUndChapVIA"))
                         Next
-                        Exit Do
+                        Line = "" : Exit Do
                     End If
                     sw.WriteLine(Line)
                     ComboBox1.Items.Add(Line)
@@ -436,7 +436,7 @@ Partial Public Class frmZALVERIX5
                         For kk1 = 0 To ComboBox1.Items.Count - 1
                             sw.WriteLine(Replace(ComboBox1.Items.Item(kk1), "UsrDeductUndChapVIA", "DeductUndChapVIA"))
                         Next
-                        Exit Do
+                        Line = "" : Exit Do
                     End If
                     sw.WriteLine(Line)
                     ComboBox1.Items.Add(Line)

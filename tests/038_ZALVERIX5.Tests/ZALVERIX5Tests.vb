@@ -67,12 +67,13 @@ Public Class ZALVERIX5Tests
         End Using
     End Function
 
-    ' The generated return: root, sections in the passes' order, a digest from the stand-in, no
-    ' work file left, the Table1 row.
+    ' The generated return: well-formed XML whose root holds only ZALVERIX5, sections in the
+    ' passes' order, a digest from the stand-in, no work file left, the Table1 row.
     Private Shared Function Generated(code As String, pan As String) As String
         Dim xmlDir = NewFolder()
         Assert.Equal(0, Run(code, xmlDir, True))
         Dim xml = Path.Combine(xmlDir, code.Substring(code.Length - 7), pan & "_ZALVERIX5.xml")
+        Assert.Equal("ZALVERIX5", XDocument.Load(xml).Root.Elements().Single().Name.LocalName)
         Dim t = File.ReadAllText(xml)
         Assert.StartsWith("<ITRETURN:ZALVERIX ", t.Split({vbLf}, StringSplitOptions.None)(1))
         Assert.Contains("<ZALVERIX5FORM:ZALVERIX5>", t)

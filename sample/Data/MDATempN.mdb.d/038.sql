@@ -73,3 +73,14 @@ INSERT INTO ret_dep1 (code, d_type, name, "add", city, state, pin, descr, fig_1,
 INSERT INTO ret_misc (code) VALUES ('Z5A2019-20'), ('Z5B2016-17'), ('Z5C2021-22');
 
 UPDATE ret_cgain SET fig_l1 = '0', fig_l1_1 = '0', fig_l1_2 = '0', fig_l1_3 = '0', fig_l1_4 = '0', fig_l1_5 = '0', fig_l1_c = '0', fig_l2 = '0', fig_l3 = '0', fig_l4 = '0', fig_s1 = '0', fig_s1_1 = '0', fig_s1_2 = '0', fig_s1_3 = '0', fig_s1_4 = '0', fig_s1_5 = '0', fig_s1_c = '0', fig_s2 = '0', fig_s3 = '0', fig_s4 = '0' WHERE code LIKE 'Z5%';
+ALTER TABLE ret_taxauditnew ADD COLUMN descr1 TEXT;
+ALTER TABLE ret_taxauditnew ADD COLUMN descr3 TEXT;
+ALTER TABLE ret_taxauditnew ADD COLUMN descr4 TEXT;
+-- Balance sheet rows the F_BSXML pass turns into PARTA_BS (the totals close FundSrc and FundApply and
+-- open NoBooksOfAccBS; the row after TotFundApply is skipped), and for AY 2019-20 the PL head that
+-- F_BSXML_2019 opens PARTA_PL with.
+INSERT INTO ret_taxauditnew (code, d_type, slno, pslno, xmlhead, fig, headbreak, figure) VALUES
+ ('Z5A2019-20', 'BS_5', 1, 1, 'TotFundSrc', '0', '0', '0'), ('Z5A2019-20', 'BS_5', 2, 2, 'TotFundApply', '0', '0', '0'),
+ ('Z5A2019-20', 'BS_5', 3, 3, 'NoBooksOfAccBS', '1', '0', '0'), ('Z5A2019-20', 'PL_5', 1, 1, 'PARTA_PL', '1', '0', '0'),
+ ('Z5B2016-17', 'BS_5', 1, 1, 'TotFundSrc', '0', '0', '0'), ('Z5B2016-17', 'BS_5', 2, 2, 'TotFundApply', '0', '0', '0'),
+ ('Z5B2016-17', 'BS_5', 3, 3, 'NoBooksOfAccBS', '1', '0', '0');
