@@ -32,7 +32,7 @@ Partial Public Class frmZALVERIX5
         If SQLPan1.RecordCount > 0 Then
             ' With no ret_1 row the name falls back to ZALVERIX5.xml and GLPAN keeps its previous
             ' value.
-            RelativePath = Trim(SQLPan1.Fields("pan").Value & "") & "_ZALVERIX5.xml"
+            RelativePath = Trim(SQLPan1.Fields("pan").Value & "") & "_ZALVERIX5." & IIf(Val(Mid(SQLPan1.Fields("assyr").Value & "", 1, 4)) >= 2021, "json", "xml")
             GLPAN = Trim(SQLPan1.Fields("pan").Value & "")
         Else
             RelativePath = "ZALVERIX5.xml"
@@ -47,7 +47,7 @@ Partial Public Class frmZALVERIX5
         GetDatabasePath()
         GetGlDrive()
         GetGlCode()
-        SFD.Filter = "Xml Files(*.xml)|*.xml"
+        SFD.Filter = "Xml Files(*.xml)|*.xml|Json Files(*.json)|*.json"
         SFD.DefaultExt = ".Xml"
         Dim xmlfile As New clsIniFile
         xmlfile.INIFileName = Application.StartupPath & "\Settings.ini"
@@ -228,7 +228,7 @@ Partial Public Class frmZALVERIX5
 
 
     ''' <summary>
-    ''' Opens con, reads the assessment year, builds the XML, records the file name and reads the
+    ''' Opens con, reads the assessment year, builds the XML (JSON from AY 2021-22), records the file name and reads the
     ''' filing password. con is closed at the end.
     ''' </summary>
     Private Sub LoadData()
@@ -247,7 +247,7 @@ Partial Public Class frmZALVERIX5
             GlYear = RsPayment.Fields("ASSYR").Value
         End If
         RsPayment.Close()
-        CreateForm2Xml()
+        If Val(Mid(GlYear, 1, 4)) >= 2021 Then CreateForm5JSON() Else CreateForm2Xml()
         ' The delete before the insert keeps a single Table1 row per code.
         con.Execute("delete from Table1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'")
         con.Execute("insert into table1 (code,filename) values ('" & Replace(Trim(Glcode), "'", "''") & "','" & Replace(txtXML.Text, "'", "''") & "')")

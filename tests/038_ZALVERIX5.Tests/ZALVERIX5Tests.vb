@@ -1,14 +1,14 @@
 Imports System.Diagnostics
 Imports System.IO
-Imports System.Reflection
+Imports System.Security.Cryptography
 Imports System.Threading
 Imports System.Xml.Linq
 Imports Xunit
 
 ' ZALVERIX5.exe (ITR-5 generator) on the sample MDATempN.mdb (sample/Data/MDATempN.mdb.d/038.sql: firms
 ' Z5A2019-20, Z5B2016-17, Z5C2021-22). The form is worked with xdotool as a user would: Browse, Save As,
-' Generate, then No in the upload dialog Form2. No handler calls the JSON writer; its test calls the
-' program's own top writer.
+' Generate, then No in the upload dialog Form2. From AY 2021-22 Browse offers a .json name and Generate
+' writes the JSON return.
 Public Class ZALVERIX5Tests
     Private Shared Function Xdo(ParamArray a() As String) As String
         Dim psi As New ProcessStartInfo("xdotool", String.Join(" ", a)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
@@ -110,31 +110,22 @@ Public Class ZALVERIX5Tests
     End Sub
 
     <Fact>
-    Public Sub WritesTheJsonReturnThatParses()
-        Environment.SetEnvironmentVariable("ODBCSYSINI", Install)
-        Dim md = GetType(ZALVERIX_5.frmZALVERIX5).Assembly.GetType("ZALVERIX_5.mdMain")
-        md.GetField("Glcode").SetValue(Nothing, "Z5C2021-22")
-        md.GetField("GlYear").SetValue(Nothing, "2021-22")
-        md.GetField("dataPath").SetValue(Nothing, Path.Combine(Install, "Data"))
-        Dim con = CType(md.GetField("con").GetValue(Nothing), ADODB.Connection)
-        con.Open("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & Path.Combine(Install, "Data", "MDATempN.mdb") & ";")
-        Dim json = Path.Combine(NewFolder(), "r.json")
-        ' CreateForm5JSON opens the writer on the file, calls the top writer and closes it; the digest
-        ' step after it looks for the stand-in beside the entry program, which here is the test host.
-        Dim f As New ZALVERIX_5.frmZALVERIX5()
-        Dim t = GetType(ZALVERIX_5.frmZALVERIX5)
-        Using w As New StreamWriter(json)
-            t.GetField("_jsonWriter", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(f, w)
-            t.GetMethod("ReadDataFromTableForJSON", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, Nothing)
-        End Using
-        con.Close()
+    Public Sub WritesTheAy2021JsonReturnWithDigest()
+        Dim xmlDir = NewFolder()
+        Assert.Equal(0, Run("Z5C2021-22", xmlDir, True))
+        Dim json = Path.Combine(xmlDir, "2021-22", "AAFZC5003C_ZALVERIX5.json")
+        Assert.Equal({json}, Directory.GetFiles(Path.GetDirectoryName(json)))
+        Assert.Equal(json, Table1("Z5C2021-22"))
         Dim text = File.ReadAllText(json)
-        Assert.Contains(vbLf & """Digest"":""-"",", text)
         Using r = Runtime.Serialization.Json.JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(json), Xml.XmlDictionaryReaderQuotas.Max)
             Dim z = XElement.Load(r).Element("ZALVERIX").Element("ZALVERIX5")
             Assert.Equal("AAFZC5003C", z.Element("PartA_GEN1").Element("OrgFirmInfo").Element("PAN").Value)
             Assert.Equal("ZALVERIX-5", z.Element("Form_ZALVERIX5").Element("FormName").Value)
             Assert.NotNull(z.Element("PartB-TI"))
+            ' The digest the stand-in gave is the Base64 SHA-256 of the file as it was with Digest "-".
+            Dim dg = z.Element("CreationInfo").Element("Digest").Value
+            Dim before = System.Text.Encoding.UTF8.GetBytes(text.Replace("""Digest"":""" & dg & """", """Digest"":""-"""))
+            Assert.Equal(Convert.ToBase64String(SHA256.Create().ComputeHash(before)), dg)
         End Using
     End Sub
 End Class
