@@ -17,6 +17,10 @@ Public Class ImportIntimationTests
     ' The form's Activated event, where the program starts its work, needs a window manager.
     Private ReadOnly Wm As Process = Process.Start(New ProcessStartInfo("evilwm") With {.UseShellExecute = False, .RedirectStandardError = True})
 
+    Public Sub New()
+        Thread.Sleep(1500) ' the window manager takes the display before the program's form appears
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not Wm.HasExited Then Wm.Kill()
     End Sub
