@@ -5,16 +5,9 @@ Imports VB = Microsoft.VisualBasic
 
 ' Pieces of clsMain that FillMainForm/FillMainForm_2019 call and this part lacks, taken over from the
 ' ITR-2 generator 031_ZALVERIX2 (ScheduleS_Details: 031 clsMain.3.vb; ScheduleCFL_Details_2008: 031
-' clsMain.9.vb) with this program's connection and return id (ITRNO) in place of 031's con and
-' ZALVERIX2_Id. The shared members of 034 (035_RENTEREN/src/clsMain.034.vb) name the connection
-' `con`: here that is Connection2.
+' clsMain.9.vb) with the return id ITRNO in place of 031's ZALVERIX2_Id. Built into 033 and 035;
+' `con` is the program's connection (035: mdMain.con; 033: clsMain.con.vb).
 Partial Public Class clsMain
-
-    Private ReadOnly Property con As ADODB.Connection
-        Get
-            Return Connection2
-        End Get
-    End Property
 
     ''' <summary>
     ''' Single-employer version: reads only the first ret_sal row of the client.
@@ -38,7 +31,7 @@ Partial Public Class clsMain
 
         rst = New ADODB.Recordset
         rst.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        rst.Open("select * from ret_sal where code = '" & Replace(Trim(Glcode), "'", "''") & "'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        rst.Open("select * from ret_sal where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rst.RecordCount > 0 Then
             ' No salary schedule is written when both the total and the salary are zero.
             If Val(rst.Fields("fig_220").Value & "") <> 0 Or Val(rst.Fields("fig_201").Value & "") <> 0 Then
@@ -129,7 +122,7 @@ Partial Public Class clsMain
 
         ' Single quotes in the code are doubled so that a code such as O'Neil stays inside the SQL
         ' string literal.
-        rsMain.Open("select * from ret_cfloss where code = '" & Replace(VB.Trim(Glcode), "'", "''") & "'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        rsMain.Open("select * from ret_cfloss where code = '" & Replace(VB.Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         Dim mtableTotalLossCFSummary As DataTable
         Dim mrowTotalLossCFSummary As DataRow
