@@ -311,14 +311,18 @@ L1:
         Else
             DB = "JALRIVIA_iTaxCompany"
             Temp = "Driver={SQL Server};server=" & ServerName & ";app=Microsoft Data Access Components;database=" & DB & ";uid=" & Trim(LoginNM) & ";pwd=" & Trim(LoginPwd)
-            dCompany.ConnectionTimeout = 600
-            dCompany.ConnectionString = Temp
+            If dCompany.State <> 1 Then
+                dCompany.ConnectionTimeout = 600
+                dCompany.ConnectionString = Temp
+            End If
             If dCompany.State <> 1 Then dCompany.Open()
 
             DB = "JALRIVIA_iTaxBalance"
             Temp = "Driver={SQL Server};server=" & ServerName & ";app=Microsoft Data Access Components;database=" & DB & ";uid=" & Trim(LoginNM) & ";pwd=" & Trim(LoginPwd)
-            dBalance.ConnectionTimeout = 360
-            dBalance.ConnectionString = Temp
+            If dBalance.State <> 1 Then
+                dBalance.ConnectionTimeout = 360
+                dBalance.ConnectionString = Temp
+            End If
             If dBalance.State <> 1 Then dBalance.Open()
 
         End If
