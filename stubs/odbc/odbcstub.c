@@ -133,7 +133,7 @@ static long findkw(const char *s, const char *kw) {
     return -1;
 }
 
-/* #m/d/yyyy[ h:mm[:ss][ AM|PM]]# or #yyyy-mm-dd...# -> 'yyyy-mm-dd[ hh:mm:ss]' */
+/* #m/d/yyyy[ h:mm[:ss][ AM|PM]]# (d/m/yyyy when m > 12, as Jet reads it) or #yyyy-mm-dd...# -> 'yyyy-mm-dd[ hh:mm:ss]' */
 static int parsedate(const char *s, int *Y, int *M, int *D, int *h, int *m, int *sec);
 static int datelit(const char *s, Buf *o) {
     const char *e = strchr(s + 1, '#');
@@ -411,7 +411,7 @@ static int parsedate(const char *s, int *Y, int *M, int *D, int *h, int *m, int 
     *h = *m = *sec = 0;
     if (sscanf(s, " %d%c%d%c%d%n", &a, &s1, &b, &s2, &c, &n) < 5 || s1 != s2 || !strchr("-/.", s1)) return 0;
     if (a > 999) { *Y = a; *M = b; *D = c; }
-    else if (s1 == '/') { *M = a; *D = b; *Y = c; }
+    else if (s1 == '/' && a <= 12) { *M = a; *D = b; *Y = c; }
     else { *D = a; *M = b; *Y = c; }
     s += n; while (*s == ' ' || *s == 'T') s++;
     if (*s) {

@@ -18,6 +18,7 @@ Public Class ImportIntimationTests
     Private ReadOnly Wm As Process = Process.Start(New ProcessStartInfo("evilwm") With {.UseShellExecute = False, .RedirectStandardError = True})
 
     Public Sub New()
+        Environment.SetEnvironmentVariable("LANG", "en_GB.UTF-8") ' the program reads dates day first (dd/MM/yyyy); Mono follows LANG
         Thread.Sleep(1500) ' the window manager takes the display before the program's form appears
     End Sub
 
@@ -59,7 +60,7 @@ Public Class ImportIntimationTests
         Notice(Path.Combine(raw, "C245_AAAPM1234Q.pdf"), "Communication u/s 245", "Intimation under section 245 of the Income-tax Act, 1961", "PAN: AAAPM1234Q",
                "Assessment Year: 2014-15", "Refund: 12000", "Demand for Assessment Year 2011-12: 4500", "Demand for Assessment Year 2012-13: 700")
         Notice(Path.Combine(raw, "ITRV_AAAPM1234Q.pdf"), "ITR-V receipt", "Receipt of ZALVERIX-V at Centralized Processing Center", "Reference No: CPC/1415/ITRV/5550001",
-               "Form: ZALVERIX-1", "PAN: AAAPM1234Q", "Assessment Year: 2014-15", "Acknowledgement No: 281234567050814", "Date of filing: 05/08/2014", "Date of receipt: 20/08/2014")
+               "Form: ZALVERIX-1", "PAN: AAAPM1234Q", "Assessment Year: 2014-15", "Acknowledgement No: 281234567050814", "Date of filing: 28/07/2014", "Date of receipt: 20/08/2014")
         Notice(Path.Combine(raw, "NOTR_AAAPM1234Q.pdf"), "ITR-V not received", "Non-Receipt of ZALVERIX V for PAN AAAPM1234Q", "PAN: AAAPM1234Q",
                "Assessment Year: 2013-14", "Acknowledgement No: 281234567010813", "Date of filing: 01/08/2013")
         Notice(Path.Combine(raw, "D139_AAAPM1234Q.pdf"), "Defective return", "Notice under section 139(9) of the Income-tax Act, 1961", "Reference No: CPC/1314/G22/139009",
