@@ -12,6 +12,8 @@ for mk in stubs/*/Makefile; do
 done
 dotnet build Suite.sln -nologo -v:q -clp:ErrorsOnly
 cp -r sample/. install/
+# A database made of additions alone starts empty at each build.
+find install -type d -name '*.d' | while read -r dir; do [ -f "${dir%.d}.sql" ] || rm -f "${dir%.d}"; done
 find install -name '*.sql' -not -path '*.d/*' | while read -r sql; do
   db="${sql%.sql}"; rm -f "$db"; sqlite3 "$db" < "$sql"; rm -f "$sql"
 done
