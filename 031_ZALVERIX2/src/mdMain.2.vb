@@ -4,7 +4,15 @@ Partial Module mdMain
     Public TempT3 As Boolean = False
     Public CFIG1, CFIG2, CFIG3, CFIG4, CFIG5 As Double
     Public Temp92e As String
-    ' Set by PartA_GEN1_Details (from 033).
+    ' 033's clsmain.2.vb (PartA_GEN1_Details, built here) names the connection Connection2 and the
+    ' return ITRNO.
+    Public ReadOnly Property Connection2 As ADODB.Connection
+        Get
+            Return con
+        End Get
+    End Property
+    Public Const ITRNO As String = "ZALVERIX2"
+    ' Set by PartA_GEN1_Details.
     Public GLStatus As String = "01"
     Public GLR_STATUS As String = "01"
     Public TempReturnType As String = "1"

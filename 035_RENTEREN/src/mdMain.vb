@@ -3,6 +3,12 @@ Module mdMain
     Public GLName, GLPAN, Glcode, GlYear As String
     Dim GlDrive As String
     Public con As New ADODB.Connection
+    ' 033's clsMain files built here name the connection Connection2.
+    Public ReadOnly Property Connection2 As ADODB.Connection
+        Get
+            Return con
+        End Get
+    End Property
     Public dataPath As String
     Public MainFlag As Boolean = False
     Public FLG_50 As Boolean = False
