@@ -279,7 +279,7 @@ Partial Public Class frmZALVERIX3
             TAMTCCF = TAMTCCF + Val(rs.Fields("txt3").Value & "")
 
         Else
-            WriteJSON("""CurrAssYr"":" & Glyear & ",")
+            WriteJSON("""CurrAssYr"":""" & Glyear & """,")
             WriteJSON("""CurrYrAmtCreditFwd"":0,")
             WriteJSON("""CurrYrCreditCarryFwd"":0,")
 

@@ -142,6 +142,8 @@ Public Class GeneratorTests
         End Using
         Dim ret = doc.Root.Element("ZALVERIX").Element("ZALVERIX2")
         Assert.Equal("60000", ret.Element("AllwncExemptUs10").Descendants("SalOthAmount").Single().Value)
+        ' The client has no MATC row of the year; the reader would take an unquoted 2024-25 for a number.
+        Assert.Equal("string", ret.Element("ScheduleAMTC").Element("CurrAssYr").Attribute("type").Value)
         For Each k In {"ScheduleCGFor23", "ScheduleOS", "ScheduleAMT", "ScheduleSI", "PartB-TI"}
             Assert.NotNull(ret.Elements().SingleOrDefault(Function(e) e.Attribute("item")?.Value = k OrElse e.Name.LocalName = k))
         Next

@@ -419,4 +419,3 @@ INSERT INTO efile (code, type, num1, num2, num3, num4, num5, num6, num7, num8, n
 INSERT INTO efile (code, type, num1, num2, num3, num4, num5, num6, num7, num8, num9, num10) VALUES ('Z3032024-25', 'BCap2014_3', '0', '0', '0', '0', '0', '0', '0', '0', '0', '0');
 INSERT INTO efile (code, type, num1, num2, num3, num4, num5, num6, num7, num8, num9, num10) VALUES ('Z3032024-25', 'BCap2014_4', '0', '0', '0', '0', '0', '0', '0', '0', '0', '0');
 INSERT INTO efile (code, type, num1, num2, num3, num4, num5, num6, num7, num8, num9, num10) VALUES ('Z3032024-25', 'BCap2014_5', '0', '0', '0', '0', '0', '0', '0', '0', '0', '0');
-INSERT INTO efile (code, type, txt1, txt3) VALUES ('Z3032024-25', 'MATC', '2024-25', '0');
