@@ -54,7 +54,7 @@ Partial Public Class ZalverixJsonForm
             LineIn = Reader.ReadLine
             If InStr(LineIn, "<NoBooksOfAccPL>", CompareMethod.Text) <> 0 Then
 
-                Do While Reader.Peek > -1
+                Do Until LineIn Is Nothing
 
                     If InStr(LineIn, "<GrossReceiptPrf>", CompareMethod.Text) <> 0 Then
                         Writer.WriteLine(LineIn)

@@ -1256,7 +1256,7 @@ L2:
         Do While sr.Peek() > -1
             finaldata = sr.ReadLine
             If InStr(finaldata, "<NoBooksOfAccPL>", CompareMethod.Text) Then
-                Do While sr.Peek() > -1
+                Do Until finaldata Is Nothing
                     If InStr(finaldata, "<GrossReceipt>", CompareMethod.Text) Then
                         write_op.WriteLine(finaldata)
                         write_op.WriteLine("<GrsRcptAccPayeeOrBankMode>" & No1 & "</GrsRcptAccPayeeOrBankMode>")

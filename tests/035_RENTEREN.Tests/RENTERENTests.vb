@@ -63,6 +63,7 @@ Public Class RENTERENTests
         Assert.Matches("<ZALVERIXForm:Digest>[A-Za-z0-9+/=]{20,}</ZALVERIXForm:Digest>", x)
     End Sub
 
+    ' R35C's P&L has no GrossReceipt(Prf) row: the no-books passes must still copy the return to its last line.
     <Fact>
     Public Sub GeneratesTheAy2019Itr3XmlReturn()
         Dim x = Generate("R35C2019-20", ".xml")
