@@ -78,7 +78,6 @@ Partial Public Class ZalverixJsonForm
         PartA_QD_JSON()
         DOAJSON()
         SchBPJson()
-        PresJSON()
         If Yr >= 2025 Then SchCGJSON25() Else SchCGJSON()
         SchOSJSON()
         If Yr >= 2025 Then
