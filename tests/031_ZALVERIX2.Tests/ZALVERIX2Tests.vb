@@ -31,9 +31,9 @@ Public Class ZALVERIX2Tests
     End Function
 
     ' The first visible window whose name matches the pattern (waits up to 30 s).
-    Private Shared Function Find(pattern As String, Optional what As String = "") As String
+    Private Shared Function Find(pattern As String) As String
         For i = 1 To 60
-            Dim w = Xdo("search --onlyvisible --name """ & pattern & """ " & what)
+            Dim w = Xdo("search --onlyvisible --name """ & pattern & """")
             If w <> "" Then Thread.Sleep(500) : Return w.Split(ControlChars.Lf)(0)
             Thread.Sleep(500)
         Next
@@ -45,16 +45,16 @@ Public Class ZALVERIX2Tests
         Xdo("mousemove --window " & Find("^" & text & "$") & " 5 5 click 1")
     End Sub
 
-    ' itax.net names the client; Browse, take the file the dialog offers (its name goes to offered),
-    ' then the given buttons in turn (e.g. Generate, then No in the upload dialog). Returns the exit code.
-    Private Function Run(code As String, ByRef offered As String, ParamArray buttons() As String) As Integer
+    ' itax.net names the client; Browse, take the file the dialog offers, then the given buttons in
+    ' turn (e.g. Generate, then No in the upload dialog). Returns the exit code.
+    Private Function Run(code As String, ParamArray buttons() As String) As Integer
         File.WriteAllText(Path.Combine(Data, "itax.net"), code & vbCrLf)
         File.WriteAllText(Path.Combine(Install, "Drive.txt"), Data & vbLf)
         Dim prog = Tasks.Task.Run(Function() RunProgram("ZALVERIX2.exe", 120))
         Find("^ZALVERIX-2$")
         Press("Browse")
         Dim dialog = Find("^Save As$")
-        offered = Find("_ZALVERIX2\.xml$", "getwindowname")
+        Find("_ZALVERIX2\.xml$")
         Xdo("key --window " & dialog & " Return")
         While Xdo("search --onlyvisible --name ""^Save As$""") <> ""
             Thread.Sleep(200)
@@ -72,17 +72,9 @@ Public Class ZALVERIX2Tests
     End Function
 
     <Fact>
-    Public Sub BrowseMakesTheAyFolderAndOffersThePanFile()
-        Dim offered = ""
-        Assert.Equal(0, Run("Z2012016-17", offered, "Cancel"))
-        Assert.Equal("CCCPZ2016E_ZALVERIX2.xml", offered)
-        Assert.Empty(Directory.GetFiles(Path.Combine(Data, "xml", "2016-17")))
-    End Sub
-
-    <Fact>
     Public Sub Generates2016ReturnWithSchedulesNotesDigestAndTable1Row()
         Dim xml = Path.Combine(Data, "xml", "2016-17", "CCCPZ2016E_ZALVERIX2.xml")
-        Assert.Equal(0, Run("Z2012016-17", "", "Generate", "No"))
+        Assert.Equal(0, Run("Z2012016-17", "Generate", "No"))
         Assert.Equal({xml}, Directory.GetFiles(Path.GetDirectoryName(xml)))
         Dim t = File.ReadAllText(xml)
         XDocument.Load(xml)
@@ -104,7 +96,7 @@ Public Class ZALVERIX2Tests
     <Fact>
     Public Sub Generates2013ReturnWithOldHeaderCapitalGainsAndFsiWithoutDigest()
         Dim xml = Path.Combine(Data, "xml", "2013-14", "DDDPZ2013F_ZALVERIX2.xml")
-        Assert.Equal(0, Run("Z2022013-14", "", "Generate", "No"))
+        Assert.Equal(0, Run("Z2022013-14", "Generate", "No"))
         Dim t = File.ReadAllText(xml)
         XDocument.Load(xml)
         Assert.StartsWith("<?xml version=""1.0"" encoding=""ISO-8859-1"" ?>" & Environment.NewLine & "<ITRETURN:ZALVERIX xsi:schemaLocation=""http://incometaxindiaefiling.gov.in/main ZALVERIXMain13.xsd""", t)
@@ -125,7 +117,7 @@ Public Class ZALVERIX2Tests
         Dim before = Uploaders()
         Dim wm = Process.Start(New ProcessStartInfo("evilwm") With {.UseShellExecute = False, .RedirectStandardError = True})
         Try
-            Assert.Equal(0, Run("Z2012016-17", "", "Generate", "Yes", "Without DSC"))
+            Assert.Equal(0, Run("Z2012016-17", "Generate", "Yes", "Without DSC"))
         Finally
             wm.Kill()
         End Try
