@@ -634,6 +634,7 @@ LOOP14:
                 GoTo LOOP36
             End If
         ElseIf Val(Mid(GlYear, 1, 4)) >= 2016 Then
+            WriteJSON("""SplCodeRateTax"":[")
 LOOP36:
             ' This is the fixed zero list for a return with no special-rate figures. Its last
             ' element has no trailing comma, and Str is set so any PTI or 5BBH row that follows

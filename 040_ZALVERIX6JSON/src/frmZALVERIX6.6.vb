@@ -515,6 +515,7 @@ nxtDone:
             End If
             GoTo nxtClose
         End If
+        WriteJSON("""SplCodeRateTax"":[")
         ' This block is reached in two cases: when ret_misc has no row for the client, and
         ' through zro when the detail condition fails. In both cases trmSep is still empty
         ' here.

@@ -229,9 +229,8 @@ INSERT INTO zalverix_1 (code, fig_pgbp, fig_gti, fig_ti, fig_ded, fig_tot_heads,
 INSERT INTO ret_misc (code, fig_242) VALUES ('Z6J2024-25', '50000');
 INSERT INTO ret_cgain (code,fig_2biv,fig_2d,fig_2e,fig_2f,fig_3255,fig_3260,fig_3385,fig_3390,fig_3400,fig_3d,fig_3e,fig_607,fig_609,fig_610,fig_611,fig_616,fig_643,fig_657,fig_659,fig_660,fig_661,fig_666,fig_947,fig_biv,fig_l1,fig_l1_1,fig_l1_2,fig_l1_3,fig_l1_4,fig_l1_5,fig_l1_c,fig_l2,fig_l3,fig_l4,fig_s1,fig_s1_1,fig_s1_2,fig_s1_3,fig_s1_4,fig_s1_5,fig_s1_c,fig_s2,fig_s3,fig_s4) VALUES ('Z6J2024-25','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0');
 INSERT INTO efile (code, type) VALUES ('Z6J2024-25', 'Cap2014_3');
--- Z6T2023-24 (AAACZ6002G), AY 2023-24: no Ind-AS rows (the templates INDASBS2022.txt/INDASPL2023.txt are written).
+-- Z6T2023-24 (AAACZ6002G), AY 2023-24: no Ind-AS rows (the templates INDASBS2022.txt/INDASPL2023.txt are written), no ret_misc row.
 INSERT INTO ret_1 (code, assyr, pan, ass_name, add1, add5, add6, pincode, dob, status, r_sec, q_resident, ver_name, ver_place, ver_date, n_company, q_44aa, q_44ab_a) VALUES
  ('Z6T2023-24', '2023-24', 'AAACZ6002G', 'ZETA TWO TRADERS PVT LTD', '3 DOCK STREET', 'KOCHI', 'KERALA', '682001', '01/08/2012', '2', '11', '1', 'MEERA NAIR', 'KOCHI', '15/10/2023', '4', '0', '0');
 INSERT INTO efile (code, type) VALUES ('Z6T2023-24', 'Cap2014_3');
 INSERT INTO ret_cgain (code,fig_2biv,fig_2d,fig_2e,fig_2f,fig_3255,fig_3260,fig_3385,fig_3390,fig_3400,fig_3d,fig_3e,fig_607,fig_609,fig_610,fig_611,fig_616,fig_643,fig_657,fig_659,fig_660,fig_661,fig_666,fig_947,fig_biv,fig_l1,fig_l1_1,fig_l1_2,fig_l1_3,fig_l1_4,fig_l1_5,fig_l1_c,fig_l2,fig_l3,fig_l4,fig_s1,fig_s1_1,fig_s1_2,fig_s1_3,fig_s1_4,fig_s1_5,fig_s1_c,fig_s2,fig_s3,fig_s4) VALUES ('Z6T2023-24','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0');
-INSERT INTO ret_misc (code) VALUES ('Z6T2023-24');
