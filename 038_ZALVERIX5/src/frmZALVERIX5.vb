@@ -112,7 +112,7 @@ Partial Public Class frmZALVERIX5
             finaldata = sr.ReadLine
             ' InStr with CompareMethod.Text matches the tags without regard to case.
             If InStr(finaldata, "<NoBooksOfAccPL>", CompareMethod.Text) Then
-                Do While sr.Peek() > -1
+                Do While finaldata IsNot Nothing
                     ' The current line is tested before reading the next one, so a GrossReceiptPrf
                     ' on the NoBooksOfAccPL line itself still matches.
                     If InStr(finaldata, "<GrossReceiptPrf>", CompareMethod.Text) Then
@@ -179,7 +179,7 @@ Partial Public Class frmZALVERIX5
         Do While sr.Peek() > -1
             finaldata = sr.ReadLine
             If InStr(finaldata, "<NoBooksOfAccPL>", CompareMethod.Text) Then
-                Do While sr.Peek() > -1
+                Do While finaldata IsNot Nothing
                     If InStr(finaldata, "<GrossReceipt>", CompareMethod.Text) Then
                         write_op.WriteLine(finaldata)
                         write_op.WriteLine("<GrsRcptAccPayeeOrBankMode>" & No1 & "</GrsRcptAccPayeeOrBankMode>")

@@ -78,9 +78,14 @@ ALTER TABLE ret_taxauditnew ADD COLUMN descr3 TEXT;
 ALTER TABLE ret_taxauditnew ADD COLUMN descr4 TEXT;
 -- Balance sheet rows the F_BSXML pass turns into PARTA_BS (the totals close FundSrc and FundApply and
 -- open NoBooksOfAccBS; the row after TotFundApply is skipped), and for AY 2019-20 the PL head that
--- F_BSXML_2019 opens PARTA_PL with.
+-- F_BSXML_2019 opens PARTA_PL with, then a P&L whose NoBooksOfAccPL (opened after PartnerAccBalTrf, the row
+-- after it skipped) has no GrossReceipt/GrossReceiptPrf row.
 INSERT INTO ret_taxauditnew (code, d_type, slno, pslno, xmlhead, fig, headbreak, figure) VALUES
  ('Z5A2019-20', 'BS_5', 1, 1, 'TotFundSrc', '0', '0', '0'), ('Z5A2019-20', 'BS_5', 2, 2, 'TotFundApply', '0', '0', '0'),
  ('Z5A2019-20', 'BS_5', 3, 3, 'NoBooksOfAccBS', '1', '0', '0'), ('Z5A2019-20', 'PL_5', 1, 1, 'PARTA_PL', '1', '0', '0'),
+ ('Z5A2019-20', 'PL_5', 2, 2, 'CreditsToPL', '1', '0', '0'), ('Z5A2019-20', 'PL_5', 3, 3, 'TotRevenueFrmOperations', '0', '0', '0'),
+ ('Z5A2019-20', 'PL_5', 4, 4, 'TotCreditsToPL', '0', '0', '0'), ('Z5A2019-20', 'PL_5', 5, 5, 'PBT', '0', '0', '0'),
+ ('Z5A2019-20', 'PL_5', 6, 6, 'PartnerAccBalTrf', '0', '0', '0'), ('Z5A2019-20', 'PL_5', 7, 7, 'NoBooksOfAccPL', '1', '0', '0'),
+ ('Z5A2019-20', 'PL_5', 8, 8, 'TotBusinessProfession', '0', '0', '0'),
  ('Z5B2016-17', 'BS_5', 1, 1, 'TotFundSrc', '0', '0', '0'), ('Z5B2016-17', 'BS_5', 2, 2, 'TotFundApply', '0', '0', '0'),
  ('Z5B2016-17', 'BS_5', 3, 3, 'NoBooksOfAccBS', '1', '0', '0');
