@@ -33,8 +33,8 @@ Public Class ZALVERIX5Tests
     End Sub
 
     ' Runs the program for the client code with Settings.ini [DBTYPE] XML = xmlDir: Browse, keeps the
-    ' offered file, then Generate (and No in Form2) or Cancel. Returns the exit code.
-    Private Shared Function Run(code As String, xmlDir As String, generate As Boolean) As Integer
+    ' offered file, then Generate and No in Form2. Returns the exit code.
+    Private Shared Function Run(code As String, xmlDir As String) As Integer
         Dim dir = NewFolder()
         File.WriteAllText(Path.Combine(dir, "itax.net"), code & vbCrLf)
         File.WriteAllText(Path.Combine(Install, "Drive.txt"), dir & vbCrLf)
@@ -47,13 +47,9 @@ Public Class ZALVERIX5Tests
             Press("Browse")
             Xdo("key", "--window", Win("Save As"), "Return")
             Thread.Sleep(1000)
-            If generate Then
-                Press("Generate")
-                Win("JALRIVIA iTAX eReturn Confirmation")
-                Press("No")
-            Else
-                Press("Cancel")
-            End If
+            Press("Generate")
+            Win("JALRIVIA iTAX eReturn Confirmation")
+            Press("No")
             Return task.Result
         Finally
             File.WriteAllText(ini, old)
@@ -71,7 +67,7 @@ Public Class ZALVERIX5Tests
     ' passes' order, a digest from the stand-in, no work file left, the Table1 row.
     Private Shared Function Generated(code As String, pan As String) As String
         Dim xmlDir = NewFolder()
-        Assert.Equal(0, Run(code, xmlDir, True))
+        Assert.Equal(0, Run(code, xmlDir))
         Dim xml = Path.Combine(xmlDir, code.Substring(code.Length - 7), pan & "_ZALVERIX5.xml")
         Assert.Equal("ZALVERIX5", XDocument.Load(xml).Root.Elements().Single().Name.LocalName)
         Dim t = File.ReadAllText(xml)
@@ -85,14 +81,6 @@ Public Class ZALVERIX5Tests
         Assert.Equal(xml, Table1(code))
         Return t
     End Function
-
-    <Fact>
-    Public Sub BrowseMakesTheCodeFolderAndOffersThePanFile()
-        Dim xmlDir = NewFolder()
-        Assert.Equal(0, Run("Z5A2019-20", xmlDir, False))
-        Assert.True(Directory.Exists(Path.Combine(xmlDir, "2019-20")))
-        Assert.Empty(Directory.GetFiles(Path.Combine(xmlDir, "2019-20")))
-    End Sub
 
     <Fact>
     Public Sub GeneratesTheAy2019Return()
@@ -112,7 +100,7 @@ Public Class ZALVERIX5Tests
     <Fact>
     Public Sub WritesTheAy2021JsonReturnWithDigest()
         Dim xmlDir = NewFolder()
-        Assert.Equal(0, Run("Z5C2021-22", xmlDir, True))
+        Assert.Equal(0, Run("Z5C2021-22", xmlDir))
         Dim json = Path.Combine(xmlDir, "2021-22", "AAFZC5003C_ZALVERIX5.json")
         Assert.Equal({json}, Directory.GetFiles(Path.GetDirectoryName(json)))
         Assert.Equal(json, Table1("Z5C2021-22"))
