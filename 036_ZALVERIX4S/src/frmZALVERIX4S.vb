@@ -57,7 +57,7 @@ Partial Public Class frmZALVERIX4S
         Dim rs As New ADODB.Recordset
         con.Open("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & dataPath & "\MDATempN.mdb;")
         rs.CursorLocation = CursorLocationEnum.adUseClient
-        rs.Open("select pan from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        rs.Open(CodeCommand("select pan from ret_1 where code = ?"), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             GLPAN = Trim(rs.Fields("pan").Value & "")
             GetPanNo = GLPAN & "_ZALVERIX4S.xml"
@@ -66,6 +66,14 @@ Partial Public Class frmZALVERIX4S
         End If
         rs.Close()
         con.Close()
+    End Function
+
+    ' The query on con with its one ? bound to the client code.
+    Private Function CodeCommand(ByVal Sql As String) As ADODB.Command
+        CodeCommand = New ADODB.Command
+        CodeCommand.ActiveConnection = con
+        CodeCommand.CommandText = Sql
+        CodeCommand.Parameters.Append(CodeCommand.CreateParameter("code", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, 50, Trim(Glcode)))
     End Function
 
     Private Sub cmdBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdBrowse.Click
@@ -94,7 +102,7 @@ Partial Public Class frmZALVERIX4S
             con.Open("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & dataPath & "\MDATempN.mdb;")
             Dim rs As New ADODB.Recordset
             rs.CursorLocation = CursorLocationEnum.adUseClient
-            rs.Open("select ASSYR from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+            rs.Open(CodeCommand("select ASSYR from ret_1 where code = ?"), , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If rs.RecordCount > 0 Then
                 GlYear = rs.Fields("ASSYR").Value
             End If
