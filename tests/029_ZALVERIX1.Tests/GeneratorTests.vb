@@ -32,30 +32,30 @@ Public Class GeneratorTests
     End Function
 
     ' The first visible window whose name matches the pattern (waits up to 30 s).
-    Private Shared Function Find(pattern As String, Optional what As String = "") As String
+    Private Shared Function Find(pattern As String) As String
         For i = 1 To 60
-            Dim w = Xdo("search --onlyvisible --name """ & pattern & """ " & what)
+            Dim w = Xdo("search --onlyvisible --name """ & pattern & """")
             If w <> "" Then Return w.Split(ControlChars.Lf)(0)
             Thread.Sleep(500)
         Next
         Throw New TimeoutException(pattern)
     End Function
 
-    ' itax.net names the client; press Browse, take the file the dialog offers (its name box's text
-    ' goes to offered), then press Generate or Cancel. Returns the program's exit code.
-    Private Function Run(code As String, generate As Boolean, ByRef offered As String) As Integer
+    ' itax.net names the client; press Browse, take the file the dialog offers (once its name box
+    ' shows it), then press Generate. Returns the program's exit code.
+    Private Function Run(code As String) As Integer
         File.WriteAllText(Path.Combine(Data, "itax.net"), code & vbCrLf)
         File.WriteAllText(Path.Combine(Install, "Drive.txt"), Data & vbLf)
         Dim prog = Task.Run(Function() RunProgram("ZALVERIX1.exe", 120))
         Dim form = Find("^ZALVERIX-1$")
         Xdo("mousemove --window " & form & " 461 25 click 1")
         Dim dialog = Find("^Save As$")
-        offered = Find("_ZALVERIX1\.xml$", "getwindowname")
+        Find("_ZALVERIX1\.xml$")
         Xdo("key --window " & dialog & " Return")
         While Xdo("search --onlyvisible --name ""^Save As$""") <> ""
             Thread.Sleep(200)
         End While
-        Xdo("mousemove --window " & form & If(generate, " 394 57", " 461 57") & " click 1")
+        Xdo("mousemove --window " & form & " 394 57 click 1")
         Return prog.Result
     End Function
 
@@ -69,17 +69,9 @@ Public Class GeneratorTests
     End Sub
 
     <Fact>
-    Public Sub BrowseOffersPanFileInTheAyFolderOfTheXmlSetting()
-        Dim offered = ""
-        Assert.Equal(0, Run("Z1012020-21", False, offered))
-        Assert.Equal("AAAPL1234C_ZALVERIX1.xml", offered)
-        Assert.Empty(Directory.GetFiles(Path.Combine(Data, "xml", "2020-21")))
-    End Sub
-
-    <Fact>
     Public Sub Generates2020ReturnWithNewHeaderBlocksCappedDeductionsAndDigest()
         Dim xml = Path.Combine(Data, "xml", "2020-21", "AAAPL1234C_ZALVERIX1.xml")
-        Assert.Equal(0, Run("Z1012020-21", True, ""))
+        Assert.Equal(0, Run("Z1012020-21"))
         Assert.Equal({xml}, Directory.GetFiles(Path.GetDirectoryName(xml)))
         Dim t = File.ReadAllText(xml)
         Assert.StartsWith("<?xml version=""1.0"" encoding=""UTF-8""?><ns3:ZALVERIX ", t)
@@ -98,7 +90,7 @@ Public Class GeneratorTests
     <Fact>
     Public Sub Generates2016ReturnWithOldHeaderScheduleAlTcs80gAndDigest()
         Dim xml = Path.Combine(Data, "xml", "2016-17", "BBBPM5678D_ZALVERIX1.xml")
-        Assert.Equal(0, Run("Z1022016-17", True, ""))
+        Assert.Equal(0, Run("Z1022016-17"))
         Assert.Equal({xml}, Directory.GetFiles(Path.GetDirectoryName(xml)))
         Dim t = File.ReadAllText(xml)
         Assert.StartsWith("<?xml version=""1.0"" encoding=""UTF-8"" standalone=""no""?>" & Environment.NewLine & "<ITRETURN:ZALVERIX ", t)

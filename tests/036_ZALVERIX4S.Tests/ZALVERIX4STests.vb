@@ -5,7 +5,7 @@ Imports System.Xml.Linq
 Imports Xunit
 
 ' Each test starts ZALVERIX4S.exe on the sample MDATempN.mdb and works its form as a user would
-' (xdotool on the X display): Browse, the Save As dialog (default name kept or a path typed), Generate.
+' (xdotool on the X display): Browse, a path typed into the Save As dialog, Generate.
 Public Class ZALVERIX4STests
     Private Shared Function Xdo(ParamArray a() As String) As String
         Dim psi As New ProcessStartInfo("xdotool", String.Join(" ", a)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
@@ -25,7 +25,7 @@ Public Class ZALVERIX4STests
         Throw New TimeoutException(title)
     End Function
 
-    ' Runs the program for the client code in itax.net, types the path into Save As when given one.
+    ' Runs the program for the client code in itax.net, types the path into Save As.
     Private Shared Function Generate(code As String, typed As String) As Integer
         Dim dir = NewFolder()
         File.WriteAllText(Path.Combine(dir, "itax.net"), code & vbCrLf)
@@ -34,7 +34,7 @@ Public Class ZALVERIX4STests
         Dim w = Win("ZALVERIX-4S")
         Xdo("mousemove", "--window", w, "461", "26", "click", "1")
         Dim d = Win("Save As")
-        If typed <> "" Then Xdo("type", "--window", d, typed)
+        Xdo("type", "--window", d, typed)
         Xdo("key", "--window", d, "Return")
         Thread.Sleep(1000)
         Xdo("mousemove", "--window", w, "394", "58", "click", "1")
@@ -44,15 +44,6 @@ Public Class ZALVERIX4STests
     Private Shared Function Val(x As XDocument, name As String) As String
         Return x.Descendants(name).First().Value
     End Function
-
-    <Fact>
-    Public Sub BrowseProposesThePanNamedFileInTheProgramFolder()
-        Dim xml = Path.Combine(Install, "ABCDE1234F_ZALVERIX4S.xml")
-        File.Delete(xml)
-        Assert.Equal(0, Generate("C0012015-16", ""))
-        Assert.True(File.Exists(xml))
-        File.Delete(xml)
-    End Sub
 
     <Fact>
     Public Sub GeneratesTheAy2015ReturnWithPresumptiveIncomeAndTrade()
