@@ -1,4 +1,4 @@
-' Members the form's passes call that the first commit holds nowhere (038 notes §4).
+' Members the form's passes call that the first commit holds nowhere.
 Partial Public Class frmZALVERIX5
 
     ''' <summary>
