@@ -316,25 +316,3 @@ Partial Public Class frmZALVERIX6
         Return "0"
     End Function
 End Class
-
-''' <summary>Form 6's clsMain: of its members the JSON writers call only ChkSecCode (038's body).</summary>
-Public Class clsMain
-    Public Function ChkSecCode(ByVal TempSec As String, ByVal TempRate As Double) As String
-        ChkSecCode = "1A"
-        If TempSec = "112" And TempRate = 20 Then
-            ChkSecCode = "21"
-        ElseIf TempSec = "112" And TempRate = 10 Then
-            ChkSecCode = "22"
-        ElseIf TempSec = "115BB" And TempRate = 30 Then
-            ChkSecCode = "5BB"
-        ElseIf TempSec = "5BBD" And TempRate = 15 Then
-            ChkSecCode = "5BBD"
-        ElseIf TempSec = "115BBE" And TempRate = 30 Then
-            ChkSecCode = "5BBE"
-        ElseIf TempSec = "112A" And TempRate = 10 Then
-            ChkSecCode = "2A"
-        ElseIf TempSec = "DTAA" Or TempSec = "4A1" Or TempSec = "5A1b2" Or TempSec = "7A" Or TempSec = "5A1b1" Or TempSec = "5A1a" Then
-            ChkSecCode = TempSec
-        End If
-    End Function
-End Class
