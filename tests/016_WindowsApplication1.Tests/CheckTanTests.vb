@@ -3,15 +3,18 @@ Imports System.Threading
 Imports Xunit
 
 Public Class CheckTanTests
-    ' Presses Enter on the message box titled caption (xdotool, on the test's display) until done is set; true if it was seen.
-    Private Shared Function AnswerMessageBox(caption As String, done As ManualResetEvent) As Boolean
-        Dim seen = False
-        While Not done.WaitOne(500)
-            Dim p = Process.Start(New ProcessStartInfo("xdotool", "search --name """ & caption & """ windowfocus key Return") With {.UseShellExecute = False})
-            p.WaitForExit()
-            seen = seen Or p.ExitCode = 0
-        End While
-        Return seen
+    ' The text of the message box titled caption, copied as the box offers (Ctrl+C, on the test's display); then Enter closes it.
+    Private Shared Function MessageBoxText(caption As String) As String
+        For i = 1 To 120
+            Process.Start(New ProcessStartInfo("xdotool", "search --name """ & caption & """ windowfocus key ctrl+c") With {.UseShellExecute = False}).WaitForExit()
+            Dim text = Clipboard.GetText()
+            If text.Contains(caption) Then
+                Process.Start(New ProcessStartInfo("xdotool", "search --name """ & caption & """ windowfocus key Return") With {.UseShellExecute = False}).WaitForExit()
+                Return text
+            End If
+            Thread.Sleep(500)
+        Next
+        Return ""
     End Function
 
     <Fact>
@@ -20,13 +23,10 @@ Public Class CheckTanTests
         File.WriteAllText(Path.Combine(data, "itaxsite.ini"), "[CHALLAN]" & vbLf & "TAN=abcd 12345-e" & vbLf)
         File.WriteAllText(Path.Combine(Install, "Drive.txt"), "C:\" & vbLf & data)
         File.WriteAllText(Path.Combine(Install, "GetTAN-Client.txt"), "ABCD12345E=TEST DEDUCTOR" & vbLf)
-        Dim done As New ManualResetEvent(False)
-        Dim answer = Tasks.Task.Run(Function() AnswerMessageBox("JALRIVIA TAN Verification", done))
-        Dim rc = RunProgram("CheckTAN.exe", 60)
-        done.Set()
-        Assert.Equal(0, rc)
-        Assert.True(answer.Result)
-        Assert.Equal("TAN : ABCD12345E" & vbLf & "Name : TEST DEDUCTOR" & vbLf & "Error if any:null" & vbLf, File.ReadAllText(Path.Combine(Install, "a.txt")))
+        Dim shown = Tasks.Task.Run(Function() MessageBoxText("JALRIVIA TAN Verification"))
+        Assert.Equal(0, RunProgram("CheckTAN.exe", 60))
+        Dim line = "---------------------------" & vbLf
+        Assert.Equal(line & "JALRIVIA TAN Verification" & vbLf & line & "TAN : ABCD12345E" & vbLf & "Name : TEST DEDUCTOR" & vbLf & vbLf & vbLf & line & "OK   " & vbLf & line, shown.Result)
         Assert.False(File.Exists(Path.Combine(Install, "CheckTan.bat")))
     End Sub
 End Class
