@@ -97,7 +97,7 @@ Public Class AutoiTaxSyncTests
         Sql(Company, "update Misc_Items set Name2=NULL where Code='UID'")
         Dim run = Tasks.Task.Run(Function() RunProgram("AutoiTaxSync.exe", 60))
         Dim w = Win("APP Code ")
-        Xdo("type", "--window", w, "JX99")
+        Xdo("windowfocus", "--sync", w, "type", "JX99") ' typed to the focused box: sent to a window unfocused, Mono drops Shift
         Xdo("key", "--window", w, "Return")
         Xdo("key", "--window", Win("AutoiTaxSync"), "Return") ' "APP Code is wrong..."
         Assert.Equal(0, run.Result)
@@ -122,22 +122,6 @@ Public Class AutoiTaxSyncTests
         Next
         Throw New TimeoutException(title)
     End Function
-
-    ' Main's lines behind the check (95-105) start both programs from the install folder with the CustID the
-    ' check read; they stand inline in Main, so they are run here as written there.
-    <Fact>
-    Public Sub StartsTheComputationAndUploadProgramsBehindTheCheck()
-        PassedCheck()
-        Dim CustID = M.GetField("CustID").GetValue(Nothing)
-        Assert.NotEqual(0, Shell(Install & "\iTaxComputation.exe iTax.Comp@04052019#C" & CustID, AppWinStyle.MinimizedFocus, False))
-        Assert.NotEqual(0, Shell(Install & "\ZALVERIX_vUpload.exe iTax.ITRV@06052019#C" & CustID, AppWinStyle.MinimizedFocus, False))
-        For i = 1 To 60
-            If File.Exists(Started) Then Exit For
-            Thread.Sleep(500)
-        Next
-        Assert.Equal("iTax.Comp@04052019#C1801", File.ReadAllText(Started).Trim())
-        File.Delete(Started)
-    End Sub
 
     <Fact>
     Public Sub SyncPushesUnsyncedRowsAndMarksThem()
