@@ -44,14 +44,14 @@ Public Class BravoTixTests
     Public Sub TallyXmlMasterTrialBalanceDayBookAndVoucherTypes()
         OnUi(Sub(f)
                  SetText(f, "TxtMaster", Sample("tally_master.xml"))
-                 Invoke(f, "ProcessMaster_New", "")
-                 Invoke(f, "ProcessLedger_New", Sample("tally_tb.xml"))
-                 f.CorrectXMLFiles(Sample("tally_daybook.xml"), "DB")
-                 Invoke(f, "ProcessDaybook", Application.StartupPath & "\DB.xml")
-                 f.ImportDayBook_Items(Application.StartupPath & "\DB.xml")
-                 f.CorrectXMLFiles(Sample("tally_vchtypes.xml"), "VM")
-                 f.ProcessVoucherParent(Application.StartupPath & "\VM.xml")
+                 SetText(f, "TxtPath", Sample("tally_tb.xml"))
+                 SetText(f, "TxtPath1", Sample("tally_daybook.xml"))
+                 SetText(f, "TxtPath2", Sample("tally_vchtypes.xml"))
+                 Answer = "Yes" ' import other parts: the form stays
+                 CType(Member(f, "CmdOk"), Button).PerformClick()
+                 Answer = "OK"
                  NoSqlErrors()
+                 Assert.Equal("", CType(Member(f, "TxtMaster"), Control).Text)
                  Assert.Equal({"Cash-in-hand|1|Current Assets", "Bank Accounts|2|Current Assets", "Sundry Debtors|3|Current Assets", "Sales Accounts|4|", "General Group|5|"},
                               Rows("select Name, POS, Parent from Maacct2 where Code='C1' order by POS"))
                  Assert.Equal({"Cash|1|5000|", "HDFC Bank|2|20000|", "ABC Traders|3|0|27AAAAA0000A1Z5", "Sales|4|0|"},
