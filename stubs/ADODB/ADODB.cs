@@ -11,14 +11,14 @@ using Microsoft.VisualBasic.CompilerServices;
 
 namespace ADODB
 {
-    public enum CursorLocationEnum { adUseNone = 1, adUseServer = 2, adUseClient = 3, adUseClientBatch = 3 }
-    public enum CursorTypeEnum { adOpenUnspecified = -1, adOpenForwardOnly = 0, adOpenKeyset = 1, adOpenDynamic = 2, adOpenStatic = 3 }
-    public enum LockTypeEnum { adLockUnspecified = -1, adLockReadOnly = 1, adLockPessimistic = 2, adLockOptimistic = 3, adLockBatchOptimistic = 4 }
+    public enum CursorLocationEnum { adUseServer = 2, adUseClient = 3, adUseClientBatch = 3 }
+    public enum CursorTypeEnum { adOpenUnspecified = -1, adOpenForwardOnly = 0, adOpenDynamic = 2, adOpenStatic = 3 }
+    public enum LockTypeEnum { adLockUnspecified = -1, adLockReadOnly = 1, adLockOptimistic = 3, adLockBatchOptimistic = 4 }
     public enum DataTypeEnum { adVarChar = 200, adVarWChar = 202 }
     public enum ParameterDirectionEnum { adParamInput = 1 }
-    public enum ObjectStateEnum { adStateClosed = 0, adStateOpen = 1 }
+    public enum ObjectStateEnum { adStateOpen = 1 }
     public enum CommandTypeEnum { adCmdUnspecified = -1 }
-    public enum FieldAttributeEnum { adFldIsNullable = 32 }
+    public enum FieldAttributeEnum { }
 
     public class Connection
     {
@@ -71,8 +71,6 @@ namespace ADODB
         }
     }
 
-    public class ConnectionClass : Connection { }
-
     public class Parameter
     {
         public string Name;
@@ -112,8 +110,6 @@ namespace ADODB
         }
     }
 
-    public class CommandClass : Command { }
-
     public class Recordset
     {
         DataTable table;
@@ -148,7 +144,6 @@ namespace ADODB
 
         public int RecordCount => Opened().Rows.Count;
         public bool EOF => pos >= Opened().Rows.Count;
-        public bool BOF => pos < 0 || Opened().Rows.Count == 0;
 
         public void MoveFirst() { NotEmpty(); pos = 0; }
         public void MoveLast() { NotEmpty(); pos = table.Rows.Count - 1; }

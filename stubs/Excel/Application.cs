@@ -68,7 +68,6 @@ namespace Excel
         readonly List<Worksheet> sheets = new List<Worksheet>();
         internal void Add(Worksheet sheet) { sheets.Add(sheet); }
         public Worksheet Item(int Index) { return sheets[Index - 1]; }
-        public int Count => sheets.Count;
     }
 
     public class Worksheet

@@ -30,7 +30,7 @@ namespace Scripting
         {
             if (Directory.Exists(Path)) throw new IOException("File already exists");
             Directory.CreateDirectory(Path);
-            return new Folder(Path);
+            return new Folder();
         }
 
         public string GetAbsolutePathName(string Path)
@@ -75,11 +75,7 @@ namespace Scripting
         }
     }
 
-    public class Folder
-    {
-        internal Folder(string path) { Path = path; }
-        public string Path { get; }
-    }
+    public class Folder { }
 
     public class Drive
     {
