@@ -20,7 +20,8 @@ Public Class BravoTixTests
         Dim run = Threading.Tasks.Task.Run(Function() RunProgram("bravoTix.exe", 20))
         Assert.Equal(0, XDo("search --sync --name ""JALRIVIA Audit"" windowfocus --sync type 9999100120241X"))
         XDo("key Tab space")
-        Assert.Equal(0, XDo("search --sync --name ""^bravoTix$"" windowfocus --sync key Return"))
+        ' The box's first window may be gone as it opens: Return is pressed until a window of it takes it.
+        Assert.True(Enumerable.Range(1, 5).Any(Function(i) XDo("search --sync --name ""^bravoTix$"" windowfocus --sync key Return") = 0))
         Assert.Equal(0, XDo("search --name ""JALRIVIA Audit - """))
         Assert.Equal(-1, run.Result) ' still open at the time-out
 
