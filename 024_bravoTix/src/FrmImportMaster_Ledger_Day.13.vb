@@ -313,7 +313,6 @@ Partial Public Class FrmImportMaster_Ledger_Day
                 ExecuteSQL("Delete from ProcessTable Where Proc_Comp='" & GlCode & "'", CnnSQL)
                 ExecuteSQL("Delete from Maacct22 Where Code='" & GlCode & "'", CnnSQL)
                 ExecuteSQL("Delete from Trvchr" & GlCode & " Where Code='" & GlCode & "'", CnnSQL)
-                ExecuteSQL("Delete from Trvchr_" & GlCode & " Where Code='" & GlCode & "'", CnnSQL)
                 ExecuteSQL("Delete from setup Where Code='" & GlCode & "'", CnnSQL)
                 ExecuteSQL("Delete from AccDateWiseDetail where  code = '" & Trim(GlCode) & "'", CnnSQL)
                 ExecuteSQL("Delete from AccSmry where  code = '" & Trim(GlCode) & "'", CnnSQL)
