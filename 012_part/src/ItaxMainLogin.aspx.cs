@@ -86,7 +86,7 @@ public partial class ItaxMainLogin : System.Web.UI.Page
         Response.Redirect(next);
     }
 
-    /// <summary>Leaves Code and EfileOtherDetails for itax_eFiling (012 notes §4) and opens it.</summary>
+    /// <summary>Leaves in Session Code and EfileOtherDetails, the "~"-joined fields that itax_eFiling splits into its hidden fields, and opens it.</summary>
     protected void btnLogin_Click(object sender, EventArgs e)
     {
         string[] v = ((string)ViewState["Login"]).Split('~'); // ID, DSC, 44AB, 92E, form, PAN, AY

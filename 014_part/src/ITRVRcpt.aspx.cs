@@ -175,7 +175,7 @@ public partial class ITRVRcpt : System.Web.UI.Page
             sPostString = sPostString + "requestId=" + requestId;
             sPostString = sPostString + "&nextPage=myReturn";
             sPostString = sPostString + "&userName=" + aUID.Trim();
-            sPostString = sPostString + "&password=" + aPWD.Trim();
+            sPostString = sPostString + "&password=" + HttpUtility.UrlEncode(aPWD.Trim());
             sPostString = sPostString + "&dob=" + aDOB.Trim();
             sPostString = sPostString + "&requestId=" + requestId;
 

@@ -174,7 +174,7 @@ public partial class ITaxGet26AS : System.Web.UI.Page
             sPostString = sPostString + "requestId=" + requestId;
             sPostString = sPostString + "&nextPage=";
             sPostString = sPostString + "&userName=" + aUID.Trim();
-            sPostString = sPostString + "&password=" + aPWD.Trim();
+            sPostString = sPostString + "&password=" + HttpUtility.UrlEncode(aPWD.Trim());
             sPostString = sPostString + "&dob=" + aDOB.Trim();
             sPostString = sPostString + "&requestId=" + requestId;
 

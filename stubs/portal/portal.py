@@ -19,7 +19,8 @@ from http.server import BaseHTTPRequestHandler, ThreadingHTTPServer
 HERE = os.path.dirname(os.path.abspath(__file__))
 LOGIN = "/e-Filing/UserLogin/LoginHome.html"
 CAPTCHAS = {}  # captchaId (the login page's requestId) -> the 6 characters shown on that login page
-SESSIONS = {}  # JSESSIONID -> {"pan", "id" (the requestId its pages carry), "captcha", "otp", "traces", "pending"}
+SESSIONS = {}  # JSESSIONID -> {"pan", "id" (the requestId its pages carry), "captcha", "traces", "pending"}
+OTPS = {}      # PAN -> the last Aadhaar OTP sent for it
 UPLOADS = []   # [PAN, year, form, ack] of the returns uploaded while running
 LINKS = {}     # (PAN, form, year) -> membership number of the CA assigned at run time
 TIMES = set()  # TRACES time stamps handed out
@@ -35,7 +36,7 @@ def user(pan):
 
 
 def returns(pan):
-    return [r for r in rows("returns.txt") + UPLOADS if r[0] == pan]
+    return [r for r in (rows("returns.txt") + UPLOADS)[::-1] if r[0] == pan]  # newest first
 
 
 def cas():
@@ -96,8 +97,8 @@ def captcha(h, f, s):
 def otp(h, f, s):
     """Generate: a new OTP to the mobile linked with the PAN's Aadhaar (the log stands for the SMS); submit: the form only."""
     if "Generate" in h.path:
-        s["otp"] = code(6, string.digits)
-        sys.stderr.write(f"OTP {s['otp']} sent to the mobile of {s['pan']}\n")
+        OTPS[s["pan"]] = code(6, string.digits)
+        sys.stderr.write(f"OTP {OTPS[s['pan']]} sent to the mobile of {s['pan']}\n")
     form(h, "aadhaarOtpForm", '<input type="text" name="aadhaarOtp" id="aadhaarOtp">', s)
 
 
@@ -115,7 +116,7 @@ def upload(h, f, s):
         err = "Invalid signature file."
     elif opt == "UNUSEDEVC" and not (len(f.get("retDtlsBean.evc", "")) == 10 and f["retDtlsBean.evc"].isalnum()):
         err = "Invalid EVC."
-    elif opt == "AADHAAR" and not (f.get("aadhaarOtp", "").isdigit() and len(f["aadhaarOtp"]) == 6 and s.get("otp", f["aadhaarOtp"]) == f["aadhaarOtp"]):
+    elif opt == "AADHAAR" and f.get("aadhaarOtp", "") != OTPS.get(s["pan"]):
         err = "Invalid Aadhaar OTP."
     elif opt not in ("DSC", "UNUSEDEVC", "AADHAAR", "ITRV"):
         err = "Please select the option to verify the return."

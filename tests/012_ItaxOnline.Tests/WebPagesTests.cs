@@ -108,9 +108,16 @@ public class WebPagesTests : IClassFixture<Servers>
         return d;
     }
 
+    static readonly HashSet<string> Acks = new HashSet<string>();
+
+    /// <summary>The OTP the portal sent last (its log stands for the SMS).</summary>
+    string Otp() { return Regex.Matches(servers.Log, "OTP (\\d{6}) sent").Cast<Match>().Last().Groups[1].Value; }
+
+    /// <summary>Each upload of the PAN and year shows its own acknowledgement number, not an earlier one's.</summary>
     void AckAndLogout()
     {
-        Assert.Matches("Acknowledgement Number.*<b>\\d{15}</b>", Get("GetAck_AfterEfile.aspx"));
+        var ack = Regex.Match(Get("GetAck_AfterEfile.aspx"), "Acknowledgement Number.*<b>(\\d{15})</b>").Groups[1].Value;
+        Assert.True(ack != "" && Acks.Add(ack), ack);
         Assert.Contains("GET /e-Filing/Logout.html", servers.Log);
     }
 
@@ -141,10 +148,13 @@ public class WebPagesTests : IClassFixture<Servers>
         {
             page = Upload("N", how, "");
             Assert.Contains("txtadhOtp", page);
-            page = Post(page, "btnOtp", "txtadhOtp", Regex.Matches(servers.Log, "OTP (\\d{6}) sent").Cast<Match>().Last().Groups[1].Value);
+            page = Post(page, "btnOtp", "txtadhOtp", Otp());
         }
         else
-            page = Post(Upload("N", how, how == "EVC" ? "AB12CD34EF" : "123456"), "btnSubmit");
+        {
+            if (how == "ADH") Upload("N", "ADHGEN", ""); // ADH takes an OTP sent before, typed at the login
+            page = Post(Upload("N", how, how == "EVC" ? "AB12CD34EF" : Otp()), "btnSubmit");
+        }
         Assert.Contains(how == "DSC" ? "successfully</span> with DSC" : how == "EVC" ? "verified with EVC" : "verified with Aadhaar", page);
         AckAndLogout();
     }
@@ -184,13 +194,13 @@ public class WebPagesTests : IClassFixture<Servers>
     public void Job6_ItrvRcptAndITaxGet26ASLogInThemselves()
     {
         var folder = Folder() + "/new/";
-        string query = "?U=ABCDE1234F&D=01/01/1990&Ayr=2018-19&TPath=" + folder + "&P=";
-        Assert.Contains("Your ZALVERIX-V Receipt File Path -->> " + folder + "ABCDE1234F2018-19.pdf", Post(Get("ITRVRcpt.aspx" + query + "Sample%23123&SCode=" + SCode(43.67)), "btnLoad"));
-        Assert.DoesNotContain("/Encrypt", File.ReadAllText(folder + "ABCDE1234F2018-19.pdf"));
+        string query = "?U=AAATZ7001A&D=01/04/1990&Ayr=2018-19&TPath=" + folder + "&P="; // password Seva#1&2
+        Assert.Contains("Your ZALVERIX-V Receipt File Path -->> " + folder + "AAATZ7001A2018-19.pdf", Post(Get("ITRVRcpt.aspx" + query + "Seva%231%262&SCode=" + SCode(43.67)), "btnLoad"));
+        Assert.DoesNotContain("/Encrypt", File.ReadAllText(folder + "AAATZ7001A2018-19.pdf"));
         folder += "26as/";
         query = query.Replace("new/", "new/26as/");
-        Assert.Contains("Your 26AS File Path -->> " + folder + "ABCDE1234F-2018-19.txt", Post(Get("ITaxGet26AS.aspx" + query + "Sample%23123&SCode=" + SCode(89.96)), "btnLoad"));
-        Assert.True(File.Exists(folder + "ABCDE1234F-2018-19.txt"));
+        Assert.Contains("Your 26AS File Path -->> " + folder + "AAATZ7001A-2018-19.txt", Post(Get("ITaxGet26AS.aspx" + query + "Seva%231%262&SCode=" + SCode(89.96)), "btnLoad"));
+        Assert.True(File.Exists(folder + "AAATZ7001A-2018-19.txt"));
         Assert.Contains("Invalid PAN, password or date of birth", Post(Get("ITaxGet26AS.aspx" + query + "wrong&SCode=" + SCode(89.96)), "btnLoad"));
     }
 
