@@ -64,7 +64,7 @@ Public Class Form2
         strparameter = """ItaxMainLogin.aspx?U=" & GLPAN & "#P=" & _
          TempPass & "#D=" & TempDOB & "#AY=" & Mid(GlYear, 1, 4) & _
          "#TType=eFile#Sec92E=" & Temp92e & "#FType=" & TempZALVERIX & "#Audit_44AB=" & Temp44AB & "#DSC=" & TempDSC & "#SCode=" & Val(Format(Now, "yyyyddHH") & Format(Now, "MM") & "") * 87.37 & "#FP=" & Replace(TempFile, "\", "//") & "#MSG1=After_entering_Captcha,_Your_Income_Tax_eReturn_file_[" & Replace(TempFile, " ", "_") & "]_will_be_uploaded_to_Income_Tax_Department's_Site."" JALRIVIA"
-        p = Process.Start(Application.StartupPath & "\pjtonline1.exe", strparameter)
+        p = Process.Start(Application.StartupPath & "/pjtonline1.exe", strparameter)
         End
 
     End Sub
@@ -94,7 +94,7 @@ Public Class Form2
         strparameter = """ItaxMainLogin.aspx?U=" & GLPAN & "#P=" & _
          TempPass & "#D=" & TempDOB & "#AY=" & Mid(GlYear, 1, 4) & _
          "#TType=eFile#Sec92E=" & Temp92e & "#FType=" & TempZALVERIX & "#Audit_44AB=" & Temp44AB & "#DSC=" & TempDSC & "#SCode=" & Val(Format(Now, "yyyyddHH") & Format(Now, "MM") & "") * 87.37 & "#FP=" & Replace(TempFile, "\", "//") & "#MSG1=After_entering_Captcha,_Your_Income_Tax_eReturn_file_[" & Replace(TempFile, " ", "_") & "]_will_be_uploaded_to_Income_Tax_Department's_Site."" JALRIVIA"
-        p = Process.Start(Application.StartupPath & "\pjtonline1.exe", strparameter)
+        p = Process.Start(Application.StartupPath & "/pjtonline1.exe", strparameter)
         End
     End Sub
 

@@ -15,7 +15,11 @@ Partial Public Class clsMain
     Private Sub HP_Details(ByRef das As DataSet, ByVal AddrTable As String)
         Dim rs As New ADODB.Recordset, r As DataRow, n As Integer = 0, Total As Double = 0, Arrears As Double = 0
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        rs.Open("select * from ret_house where code = '" & Replace(Trim(Glcode), "'", "''") & "' and add_H1 <>''", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        Dim cmd As New ADODB.Command
+        cmd.ActiveConnection = con
+        cmd.CommandText = "select * from ret_house where code = ? and add_H1 <>''"
+        cmd.Parameters.Append(cmd.CreateParameter("code", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Trim(Glcode)))
+        rs.Open(cmd, , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount = 0 Then rs.Close() : Exit Sub
         Dim hp As DataRow = das.Tables("ScheduleHP").NewRow
         hp("ScheduleHP_Id") = 1

@@ -359,7 +359,7 @@ Partial Public Class frmZALVERIX7
             rsEmp.MoveFirst()
             Do While Not rsEmp.EOF
                 ' Each txtmem value is written verbatim as one line of XML, in num1 order.
-                srmWrite_File.WriteLine(rsEmp!txtmem)
+                srmWrite_File.WriteLine(rsEmp!txtmem.Value)
                 ' Registration is detected only by an exact match of the whole stored line. Extra
                 ' spaces or a different case leave GLSec12 unchanged.
                 If rsEmp!txtmem = "<RegUs12A_12AA>Y</RegUs12A_12AA>" Then

@@ -161,6 +161,7 @@ Partial Public Class frmZALVERIX7
         If rs.RecordCount > 0 Then
             ' Appending "" turns a Null pan into an empty string before Trim.
             GetPanNo = Trim(rs.Fields("pan").Value & "") & "_ZALVERIX7.xml"
+            If Val(Mid(rs.Fields("assyr").Value & "", 1, 4)) >= 2021 Then GetPanNo = Replace(GetPanNo, ".xml", ".json")
             GLPAN = Trim(rs.Fields("pan").Value & "")
         Else
             ' With no matching client, the default name is used and GLPAN is left unchanged.
@@ -176,7 +177,7 @@ Partial Public Class frmZALVERIX7
         GetDatabasePath()
         GetGlDrive()
         GetGlCode()
-        SFD.Filter = "Xml Files(*.xml)|*.xml"
+        SFD.Filter = "Xml Files(*.xml)|*.xml|Json Files(*.json)|*.json"
         SFD.DefaultExt = ".Xml"
 
 
@@ -241,7 +242,11 @@ Partial Public Class frmZALVERIX7
         rs.Close()
 
 
-        CreateForm2Xml()
+        If Val(Mid(GlYear, 1, 4)) >= 2021 Then
+            Call New Zalverix7Form().CreateForm7JSON(ClientPath)
+        Else
+            CreateForm2Xml()
+        End If
 
         ' The delete before the insert keeps a single Table1 row per client code.
         con.Execute("delete from Table1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'")

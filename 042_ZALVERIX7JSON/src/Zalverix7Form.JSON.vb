@@ -20,13 +20,24 @@ Partial Public Class Zalverix7Form
         _jsonWriter.WriteLine(FSt)
     End Sub
 
+    ''' <summary>The rows of Sql (open con), its ? markers taking Values in order.</summary>
+    Private Function Rows(ByVal Sql As String, ByVal ParamArray Values() As String) As Recordset
+        Dim Cmd As New ADODB.Command
+        Cmd.ActiveConnection = con
+        Cmd.CommandText = Sql
+        For Each V As String In Values
+            Cmd.Parameters.Append(Cmd.CreateParameter("p", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, 255, V))
+        Next
+        Rows = New Recordset
+        Rows.CursorLocation = CursorLocationEnum.adUseClient
+        Rows.Open(Cmd, , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+    End Function
+
     ''' <summary>
     ''' The efile rows of one type, in val(num1) order (empty recordset when none).
     ''' </summary>
     Private Function EfileRows(ByVal TempType As String) As Recordset
-        EfileRows = New Recordset
-        EfileRows.CursorLocation = CursorLocationEnum.adUseClient
-        EfileRows.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = '" & TempType & "' order by val(num1)", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        EfileRows = Rows("select * from efile where code = ? and type = ? order by val(num1)", Trim(Glcode), TempType)
     End Function
 
     ''' <summary>
@@ -64,9 +75,7 @@ Partial Public Class Zalverix7Form
 
     ''' <summary>PartA_GEN2 from ret_1 (as 041 clsMain.PartA_GEN2_Details).</summary>
     Private Sub FillGen2()
-        Dim rs As New Recordset
-        rs.CursorLocation = CursorLocationEnum.adUseClient
-        rs.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        Dim rs As Recordset = Rows("select * from ret_1 where code = ?", Trim(Glcode))
         If rs.RecordCount > 0 Then
             WriteJSON("""PartA_GEN2"":{")
             If Val(rs.Fields("q_44ab_a").Value & "") = 1 Or Val(rs.Fields("q_44ab_c").Value & "") = 1 Then
@@ -141,9 +150,7 @@ Partial Public Class Zalverix7Form
 
     ''' <summary>The second PartB_TI part from AY 2022-23: total income and chargeable income from zalverix_1.</summary>
     Private Sub SchTI2JSON2022()
-        Dim rs As New Recordset
-        rs.CursorLocation = CursorLocationEnum.adUseClient
-        rs.Open("select * from zalverix_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        Dim rs As Recordset = Rows("select * from zalverix_1 where code = ?", Trim(Glcode))
         If rs.RecordCount > 0 Then WriteJSON("""PartB_TI2"":{""GrossTotalIncome"":" & Val(rs.Fields("fig_gti").Value & "") & ",""TotalIncome"":" & Val(rs.Fields("fig_ti").Value & "") & "},")
         rs.Close()
     End Sub

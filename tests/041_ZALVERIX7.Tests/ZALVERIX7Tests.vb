@@ -6,7 +6,6 @@ Imports Xunit
 
 ' ZALVERIX7.exe (ITR-7 generator) on the sample MDATempN.mdb (clients Z7T2018-19, Z7T2019-20, Z7T2021-22):
 ' the form is worked with xdotool as a user would (Browse, Save As, Generate, the upload dialog Form2).
-' The JSON writer has no way in from the form, so its test calls the program's own driver.
 Public Class ZALVERIX7Tests
     Private Shared Function Xdo(ParamArray a() As String) As String
         Dim psi As New ProcessStartInfo("xdotool", String.Join(" ", a)) With {.UseShellExecute = False, .RedirectStandardOutput = True}
@@ -68,13 +67,6 @@ Public Class ZALVERIX7Tests
         End Using
     End Function
 
-    <Fact>
-    Public Sub BrowseMakesTheClientFolderUnderTheXmlFolderAndProposesThePanFile()
-        Dim xmlDir = NewFolder()
-        Assert.Equal(0, Generate("Z7T2018-19", "", xmlDir))
-        Assert.True(File.Exists(Path.Combine(xmlDir, "2018-19", "AAATZ7001A_ZALVERIX7.xml")))
-    End Sub
-
     <Theory>
     <InlineData("Z7T2018-19", "AAATZ7001A")>
     <InlineData("Z7T2019-20", "AAATZ7002B")>
@@ -82,6 +74,7 @@ Public Class ZALVERIX7Tests
         Dim xml = Path.Combine(NewFolder(), "r.xml")
         Assert.Equal(0, Generate(code, xml))
         Dim text = File.ReadAllText(xml)
+        Assert.DoesNotContain("ADODB", text)
         Assert.StartsWith("<ITRETURN:ZALVERIX ", text.Split({vbLf}, StringSplitOptions.None)(1))
         Dim x = XDocument.Parse(text)
         Dim cm As XNamespace = "http://incometaxindiaefiling.gov.in/Corpmaster"
@@ -94,18 +87,14 @@ Public Class ZALVERIX7Tests
         Assert.Equal(xml, Table1(code))
     End Sub
 
+    ' From AY 2021-22 Browse makes the client folder under the XML folder and proposes the PAN's .json;
+    ' Generate writes the JSON return there.
     <Fact>
-    Public Sub WritesTheJsonReturnThatParses()
-        Environment.SetEnvironmentVariable("ODBCSYSINI", Install)
-        ' The globals LoadData sets before a return is written (mdMain is Friend, so through reflection).
-        Dim md = GetType(ZALVERIX_7.Zalverix7Form).Assembly.GetType("ZALVERIX_7.mdMain")
-        md.GetField("Glcode").SetValue(Nothing, "Z7T2021-22")
-        md.GetField("GlYear").SetValue(Nothing, "2021-22")
-        Dim con = CType(md.GetField("con").GetValue(Nothing), ADODB.Connection)
-        con.Open("Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & Path.Combine(Install, "Data", "MDATempN.mdb") & ";")
-        Dim json = Path.Combine(NewFolder(), "r.json")
-        Call New ZALVERIX_7.Zalverix7Form().CreateForm7JSON(json)
-        con.Close()
+    Public Sub BrowseAndGenerateWriteTheAy2021JsonReturn()
+        Dim xmlDir = NewFolder()
+        Assert.Equal(0, Generate("Z7T2021-22", "", xmlDir))
+        Dim json = Path.Combine(xmlDir, "2021-22", "AAATZ7003C_ZALVERIX7.json")
+        Assert.Equal(json, Table1("Z7T2021-22"))
         Using r = Runtime.Serialization.Json.JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(json), Xml.XmlDictionaryReaderQuotas.Max)
             Dim x = XElement.Load(r)
             Dim z = x.Element("ZALVERIX").Element("ZALVERIX7")
@@ -115,31 +104,36 @@ Public Class ZALVERIX7Tests
         End Using
     End Sub
 
-    ' Yes, then With DSC (Y) or Without DSC (N): pjtonline1.exe is started with the login of the assessee.
-    ' Form2 shows the two buttons only after its Activated event, which Mono raises through a window
-    ' manager: the test runs one (Debian's evilwm) while the dialog is up.
+    ' Yes, then With DSC (Y) or Without DSC (N): pjtonline1.exe serves the login page and the browser opens it;
+    ' the page logs in to the portal stand-in (web.config's 127.0.0.1:8010) with the assessee's PAN, password
+    ' and date of birth, which the portal accepts (303). Form2 shows the two buttons only after its Activated
+    ' event, which Mono raises through a window manager: the test runs one (Debian's evilwm).
     <Theory>
     <InlineData("With DSC", "Y")>
     <InlineData("Without DSC", "N")>
-    Public Sub UploadStartsTheUploaderWithTheAssesseeLogin(button As String, dsc As String)
+    Public Sub UploadOpensTheLoginPageThatLogsTheAssesseeIn(button As String, dsc As String)
         Dim xml = Path.Combine(NewFolder(), "r.xml")
-        Dim before = Uploaders()
+        Dim before = Uploaders(), log = ""
+        Dim portal = Process.Start(New ProcessStartInfo("python3", Path.Combine(Install, "..", "stubs", "portal", "portal.py")) With {.UseShellExecute = False, .RedirectStandardError = True})
+        AddHandler portal.ErrorDataReceived, Sub(s, e) log &= e.Data & vbLf
+        portal.BeginErrorReadLine()
         Dim wm = Process.Start(New ProcessStartInfo("evilwm") With {.UseShellExecute = False, .RedirectStandardError = True})
+        Dim args = ""
         Try
             Assert.Equal(0, Generate("Z7T2018-19", xml, "", button))
+            For i = 1 To 120
+                If log.Contains("/e-Filing/UserLogin/Login HTTP/1.0"" 303") Then Exit For
+                Thread.Sleep(500)
+            Next
         Finally
+            For Each p In Uploaders().Except(before)
+                args &= File.ReadAllText("/proc/" & p & "/cmdline")
+                Process.GetProcessById(p).Kill()
+            Next
             wm.Kill()
+            portal.Kill()
         End Try
-        Dim args As String = Nothing
-        For i = 1 To 20
-            args = Uploaders().Except(before).Select(Function(p) File.ReadAllText("/proc/" & p & "/cmdline").Replace(vbNullChar, " ")).FirstOrDefault()
-            If args IsNot Nothing Then Exit For
-            Thread.Sleep(500)
-        Next
-        For Each p In Uploaders().Except(before)
-            Process.GetProcessById(p).Kill()
-        Next
-        Assert.Contains("ItaxMainLogin.aspx?U=AAATZ7001A#P=SevaHASSH1Ampercent2#D=01/04/1990#AY=2018#", args)
+        Assert.Contains("/e-Filing/UserLogin/Login HTTP/1.0"" 303", log)
         Assert.Contains("#FType=ZALVERIX-7#Audit_44AB=N#DSC=" & dsc & "#", args)
     End Sub
 
