@@ -187,7 +187,7 @@ def traces_page(h, f, s):
 def form26as(h, f, s):
     """tapn/srv: time stamp, then the zip for that time stamp (the portal's user); serv: the zip after TRACES' login."""
     if f.get("reqtype") == "getTimeStamp":
-        t = base64.b64encode(os.urandom(7)).decode()
+        t = base64.urlsafe_b64encode(os.urandom(7)).decode()
         TIMES.add(t)
         return h.reply(200, f'[{{"enc1":"{t}"}}]', "application/json")
     if f.get("reqtype") != "GetTaxPayer" or ("/tapn/" in h.path and f.get("reqTime", "").replace(".", "=") not in TIMES) or ("/tapn/" not in h.path and not s.get("traces")):
