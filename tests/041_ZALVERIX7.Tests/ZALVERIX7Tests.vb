@@ -36,9 +36,11 @@ Public Class ZALVERIX7Tests
         Dim dir = NewFolder()
         File.WriteAllText(Path.Combine(dir, "itax.net"), code & vbCrLf)
         File.WriteAllText(Path.Combine(Install, "Drive.txt"), dir & vbCrLf)
-        ' Settings.ini is shared: only [DBTYPE] XML is set, the other keys stay.
+        ' Settings.ini is shared (other tests rewrite it): [DBTYPE] XML and the installed [MDA] Browser are set, the other keys stay.
         Dim ini = Path.Combine(Install, "Settings.ini")
-        Dim lines = File.ReadAllLines(ini).Where(Function(l) Not l.StartsWith("XML=")).ToList()
+        Dim lines = File.ReadAllLines(ini).Where(Function(l) Not l.StartsWith("XML=") AndAlso Not l.StartsWith("Browser=")).ToList()
+        If Not lines.Contains("[MDA]") Then lines.Add("[MDA]")
+        lines.Insert(lines.IndexOf("[MDA]") + 1, "Browser=browser.sh")
         If Not lines.Contains("[DBTYPE]") Then lines.Add("[DBTYPE]")
         lines.Insert(lines.IndexOf("[DBTYPE]") + 1, "XML=" & xmlDir)
         File.WriteAllLines(ini, lines)
