@@ -11,7 +11,7 @@ Public Class BravoTixTests
 
     Private Shared Function XDo(args As String) As Integer
         Dim p = Process.Start(New ProcessStartInfo("xdotool", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        p.WaitForExit()
+        If Not p.WaitForExit(30000) Then p.Kill() : Return -1 ' a window that never comes
         Return p.ExitCode
     End Function
 
@@ -20,8 +20,14 @@ Public Class BravoTixTests
         Dim run = Threading.Tasks.Task.Run(Function() RunProgram("bravoTix.exe", 20))
         Assert.Equal(0, XDo("search --sync --name ""JALRIVIA Audit"" windowfocus --sync type 9999100120241X"))
         XDo("key Tab space")
-        ' The box's first window may be gone as it opens: Return is pressed until a window of it takes it.
-        Assert.True(Enumerable.Range(1, 5).Any(Function(i) XDo("search --sync --name ""^bravoTix$"" windowfocus --sync key Return") = 0))
+        Assert.Equal(0, XDo("search --sync --name ""^bravoTix$"""))
+        ' The box's first window may be gone as it opens: Return is pressed while a window of it is there.
+        For i = 1 To 5
+            XDo("search --name ""^bravoTix$"" windowfocus --sync key Return")
+            Threading.Thread.Sleep(500)
+            If XDo("search --name ""^bravoTix$""") <> 0 Then Exit For
+        Next
+        Assert.NotEqual(0, XDo("search --name ""^bravoTix$"""))
         Assert.Equal(0, XDo("search --name ""JALRIVIA Audit - """))
         Assert.Equal(-1, run.Result) ' still open at the time-out
 
