@@ -13,13 +13,8 @@ Partial Public Class clsMain
     End Sub
 
     Private Sub HP_Details(ByRef das As DataSet, ByVal AddrTable As String)
-        Dim rs As New ADODB.Recordset, r As DataRow, n As Integer = 0, Total As Double = 0, Arrears As Double = 0
-        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        Dim cmd As New ADODB.Command
-        cmd.ActiveConnection = con
-        cmd.CommandText = "select * from ret_house where code = ? and add_H1 <>''"
-        cmd.Parameters.Append(cmd.CreateParameter("code", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Trim(Glcode)))
-        rs.Open(cmd, , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        Dim rs As ADODB.Recordset = Rows("select * from ret_house where code = ? and add_H1 <>''", Trim(Glcode))
+        Dim r As DataRow, n As Integer = 0, Total As Double = 0, Arrears As Double = 0
         If rs.RecordCount = 0 Then rs.Close() : Exit Sub
         Dim hp As DataRow = das.Tables("ScheduleHP").NewRow
         hp("ScheduleHP_Id") = 1

@@ -20,19 +20,6 @@ Partial Public Class Zalverix7Form
         _jsonWriter.WriteLine(FSt)
     End Sub
 
-    ''' <summary>The rows of Sql (open con), its ? markers taking Values in order.</summary>
-    Private Function Rows(ByVal Sql As String, ByVal ParamArray Values() As String) As Recordset
-        Dim Cmd As New ADODB.Command
-        Cmd.ActiveConnection = con
-        Cmd.CommandText = Sql
-        For Each V As String In Values
-            Cmd.Parameters.Append(Cmd.CreateParameter("p", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, 255, V))
-        Next
-        Rows = New Recordset
-        Rows.CursorLocation = CursorLocationEnum.adUseClient
-        Rows.Open(Cmd, , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-    End Function
-
     ''' <summary>
     ''' The efile rows of one type, in val(num1) order (empty recordset when none).
     ''' </summary>
@@ -259,3 +246,19 @@ Partial Public Class Zalverix7Form
 
     End Function
 End Class
+
+' Shared with clsMain (ScheduleHP).
+Partial Module mdMain
+    ''' <summary>The rows of Sql (open con), its ? markers taking Values in order.</summary>
+    Public Function Rows(ByVal Sql As String, ByVal ParamArray Values() As String) As Recordset
+        Dim Cmd As New ADODB.Command
+        Cmd.ActiveConnection = con
+        Cmd.CommandText = Sql
+        For Each V As String In Values
+            Cmd.Parameters.Append(Cmd.CreateParameter("p", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, 255, V))
+        Next
+        Rows = New Recordset
+        Rows.CursorLocation = CursorLocationEnum.adUseClient
+        Rows.Open(Cmd, , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+    End Function
+End Module
