@@ -273,7 +273,11 @@ public partial class itax_eFiling : System.Web.UI.Page
                             , ccCookie, hepPost,
                         sFile, sFilename2, sDestCode, sUploadPost);
 
-                sOutput = new System.IO.StreamReader(objWebResponse.GetResponseStream()).ReadToEnd();
+                using (objWebResponse)
+                using (System.IO.StreamReader objReader = new System.IO.StreamReader(objWebResponse.GetResponseStream()))
+                {
+                    sOutput = objReader.ReadToEnd();
+                }
 
                 if (sOutput.Contains("id=\"UploadReturn\"") && sOutput.Contains("name=\"noRegDscFlag\""))      // invalid response
                 {
