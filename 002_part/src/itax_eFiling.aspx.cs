@@ -179,6 +179,7 @@ public partial class itax_eFiling : System.Web.UI.Page
             RemoteCertValCallBack = new RemoteCertificateValidationCallback(
                      ValidateServerCertificate);
         }
+        System.Net.ServicePointManager.ServerCertificateValidationCallback -= RemoteCertValCallBack;
         System.Net.ServicePointManager.ServerCertificateValidationCallback += RemoteCertValCallBack;
         HttpWebResponse objWebResponse = null;
         
