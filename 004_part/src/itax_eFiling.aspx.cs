@@ -250,7 +250,10 @@ public partial class itax_eFiling : System.Web.UI.Page
                    "text/html,application/xhtml+xml,application/xml;q=0.9,*/*;q=0.8",
                    ccCookie, colNameNPFM, filePath, fileName, sCode, sPostString);
 
-                sHTML = new StreamReader(resp.GetResponseStream()).ReadToEnd();
+                using (StreamReader sr = new StreamReader(resp.GetResponseStream()))
+                {
+                    sHTML = sr.ReadToEnd();
+                }
 
                 // If the response still contains the upload form with its bankId field, the portal
                 // rejected the return. Its "error" div text is shown in red instead of a success
@@ -290,6 +293,13 @@ public partial class itax_eFiling : System.Web.UI.Page
                 spnInfo.InnerText = "";
                 return;
 
+            }
+            finally
+            {
+                if (resp != null)
+                {
+                    resp.Close();
+                }
             }
 
             // The upload page URL becomes the referrer for the logout request.
