@@ -93,7 +93,7 @@ public partial class ItaxAddCA : System.Web.UI.Page
         string captchaFolderPath = Server.MapPath("~/IMG/");
 
         ServicePointManager.Expect100Continue = false;
-        ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3;
+        ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12;
         if (RemoteCertValCallBack == null)
         {
             RemoteCertValCallBack = new RemoteCertificateValidationCallback(ValidateServerCertificate);
@@ -135,16 +135,25 @@ public partial class ItaxAddCA : System.Web.UI.Page
         }
         else if (hdn1.Value == "2")
         {
-            sReferURL = Session["referURL"].ToString();
-            sURL = "https://incometaxindiaefiling.gov.in/e-Filing/CreateCaptcha.do?0.8241880585541884";
-            CookieContainer Cc = (CookieContainer)Session["Cc"];
-            Session["Cc"] = null;
+            try
+            {
+                sReferURL = Session["referURL"].ToString();
+                sURL = "https://incometaxindiaefiling.gov.in/e-Filing/CreateCaptcha.do?0.8241880585541884";
+                CookieContainer Cc = (CookieContainer)Session["Cc"];
+                Session["Cc"] = null;
 
-            webResponse = ObjM.GetWebResponse(sURL, sReferURL, "GET", "image/gif, image/jpeg, image/pjpeg, image/pjpeg, application/x-shockwave-flash, application/vnd.ms-excel, application/vnd.ms-powerpoint, application/msword, application/xaml+xml, application/x-ms-xbap, application/x-ms-application,text/html,application/xhtml+xml,application/xml, */*", Cc);
-            Session["Cc"] = Cc;
-            Stream stResponse = webResponse.GetResponseStream();
-            ObjM.ReadCapchaFile(stResponse, captchaFolderPath);
-            Response.Flush();
+                webResponse = ObjM.GetWebResponse(sURL, sReferURL, "GET", "image/gif, image/jpeg, image/pjpeg, image/pjpeg, application/x-shockwave-flash, application/vnd.ms-excel, application/vnd.ms-powerpoint, application/msword, application/xaml+xml, application/x-ms-xbap, application/x-ms-application,text/html,application/xhtml+xml,application/xml, */*", Cc);
+                Session["Cc"] = Cc;
+                Stream stResponse = webResponse.GetResponseStream();
+                ObjM.ReadCapchaFile(stResponse, captchaFolderPath);
+                Response.Flush();
+            }
+            catch (Exception ex)
+            {
+                ShowOutput("<center><b><span class=\"clsRed\">Error Occured While Resolving Url :" + ObjM.reqUrl + "</span></b><br /><br /><input type=\"button\" value=\"Close\" onClick=\"window.close();\" /></center>");
+                spnInfo.InnerText = "";
+                return;
+            }
         }
         else
         {
@@ -175,13 +184,13 @@ public partial class ItaxAddCA : System.Web.UI.Page
                     Session.Remove("UID");
 
                     sPostString = string.Empty;
-                    sPostString += "requestId=" + sCode.Trim() + "";
-                    sPostString += "&pan=" + sPAN.Trim() + "";
-                    sPostString += "&membershipNumber=" + sMembershipNo.Trim() + "";
-                    sPostString += "&caName=" + sCaName.Trim() + "";
-                    sPostString += "&formName=" + sFormeName.Trim() + "";
-                    sPostString += "&assessmentYear=" + sAssYr.Trim() + "";
-                    sPostString += "&captchaCode=" + hdn1.Value.Trim() + "";
+                    sPostString += "requestId=" + HttpUtility.UrlEncode(sCode.Trim()) + "";
+                    sPostString += "&pan=" + HttpUtility.UrlEncode(sPAN.Trim()) + "";
+                    sPostString += "&membershipNumber=" + HttpUtility.UrlEncode(sMembershipNo.Trim()) + "";
+                    sPostString += "&caName=" + HttpUtility.UrlEncode(sCaName.Trim()) + "";
+                    sPostString += "&formName=" + HttpUtility.UrlEncode(sFormeName.Trim()) + "";
+                    sPostString += "&assessmentYear=" + HttpUtility.UrlEncode(sAssYr.Trim()) + "";
+                    sPostString += "&captchaCode=" + HttpUtility.UrlEncode(hdn1.Value.Trim()) + "";
                     sPostString += "&buttonType=Submit";
 
                     sURL = "https://incometaxindiaefiling.gov.in/e-Filing/MyAccount/addCAAction.html";
@@ -202,11 +211,11 @@ public partial class ItaxAddCA : System.Web.UI.Page
                             {
                                 Panel2.Visible = true;
                                 sPostString = string.Empty;
-                                sPostString += "requestId=" + sCode.Trim() + "";
-                                sPostString += "&pan=" + sPAN.Trim() + "";
-                                sPostString += "&membershipNumber=" + sMembershipNo.Trim() + "";
-                                sPostString += "&caName=" + sCaName.Trim() + "";
-                                sPostString += "&captchaCode=" + hdn1.Value.Trim() + "";
+                                sPostString += "requestId=" + HttpUtility.UrlEncode(sCode.Trim()) + "";
+                                sPostString += "&pan=" + HttpUtility.UrlEncode(sPAN.Trim()) + "";
+                                sPostString += "&membershipNumber=" + HttpUtility.UrlEncode(sMembershipNo.Trim()) + "";
+                                sPostString += "&caName=" + HttpUtility.UrlEncode(sCaName.Trim()) + "";
+                                sPostString += "&captchaCode=" + HttpUtility.UrlEncode(hdn1.Value.Trim()) + "";
                                 Session["sPostString"] = sPostString.Trim();
                                 Session["Cc"] = null;
                                 Session["Cc"] = Cc;
