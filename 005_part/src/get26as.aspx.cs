@@ -83,7 +83,7 @@ public partial class get26as : System.Web.UI.Page
         string sAssYr = null;
 
         ServicePointManager.Expect100Continue = false;
-        ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3;
+        ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12;
         if (RemoteCertValCallBack == null)
         {
             RemoteCertValCallBack = new RemoteCertificateValidationCallback(ValidateServerCertificate);
@@ -117,19 +117,18 @@ public partial class get26as : System.Web.UI.Page
                 int size = myData.Length;
                 int offset = 0;
                 int read;
+                System.IO.MemoryStream ms = new System.IO.MemoryStream();
                 while (size > 0)
                 {
-                    read = stResponse.Read(myData, offset, size);
+                    read = stResponse.Read(myData, 0, size);
                     if (read == 0)
                     {
                         break;
                     }
+                    ms.Write(myData, 0, read);
                     offset += read;
-                    size = size - read;
                 }
 
-                System.IO.MemoryStream ms = new System.IO.MemoryStream();
-                ms.Write(myData, 0, offset);
                 stResponse.Close();
                 byte[] b = ms.ToArray();
                 ms.Close();
