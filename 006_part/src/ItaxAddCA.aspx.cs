@@ -109,6 +109,7 @@ public partial class ItaxAddCA : System.Web.UI.Page
         {
             RemoteCertValCallBack = new System.Net.Security.RemoteCertificateValidationCallback(ValidateServerCertificate);
         }
+        System.Net.ServicePointManager.ServerCertificateValidationCallback -= RemoteCertValCallBack;
         System.Net.ServicePointManager.ServerCertificateValidationCallback += RemoteCertValCallBack;
 
         if (hdn1.Value == "")
@@ -188,6 +189,12 @@ public partial class ItaxAddCA : System.Web.UI.Page
         }
         else if (hdn1.Value == "2")
         {
+            if (Session["referURL"] == null || Session["Cc"] == null)
+            {
+                ShowOutput("<center><b><span class=\"clsRed\">Session Expired! Please login again.... </span></b><br /><br /><input type=\"button\" value=\"Close\" onClick=\"window.close();\" /></center>");
+                spnInfo.InnerText = "";
+                return;
+            }
             sSRC = Session["referURL"].ToString();
             CookieContainer ccCookie = (CookieContainer)Session["Cc"];
             Session["Cc"] = null;
