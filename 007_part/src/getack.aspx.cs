@@ -73,7 +73,7 @@ public partial class getack : System.Web.UI.Page
         string assYr = null;
         string ntid = null;
         ServicePointManager.Expect100Continue = false;
-        ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3;
+        ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12;
         if (RemoteCertValCallBack == null)
         {
             RemoteCertValCallBack = new System.Net.Security.RemoteCertificateValidationCallback(ValidateServerCertificate);
@@ -119,6 +119,11 @@ public partial class getack : System.Web.UI.Page
                         break;
                     size += sz1;
                     nSize -= sz1;
+                    if (nSize == 0)
+                    {
+                        Array.Resize(ref arr, arr.Length * 2);
+                        nSize = arr.Length - size;
+                    }
                 }
                 MemoryStream ms = new MemoryStream();
                 ms.Write(arr, 0, size);
@@ -139,7 +144,7 @@ public partial class getack : System.Web.UI.Page
                     return;
                 }
                 string opFile = path + "//" + opFileName;
-                FileStream fw1 = new FileStream(opFile, FileMode.OpenOrCreate, FileAccess.Write);
+                FileStream fw1 = new FileStream(opFile, FileMode.Create, FileAccess.Write);
                 fw1.Write(buf, 0, buf.Length);
                 fw1.Close();
                 string sRet = "OK";
