@@ -87,7 +87,7 @@ public partial class getack : System.Web.UI.Page
         string ACK = null;
 
         System.Net.ServicePointManager.Expect100Continue = false;
-        System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Ssl3;
+        System.Net.ServicePointManager.SecurityProtocol = System.Net.SecurityProtocolType.Tls12;
         if (RemoteCertValCallBack == null)
         {
             RemoteCertValCallBack = new RemoteCertificateValidationCallback(ValidateServerCertificate);
@@ -129,6 +129,11 @@ public partial class getack : System.Web.UI.Page
                     n = st1.Read(buf, bufpos, buflen);
                     if (n == 0) break;
                     bufpos += n; buflen -= n;
+                    if (buflen == 0)
+                    {
+                        Array.Resize(ref buf, buf.Length * 2);
+                        buflen = buf.Length - bufpos;
+                    }
                 }
                 MemoryStream ms = new MemoryStream();
                 ms.Write(buf, 0, bufpos);
@@ -149,7 +154,7 @@ public partial class getack : System.Web.UI.Page
                     spnInfo.InnerText = "";
                     return ;
                 }
-                System.IO.FileStream fstreaM = new System.IO.FileStream(sInput, System.IO.FileMode.OpenOrCreate, System.IO.FileAccess.Write);
+                System.IO.FileStream fstreaM = new System.IO.FileStream(sInput, System.IO.FileMode.Create, System.IO.FileAccess.Write);
                 fstreaM.Write(response1, 0, response1.Length);
                 fstreaM.Close();
 
@@ -165,7 +170,7 @@ public partial class getack : System.Web.UI.Page
             }
             catch (Exception)
             {
-                ShowOutput("<center><b><span class=\"clsRed\">Error Occured While Resolving Url :" + ObjM.reqUrl + "</span></b><br /><br /><input type=\"button\" value=\"Close\" onClick=\"window.close();\" /></center>");
+                ShowOutput("<center><b><span class=\"clsRed\">Error Occured While Resolving Url :" + HttpUtility.HtmlEncode(ObjM.reqUrl) + "</span></b><br /><br /><input type=\"button\" value=\"Close\" onClick=\"window.close();\" /></center>");
                 spnInfo.InnerText = "";
                 return ;
             }
