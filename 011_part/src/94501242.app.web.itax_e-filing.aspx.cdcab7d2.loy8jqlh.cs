@@ -187,7 +187,7 @@ public class itax_eFiling : System.Web.UI.Page, System.Web.SessionState.IRequire
         {
             RemoteCertValCallBack = new System.Net.Security.RemoteCertificateValidationCallback(ValidateServerCertificate);
         }
-        System.Net.ServicePointManager.ServerCertificateValidationCallback = ((System.Net.Security.RemoteCertificateValidationCallback)(System.Delegate.Combine(System.Net.ServicePointManager.ServerCertificateValidationCallback, RemoteCertValCallBack)));
+        System.Net.ServicePointManager.ServerCertificateValidationCallback = ((System.Net.Security.RemoteCertificateValidationCallback)(System.Delegate.Combine(System.Delegate.Remove(System.Net.ServicePointManager.ServerCertificateValidationCallback, RemoteCertValCallBack), RemoteCertValCallBack)));
         System.Net.HttpWebResponse response = null;
         if (((this.Session["Cc"] != null) 
                     && ((this.Session["FP"] != null) 
@@ -210,6 +210,10 @@ public class itax_eFiling : System.Web.UI.Page, System.Web.SessionState.IRequire
             UpPara.Add("retDtlsBean.formName", this.hdnFType.Value.Trim());
             UpPara.Add("retDtlsBean.asstYear", this.hdnAY.Value.Trim());
             bool Aud44ABc = (this.hdnAudit_44AB.Value == "Y");
+            if (Aud44ABc)
+            {
+                UpPara.Add("retDtlsBean.flagDetails.section44AB", "true");
+            }
             UpPara.Add("__checkbox_retDtlsBean.flagDetails.section44AB", "true");
             UpPara.Add("retDtlsBean.flagDetails.dscFlag", this.hdn_FlagDSC.Value);
             bool DscBc = (this.hdn_FlagDSC.Value == "Y");
