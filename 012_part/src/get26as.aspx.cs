@@ -76,12 +76,12 @@ public class get26as : System.Web.UI.Page, System.Web.SessionState.IRequiresSess
         string sAssYr = null;
         string Destpath = null;
         ServicePointManager.Expect100Continue = false;
-        ServicePointManager.SecurityProtocol = (SecurityProtocolType)(SecurityProtocolType.Ssl3);
+        ServicePointManager.SecurityProtocol = (SecurityProtocolType)(SecurityProtocolType.Tls12);
         if (RemoteCertValCallBack == null)
         {
             RemoteCertValCallBack = new RemoteCertificateValidationCallback(ValidateServerCertificate);
         }
-        ServicePointManager.ServerCertificateValidationCallback = (RemoteCertificateValidationCallback)System.Delegate.Combine(ServicePointManager.ServerCertificateValidationCallback, RemoteCertValCallBack);
+        ServicePointManager.ServerCertificateValidationCallback = (RemoteCertificateValidationCallback)System.Delegate.Combine(System.Delegate.Remove(ServicePointManager.ServerCertificateValidationCallback, RemoteCertValCallBack), RemoteCertValCallBack);
         HttpWebResponse WebResp = null;
         if (Session["Cc"] != null && Session["FP"] != null && Session["Uid"] != null && Session["DOB"] != null && Session["Code"] != null && Session["referURL"] != null)
         {
