@@ -264,7 +264,7 @@ public partial class itax_eFiling : System.Web.UI.Page
                 sUrl = "https://incometaxindiaefiling.gov.in/e-Filing/MyAccount/UploadReturnWithOptedEVerification.html";
             }
 
-            sUrl = sUrl.Replace("https://", "https://portal.");
+            sUrl = sUrl.Replace("https://www.", "https://").Replace("https://", "https://portal.");
             dvMain.Visible = false;
             dvAadhaarOtp.Visible = false;
             if (hdn_EvcOption.Value == "DSC" && hdnCerChain.Value.Length < 10)
