@@ -158,7 +158,7 @@ namespace ZALVERIX_4
 				}
 				}
 			 drow["Section80E"]= Conversion.Val(rs.Fields["fig_239"].Value + "");
-			 mdMain.GLTOT6A = mdMain.GLTOT6A + Conversion.Val(rs.Fields["fig_239"].Value + "") + Conversion.Val(rs.Fields["fig_240"].Value + "");
+			 mdMain.GLTOT6A = mdMain.GLTOT6A + Conversion.Val(rs.Fields["fig_239"].Value + "");
 		  // & binds tighter than |, so this matches 2014 and 2015, or 2017 onward, and skips 2016.
 		  if (Conversion.Val(Strings.Mid(mdMain.GlYear,1,4)) >= 2014 & Conversion.Val(Strings.Mid(mdMain.GlYear,1,4)) < 2016 | Conversion.Val(Strings.Mid(mdMain.GlYear,1,4)) >= 2017) {
 			 drow["Section80EE"]= 0;
@@ -224,7 +224,6 @@ namespace ZALVERIX_4
 			 mdMain.GLTOT6A = mdMain.GLTOT6A + Conversion.Val(rs.Fields["fig_292"].Value + "") + Conversion.Val(rs.Fields["fig_295"].Value + "") + Conversion.Val(rs.Fields["fig_252"].Value + "") + Conversion.Val(rs.Fields["fig_256"].Value + "") + Conversion.Val(rs.Fields["fig_8810"].Value + "") + Conversion.Val(rs.Fields["fig_8815"].Value + "");
 		if (Conversion.Val(Strings.Mid(mdMain.GlYear,1,4)) < 2012) {
 			 drow["Section80JJA"]= Conversion.Val(rs.Fields["fig_256"].Value + "");
-			 mdMain.GLTOT6A = mdMain.GLTOT6A + Conversion.Val(rs.Fields["fig_256"].Value + "");
 				} else {
 			 drow["Section80JJA"]= Conversion.Val("0");
 			 rst.Open("select * from efile where code = '" + glcode + "' and type = '80JJA'", mdMain.con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic);
