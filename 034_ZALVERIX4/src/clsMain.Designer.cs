@@ -59,6 +59,7 @@ namespace ZALVERIX_4
 
             if (addSchedule)
             {
+                rsL.MoveLast();
                 dr = dt.NewRow();
                 dr["RentOfEarlierYrSec25AandAA"] = Conversion.Val(rsL.Fields["fig_335"].Value + "");
                 if (Conversion.Val(Strings.Mid(mdMain.GlYear, 1, 4)) < 2017)
