@@ -24,11 +24,11 @@ namespace ZALVERIX_4
 			double TOT80C;
 			TOT80C = 0;
 			ComboBox1.Items.Clear();
-			// FileMode.Append on the side file means a leftover "_Dup" from an earlier pass would
-			// keep its old text ahead of the new output.
+			// FileMode.Create on the side file means a leftover "_Dup" from an earlier pass is
+			// emptied before the new output is written.
 			fs = new FileStream(ClientPath, FileMode.Open);
 			FileStream fs1 = null;
-			fs1 = new FileStream(ClientPath + "_Dup", FileMode.Append);
+			fs1 = new FileStream(ClientPath + "_Dup", FileMode.Create);
 			StreamWriter sw = new StreamWriter(fs1);
 			StreamReader sr = new StreamReader(fs);
 			string strText;
