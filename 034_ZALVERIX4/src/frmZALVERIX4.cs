@@ -1001,10 +1001,10 @@ namespace ZALVERIX_4
 
 
                     // The file is copied line by line into ClientPath + "_Dup", with the digest
-                    // placeholder replaced. FileMode.Append means any "_Dup" file left from an
-                    // earlier run would keep its old contents ahead of the new ones.
+                    // placeholder replaced. FileMode.Create means any "_Dup" file left from an
+                    // earlier run is emptied before the new contents are written.
                     fs = new FileStream(ClientPath, FileMode.Open);
-                    FileStream newFS = new FileStream(ClientPath + "_Dup", FileMode.Append);
+                    FileStream newFS = new FileStream(ClientPath + "_Dup", FileMode.Create);
 
                     System.IO.StreamWriter sw = new System.IO.StreamWriter(newFS);
                     System.IO.StreamReader sr = new System.IO.StreamReader(fs);
