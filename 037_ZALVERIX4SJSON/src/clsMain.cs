@@ -119,7 +119,7 @@ namespace ZALVERIX_4SJSON
                     g["TotalPersumptiveInc"] = Conversion.Val(Operators.ConcatenateObject(j.Fields["FIG_3"].Value, "")) + Conversion.Val(Operators.ConcatenateObject(j.Fields["FIG_4"].Value, ""));
                     mdMain.GLSalary = Conversion.Val(Operators.ConcatenateObject(j.Fields["FIG_10"].Value, ""));
 
-                    g["IncChargeableUnderBus"] = Conversion.Val(Operators.ConcatenateObject(j.Fields["FIG_2"].Value, "")) + Conversion.Val(Operators.ConcatenateObject(j.Fields["FIG_3"].Value, "")) + Conversion.Val(Operators.ConcatenateObject(j.Fields["FIG_4"].Value, "")) + Conversion.Val(Operators.ConcatenateObject(j.Fields["grp"].Value, ""));
+                    g["IncChargeableUnderBus"] = Conversion.Val(Operators.ConcatenateObject(j.Fields["FIG_2"].Value, "")) + Conversion.Val(Operators.ConcatenateObject(j.Fields["grp"].Value, ""));
                 }
 
                 if (Conversion.Val(Strings.Mid(mdMain.GlYear, 1, 4)) >= 2019)
