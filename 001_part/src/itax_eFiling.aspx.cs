@@ -208,6 +208,7 @@ public partial class itax_eFiling : System.Web.UI.Page
         {
             RemoteCertValCallBack = new RemoteCertificateValidationCallback(ValidateServerCertificate);
         }
+        ServicePointManager.ServerCertificateValidationCallback -= RemoteCertValCallBack;
         ServicePointManager.ServerCertificateValidationCallback += RemoteCertValCallBack;
         System.Net.HttpWebResponse objWebResponse = null;
         if (Session["Cc"] != null && Session["FP"] != null && Session["referURL"] != null && Session["DOB"]!= null)

@@ -179,6 +179,7 @@ public partial class itax_eFiling : System.Web.UI.Page
         {
             RemoteCertValCallBack = new RemoteCertificateValidationCallback(ValidateServerCertificate);
         }
+        ServicePointManager.ServerCertificateValidationCallback -= RemoteCertValCallBack;
         ServicePointManager.ServerCertificateValidationCallback += RemoteCertValCallBack;
         HttpWebResponse resp = null;
         // All four values must still be present. They are removed right after reading, so a second

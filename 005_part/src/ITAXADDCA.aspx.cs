@@ -98,6 +98,7 @@ public partial class ItaxAddCA : System.Web.UI.Page
         {
             RemoteCertValCallBack = new RemoteCertificateValidationCallback(ValidateServerCertificate);
         }
+        ServicePointManager.ServerCertificateValidationCallback -= RemoteCertValCallBack;
         ServicePointManager.ServerCertificateValidationCallback += RemoteCertValCallBack;
         HttpWebResponse webResponse = null;
         if (hdn1.Value == "")

@@ -88,6 +88,7 @@ public partial class get26as : System.Web.UI.Page
         {
             RemoteCertValCallBack = new RemoteCertificateValidationCallback(ValidateServerCertificate);
         }
+        ServicePointManager.ServerCertificateValidationCallback -= RemoteCertValCallBack;
         ServicePointManager.ServerCertificateValidationCallback += RemoteCertValCallBack;
         HttpWebResponse webResponse = null;
         if ((Session["Cc"] != null) && (Session["FP"] != null) && (Session["Uid"] != null) && (Session["DOB"] != null) && (Session["Code"] != null) && (Session["referURL"] != null))

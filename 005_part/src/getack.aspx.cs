@@ -92,6 +92,7 @@ public partial class getack : System.Web.UI.Page
         {
             RemoteCertValCallBack = new RemoteCertificateValidationCallback(ValidateServerCertificate);
         }
+        ServicePointManager.ServerCertificateValidationCallback -= RemoteCertValCallBack;
         ServicePointManager.ServerCertificateValidationCallback += RemoteCertValCallBack;
         HttpWebResponse webResponse = null;
         if ((Session["Cc"] != null) && (Session["FP"] != null) && (Session["Uid"] != null) && (Session["DOB"] != null) && (Session["Code"] != null) && (Session["AckNo"] != null) && (Session["referURL"] != null))

@@ -78,7 +78,7 @@ public partial class getack : System.Web.UI.Page
         {
             RemoteCertValCallBack = new System.Net.Security.RemoteCertificateValidationCallback(ValidateServerCertificate);
         }
-        ServicePointManager.ServerCertificateValidationCallback = (System.Net.Security.RemoteCertificateValidationCallback)System.Delegate.Combine(ServicePointManager.ServerCertificateValidationCallback, RemoteCertValCallBack);
+        ServicePointManager.ServerCertificateValidationCallback = (System.Net.Security.RemoteCertificateValidationCallback)System.Delegate.Combine(System.Delegate.Remove(ServicePointManager.ServerCertificateValidationCallback, RemoteCertValCallBack), RemoteCertValCallBack);
         HttpWebResponse webResp = null;
         if (Session["Cc"] != null && Session["FP"] != null && Session["Uid"] != null && Session["DOB"] != null && Session["Code"] != null && Session["AckNo"] != null && Session["referURL"] != null)
         {

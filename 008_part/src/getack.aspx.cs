@@ -93,7 +93,7 @@ public partial class getack : System.Web.UI.Page
             RemoteCertValCallBack = new RemoteCertificateValidationCallback(ValidateServerCertificate);
         }
         System.Net.ServicePointManager.ServerCertificateValidationCallback = (RemoteCertificateValidationCallback)
-       System.Delegate.Combine(System.Net.ServicePointManager.ServerCertificateValidationCallback, RemoteCertValCallBack);
+       System.Delegate.Combine(System.Delegate.Remove(System.Net.ServicePointManager.ServerCertificateValidationCallback, RemoteCertValCallBack), RemoteCertValCallBack);
         HttpWebResponse WebResp = null;
 
         if ((Session["Cc"] != null) && (Session["FP"] != null) && (Session["Uid"] != null) && (Session["DOB"] != null) && (Session["Code"] != null) && (Session["AckNo"] != null) && (Session["referURL"] != null)) 
