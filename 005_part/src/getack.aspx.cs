@@ -87,7 +87,7 @@ public partial class getack : System.Web.UI.Page
         string sAckNo = null;
 
         ServicePointManager.Expect100Continue = false;
-        ServicePointManager.SecurityProtocol = SecurityProtocolType.Ssl3;
+        ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12;
         if (RemoteCertValCallBack == null)
         {
             RemoteCertValCallBack = new RemoteCertificateValidationCallback(ValidateServerCertificate);
