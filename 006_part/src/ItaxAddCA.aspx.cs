@@ -1,5 +1,6 @@
 using System;
 using System.Net;
+using System.Web;
 using ItaxWS;
 
 public partial class ItaxAddCA : System.Web.UI.Page
@@ -181,7 +182,7 @@ public partial class ItaxAddCA : System.Web.UI.Page
             }
             catch (Exception Exc)
             {
-                ShowOutput("<center><b><span class=\"clsRed\">Error Occured While Resolving Url :" + ObjM.reqUrl + "</span></b><br /><br /><input type=\"button\" value=\"Close\" onClick=\"window.close();\" /></center>");
+                ShowOutput("<center><b><span class=\"clsRed\">Error Occured While Resolving Url :" + HttpUtility.HtmlEncode(ObjM.reqUrl) + "</span></b><br /><br /><input type=\"button\" value=\"Close\" onClick=\"window.close();\" /></center>");
 
                 spnInfo.InnerText = "";
 

@@ -155,7 +155,7 @@ public class get26as : System.Web.UI.Page, System.Web.SessionState.IRequiresSess
             }
             catch (Exception)
             {
-                Show_Alert("<div class=\"alert alert-danger\">Error Occured While Resolving Url :" + ObjM.reqUrl + "</div>");
+                Show_Alert("<div class=\"alert alert-danger\">Error Occured While Resolving Url :" + HttpUtility.HtmlEncode(ObjM.reqUrl) + "</div>");
                 spnInfo.InnerText = "";
                 return;
             }
