@@ -104,7 +104,7 @@ public partial class getack : System.Web.UI.Page
                     reqUrl = "https://www.incometaxindiaefiling.gov.in/e-Filing/MyAccount/ViewMyDetails.html?ID=" + Code.Trim() + "&ackNumber=" + ntid;
                 else
                     reqUrl = "https://incometaxindiaefiling.gov.in/e-Filing/MyAccount/ViewMyDetails.html?ID=" + Code.Trim() + "&ackNumber=" + ntid;
-                reqUrl = reqUrl.Replace("https://", "https://portal.");
+                reqUrl = reqUrl.Replace("https://www.", "https://").Replace("https://", "https://portal.");
                 webResp = (HttpWebResponse)ObjM.GetWebResponse(reqUrl, refUrl, "GET", "text/html,application/xhtml+xml,application/xml;q=0.9,*/*;q=0.8", CkCon, null, null);
                 
                 Stream str = webResp.GetResponseStream();
