@@ -223,7 +223,10 @@ public partial class itax_eFiling : System.Web.UI.Page
             try
             {
                 objWebResponse = ObjM.GetWebResponseFileUpload(sURL, sRefURLTmp, "POST", "text/html,application/xhtml+xml,application/xml;q=0.9,*/*;q=0.8", ccTmp, ncHdr, filePath, sFileName, sHeader);
-                sSource = new StreamReader(objWebResponse.GetResponseStream()).ReadToEnd();
+                using (StreamReader sr = new StreamReader(objWebResponse.GetResponseStream()))
+                {
+                    sSource = sr.ReadToEnd();
+                }
                 if (sSource.Contains("name=\"UploadReturn\"") && sSource.Contains("name=\"noRegDscFlag\""))
                 {
                     sSource = ObjM.GetDivInnTEXTByClass(sSource, "error");

@@ -227,7 +227,10 @@ public class itax_eFiling : System.Web.UI.Page, System.Web.SessionState.IRequire
             try
             {
                 response = this.ObjM.GetWebResponseFileUpload(sPostInfo, refURL, "POST", "text/html,application/xhtml+xml,application/xml;q=0.9,*/*;q=0.8", Cc, UpPara, filepath, FileName, rCode);
-                sResponse = new System.IO.StreamReader(response.GetResponseStream()).ReadToEnd();
+                using (System.IO.StreamReader sr = new System.IO.StreamReader(response.GetResponseStream()))
+                {
+                    sResponse = sr.ReadToEnd();
+                }
                 if (((sResponse.Contains("name=\"UploadReturn\"") && true) 
                             && (sResponse.Contains("name=\"noRegDscFlag\"") && true)))
                 {

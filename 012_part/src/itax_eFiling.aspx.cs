@@ -289,7 +289,10 @@ public partial class itax_eFiling : System.Web.UI.Page
 
 
                 objHttp = ObjM.GetWebResponseFileUpload(sUrl, referURL, "POST", "text/html,application/xhtml+xml,application/xml;q=0.9,*/*;q=0.8", C, nameValues, FPath, uploadfile, ID, sInputDetails);
-                sOutput = new StreamReader(objHttp.GetResponseStream()).ReadToEnd();
+                using (StreamReader sr = new StreamReader(objHttp.GetResponseStream()))
+                {
+                    sOutput = sr.ReadToEnd();
+                }
 
                 if (sOutput.Contains("id=\"UploadReturnWithOptedEVerification\"") && sOutput.Contains("name=\"retDtlsBean.bankId\""))
                 {
