@@ -248,16 +248,16 @@ public partial class ItaxAddCA : System.Web.UI.Page
                 CookieContainer ccCookie = (CookieContainer)Session["Cc"];
                 Session.Remove("Cc");
                 sPostString = string.Empty;
-                sPostString += "requestId=" + sCode.Trim();
-                sPostString += "&addCABean.pan=" + sUsrID.Trim();
-                sPostString += "&addCABean.userId=" + sUsrID.Trim();
-                sPostString += "&userType=" + sUserType;
+                sPostString += "requestId=" + HttpUtility.UrlEncode(sCode.Trim());
+                sPostString += "&addCABean.pan=" + HttpUtility.UrlEncode(sUsrID.Trim());
+                sPostString += "&addCABean.userId=" + HttpUtility.UrlEncode(sUsrID.Trim());
+                sPostString += "&userType=" + HttpUtility.UrlEncode(sUserType);
                 sPostString += "&cafieldval=";
-                sPostString += "&addCABean.membershipNumber=" + sMembershipNumber.Trim();
-                sPostString += "&caName=" + sCAName.Trim();
-                sPostString += "&addCABean.formName=" + sForm.Trim();
-                sPostString += "&addCABean.assessmentYear=" + sAay.Trim();
-                sPostString += "&captchaCode=" + hdn1.Value.Trim();
+                sPostString += "&addCABean.membershipNumber=" + HttpUtility.UrlEncode(sMembershipNumber.Trim());
+                sPostString += "&caName=" + HttpUtility.UrlEncode(sCAName.Trim());
+                sPostString += "&addCABean.formName=" + HttpUtility.UrlEncode(sForm.Trim());
+                sPostString += "&addCABean.assessmentYear=" + HttpUtility.UrlEncode(sAay.Trim());
+                sPostString += "&captchaCode=" + HttpUtility.UrlEncode(hdn1.Value.Trim());
                 sPostString += "&buttonType=Submit";
                 sUrl = "https://incometaxindiaefiling.gov.in/e-Filing/MyAccount/addCAAction.html";
 
@@ -276,11 +276,11 @@ public partial class ItaxAddCA : System.Web.UI.Page
                         {
                             Panel2.Visible = true;
                             sPostString = string.Empty;
-                            sPostString += "requestId=" + sCode.Trim();
-                            sPostString += "&pan=" + sUsrID.Trim();
-                            sPostString += "&membershipNumber=" + sMembershipNumber.Trim();
-                            sPostString += "&caName=" + sCAName.Trim();
-                            sPostString += "&captchaCode=" + hdn1.Value.Trim();
+                            sPostString += "requestId=" + HttpUtility.UrlEncode(sCode.Trim());
+                            sPostString += "&pan=" + HttpUtility.UrlEncode(sUsrID.Trim());
+                            sPostString += "&membershipNumber=" + HttpUtility.UrlEncode(sMembershipNumber.Trim());
+                            sPostString += "&caName=" + HttpUtility.UrlEncode(sCAName.Trim());
+                            sPostString += "&captchaCode=" + HttpUtility.UrlEncode(hdn1.Value.Trim());
                             Session["sPostString"] = sPostString.Trim();
                             Session["Cc"] = ccCookie;
                             ShowOutput("<center><b><span class=\"clsRed\">" + sValue + "</span></b></center>");
