@@ -448,7 +448,7 @@ Partial Public Class clsMain
                 End If
             End If
             drow("Section80E") = Val(rs.Fields("fig_239").Value & "")
-            GLTOT6A = GLTOT6A + Val(rs.Fields("fig_239").Value & "") + Val(rs.Fields("fig_240").Value & "")
+            GLTOT6A = GLTOT6A + Val(rs.Fields("fig_239").Value & "")
             If Val(Mid(GlYear, 1, 4)) >= 2014 And Val(Mid(GlYear, 1, 4)) < 2016 Or Val(Mid(GlYear, 1, 4)) >= 2017 Then
                 drow("Section80EE") = 0
                 rst.Open("Select * from efile where code = '" & glcode & "' and type='80EE'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
@@ -502,7 +502,6 @@ Partial Public Class clsMain
             GLTOT6A = GLTOT6A + Val(rs.Fields("fig_292").Value & "") + Val(rs.Fields("fig_295").Value & "") + Val(rs.Fields("fig_252").Value & "") + Val(rs.Fields("fig_256").Value & "") + Val(rs.Fields("fig_8810").Value & "") + Val(rs.Fields("fig_8815").Value & "")
             If Val(Mid(GlYear, 1, 4)) < 2012 Then
                 drow("Section80JJA") = Val(rs.Fields("fig_256").Value & "")
-                GLTOT6A = GLTOT6A + Val(rs.Fields("fig_256").Value & "")
             Else
                 drow("Section80JJA") = Val("0")
                 rst.Open("select * from efile where code = '" & glcode & "' and type = '80JJA'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
