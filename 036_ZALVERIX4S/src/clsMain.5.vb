@@ -92,7 +92,7 @@ Partial Public Class clsMain
             ElseIf Val(Mid(GlYear, 1, 4)) >= 2019 Then
                 drPresInc44AE("TotalPersumptiveInc") = Val(adoRsDep.Fields("FIG_3").Value & "") + Val(adoRsDep.Fields("FIG_4").Value & "")
                 GLSalary = Val(adoRsDep.Fields("FIG_10").Value & "")
-                drPresInc44AE("IncChargeableUnderBus") = Val(adoRsDep.Fields("FIG_2").Value & "") + Val(adoRsDep.Fields("FIG_3").Value & "") + Val(adoRsDep.Fields("FIG_4").Value & "") + Val(adoRsDep.Fields("grp").Value & "")
+                drPresInc44AE("IncChargeableUnderBus") = Val(adoRsDep.Fields("FIG_2").Value & "") + Val(adoRsDep.Fields("grp").Value & "")
             End If
             If Val(Mid(GlYear, 1, 4)) >= 2019 Then
                 adoRsDep2.Open("select * from efile where code = '" & Replace(VB.Trim(Glcode), "'", "''") & "' AND TYPE='VEHTN'", con, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)

@@ -68,7 +68,7 @@ Public Class ZALVERIX4STests
         Dim x = XDocument.Load(xml)
         Assert.Equal("ZALVERIX-4", Val(x, "FormName"))
         Assert.Equal("90000", Val(x, "TotPersumInc44AE")) ' the two VEHTN vehicles
-        Assert.Equal("294000", Val(x, "IncChargeableUnderBus"))
+        Assert.Equal("204000", Val(x, "IncChargeableUnderBus")) ' 64000 + 50000 + the 90000 of the vehicles, counted once
         Assert.Equal("50000", Val(x, "TotPersumptiveInc44ADA"))
         Assert.Equal("650000", Val(x, "TotalAssets"))
         Assert.Equal("Iyer Transport", Val(x, "TradeName1"))
