@@ -42,9 +42,7 @@ namespace ZALVERIX_4
                 TblTenantDetails = new DataTable();
                 TblTenantDetails = das.Tables["TenantDetails"];
 
-                // The schedule-level figures below are read from whichever record is current.
-                // Without the address scan that is the last record; after a scan that breaks
-                // early, it is the first record with an address.
+                // The schedule-level figures below are read from the last record.
                 rsh.MoveLast();
                 bool hasHouseProperty = Conversion.Val(Convert.ToString(rsh.Fields["fig_347"].Value) + "") != 0;
                 // From return year 2012, a property counts as present if any record has an
@@ -64,6 +62,7 @@ namespace ZALVERIX_4
                 }
                 if (hasHouseProperty)
                 {
+                    rsh.MoveLast();
                     // Only one schedule row is ever created, however many property records exist.
                     dr_171 = TblScheduleHP.NewRow();
                     if (Conversion.Val(Strings.Mid(mdMain.GlYear, 1, 4)) < 2019)

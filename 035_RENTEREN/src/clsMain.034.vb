@@ -255,6 +255,7 @@ Partial Public Class clsMain
         End If
 
         If addSchedule Then
+            rsL.MoveLast()
             dr = dt.NewRow()
             dr("RentOfEarlierYrSec25AandAA") = Val(rsL.Fields("fig_335").Value & "")
             If Val(Mid(GlYear, 1, 4)) < 2017 Then
@@ -453,7 +454,7 @@ Partial Public Class clsMain
             TblTenantDetails = New DataTable
             TblTenantDetails = das.Tables("TenantDetails")
 
-            ' The schedule-level figures are read from whichever record is current.
+            ' The schedule-level figures are read from the last record.
             rsh.MoveLast()
             Dim hasHouseProperty As Boolean = Val(Convert.ToString(rsh.Fields("fig_347").Value) & "") <> 0
             ' From 2012, a property counts as present if any record has an address.
@@ -468,6 +469,7 @@ Partial Public Class clsMain
                 End While
             End If
             If hasHouseProperty Then
+                rsh.MoveLast()
                 ' Only one schedule row is ever created.
                 dr_171 = TblScheduleHP.NewRow()
                 If Val(Mid(GlYear, 1, 4)) < 2019 Then

@@ -35,7 +35,7 @@ Partial Public Class clsMain
             TblTenantDetails = New DataTable
             TblTenantDetails = das.Tables("TenantDetails")
 
-            ' The schedule-level figures are read from whichever record is current.
+            ' The schedule-level figures are read from the last record.
             rsh.MoveLast()
             Dim hasHouseProperty As Boolean = Val(Convert.ToString(rsh.Fields("fig_347").Value) & "") <> 0
             ' From 2012, a property counts as present if any record has an address.
@@ -50,6 +50,7 @@ Partial Public Class clsMain
                 End While
             End If
             If hasHouseProperty Then
+                rsh.MoveLast()
                 ' Only one schedule row is ever created.
                 dr_171 = TblScheduleHP.NewRow()
                 If Val(Mid(GlYear, 1, 4)) < 2019 Then
