@@ -59,6 +59,7 @@ Public Class RENTERENTests
         Assert.Contains("<ZALVERIXForm:NameOfEmployer>Lakshmi Software Ltd</ZALVERIXForm:NameOfEmployer>", x) ' ScheduleS
         Assert.Contains("<ZALVERIXForm:AnnualLetableValue>150000</ZALVERIXForm:AnnualLetableValue>", x) ' ScheduleHP
         Assert.Contains("<ZALVERIXForm:Section80C>150000</ZALVERIXForm:Section80C>", x) ' ScheduleVIA
+        Assert.Equal(2, Text.RegularExpressions.Regex.Matches(x, "TotalChapVIADeductions>215000<").Count) ' the stored total and the one summed in ScheduleVIA_Details: 80C, 80D and 80DDB, each once
         Assert.Contains("<ZALVERIXForm:SpecifiedPersonName>Asha Rentala</ZALVERIXForm:SpecifiedPersonName>", x) ' ScheduleSPI
         Assert.Matches("<ZALVERIXForm:Digest>[A-Za-z0-9+/=]{20,}</ZALVERIXForm:Digest>", x)
     End Sub
