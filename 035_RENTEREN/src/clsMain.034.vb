@@ -2,8 +2,8 @@ Option Strict Off
 Option Explicit On
 
 ' VB rendering of three clsMain members that exist only in the C# copy 034_ZALVERIX4 (which stays out
-' of the build): ScheduleS_DetailsMulti with SqlText (034 clsMain.3.cs), ScheduleHP_Details with
-' CreateScheduleHPCommand (034 clsMain.Designer.cs) and ScheduleHP_Details_2017 (034 clsmain.4.cs),
+' of the build): ScheduleS_DetailsMulti with SqlText (034 clsMain.ScheduleS.cs), ScheduleHP_Details with
+' CreateScheduleHPCommand (034 clsMain.ScheduleHP.cs) and ScheduleHP_Details_2017 (034 clsMain.ScheduleHP_2017.cs),
 ' statement for statement. One file, compiled into the clsMain of 035_RENTEREN and of
 ' 033_ZALVERIX3JSON; `con` is the program's connection (035: mdMain.con; 033: the clsMain member
 ' over mdMain.Connection2), GetStateCode the program's own.

@@ -12,7 +12,7 @@ namespace ZALVERIX_4
     /// name. Only the rows for mdMain.Glcode are read, and the year-dependent columns depend on
     /// mdMain.GlYear.
     /// </summary>
-    public class clsMain
+    public partial class clsMain
     {
         public void ScheduleIF_Details(ref DataSet das)
         {

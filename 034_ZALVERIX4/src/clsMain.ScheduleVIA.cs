@@ -10,7 +10,7 @@ using System.Windows.Forms;
 
 namespace ZALVERIX_4
 {
-	public class clsMain
+	public partial class clsMain
 	{
 		
 		/// <summary>
