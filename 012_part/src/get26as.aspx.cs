@@ -76,7 +76,7 @@ public class get26as : System.Web.UI.Page, System.Web.SessionState.IRequiresSess
         string sAssYr = null;
         string Destpath = null;
         ServicePointManager.Expect100Continue = false;
-        ServicePointManager.SecurityProtocol = (SecurityProtocolType)(SecurityProtocolType.Tls12);
+        ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12;
         if (RemoteCertValCallBack == null)
         {
             RemoteCertValCallBack = new RemoteCertificateValidationCallback(ValidateServerCertificate);
