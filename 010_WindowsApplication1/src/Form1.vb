@@ -95,6 +95,7 @@ Public Class Form1
 
         BB = CC
         AA = CC
+        CC.Quit()
 
         XF = objIniFile.GetValue("MDA", "PORTAL") & "/e-Filing/UserLogin/LoginHome.html?nextPage=efile"
 
@@ -235,9 +236,10 @@ Public Class Form1
     Private Sub WB1_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs) Handles WB1.DocumentCompleted
 
         Dim element As HtmlElement
-        ' Login fields are filled only on the first completed page load. Later loads do nothing
-        ' here.
+        ' Login fields are filled only on the first completed page load that has the login field.
+        ' Later loads do nothing here.
         If FirstRun = True Then
+            If WB1.Document.GetElementById("Login_userName") Is Nothing Then Exit Sub
             FirstRun = False
             FirstRun1 = True
 
@@ -293,11 +295,11 @@ Public Class Form1
         coll = WB1.Document.GetElementsByTagName("input")
         For Each element As HtmlElement In coll
 
-            ' Enter is sent to every submit input found, not only the first one.
+            ' Enter is sent to the first submit input found only.
             If element.GetAttribute("type") = "submit" Then
                 element.Focus()
                 SendKeys.Send("{ENTER}")
-
+                Exit For
             End If
 
         Next
