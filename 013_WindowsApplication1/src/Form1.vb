@@ -28,8 +28,13 @@ Public Class Form1
 
         Dim Server As Microsoft.VisualStudio.WebHost.Server
         Server.Stop()
+        Err.Clear()
         Server = New Microsoft.VisualStudio.WebHost.Server(8080, "/MDA", Application.StartupPath & "\eReturn\Online")
         Server.Start()
+        If Err.Number <> 0 Then
+            MsgBox("Could not start the web server: " & Err.Description)
+            End
+        End If
         Dim RootURL As String = Server.RootUrl
         ' URL-special characters arrive as word tokens and are restored here. "a=1#b=2" becomes
         ' "a=1&b=2", and Percentage becomes %2525, which decodes to "%" only after two decodes.
