@@ -11,10 +11,10 @@ Public Class clsIniFile
     '* Description   : Read/Write access to an INI File
     '***************************************************************************
 
-    Private Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Long, ByVal lpFileName As String) As Long
-    Private Declare Function GetPrivateProfileSection Lib "kernel32" Alias "GetPrivateProfileSectionA" (ByVal lpAppName As String, ByVal lpReturnedString As String, ByVal nSize As Long, ByVal lpFileName As String) As Long
-    Private Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Long
-    Private Declare Function WritePrivateProfileSection Lib "kernel32" Alias "WritePrivateProfileSectionA" (ByVal lpAppName As String, ByVal lpString As String, ByVal lpFileName As String) As Long
+    Private Declare Function GetPrivateProfileString Lib "kernel32" Alias "GetPrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpDefault As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+    Private Declare Function GetPrivateProfileSection Lib "kernel32" Alias "GetPrivateProfileSectionA" (ByVal lpAppName As String, ByVal lpReturnedString As String, ByVal nSize As Integer, ByVal lpFileName As String) As Integer
+    Private Declare Function WritePrivateProfileString Lib "kernel32" Alias "WritePrivateProfileStringA" (ByVal lpApplicationName As String, ByVal lpKeyName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
+    Private Declare Function WritePrivateProfileSection Lib "kernel32" Alias "WritePrivateProfileSectionA" (ByVal lpAppName As String, ByVal lpString As String, ByVal lpFileName As String) As Integer
 
     ''' <summary>
     ''' Size of the buffer handed to the section and key-list calls; text beyond it is not returned.
@@ -79,11 +79,11 @@ Public Class clsIniFile
                 If InStr(1, strTextLine, strSection, CompareMethod.Text) Then
                     Do
                         strTextLine = objIniFileSR.ReadLine
-                        If InStr(1, strTextLine, strKey, CompareMethod.Text) Then
+                        If strTextLine Is Nothing OrElse Left(LTrim(strTextLine), 1) = "[" Then
+                            Exit Do
+                        ElseIf InStr(1, strTextLine, strKey, CompareMethod.Text) > 0 AndAlso InStr(strTextLine, "=") > 0 Then
                             strKeyValue = Split(strTextLine, "=")
                             blnFound = True
-                            Exit Do
-                        ElseIf strTextLine = Nothing Then
                             Exit Do
                         End If
                     Loop
