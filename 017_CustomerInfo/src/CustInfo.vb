@@ -70,8 +70,8 @@ Partial Public Class CustInfo
             End If
             Dtb1.Tables.Remove("BB")
             Dcnn.Close()
-        Catch
-            End
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Information, "Information")
         End Try
     End Sub
     Public Sub GetConnected()
@@ -118,7 +118,8 @@ Partial Public Class CustInfo
                 GetDetailFrom_UCode_Mste()
             End If
             Dtb.Tables.Remove("AA")
-        Catch
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Error")
             End
         End Try
     End Sub
@@ -227,8 +228,8 @@ Partial Public Class CustInfo
             MsgBox("Information Feeded Successfully...", MsgBoxStyle.Information, "Information")
             WriteIni()
             End
-        Catch
-            End
+        Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Error")
         End Try
     End Sub
 
