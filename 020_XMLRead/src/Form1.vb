@@ -52,9 +52,9 @@ Public Class Form1
     ''' and then ends the program.
     ''' </summary>
     Public Sub NewXML_Read()
-        ' A missing table makes the Drop below raise an error; this handler lets the following
-        ' Create still run, and it also skips every other failing statement.
-        On Error Resume Next
+        ' Any failing statement stops the import and shows the error. Only the Drop below skips
+        ' its error, so the following Create still runs when the table is missing.
+        On Error GoTo ImportFailed
 
         CnnTemp.ConnectionString = "DBQ=" & Application.StartupPath & "\data\Temp.mdb;DefaultDir=" & Application.StartupPath & ";Driver={Microsoft Access Driver (*.mdb)};DriverId=25;FIL=MS Access;FILEDSN=" & Application.StartupPath & "\Temp.dsn;MaxBufferSize=2048;MaxScanRows=8;PageTimeout=5;SafeTransactions=0;Threads=3;UID=admin;UserCommitSync=Yes;"
         Dim xmldoc As New DataSet
@@ -87,6 +87,12 @@ Public Class Form1
                 Else
                     If dt.Columns(iCol).DataType.Name = "String" Then
                         Rst_Name = "Text"
+                    ElseIf dt.Columns(iCol).DataType.Name = "DateTime" Then
+                        Rst_Name = "DateTime"
+                    ElseIf dt.Columns(iCol).DataType.Name = "Decimal" Or dt.Columns(iCol).DataType.Name = "Double" Then
+                        Rst_Name = "Number"
+                    Else
+                        Rst_Name = "Text"
                     End If
                 End If
 
@@ -107,9 +113,11 @@ Public Class Form1
             cmd.Connection = CnnTemp
             ' The Drop and Insert reach the created table only when this gives the same name as
             ' the Create statement built above.
-            PrintName = IIf(InStr(dt.TableName, "-") > 0, Replace(dt.TableName, "-", "_"), Replace(dt.TableName, "Date", "Date1"))
+            PrintName = IIf(InStr(dt.TableName, "-") > 0, Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1"), Replace(dt.TableName, "Date", "Date1"))
             cmd.CommandText = "Drop table   " & QuoteName(PrintName)
+            On Error Resume Next
             cmd.ExecuteNonQuery()
+            On Error GoTo ImportFailed
             cmd.CommandText = CretStr
             cmd.ExecuteNonQuery()
             ' The column list builds up across the loop and has to be empty again before the next
@@ -142,7 +150,7 @@ Public Class Form1
 
 
                 Rst_Name = ""
-                Rst_Name = IIf(InStr(dt.TableName, "-") > 0, Replace(dt.TableName, "-", "_"), Replace(dt.TableName, "Date", "Date1"))
+                Rst_Name = IIf(InStr(dt.TableName, "-") > 0, Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1"), Replace(dt.TableName, "Date", "Date1"))
 
                 cmd.CommandText = "Insert Into " & QuoteName(Rst_Name) & " values (" & sqlString & ")"
                 cmd.ExecuteNonQuery()
@@ -174,6 +182,9 @@ Public Class Form1
         ' End stops the process without disposing objects, so the writer is closed first to flush
         ' the dump.
         WriteFile.Close()
+        End
+ImportFailed:
+        MsgBox(Err.Description, vbCritical)
         End
     End Sub
 
@@ -219,9 +230,9 @@ Public Class Form1
     ''' is still written to the dump.
     ''' </summary>
     Public Sub NXML_Read()
-        ' A missing table makes the Drop below raise an error; this handler lets the following
-        ' Create still run, and it also skips every other failing statement.
-        On Error Resume Next
+        ' Any failing statement stops the import and shows the error. Only the Drop below skips
+        ' its error, so the following Create still runs when the table is missing.
+        On Error GoTo ImportFailed
         Dim FName As String
         Dim FPath As String
         FName = ""
@@ -279,7 +290,9 @@ Public Class Form1
                 cmd.Connection = CnnTemp
                 PrintName = IIf(InStr(dt.TableName, "-") > 0, Replace(dt.TableName, "-", "_"), Replace(dt.TableName, "Date", "Date1"))
                 cmd.CommandText = "Drop table   " & QuoteName(PrintName)
+                On Error Resume Next
                 cmd.ExecuteNonQuery()
+                On Error GoTo ImportFailed
                 cmd.CommandText = CretStr
                 cmd.ExecuteNonQuery()
                 sqlString = ""
@@ -345,6 +358,8 @@ Public Class Form1
         ' the dump.
         WriteFile.Close()
         End
+ImportFailed:
+        MsgBox(Err.Description, vbCritical)
     End Sub
 
     ''' <summary>
