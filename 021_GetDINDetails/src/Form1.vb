@@ -65,14 +65,13 @@ Public Class clsIniFile
                 objReader = New StreamReader(objStream)
                 Do While objReader.Peek() > -1
                     s = objReader.ReadLine()
-                    ' Any line containing the section text matches, ignoring case, not only
-                    ' bracketed headers.
-                    If InStr(1, s, strSection, CompareMethod.Text) <> 0 Then
+                    ' Only the bracketed header naming this section matches, ignoring case.
+                    If String.Compare(Trim(s), "[" & strSection & "]", True) = 0 Then
                         Do
                             s = objReader.ReadLine()
-                            ' The key also matches as a substring; the value is the text between
-                            ' the first and second "=", so "MDA=a=b" returns "a".
-                            If InStr(1, s, strKey, CompareMethod.Text) <> 0 Then
+                            ' The key must match the text before the first "=", ignoring case; the value
+                            ' is the text between the first and second "=", so "MDA=a=b" returns "a".
+                            If InStr(1, s, "=") > 0 AndAlso String.Compare(Trim(Left(s, InStr(1, s, "=") - 1)), strKey, True) = 0 Then
                                 strArr = Split(s, "=")
 
                                 bFlgFound = True
@@ -95,7 +94,7 @@ Public Class clsIniFile
 
             End Try
             ' A read error leaves bFlgFound False, so failures return an empty string.
-            If bFlgFound Then
+            If bFlgFound AndAlso UBound(strArr) >= 1 Then
                 GetValue = strArr(1)
             Else
                 GetValue = ""
@@ -163,7 +162,7 @@ Public Class Form1
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim cmdDin, INIFILE, MDAWS As String
         Dim IniFil As clsIniFile
-        If My.Application.CommandLineArgs.Count > 0 Then
+        If My.Application.CommandLineArgs.Count > 1 Then
             ' The second argument must be the launch key and the first is the identifier;
             ' otherwise the process ends at once.
             If (My.Application.CommandLineArgs.Item(1)) <> "mDA.1029" Then End
