@@ -45,6 +45,7 @@ Public Class Form1
     Sub PPP1()
         On Error GoTo L0
         Dim dta As New JALRIVIATable
+        Dim NextRec As Integer = 0
         If GlPackage = True Then
             dta.OpenTable("select * from assessee where password <>'' and l_ayear = '' and convert(char,assessee.company) not in (select code from misc_items where type = 'SITE_PRO2' and name1 = 'N') order by company", dCompany)
         Else
@@ -57,7 +58,9 @@ Public Class Form1
             Dim shipFile As System.IO.FileInfo
             Dim iSpass As String
             Dim TempTime1 As Date
-            For A As Integer = 0 To dta.Rows.Count - 1
+L1:
+            For A As Integer = NextRec To dta.Rows.Count - 1
+                NextRec = A + 1
                 INI = New clsIniFile
                 Dim PASS1 = Replace(dta.Rows(A)("password").ToString & "", "&", "Ampercent")
                 PASS1 = Replace(PASS1, "%", "Persent")
@@ -94,6 +97,8 @@ Public Class Form1
         dta = Nothing
         Exit Sub
 L0:
+        MsgBox(Err.Description)
+        If NextRec > 0 Then Resume L1
     End Sub
 
 End Class
