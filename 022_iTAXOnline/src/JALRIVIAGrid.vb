@@ -29,12 +29,12 @@ Friend Class JALRIVIAGrid
         GObj.SelectionMode = System.Windows.Forms.DataGridViewSelectionMode.CellSelect
         GObj.ReadOnly = False
         For A As Integer = 0 To GObj.Columns.Count - 1
-            GObj.Columns(A).ReadOnly = IIf(rReadOnly, False, True)
+            GObj.Columns(A).ReadOnly = rReadOnly
         Next
         For A As Integer = 0 To rReadOnlyCols.Length - 1
             Dim sS As Integer = rReadOnlyCols(A)
             If sS > -1 And sS < GObj.Columns.Count Then
-                GObj.Columns(sS).ReadOnly = False
+                GObj.Columns(sS).ReadOnly = True
             End If
         Next
     End Sub
@@ -53,11 +53,11 @@ Friend Class JALRIVIAGrid
     End Sub
     Public Sub Set_ColumnType(ByVal Cols() As Integer, ByVal rType As ColType)
         For A As Integer = 0 To Cols.Length - 1
-            If Cols(A) >= 0 And Cols(A) < GObj.Columns.Count Then GObj.Columns(Cols(A)).Tag = CStr(1)
+            If Cols(A) >= 0 And Cols(A) < GObj.Columns.Count Then GObj.Columns(Cols(A)).Tag = CStr(CInt(rType))
         Next
     End Sub
     Public Sub Set_ColumnType(ByVal Col As Integer, ByVal rType As ColType)
-        If Col >= 0 And Col < GObj.Columns.Count Then GObj.Columns(Col).Tag = CStr(1)
+        If Col >= 0 And Col < GObj.Columns.Count Then GObj.Columns(Col).Tag = CStr(CInt(rType))
     End Sub
     Function Get_ColumnType(ByVal col As Integer) As String
         Dim xVal As String = ""
@@ -157,6 +157,7 @@ Friend Class JALRIVIAGrid
         Return GObj.NewRowIndex
     End Function
     Sub RowRemove(Optional ByVal Row As Integer = -1)
+        If Row < 0 AndAlso GObj.CurrentRow Is Nothing Then Exit Sub
         If Row < 0 Then Row = RowIndex()
         GObj.Rows.RemoveAt(Row)
         GObj.Refresh()
@@ -273,8 +274,9 @@ Friend Class JALRIVIAGrid
             Else
                 GObj.Columns(n).DefaultCellStyle.Font = Font
             End If
-        Finally
+        Catch
             Font.Dispose()
+            Throw
         End Try
     End Sub
     Sub ColAlignment(ByVal col As Integer, ByVal Aling As System.Windows.Forms.DataGridViewContentAlignment)
