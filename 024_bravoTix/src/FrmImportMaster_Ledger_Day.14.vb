@@ -29,9 +29,10 @@ Partial Public Class FrmImportMaster_Ledger_Day
         Dim dd As Integer
         CheckMasterXML = False
         Try
-            SSDataSet.ReadXml(TxtMaster.Text)
+            SSDataSet.ReadXml(rPath)
         Catch Exp As Exception
-            SSDataSet.ReadXml(TxtMaster.Text)
+            SSDataSet.Dispose()
+            Exit Function
         End Try
         For dd = 0 To SSDataSet.Tables.Count - 1
             If SSDataSet.Tables(dd).TableName = "TALLYMESSAGE" Then
@@ -76,12 +77,12 @@ Partial Public Class FrmImportMaster_Ledger_Day
         PB3.Step = 1
         PB3.Visible = True
         For lEsi = 0 To lT.Rows.Count - 1
+            CRO = 0
+            lCrOp = 0
             Try
                 CRO = Val(llT.Rows(lEsi)("DSPOPDRAMTA"))
                 lCrOp = Val(dt_Op.Rows(lEsi)("DSPOPCRAMTA"))
             Catch ex As Exception
-                CRO = Val(llT.Rows(lEsi)("DSPOPDRAMTA"))
-                lCrOp = Val(dt_Op.Rows(lEsi)("DSPOPCRAMTA"))
             End Try
             If Val(CRO) <> 0 And Val(lCrOp) = 0 Then AmtMethod = 1
             If Val(lCrOp) <> 0 And Val(CRO) = 0 Then AmtMethod = 0
