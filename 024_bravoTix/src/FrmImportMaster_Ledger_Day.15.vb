@@ -56,6 +56,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         Dim line, v As String
         Dim w As Integer = 0
 
+        Try
         Do While sr.Peek > -1
             line = sr.ReadLine()
 
@@ -63,6 +64,8 @@ Partial Public Class FrmImportMaster_Ledger_Day
             If InStr(line, "<GROUP NAME=") > 0 Then
                 lPos = InStr(line, "=") + 2
                 fPos = InStr(line, "RESERVEDNAME") - 2
+                If fPos < lPos Then fPos = InStr(lPos, line, """")
+                If fPos < lPos Then fPos = Len(line) + 1
                 vval = Mid(line, lPos, fPos - lPos)
                 vval = Replace((vval), "&amp;", "&")
                 vval = Replace((vval), "&apos;", "")
@@ -125,7 +128,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
                     cnt = 0
                 End If
                 k = k + 1
-                PB2.value = i + 1
+                PB2.value = w Mod (PB2.Maximum + 1)
                 Dlt = 0
                 vval = ""
                 ADet = ""
@@ -143,8 +146,10 @@ Partial Public Class FrmImportMaster_Ledger_Day
             s = ""
         End If
 
-        sr.Close()
-        fs.Close()
+        Finally
+            sr.Close()
+            fs.Close()
+        End Try
         Return k
 
     End Function
@@ -194,6 +199,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         Dim cr As Byte = 0
         Dim MExist As Byte = 0
 
+        Try
         Do While sr.Peek > -1
             line = sr.ReadLine()
 
@@ -234,7 +240,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
                 End If
             End If
 
-            If InStr(line, "<PARTYGSTIN>") > 0 Then
+            If InStr(line, "<PARTYGSTIN>") > 0 And MExist = 1 Then
                 lPos = InStr(line, ">") + 1
                 fPos = InStr(line, "</")
                 GSTIN = Mid(line, lPos, fPos - lPos)
@@ -247,7 +253,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
                 cr = 1
             End If
 
-            If MExist = 1 And cr = 1 Then
+            If MExist = 1 And cr = 1 And InStr(line, "</LEDGER>") > 0 Then
                 Dim OpenTbl As New JALRIVIATable
                 Dim OpenTbl1 As New JALRIVIATable
                 Dim OpenTbl4 As New JALRIVIATable
@@ -301,8 +307,10 @@ Partial Public Class FrmImportMaster_Ledger_Day
         PB2.Refresh()
 
 
-        sr.Close()
-        fs.Close()
+        Finally
+            sr.Close()
+            fs.Close()
+        End Try
 
     End Sub
 
