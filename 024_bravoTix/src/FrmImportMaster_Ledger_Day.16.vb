@@ -42,6 +42,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         gstin = ""
         fLen = New System.IO.FileStream(str, IO.FileMode.Open)
         objReader2 = New StreamReader(fLen)
+        Try
         AcParent = ""
         While objReader2.Peek > -1
             TextLine2 = objReader2.ReadLine
@@ -53,7 +54,9 @@ Partial Public Class FrmImportMaster_Ledger_Day
                 If EndPos > 0 Then
                     Acname = Replace(Strings.Mid(TextLine2, StartPos, EndPos - StartPos), "&amp;", "&")
                 Else
-                    Acname = Replace(Strings.Mid(TextLine2, StartPos), "&amp;", "&")
+                    EndPos = InStr(StartPos, TextLine2, """")
+                    If EndPos < StartPos Then EndPos = Len(TextLine2) + 1
+                    Acname = Replace(Strings.Mid(TextLine2, StartPos, EndPos - StartPos), "&amp;", "&")
                 End If
                 Acname = Replace(Acname, "&apos;", "")
                 Acname = Replace(Acname, "&#13;&#10;", "")
@@ -82,13 +85,12 @@ Partial Public Class FrmImportMaster_Ledger_Day
                 End If
             End If
 
-            If InStr(TextLine2, "<PARTYGSTIN>") > 0 Then
+            If InStr(TextLine2, "<PARTYGSTIN>") > 0 And Added = 1 Then
                 Dim StartPos As Object
                 Dim EndPos As Object
                 StartPos = InStr(TextLine2, ">") + 1
                 EndPos = InStr(TextLine2, "</")
                 gstin = Strings.Mid(TextLine2, StartPos, EndPos - StartPos)
-                BFAdded = 1
             End If
 
             If InStr(TextLine2, "</LEDGER>") > 0 And Added = 1 Then
@@ -145,8 +147,10 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
         PB2.Value = PB2.Maximum
         PB2.Refresh()
-        objReader2.Close() 'close streamreader object
-        fLen.Close()
+        Finally
+            objReader2.Close() 'close streamreader object
+            fLen.Close()
+        End Try
         Exit Sub
     End Sub
 
@@ -194,7 +198,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         Dim t As New JALRIVIATable
         Dim VBS_Slno As Double
         If t1.Rows.Count > 0 Then
-            t.OpenTable("Select Max(M_ID)+1 as [MaxID] from Maacct_" & GlCode & " Where Code='" & GlCode & "'", CnnSQL)
+            t.OpenTable("Select isnull(Max(M_ID),0)+1 as [MaxID] from Maacct_" & GlCode & " Where Code='" & GlCode & "'", CnnSQL)
             If t.Rows.Count > 0 Then
                 VBS_Slno = Val(t.Rows(0).Item("MaxID").ToString & "")
             End If
