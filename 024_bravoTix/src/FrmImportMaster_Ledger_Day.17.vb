@@ -38,9 +38,9 @@ Partial Public Class FrmImportMaster_Ledger_Day
                 ' its SQL literal.
                 mSQL = mSQL & "'" & RS3.Rows(I).Item("Vno").ToString.Replace("'", "''") & "',"
             Next I
-            ' Every item is written with a trailing comma, so a final 0 closes the IN list. For
-            ' example, vouchers A and B give 'A','B',0.
-            mSQL = mSQL & "0"
+            ' Every item is written with a trailing comma, so the last comma is removed to close the
+            ' IN list. For example, vouchers A and B give 'A','B'.
+            mSQL = Strings.Left(mSQL, Len(mSQL) - 1)
             ExecuteSQL("Delete From Trvchr_" & GlCode & " Where Code='" & GlCode & "' and Vno in ( " & mSQL & ")", CnnSQL)
         End If
 
@@ -49,17 +49,17 @@ Partial Public Class FrmImportMaster_Ledger_Day
         ExecuteSQL("UPDATE Trvchr_" & GlCode & " SET accountid = maacct_" & GlCode & ".M_ID FROM Trvchr_" & GlCode & " INNER JOIN Maacct_" & GlCode & "  on Trvchr_" & GlCode & ".Name = Maacct_" & GlCode & ".Name  AND trvchr_" & GlCode & ".code =maacct_" & GlCode & ".code Where Trvchr_" & GlCode & ".Code='" & GlCode & "'", CnnSQL)
         ExecuteSQL("UPDATE Trvchr_" & GlCode & " SET POS = maacct_" & GlCode & ".pos FROM Trvchr_" & GlCode & " INNER JOIN Maacct_" & GlCode & " on Trvchr_" & GlCode & ".accountid = Maacct_" & GlCode & ".M_id  AND trvchr_" & GlCode & ".code =maacct_" & GlCode & ".code Where Trvchr_" & GlCode & ".Code='" & GlCode & "'", CnnSQL)
 
-        RS.OpenTable("Select count(M_Id) as MX from Maacct_" & GlCode & " Where  code='" & GlCode & "'", CnnSQL)
+        RS.OpenTable("Select isnull(max(M_Id),0) as MX from Maacct_" & GlCode & " Where  code='" & GlCode & "'", CnnSQL)
 
         If Val(RS.Rows(0)("MX")) > 0 Then
             Dim MX As Integer
             MX = Val(RS.Rows(0)("MX"))
 
-            ' This loop updates M_id ranges in steps of 1000, from 1 up to the account count. For
+            ' This loop updates M_id ranges in steps of 1000, from 1 up to the highest account id. For
             ' example, MX = 2500 gives J = 1, 1001 and 2001. Both range ends are inclusive, so an
             ' id such as 1001 falls in two batches and is computed again with the same value.
             For J = 1 To MX - 0 Step 1000
-                ' With fewer than 1000 accounts, the first and only batch shows the total as both
+                ' With a highest id below 1000, the first and only batch shows the total as both
                 ' done and total.
                 If J = 1 And Val(RS.Rows(0)("MX")) < 1000 Then
                     CmdCloseBalance.Text = "Updating (" & Val(RS.Rows(0)("MX")) & "/" & Val(RS.Rows(0)("MX")) & ")"
@@ -240,6 +240,8 @@ Partial Public Class FrmImportMaster_Ledger_Day
                     End If
                 End If
             Catch ex As Exception
+            Finally
+                oldCnnTemp.Close()
             End Try
         End If
     End Sub
