@@ -13,6 +13,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
             ' inside the bracketed identifier.
             Dim sTbl As String = Replace(GlCode, "]", "]]")
             ExecuteSQL("Delete from [Maacct_" & sTbl & "] Where Code='" & sCode & "'", CnnSQL)
+            ExecuteSQL("Delete from Maacct Where Code='" & sCode & "'", CnnSQL)
             ExecuteSQL("Delete from Maacct2 Where Code='" & sCode & "'", CnnSQL)
             ExecuteSQL("Delete from Trvchr Where Code='" & sCode & "'", CnnSQL)
             ExecuteSQL("Delete from VoucherTypeLink Where Code='" & sCode & "'", CnnSQL)
