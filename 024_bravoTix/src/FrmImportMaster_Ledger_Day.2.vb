@@ -23,6 +23,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
             ' Fails with a COMException if a file already exists at the path.
             accessCatalog.Create(connectionString)
+            CallByName(accessCatalog.ActiveConnection, "Close", CallType.Method)
 
             Return True
         Catch comError As System.Runtime.InteropServices.COMException
