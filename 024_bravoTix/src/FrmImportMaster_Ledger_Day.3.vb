@@ -36,6 +36,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         SetDGV4()
 
         Dim ExcelObj4 = CreateObject("Excel.Application")
+        Try
         ExcelObj4.Workbooks.Open(TxtMaster.Text)
 
         Dim ExcelWB4 = ExcelObj4.ActiveWorkbook
@@ -76,10 +77,12 @@ Partial Public Class FrmImportMaster_Ledger_Day
             PB2.Step = PB2.Step + 1
             PB2.Value = rowcounter4
         Next
+        Finally
 
         ' The workbooks are closed before Quit so the Excel instance started above can exit.
         ExcelObj4.Application.Workbooks.Close()
         ExcelObj4.Quit()
+        End Try
 
         ExcelObj4 = Nothing
 
