@@ -2,10 +2,15 @@ Partial Public Class FrmImportMaster_Ledger_Day
     Inherits System.Windows.Forms.Form
 
     Public Sub FARVisionxlsImport_New()
-        Dim XL As Object
+        Dim XL As Object = Nothing
         Dim XLWb As Object
         Dim XLSh As Object
         Try
+            XL = CreateObject("Excel.Application")
+            XL.Workbooks.Open(TxtMaster.Text)
+            XLWb = XL.ActiveWorkbook
+            XLSh = XLWb.ActiveSheet
+            XLSh = XLWb.Worksheets.Item(1)
             ExecuteSQL("Delete from Maacct Where Code='" & GlCode & "'", CnnSQL)
             ExecuteSQL("Delete from Maacct2 Where Code='" & GlCode & "'", CnnSQL)
             ExecuteSQL("Delete from Maacct22 Where Code='" & GlCode & "'", CnnSQL)
@@ -19,11 +24,6 @@ Partial Public Class FrmImportMaster_Ledger_Day
             ExecuteSQL("Delete from U_GSTR2 Where Code='" & GlCode & "'", CnnSQL)
             ExecuteSQL("Delete from ProcessRSF Where Code='" & GlCode & "'", CnnSQL)
 
-            XL = CreateObject("Excel.Application")
-            XL.Workbooks.Open(TxtMaster.Text)
-            XLWb = XL.ActiveWorkbook
-            XLSh = XLWb.ActiveSheet
-            XLSh = XLWb.Worksheets.Item(1)
             PB2.Maximum = XLSh.UsedRange.Rows.Count
             PB2.Minimum = 11
             PB2.Visible = True
@@ -84,7 +84,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
                         RtRtPrty.OpenTable("Select * from Maacct2 Where Code='" & GlCode & "' and Name='" & Replace(XLSh.cells(Cnt, 1).value, "'", "''") & "'", CnnSQL)
                         If RtRtPrty.Rows.Count = 0 Then
                             If Not IsNothing(XLSh.cells(Cnt, 1).value) Then
-                                ExecuteSQL("Insert Into Maacct2 (Name,POS,Code,Parent) VALUES ( '" & Replace(XLSh.cells(Cnt, 1).value, "'", "") & "'," & ClsRRw & ",'" & GlCode & "','" & Replace(M1, "'", "''") & "')", CnnSQL)
+                                ExecuteSQL("Insert Into Maacct2 (Name,POS,Code,Parent) VALUES ( '" & Replace(XLSh.cells(Cnt, 1).value, "'", "''") & "'," & ClsRRw & ",'" & GlCode & "','" & Replace(M1, "'", "''") & "')", CnnSQL)
                                 ClsRRw = ClsRRw + 1
                             End If
                         End If
@@ -150,11 +150,18 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
             XL.Application.Workbooks.Close()
             XL.Quit()
+            XL = Nothing
             PB2.Value = PB2.Maximum
             PB2.Refresh()
             Application.DoEvents()
         Catch ex As Exception
             ex.ToString()
+            MsgBox(ex.Message)
+        Finally
+            If XL IsNot Nothing Then
+                XL.Application.Workbooks.Close()
+                XL.Quit()
+            End If
         End Try
     End Sub
 End Class
