@@ -3,6 +3,17 @@ Partial Public Class FrmImportMaster_Ledger_Day
     Inherits System.Windows.Forms.Form
 
     Public Sub BUSYxlsImport()
+        Dim mPos As Double
+        Dim ObjExcel As Object
+        Dim objBook As Object
+        Dim objSheet As Object
+        ObjExcel = CreateObject("Excel.Application")
+        Try
+        ObjExcel.Workbooks.Open(TxtMaster.Text)
+        objBook = ObjExcel.ActiveWorkbook
+        objSheet = objBook.ActiveSheet
+        objSheet = objBook.Worksheets.Item(1)
+
         ExecuteSQL("Delete from Maacct Where Code='" & GlCode & "'", CnnSQL)
         ExecuteSQL("Delete from Maacct2 Where Code='" & GlCode & "'", CnnSQL)
         ExecuteSQL("Delete from Maacct22 Where Code='" & GlCode & "'", CnnSQL)
@@ -18,16 +29,6 @@ Partial Public Class FrmImportMaster_Ledger_Day
         ExecuteSQL("Delete from U_Misc Where Code='" & GlCode & "'", CnnSQL)
         ExecuteSQL("Delete from U_GSTR2 Where Code='" & GlCode & "'", CnnSQL)
         ExecuteSQL("Delete from ProcessRSF Where Code='" & GlCode & "'", CnnSQL)
-
-        Dim mPos As Double
-        Dim ObjExcel As Object
-        Dim objBook As Object
-        Dim objSheet As Object
-        ObjExcel = CreateObject("Excel.Application")
-        ObjExcel.Workbooks.Open(TxtMaster.Text)
-        objBook = ObjExcel.ActiveWorkbook
-        objSheet = objBook.ActiveSheet
-        objSheet = objBook.Worksheets.Item(1)
 
 
         PB2.Maximum = objSheet.UsedRange.Rows.Count
@@ -100,8 +101,10 @@ Partial Public Class FrmImportMaster_Ledger_Day
             End If
         Next
 
-        ObjExcel.Application.Workbooks.Close()
-        ObjExcel.Quit()
+        Finally
+            ObjExcel.Application.Workbooks.Close()
+            ObjExcel.Quit()
+        End Try
 
         PB2.Value = PB2.Maximum
         PB2.Refresh()
