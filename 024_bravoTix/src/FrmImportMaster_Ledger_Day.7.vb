@@ -102,6 +102,8 @@ Partial Public Class FrmImportMaster_Ledger_Day
                 If GLSt_Date > Tradate Or GLEd_Date < Tradate Then
                     Me.Cursor = Cursors.Default
                     MsgBox("Please Select Correct Day Book for Corrent Finincial Year...")
+                    Xlapp.Application.Workbooks.Close()
+                    Xlapp.Quit()
                     Exit Sub
                 End If
                 Name = ws.cells(RwId, 4).value
@@ -116,7 +118,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
                 End If
 
 
-                If Not Trim(ws.cells(RwId, 2).value.ToString) = "" Then
+                If Not IsNothing(ws.cells(RwId, 2).value) AndAlso Not Trim(ws.cells(RwId, 2).value.ToString) = "" Then
                     V_Type = ws.cells(RwId, 2).value
                 End If
                 EnteredBy = ""
@@ -210,6 +212,8 @@ Partial Public Class FrmImportMaster_Ledger_Day
         Me.Pb1.Value = Me.Pb1.Maximum
         Me.Pb1.Refresh()
         Application.DoEvents()
+        Xlapp.Application.Workbooks.Close()
+        Xlapp.Quit()
 
 
     End Sub
