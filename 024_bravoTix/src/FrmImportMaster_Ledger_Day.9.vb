@@ -64,7 +64,6 @@ Partial Public Class FrmImportMaster_Ledger_Day
                 Particulars = Sheet1.cells(i, 6).value
                 Vtype = Sheet1.cells(i, 9).value
                 Lrmode = Sheet1.cells(i, 10).value
-                Total = Sheet1.cells(i, 11).value
                 OrgVno = Sheet1.cells(i, 11).value
                 Remarks = Sheet1.cells(i, 7).value
                 If Not IsNothing(Sheet1.cells(i, 5).value) Then
@@ -91,6 +90,8 @@ Partial Public Class FrmImportMaster_Ledger_Day
             End If
             Pb1.Value = Pb1.Value + 1
         Next
+        objExcel.Application.Workbooks.Close()
+        objExcel.Quit()
 
         Rt1.OpenTable("Select Distinct V_Type from Trvchr Where Code='" & GlCode & "' order by v_type", CnnSQL)
         If Rt1.Rows.Count > 0 Then
