@@ -7,7 +7,7 @@ Public Class FrmImport
         Dim St As Integer, Fn As String, Mon As String
         Dim o As clsIniFile
 
-        CD.ShowDialog()
+        If CD.ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
         ' An empty file name means nothing was picked, so nothing is copied.
         If CD.FileName = "" Then Exit Sub
 
