@@ -15,6 +15,10 @@ Public Class FrmMain
 
     Private Sub FrmMain_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
 
+        Static activatedOnce As Boolean
+        If activatedOnce Then Exit Sub
+        activatedOnce = True
+
         ' With no switch, mail is fetched before the data file is read and the folder is
         ' processed.
         If My.Application.CommandLineArgs.Count = 0 Then
