@@ -34,7 +34,7 @@ Friend Class MDAGrid
         For i = 0 To (rReadOnlyCols.Length - 1)
             X = rReadOnlyCols(i)
             ' Indexes outside the column range are skipped instead of raising an error.
-            If X > -1 And X < GObj.Columns.Count Then GObj.Columns(X).ReadOnly = False
+            If X > -1 And X < GObj.Columns.Count Then GObj.Columns(X).ReadOnly = True
         Next
     End Sub
     Private Sub SETGrid(ByRef GridObj As system.windows.forms.DataGridView, ByVal rCols As Integer, Optional ByVal rRows As Integer = -1, Optional ByVal rHeader As Boolean = True, Optional ByVal AllowUserAddRow As Boolean = True, Optional ByVal rHeight As Double = 15)
