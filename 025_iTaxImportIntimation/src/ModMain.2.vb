@@ -88,8 +88,8 @@ Partial Module ModMain
                 cmd.Parameters.AddWithValue("?", CStr(IIf(IsDBNull(ds.Tables("b").Rows(RCount)("add_o3")), "", ds.Tables("b").Rows(RCount)("add_o3"))))
                 cmd.Parameters.AddWithValue("?", CStr(IIf(IsDBNull(ds.Tables("b").Rows(RCount)("add_o4")), "", ds.Tables("b").Rows(RCount)("add_o4"))))
                 cmd.Parameters.AddWithValue("?", CStr(IIf(IsDBNull(ds.Tables("b").Rows(RCount)("pin_o")), "", ds.Tables("b").Rows(RCount)("pin_o"))))
-                ' Any value not equal to False is sent as 1.
-                cmd.Parameters.AddWithValue("?", IIf(ds.Tables("b").Rows(RCount)("comm") = False, 0, 1))
+                ' A null value is sent as 0, and any other value not equal to False is sent as 1.
+                cmd.Parameters.AddWithValue("?", IIf(IsDBNull(ds.Tables("b").Rows(RCount)("comm")) OrElse ds.Tables("b").Rows(RCount)("comm") = False, 0, 1))
                 ' Val keeps leading digits, skips spaces and stops at the first other character.
                 ' For example, "98 765 4321" becomes 987654321, "022-1234" becomes 22, and ""
                 ' becomes 0.
@@ -100,7 +100,7 @@ Partial Module ModMain
                 cmd.Parameters.AddWithValue("?", CStr(IIf(IsDBNull(ds.Tables("b").Rows(RCount)("fax")), "", ds.Tables("b").Rows(RCount)("fax"))))
                 cmd.Parameters.AddWithValue("?", CStr(IIf(IsDBNull(ds.Tables("b").Rows(RCount)("email")), "", ds.Tables("b").Rows(RCount)("email"))))
                 cmd.Parameters.AddWithValue("?", Val(IIf(IsDBNull(ds.Tables("b").Rows(RCount)("mobile")), "", ds.Tables("b").Rows(RCount)("mobile"))))
-                cmd.Parameters.AddWithValue("?", IIf(ds.Tables("b").Rows(RCount)("sex") = False, 0, 1))
+                cmd.Parameters.AddWithValue("?", IIf(IsDBNull(ds.Tables("b").Rows(RCount)("sex")) OrElse ds.Tables("b").Rows(RCount)("sex") = False, 0, 1))
                 cmd.Parameters.AddWithValue("?", CStr(IIf(IsDBNull(ds.Tables("b").Rows(RCount)("d_o_b")), "", ds.Tables("b").Rows(RCount)("d_o_b"))))
                 cmd.Parameters.AddWithValue("?", CStr(IIf(IsDBNull(ds.Tables("b").Rows(RCount)("ward")), "", ds.Tables("b").Rows(RCount)("ward"))))
                 cmd.Parameters.AddWithValue("?", CStr(IIf(IsDBNull(ds.Tables("b").Rows(RCount)("ward_no")), "", ds.Tables("b").Rows(RCount)("ward_no"))))
@@ -120,8 +120,8 @@ Partial Module ModMain
                 ' null company is inserted as 0.
                 cmd.Parameters.AddWithValue("?", Val(IIf(IsDBNull(ds.Tables("b").Rows(RCount)("company")), "", ds.Tables("b").Rows(RCount)("company"))))
                 cmd.Parameters.AddWithValue("?", CStr(IIf(IsDBNull(ds.Tables("b").Rows(RCount)("pass")), "", ds.Tables("b").Rows(RCount)("pass"))))
-                cmd.Parameters.AddWithValue("?", IIf(ds.Tables("b").Rows(RCount)("flag") = False, 0, 1))
-                cmd.Parameters.AddWithValue("?", IIf(ds.Tables("b").Rows(RCount)("H_rebate") = False, 0, 1))
+                cmd.Parameters.AddWithValue("?", IIf(IsDBNull(ds.Tables("b").Rows(RCount)("flag")) OrElse ds.Tables("b").Rows(RCount)("flag") = False, 0, 1))
+                cmd.Parameters.AddWithValue("?", IIf(IsDBNull(ds.Tables("b").Rows(RCount)("H_rebate")) OrElse ds.Tables("b").Rows(RCount)("H_rebate") = False, 0, 1))
                 cmd.Parameters.AddWithValue("?", Val(IIf(IsDBNull(ds.Tables("b").Rows(RCount)("a_status")), "", ds.Tables("b").Rows(RCount)("a_status"))))
                 cmd.Parameters.AddWithValue("?", CStr(IIf(IsDBNull(ds.Tables("b").Rows(RCount)("fileno")), "", ds.Tables("b").Rows(RCount)("fileno"))))
                 cmd.Parameters.AddWithValue("?", CStr(IIf(IsDBNull(ds.Tables("b").Rows(RCount)("f_ayear")), "", ds.Tables("b").Rows(RCount)("f_ayear"))))
@@ -199,7 +199,7 @@ Partial Module ModMain
                 cmd.Parameters.AddWithValue("?", CStr(IIf(IsDBNull(ds.Tables("bb").Rows(RCount)("Fact")), "", ds.Tables("bb").Rows(RCount)("Fact"))))
                 ' This test is the reverse of the one for comm: only True gives 1, and anything
                 ' else gives 0.
-                cmd.Parameters.AddWithValue("?", IIf(ds.Tables("bb").Rows(RCount)("Locked") = True, 1, 0))
+                cmd.Parameters.AddWithValue("?", IIf(Not IsDBNull(ds.Tables("bb").Rows(RCount)("Locked")) AndAlso ds.Tables("bb").Rows(RCount)("Locked") = True, 1, 0))
                 cmd.Parameters.AddWithValue("?", CStr(IIf(IsDBNull(ds.Tables("bb").Rows(RCount)("Ldate")), "", ds.Tables("bb").Rows(RCount)("Ldate"))))
 
 
