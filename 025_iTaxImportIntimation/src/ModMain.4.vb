@@ -115,7 +115,7 @@ Partial Module ModMain
                 ' The password is the PAN followed by the birth date as ddMMyyyy, with any
                 ' 1800 in the combined text turned into 0001. It is lowercased at the call
                 ' below. PAN ABCDE1234F born 05/03/1980 gives abcde1234f05031980.
-                LstrFindpass = LRsAssessee.Tables("b").Rows(0)("PAN") & Replace(Replace(Format(LRsAssessee.Tables("b").Rows(0)("D_O_B"), "dd/MM/yyyy"), "/", ""), "1800", "0001")
+                LstrFindpass = LRsAssessee.Tables("b").Rows(0)("PAN") & Replace(Replace(Format(LRsAssessee.Tables("b").Rows(0)("D_O_B"), "dd\/MM\/yyyy"), "/", ""), "1800", "0001")
 1:
                 ' RemoveRestrictions writes the unlocked copy into Final under the raw file
                 ' name uppercased, with .ZIP turned into .pdf. "NOT" is the failure result
@@ -132,7 +132,7 @@ Partial Module ModMain
                 ' attempt happen once, so GoTo 1 cannot loop. When both attempts fail, the
                 ' file stays in Raw for the next run.
                 If (LRsAssessee.Tables("b").Rows.Count > 1 And LblnChk143 = False) Then
-                    LstrFindpass = LRsAssessee.Tables("b").Rows(1)("PAN") & Replace(Replace(Format(LRsAssessee.Tables("b").Rows(1)("D_O_B"), "dd/MM/yyyy"), "/", ""), "1800", "0001")
+                    LstrFindpass = LRsAssessee.Tables("b").Rows(1)("PAN") & Replace(Replace(Format(LRsAssessee.Tables("b").Rows(1)("D_O_B"), "dd\/MM\/yyyy"), "/", ""), "1800", "0001")
                     LstrExtractedname = LRsAssessee.Tables("b").Rows(1)("PAN")
                     Lintcompanyno = LRsAssessee.Tables("b").Rows(1)("company")
                     LblnChk143 = True
