@@ -153,6 +153,8 @@ SaveStatus:
                     End If
                 End If
                 transact.Rollback()
+            Finally
+                tComm.Dispose()
             End Try
 
             ' Reset so the next year gets its own single retry.
