@@ -26,7 +26,7 @@ Partial Module ModMain
                     ExecuteSQL1("delete * from misc_items where code = '" & Replace(TempCode, "'", "''") & "' and type = 'FILING'", dCompany)
                     ' Invariant culture keeps the decimal separator as "." whatever the machine
                     ' locale is.
-                    SqlStr = "insert into misc_items (code,type,amt1,date1,name1,name2,name3,linking) values ('" & Replace(TempCode, "'", "''") & "','FILING'," & Val(Assd1.Value(0, "company") & "").ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & "#" & MDADate1(TempDate) & "#,'" & Replace(TempACK, "'", "''") & "','" & Replace(Assd1.Value(0, "ward") & "", "'", "''") & "','" & Replace(Assd1.Value(0, "ward_no") & Assd1.Value(0, "ward_no1") & "", "'", "''") & "','')"
+                    SqlStr = "insert into misc_items (code,type,amt1,date1,name1,name2,name3,linking) values ('" & Replace(TempCode, "'", "''") & "','FILING'," & Val(Assd1.Value(0, "company") & "").ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & "#" & MDADate1(TempDate).ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#,'" & Replace(TempACK, "'", "''") & "','" & Replace(Assd1.Value(0, "ward") & "", "'", "''") & "','" & Replace(Assd1.Value(0, "ward_no") & Assd1.Value(0, "ward_no1") & "", "'", "''") & "','')"
                     ExecuteSQL1(SqlStr, dCompany)
                 Else
                     ExecuteSQL1("delete from misc_items where code = '" & Replace(TempCode, "'", "''") & "' and type = 'FILING'", dCompany)
@@ -68,12 +68,12 @@ L1:
         If Len(ASDF) < 10 Then
             ASDF = Replace(Replace(ASDF, ".", "-"), "/", "-")
 NXTT:
-            If InStr(1, ASDF, "-", vbTextCompare) <> 3 Then
+            If InStr(1, ASDF, "-", vbTextCompare) > 0 AndAlso InStr(1, ASDF, "-", vbTextCompare) < 3 Then
                 ASDF = "0" & ASDF
                 GoTo NXTT
             End If
 NXT:
-            If InStr(4, ASDF, "-", vbTextCompare) <> 6 Then
+            If InStr(4, ASDF, "-", vbTextCompare) > 0 AndAlso InStr(4, ASDF, "-", vbTextCompare) < 6 Then
                 ASDF = Mid(ASDF, 1, 3) & "0" & Mid(ASDF, 4)
                 GoTo NXT
             End If
