@@ -72,6 +72,8 @@ Public Class FrmXMLRead
                     FldTypes = "Number"
                 ElseIf dt.Columns(i).DataType.Name = "String" Then
                     FldTypes = "Text"
+                Else
+                    FldTypes = "Text"
                 End If
                 mystr = mystr + QuoteName(dt.Columns(i).ColumnName) + " " + FldTypes + ","
             Next
@@ -83,7 +85,7 @@ Public Class FrmXMLRead
             strQ = Replace(strQ, "Date", "Date1")
 
             cmdsr.Connection = CnnTemp
-            vtblName = IIf(InStr(dt.TableName, "-") > 0, Replace(dt.TableName, "-", "_"), Replace(dt.TableName, "Date", "Date1"))
+            vtblName = Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1")
             cmdsr.CommandText = "Drop table   " & QuoteName(vtblName)
             cmdsr.ExecuteNonQuery()
 
@@ -105,7 +107,7 @@ Public Class FrmXMLRead
                 Next
                 mystr = Mid(mystr, 1, Len(mystr) - 1)
                 Dim vtblName As String = ""
-                vtblName = IIf(InStr(dt.TableName, "-") > 0, Replace(dt.TableName, "-", "_"), Replace(dt.TableName, "Date", "Date1"))
+                vtblName = Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1")
                 cmdsr.CommandText = "Insert Into " & QuoteName(vtblName) & " values (" & mystr & ")"
                 cmdsr.ExecuteNonQuery()
                 mystr = ""
