@@ -38,12 +38,13 @@ Partial Public Class frmZALVERIX1
                     sw.WriteLine(lnstr)
                     lnstr = sr.ReadLine
                     Ssn = lnstr
-                    ' This loop ends only on a line containing the closing tag, so every address
-                    ' block must have one.
-                    Do While InStr(lnstr, "</AddressDetail>", CompareMethod.Text) = 0
+                    ' This loop ends on a line containing the closing tag, or at the end of the
+                    ' file, which also ends the section.
+                    Do While lnstr IsNot Nothing AndAlso InStr(lnstr, "</AddressDetail>", CompareMethod.Text) = 0
                         lnstr = sr.ReadLine
                         sw.WriteLine(lnstr)
                     Loop
+                    If lnstr Is Nothing Then Exit Do
                     sw.WriteLine(Ssn)
                     lnstr = sr.ReadLine
                     sw.WriteLine(lnstr)
