@@ -15,8 +15,8 @@ Partial Public Class frmZALVERIX1
         rs.CursorLocation = 3
         fs = New FileStream(ClientPath, FileMode.Open)
 
-        ' Append mode adds to any _Dup file already present.
-        Dim f As New System.IO.FileStream(ClientPath & "_Dup", FileMode.Append)
+        ' Create mode replaces any _Dup file already present.
+        Dim f As New System.IO.FileStream(ClientPath & "_Dup", FileMode.Create)
 
         Dim sw As New System.IO.StreamWriter(f)
         Dim sr As New System.IO.StreamReader(fs)
@@ -299,6 +299,7 @@ Partial Public Class frmZALVERIX1
                         End If
                     End If
                 End If
+                RSReturnRs.Close()
 
             End If
         End While
