@@ -18,7 +18,7 @@ Partial Public Class frmZALVERIX1
         fs = New System.IO.FileStream(ClientPath, IO.FileMode.Open)
 
         Dim fsTemp As New System.IO.FileStream(ClientPath + "_Dup",
-                                               IO.FileMode.Append)
+                                               IO.FileMode.Create)
         Dim sw As New System.IO.StreamWriter(fsTemp)
 
         Dim sr As New System.IO.StreamReader(fs)
@@ -207,6 +207,7 @@ Partial Public Class frmZALVERIX1
                         End If
                     End If
                 End If
+                rsTemp.Close()
             End If
         Loop
 
