@@ -20,6 +20,7 @@ Partial Public Class frmZALVERIX1
         Dim sr As New IO.StreamReader(fs)
         Dim ss As String
         Dim rs1 As Recordset
+        Try
         While sr.Peek > -1
             ss = sr.ReadLine()
             ' Until StartStr is found, lines are not copied. They jump to j1, so the checks from
@@ -146,7 +147,7 @@ j1:
             ' PortugeseCC5A from 2018 on, each within FilingStatus.
             If Val(Mid(GlYear, 1, 4)) >= 2012 And StartStr = "<ZALVERIXForm:FilingStatus >" And InStr(ss, "</ZALVERIXForm:ResidentialStatus>", vbTextCompare) Or Val(Mid(GlYear, 1, 4)) >= 2018 And StartStr = "<ZALVERIXForm:FilingStatus >" And InStr(ss, "</ZALVERIXForm:PortugeseCC5A>", vbTextCompare) Then
                 rs.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='TAXS'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-                If Val(Mid(GlYear, 1, 4)) < 2017 Then sw.WriteLine("      <ZALVERIXForm:TaxStatus>" & rs("txt1").Value & "" & "</ZALVERIXForm:TaxStatus>")
+                If Val(Mid(GlYear, 1, 4)) < 2017 And rs.RecordCount > 0 Then sw.WriteLine("      <ZALVERIXForm:TaxStatus>" & rs("txt1").Value & "" & "</ZALVERIXForm:TaxStatus>")
                 If Val(Mid(GlYear, 1, 4)) >= 2013 Then
                     If Val(Mid(GlYear, 1, 4)) < 2018 Then sw.WriteLine("      <ZALVERIXForm:PortugeseCC5A>N</ZALVERIXForm:PortugeseCC5A>")
                     If Val(Mid(GlYear, 1, 4)) >= 2014 Then
@@ -160,10 +161,12 @@ j1:
                 rs.Close()
             End If
         End While
+        Finally
         ' Closing the reader releases ClientPath, and closing the writer flushes the _Dup file,
         ' before CopyTo overwrites ClientPath.
         sr.Close()
         sw.Close()
+        End Try
         If flg = True Then
             Dim f As New IO.FileInfo(ClientPath & "_Dup")
             Dim n As IO.FileInfo = f.CopyTo(ClientPath, True)
