@@ -456,6 +456,7 @@ J1:
                 sw.WriteLine("<DepPayInvClmUndDednVIA>N</DepPayInvClmUndDednVIA>")
             End If
         End If
+        Rs_eFile.Close()
         sw.Close()
     End Sub
 End Class
