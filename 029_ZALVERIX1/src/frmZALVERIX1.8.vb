@@ -111,7 +111,7 @@ Partial Public Class frmZALVERIX1
                 If RsZALVERIX_1.Fields("txt1").Value = "OTH" Then
                     ' An OTH row can only reach this point through txt5 = 'MAllow', and its txt4
                     ' text becomes the description.
-                    Str = "<ZALVERIXForm:SalOthNatOfInc>" & RsZALVERIX_1.Fields("txt4").Value & "</ZALVERIXForm:SalOthNatOfInc>"
+                    Str = "<ZALVERIXForm:SalOthNatOfInc>" & System.Security.SecurityElement.Escape(RsZALVERIX_1.Fields("txt4").Value & "") & "</ZALVERIXForm:SalOthNatOfInc>"
                     FL_Writer.WriteLine(Str)
                 End If
                 ' The raw txt3 text is written here, but the total uses Val. Text that is not
@@ -263,7 +263,7 @@ Partial Public Class frmZALVERIX1
                             FL_Writer.WriteLine(Str)
                             Str = "<ZALVERIXForm:OthSrcNatureDesc>OTH</ZALVERIXForm:OthSrcNatureDesc>"
                             FL_Writer.WriteLine(Str)
-                            Str = "<ZALVERIXForm:OthSrcOthNatOfInc>" & RsZALVERIX_1.Fields("name").Value & "</ZALVERIXForm:OthSrcOthNatOfInc>"
+                            Str = "<ZALVERIXForm:OthSrcOthNatOfInc>" & System.Security.SecurityElement.Escape(RsZALVERIX_1.Fields("name").Value & "") & "</ZALVERIXForm:OthSrcOthNatOfInc>"
                             FL_Writer.WriteLine(Str)
                             Str = "<ZALVERIXForm:OthSrcOthAmount>" & Val(RsZALVERIX_1.Fields("Fig_1").Value & "") & "</ZALVERIXForm:OthSrcOthAmount>"
                             FL_Writer.WriteLine(Str)
