@@ -47,11 +47,11 @@ Partial Public Class frmZALVERIX1
                 End If
                 SW.WriteLine(TempCh)
                 ' Appending "" turns a Null field into an empty string.
-                TempCh = "<ZALVERIXForm:IFSCCode>" & rs.Fields("Fig_1").Value & "" & "</ZALVERIXForm:IFSCCode>"
+                TempCh = "<ZALVERIXForm:IFSCCode>" & System.Security.SecurityElement.Escape(rs.Fields("Fig_1").Value & "") & "</ZALVERIXForm:IFSCCode>"
                 SW.WriteLine(TempCh)
-                TempCh = "<ZALVERIXForm:BankName>" & rs.Fields("Fig_2").Value & "" & "</ZALVERIXForm:BankName>"
+                TempCh = "<ZALVERIXForm:BankName>" & System.Security.SecurityElement.Escape(rs.Fields("Fig_2").Value & "") & "</ZALVERIXForm:BankName>"
                 SW.WriteLine(TempCh)
-                TempCh = "<ZALVERIXForm:BankAccountNo>" & rs.Fields("Fig_3").Value & "" & "</ZALVERIXForm:BankAccountNo>"
+                TempCh = "<ZALVERIXForm:BankAccountNo>" & System.Security.SecurityElement.Escape(rs.Fields("Fig_3").Value & "") & "</ZALVERIXForm:BankAccountNo>"
                 SW.WriteLine(TempCh)
                 If Val(Mid(GlYear, 1, 4)) >= 2019 Then
                     TempCh = "<ZALVERIXForm:UseForRefund>true</ZALVERIXForm:UseForRefund>"
@@ -98,18 +98,18 @@ Partial Public Class frmZALVERIX1
                 ' NO rows are always AddtnlBankDetails, marked UseForRefund false from 2019.
                 TempCh = "<ZALVERIXForm:AddtnlBankDetails>"
                 SW.WriteLine(TempCh)
-                TempCh = "<ZALVERIXForm:IFSCCode>" & rs.Fields("Fig_1").Value & "" & "</ZALVERIXForm:IFSCCode>"
+                TempCh = "<ZALVERIXForm:IFSCCode>" & System.Security.SecurityElement.Escape(rs.Fields("Fig_1").Value & "") & "</ZALVERIXForm:IFSCCode>"
                 SW.WriteLine(TempCh)
-                TempCh = "<ZALVERIXForm:BankName>" & rs.Fields("Fig_2").Value & "" & "</ZALVERIXForm:BankName>"
+                TempCh = "<ZALVERIXForm:BankName>" & System.Security.SecurityElement.Escape(rs.Fields("Fig_2").Value & "") & "</ZALVERIXForm:BankName>"
                 SW.WriteLine(TempCh)
-                TempCh = "<ZALVERIXForm:BankAccountNo>" & rs.Fields("Fig_3").Value & "" & "</ZALVERIXForm:BankAccountNo>"
+                TempCh = "<ZALVERIXForm:BankAccountNo>" & System.Security.SecurityElement.Escape(rs.Fields("Fig_3").Value & "") & "</ZALVERIXForm:BankAccountNo>"
                 SW.WriteLine(TempCh)
                 If Val(Mid(GlYear, 1, 4)) >= 2019 Then
                     TempCh = "<ZALVERIXForm:UseForRefund>false</ZALVERIXForm:UseForRefund>"
                     SW.WriteLine(TempCh)
                 End If
                 If Val(Mid(GlYear, 1, 4)) = 2017 And Val(rs.Fields("Fig_5").Value & "") > 0 Then
-                    TempCh = "<ZALVERIXForm:CashDeposited>" & rs.Fields("Fig_5").Value & "" & "</ZALVERIXForm:CashDeposited>"
+                    TempCh = "<ZALVERIXForm:CashDeposited>" & Val(rs.Fields("Fig_5").Value & "") & "</ZALVERIXForm:CashDeposited>"
                     SW.WriteLine(TempCh)
                 End If
                 If Val(Mid(GlYear, 1, 4)) < 2017 Then
