@@ -82,7 +82,7 @@ Module mdMain
         fi = New IO.FileInfo(Temp)
 
         If fi.Exists = True Then
-            FS = New IO.FileStream(Temp, IO.FileMode.Open)
+            FS = New IO.FileStream(Temp, IO.FileMode.Open, IO.FileAccess.Read)
             SR = New IO.StreamReader(FS)
 
             ' Only the last line read is kept. An empty file leaves GlDrive as it was before the
@@ -117,7 +117,7 @@ Module mdMain
         fi = New IO.FileInfo(Temp)
 
         If fi.Exists = True Then
-            FS = New IO.FileStream(Temp, IO.FileMode.Open)
+            FS = New IO.FileStream(Temp, IO.FileMode.Open, IO.FileAccess.Read)
             SR = New IO.StreamReader(FS)
 
             ' The last line wins, and a missing file gives an empty code.
