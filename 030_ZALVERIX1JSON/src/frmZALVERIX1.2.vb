@@ -12,7 +12,7 @@ Partial Public Class frmZALVERIX1
     ''' </summary>
     Private Sub edfunGeneral_ZALVERIX_2011()
         fs = New FileStream(ClientPath, FileMode.Open)
-        Dim writerFileStream As New IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
+        Dim writerFileStream As New IO.FileStream(ClientPath & "_Dup", IO.FileMode.Create)
         Dim writer As New IO.StreamWriter(writerFileStream)
         Dim reader As New IO.StreamReader(fs)
         Dim strRead As String = reader.ReadLine()
@@ -20,7 +20,7 @@ Partial Public Class frmZALVERIX1
         ' StreamWriter writes UTF-8 by default, which matches this declaration.
         strRead = "<?xml version=" & Chr(34) & "1.0" & Chr(34) & " encoding=" & Chr(34) & "UTF-8" & Chr(34) & "?>"
         writer.WriteLine(strRead)
-        strRead = "<ITRETURN:ZALVERIX xmlns:ZALVERIX1FORM=" & Chr(34) & "http://incometaxindiaefiling.gov.in/ZALVERIX1" & Chr(34) & " xmlns:ZALVERIX2FORM=" & Chr(34) & "http://incometaxindiaefiling.gov.in/ZALVERIX2" & Chr(34) & " xmlns:ZALVERIX3FORM=" & Chr(34) & "http://incometaxindiaefiling.gov.in/ZALVERIX3" & Chr(34) & " xmlns:ZALVERIX4FORM=" & Chr(34) & "http://incometaxindiaefiling.gov.in/ZALVERIX4" & Chr(34) & " xmlns:ZALVERIX4SFORM=" & Chr(34) & "http://incometaxindiaefiling.gov.in/ZALVERIX4S" & Chr(34) & " xmlns:ITRETURN=" & Chr(34) & "http://incometaxindiaefiling.gov.in/main" & Chr(34) & " xmlns:ZALVERIXForm=" & Chr(34) & "http://incometaxindiaefiling.gov.in/master" & Chr(34) & " xmlns:xsi=" & Chr(34) & "http://www.w3.org/2001/XMLSchema-instance" & Chr(34) & " xsi:schemaLocation=" & Chr(34) & "http://incometaxindiaefiling.gov.in/main C:\DOCUME~1\JDOE~1\Desktop\schemalatest\UPDATE~1\AY11-12\ZALVERIXMain11.xsd" & Chr(34) & ">"
+        strRead = "<ITRETURN:ZALVERIX xmlns:ZALVERIX1FORM=" & Chr(34) & "http://incometaxindiaefiling.gov.in/ZALVERIX1" & Chr(34) & " xmlns:ZALVERIX2FORM=" & Chr(34) & "http://incometaxindiaefiling.gov.in/ZALVERIX2" & Chr(34) & " xmlns:ZALVERIX3FORM=" & Chr(34) & "http://incometaxindiaefiling.gov.in/ZALVERIX3" & Chr(34) & " xmlns:ZALVERIX4FORM=" & Chr(34) & "http://incometaxindiaefiling.gov.in/ZALVERIX4" & Chr(34) & " xmlns:ZALVERIX4SFORM=" & Chr(34) & "http://incometaxindiaefiling.gov.in/ZALVERIX4S" & Chr(34) & " xmlns:ITRETURN=" & Chr(34) & "http://incometaxindiaefiling.gov.in/main" & Chr(34) & " xmlns:ZALVERIXForm=" & Chr(34) & "http://incometaxindiaefiling.gov.in/master" & Chr(34) & " xmlns:xsi=" & Chr(34) & "http://www.w3.org/2001/XMLSchema-instance" & Chr(34) & " xsi:schemaLocation=" & Chr(34) & "http://incometaxindiaefiling.gov.in/main ZALVERIXMain11.xsd" & Chr(34) & ">"
         writer.WriteLine(strRead)
         ' Discards the original root start tag, so the loop starts at the third input line.
         strRead = reader.ReadLine()
@@ -46,8 +46,8 @@ Partial Public Class frmZALVERIX1
 
     Private Sub edfunGeneral_ZALVERIX_2010()
         fs = New FileStream(ClientPath, FileMode.Open)
-        Dim writerFileStream As New IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
-        Dim writer As New IO.StreamWriter(writerFileStream)
+        Dim writerFileStream As New IO.FileStream(ClientPath & "_Dup", IO.FileMode.Create)
+        Dim writer As New IO.StreamWriter(writerFileStream, System.Text.Encoding.GetEncoding("ISO-8859-1"))
         Dim reader As New IO.StreamReader(fs)
         Dim strRead As String = reader.ReadLine()
 
@@ -75,7 +75,7 @@ Partial Public Class frmZALVERIX1
     ''' </summary>
     Private Sub edfunGeneral_ZALVERIX_2008()
         fs = New FileStream(ClientPath, FileMode.Open)
-        Dim writerFileStream As New IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
+        Dim writerFileStream As New IO.FileStream(ClientPath & "_Dup", IO.FileMode.Create)
         Dim writer As New IO.StreamWriter(writerFileStream)
         Dim reader As New IO.StreamReader(fs)
         Dim strRead As String = reader.ReadLine()
