@@ -66,9 +66,12 @@ Partial Public Class clsMain
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
 
-            ' This test looks only at the first record and decides whether the schedule row is
-            ' added at all.
-            If Val(rs.Fields("bank_amt").Value & "") <> 0 Or Val(rs.Fields("circle").Value & "") <> 0 Then
+            ' Leading records with zero amounts are passed over first; the schedule row is added
+            ' only if some record remains.
+            While rs.EOF = False AndAlso Val(rs.Fields("bank_amt").Value & "") = 0 AndAlso Val(rs.Fields("circle").Value & "") = 0
+                rs.MoveNext()
+            End While
+            If rs.EOF = False Then
                 dr = dt.NewRow()
                 dr("ScheduleTDS2_Id") = Val("57")
                 dr("ZALVERIX2_Id") = Val("1")
@@ -114,7 +117,7 @@ Partial Public Class clsMain
                         dr = ADt.NewRow()
                         dr("TAN") = rs.Fields("tan").Value
                         If Val(Mid(GlYear, 1, 4)) = 2009 Then
-                            If Trim(rs.Fields("utn").Value) <> "" Then
+                            If Trim(rs.Fields("utn").Value & "") <> "" Then
                                 dr("UTN") = rs.Fields("utn").Value
                             End If
                         End If
