@@ -23,7 +23,8 @@ Partial Public Class clsMain
         Dim dtTBDDon50PercentApprReqd As New DataTable
         Dim drTBDDon50PercentApprReqd As DataRow
 
-        ' Each category numbers its donee rows from its own starting value: 948, 950, 960 and 970.
+        ' Each category numbers its donee rows from its own starting value: 948, 950, 960 and 970,
+        ' or from where the previous category stopped when that is higher.
         ' A donee row and its address row share that value as DoneewithPAN_Id, and the counter
         ' steps only after both rows are added.
         Dim _80GDetailsCounter As Double = 948
@@ -148,6 +149,7 @@ Partial Public Class clsMain
             ' 80GB feeds Don50PercentNoApprReqd with id 948. Its donees link through
             ' Don50PercentNoApprReqd_Id.
             rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GB') and fig_1 <> '0'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+            If _80GDetailsCounter1 < _80GDetailsCounter Then _80GDetailsCounter1 = _80GDetailsCounter
 
             If rs1.RecordCount > 0 Then
                 dblTotDon = 0
@@ -201,6 +203,7 @@ Partial Public Class clsMain
             ' 80GC feeds Don100PercentApprReqd with id 949. Its donees link through
             ' Don100PercentApprReqd_Id.
             rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GC') and fig_1 <> '0'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+            If _80GDetailsCounter2 < _80GDetailsCounter1 Then _80GDetailsCounter2 = _80GDetailsCounter1
 
             If rs1.RecordCount > 0 Then
                 dblTotDon = 0
@@ -253,6 +256,7 @@ Partial Public Class clsMain
             ' 80GD feeds Don50PercentApprReqd with id 950. Its donees link through
             ' Don50PercentApprReqd_Id.
             rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GD') and fig_1 <> '0'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+            If _80GDetailsCounter3 < _80GDetailsCounter2 Then _80GDetailsCounter3 = _80GDetailsCounter2
 
             If rs1.RecordCount > 0 Then
                 dblTotDon = 0
