@@ -24,6 +24,7 @@ Partial Public Class clsMain
         ' in Glcode are doubled so the SQL literal stays intact.
         reclocal.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type = 'FA1' or d_type = 'FA2' or d_type = 'FA3' or d_type = 'FA4' or d_type = 'FA5' or d_type = 'FA6' or d_type = 'FA7')", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If reclocal.RecordCount = 0 Then
+            reclocal.Close()
             Exit Sub
         End If
 
@@ -340,7 +341,7 @@ Partial Public Class clsMain
                             ' trailing space, or blank all give "N".
                             rowAcc.Item("IncDrvTaxFlag") = IIf(UCase(reclocal.Fields("circle").Value & "") = "YES", "Y", "N")
                             If rowAcc.Item("IncDrvTaxFlag") = "Y" Then
-                                rowAcc.Item("IncDrvFromTrust") = Format(Val(reclocal.Fields("state").Value & "" & ""), "###0")
+                                rowAcc.Item("IncDrvFromTrust") = Format(Val(reclocal.Fields("amt_recd").Value & "" & ""), "###0")
                                 rowAcc.Item("IncOfferedAmt") = Format(Val(reclocal.Fields("fig_tot1").Value & "" & ""), "###0")
                                 rowAcc.Item("IncOfferedSch") = reclocal.Fields("fig_tot2").Value & ""
                                 rowAcc.Item("IncOfferedSchNo") = reclocal.Fields("tds_sec").Value & ""
