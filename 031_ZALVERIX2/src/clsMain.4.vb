@@ -83,7 +83,7 @@ Partial Public Class clsMain
             rsFig.MoveFirst()
             If (Val(rsFig.Fields("fig_3400").Value & "") <> 0.0) Or _
             (Val(rsFig.Fields("fig_607").Value & "") <> 0.0) Or _
-            Val(rsFig.Fields("fig_657").Value & "") Then 'Start for Adding ScheduleCGFor23 
+            (Val(rsFig.Fields("fig_657").Value & "") <> 0.0) Then 'Start for Adding ScheduleCGFor23 
 
                 drowScheduleCGFor23 = dtTableScheduleCGFor23.NewRow
                 ' Throughout, appending "" to a field value turns a null into an empty string, and
