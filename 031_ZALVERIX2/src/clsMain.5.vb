@@ -52,6 +52,7 @@ Partial Public Class clsMain
         ' Glcode is trimmed and its single quotes are doubled so it stays inside the SQL string
         ' literal. The client-side static cursor gives the RecordCount tested next.
         RsLoss.Open("select * from ret_curloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        Try
         ' With no loss record, the schedule holds only the header row.
         If RsLoss.RecordCount > 0 Then
             ' Only the first matching record is read. Any further records for the same code are
@@ -214,11 +215,15 @@ Partial Public Class clsMain
                 ' again. Only the first matching efile row is read.
                 rsselect.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'A'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 drIncCYLA = DTIncCYLA.NewRow
+                If Not rsselect.EOF Then
                 ' Appending "" turns a Null field into an empty string, which Val reads as 0.
                 drIncCYLA("IncOfCurYrUnderThatHead") = Val(rsselect.Fields("num1").Value & "")
                 drIncCYLA("HPlossCurYrSetoff") = Val(rsselect.Fields("num2").Value & "")
                 drIncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rsselect.Fields("num4").Value & "")
                 drIncCYLA("IncOfCurYrAfterSetOff") = Val(rsselect.Fields("num5").Value & "")
+                Else
+                drIncCYLA("IncOfCurYrUnderThatHead") = 0 : drIncCYLA("HPlossCurYrSetoff") = 0 : drIncCYLA("OthSrcLossNoRaceHorseSetoff") = 0 : drIncCYLA("IncOfCurYrAfterSetOff") = 0
+                End If
                 drIncCYLA("STCG15Per_Id") = Val("387")
                 DTIncCYLA.Rows.Add(drIncCYLA)
                 rsselect.Close()
@@ -242,10 +247,14 @@ Partial Public Class clsMain
                 DTSTCGAppRate.Rows.Add(drSTCGAppRate)
                 rsselect.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'C'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 drIncCYLA = DTIncCYLA.NewRow
+                If Not rsselect.EOF Then
                 drIncCYLA("IncOfCurYrUnderThatHead") = Val(rsselect.Fields("num1").Value & "")
                 drIncCYLA("HPlossCurYrSetoff") = Val(rsselect.Fields("num2").Value & "")
                 drIncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rsselect.Fields("num4").Value & "")
                 drIncCYLA("IncOfCurYrAfterSetOff") = Val(rsselect.Fields("num5").Value & "")
+                Else
+                drIncCYLA("IncOfCurYrUnderThatHead") = 0 : drIncCYLA("HPlossCurYrSetoff") = 0 : drIncCYLA("OthSrcLossNoRaceHorseSetoff") = 0 : drIncCYLA("IncOfCurYrAfterSetOff") = 0
+                End If
                 drIncCYLA("STCGAppRate_Id") = Val("389")
                 DTIncCYLA.Rows.Add(drIncCYLA)
                 rsselect.Close()
@@ -256,10 +265,14 @@ Partial Public Class clsMain
                 DTLTCG10Per.Rows.Add(drLTCG10Per)
                 rsselect.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'D'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 drIncCYLA = DTIncCYLA.NewRow
+                If Not rsselect.EOF Then
                 drIncCYLA("IncOfCurYrUnderThatHead") = Val(rsselect.Fields("num1").Value & "")
                 drIncCYLA("HPlossCurYrSetoff") = Val(rsselect.Fields("num2").Value & "")
                 drIncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rsselect.Fields("num4").Value & "")
                 drIncCYLA("IncOfCurYrAfterSetOff") = Val(rsselect.Fields("num5").Value & "")
+                Else
+                drIncCYLA("IncOfCurYrUnderThatHead") = 0 : drIncCYLA("HPlossCurYrSetoff") = 0 : drIncCYLA("OthSrcLossNoRaceHorseSetoff") = 0 : drIncCYLA("IncOfCurYrAfterSetOff") = 0
+                End If
                 drIncCYLA("LTCG10Per_Id") = Val("390")
                 DTIncCYLA.Rows.Add(drIncCYLA)
                 rsselect.Close()
@@ -271,10 +284,14 @@ Partial Public Class clsMain
                 DTLTCG20Per.Rows.Add(drLTCG20Per)
                 rsselect.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'E'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 drIncCYLA = DTIncCYLA.NewRow
+                If Not rsselect.EOF Then
                 drIncCYLA("IncOfCurYrUnderThatHead") = Val(rsselect.Fields("num1").Value & "")
                 drIncCYLA("HPlossCurYrSetoff") = Val(rsselect.Fields("num2").Value & "")
                 drIncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rsselect.Fields("num4").Value & "")
                 drIncCYLA("IncOfCurYrAfterSetOff") = Val(rsselect.Fields("num5").Value & "")
+                Else
+                drIncCYLA("IncOfCurYrUnderThatHead") = 0 : drIncCYLA("HPlossCurYrSetoff") = 0 : drIncCYLA("OthSrcLossNoRaceHorseSetoff") = 0 : drIncCYLA("IncOfCurYrAfterSetOff") = 0
+                End If
                 drIncCYLA("LTCG20Per_Id") = Val("391")
                 DTIncCYLA.Rows.Add(drIncCYLA)
                 rsselect.Close()
@@ -308,8 +325,11 @@ Partial Public Class clsMain
 
         ' RsLoss is closed whether or not a loss record was found. rsselect is closed after each
         ' of its reads.
-        RsLoss.Close()
-        RsLoss = Nothing
+        Finally
+            If rsselect.State = ADODB.ObjectStateEnum.adStateOpen Then rsselect.Close()
+            RsLoss.Close()
+            RsLoss = Nothing
+        End Try
 
     End Sub
 
