@@ -603,7 +603,7 @@ Partial Public Class frmZALVERIX2
                 ' The file is rewritten line by line into a side file and then copied back,
                 ' because it cannot be written while it is open for reading.
                 fs = New FileStream(ClientPath, FileMode.Open)
-                Dim dup As New FileStream(ClientPath & "_Dup", FileMode.Append)
+                Dim dup As New FileStream(ClientPath & "_Dup", FileMode.Create)
                 Dim objSW As StreamWriter = New StreamWriter(dup)
                 Dim sline As String
                 objRead = New System.IO.StreamReader(fs)
