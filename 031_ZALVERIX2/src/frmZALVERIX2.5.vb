@@ -37,6 +37,7 @@ Partial Public Class frmZALVERIX2
         ' the schedule twice.
         Shcpo = New System.IO.FileStream(ClientPath & "_Dup", System.IO.FileMode.Append)
         Shpw = New System.IO.StreamWriter(Shcpo)
+        Try
         Strn = ""
         ' GlYear's first four characters are read as a number. Val returns 0 for text that does
         ' not start with digits, which takes the pre-2015 path.
@@ -643,11 +644,14 @@ Partial Public Class frmZALVERIX2
         Shpw.WriteLine("</LongTermUnder20Per>")
 
         Shpw.WriteLine("</AccruOrRecOfCG>")
+        rs.Close()
 
 
         Shpw.WriteLine("</ScheduleCGFor23>")
+        Finally
         ' Close flushes the writer and closes the underlying FileStream. Without it the appended
         ' text may not reach the file and the file stays open.
         Shpw.Close()
+        End Try
     End Sub
 End Class
