@@ -177,6 +177,7 @@ Partial Public Class frmZALVERIX2
                 strInput = srr.ReadLine
                 strPerDesg = strInput
                 strInput = srr.ReadLine
+                SAWriter.WriteLine(strInput)
                 While InStr(strInput, "</EmployerOrDeductorOrCollectDetl>", vbTextCompare) = 0
                     strInput = srr.ReadLine
                     SAWriter.WriteLine(strInput)
@@ -293,7 +294,7 @@ Partial Public Class frmZALVERIX2
                     SAWriter.WriteLine(strInput)
                 End While
                 SAWriter.WriteLine("<!-- NOTES ON RETURN")
-                SAWriter.WriteLine("Notes: " & Trim(rs.Fields("Notes").Value & "") & "-->")
+                SAWriter.WriteLine("Notes: " & Replace(Replace(Trim(rs.Fields("Notes").Value & ""), "--", "- -"), "--", "- -") & "-->")
                 srr.Close()
                 SAWriter.Close()
                 Dim source As New System.IO.FileInfo(ClientPath & "_Dup")
