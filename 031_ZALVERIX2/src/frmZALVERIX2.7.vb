@@ -38,9 +38,9 @@ Partial Public Class frmZALVERIX2
 
             Do While rs.EOF = False
                 oSW.WriteLine("<ScheduleFsiAy2014>")
-                oSW.WriteLine("<CountryName>" & rs.Fields("name_bank").Value & "" & "</CountryName>")
-                oSW.WriteLine("<CountryCode>" & rs.Fields("add_bank1").Value & "" & "</CountryCode>")
-                oSW.WriteLine("<TaxIdentificationNo>" & rs.Fields("add_bank2").Value & "" & "</TaxIdentificationNo>")
+                oSW.WriteLine("<CountryName>" & System.Security.SecurityElement.Escape(rs.Fields("name_bank").Value & "") & "</CountryName>")
+                oSW.WriteLine("<CountryCode>" & System.Security.SecurityElement.Escape(rs.Fields("add_bank1").Value & "") & "</CountryCode>")
+                oSW.WriteLine("<TaxIdentificationNo>" & System.Security.SecurityElement.Escape(rs.Fields("add_bank2").Value & "") & "</TaxIdentificationNo>")
                 oSW.WriteLine("<IncFromSal>")
                 ' Appending "" turns a Null field into "" so Val returns 0; non-numeric text also
                 ' gives 0. A zero or negative amount writes four zeros and omits
@@ -189,11 +189,11 @@ Partial Public Class frmZALVERIX2
                 ' several primary elements.
                 Typ = "<" & "PriBankDetails" & ">"
                 oSW.WriteLine(Typ)
-                Typ = "<" & "IFSCCode" & ">" & rs.Fields("Fig_1").Value & "" & "</" & "IFSCCode" & ">"
+                Typ = "<" & "IFSCCode" & ">" & System.Security.SecurityElement.Escape(rs.Fields("Fig_1").Value & "") & "</" & "IFSCCode" & ">"
                 oSW.WriteLine(Typ)
-                Typ = "<" & "BankName" & ">" & rs.Fields("Fig_2").Value & "" & "</" & "BankName" & ">"
+                Typ = "<" & "BankName" & ">" & System.Security.SecurityElement.Escape(rs.Fields("Fig_2").Value & "") & "</" & "BankName" & ">"
                 oSW.WriteLine(Typ)
-                Typ = "<" & "BankAccountNo" & ">" & rs.Fields("Fig_3").Value & "" & "</" & "BankAccountNo" & ">"
+                Typ = "<" & "BankAccountNo" & ">" & System.Security.SecurityElement.Escape(rs.Fields("Fig_3").Value & "") & "</" & "BankAccountNo" & ">"
                 oSW.WriteLine(Typ)
                 ' Any value other than exactly "Savings", including a blank, is written as CUR.
                 Typ = "<" & "BankAccountType" & ">" & IIf(rs.Fields("Fig_4").Value & "" = "Savings", "SAV", "CUR") & "</" & "BankAccountType" & ">"
@@ -221,11 +221,11 @@ Partial Public Class frmZALVERIX2
                 HeadVals = True
                 Typ = "<" & "AddtnlBankDetails" & ">"
                 oSW.WriteLine(Typ)
-                Typ = "<" & "IFSCCode" & ">" & rs.Fields("Fig_1").Value & "" & "</" & "IFSCCode" & ">"
+                Typ = "<" & "IFSCCode" & ">" & System.Security.SecurityElement.Escape(rs.Fields("Fig_1").Value & "") & "</" & "IFSCCode" & ">"
                 oSW.WriteLine(Typ)
-                Typ = "<" & "BankName" & ">" & rs.Fields("Fig_2").Value & "" & "</" & "BankName" & ">"
+                Typ = "<" & "BankName" & ">" & System.Security.SecurityElement.Escape(rs.Fields("Fig_2").Value & "") & "</" & "BankName" & ">"
                 oSW.WriteLine(Typ)
-                Typ = "<" & "BankAccountNo" & ">" & rs.Fields("Fig_3").Value & "" & "</" & "BankAccountNo" & ">"
+                Typ = "<" & "BankAccountNo" & ">" & System.Security.SecurityElement.Escape(rs.Fields("Fig_3").Value & "") & "</" & "BankAccountNo" & ">"
                 oSW.WriteLine(Typ)
                 Typ = "<" & "BankAccountType" & ">" & IIf(rs.Fields("Fig_4").Value & "" = "Savings", "SAV", "CUR") & "</" & "BankAccountType" & ">"
                 oSW.WriteLine(Typ)
