@@ -542,6 +542,7 @@ Partial Public Class frmZALVERIX2
                 mRs.MoveNext()
             Loop
         End If
+        mRs.Close()
         mRs = Nothing
     End Sub
 #End Region
