@@ -195,6 +195,9 @@ Partial Public Class frmZALVERIX2
             txtXML.Focus()
         Else
             Me.Cursor = Cursors.WaitCursor
+            ' Without Browse, the data path, client code and PAN are loaded here.
+            If dataPath = "" Then GetDatabasePath() : GetGlDrive() : GetGlCode() : GetPanNo()
+            ClientPath = Trim(txtXML.Text)
             LoadData()
             TempFile = ClientPath
             TempZALVERIX = "ZALVERIX-2"
@@ -209,6 +212,7 @@ Partial Public Class frmZALVERIX2
         strConnect = "Provider=Microsoft.Jet.OLEDB.4.0; Data Source=" & dataPath & "\MDATempN.mdb;"
         con.ConnectionString = strConnect
         con.Open()
+        Try
         rs = New ADODB.Recordset
         rs.CursorLocation = CursorLocationEnum.adUseClient
         rs.Open("select ASSYR from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
@@ -229,7 +233,9 @@ Partial Public Class frmZALVERIX2
         End If
         rs.Close()
 
-        con.Close()
+        Finally
+            con.Close()
+        End Try
     End Sub
     Private Sub CreateForm2Xml()
         If GlYear = "2007-08" Then
