@@ -30,9 +30,6 @@ Public Class Form1
         Browser.Height = Me.Height - 50
         Browser.Width = Me.Width - 50
         FirstRun = True
-        Dim ieObject As New InternetExplorerClass()
-        Dim win As IWebBrowserApp = DirectCast(ieObject, IWebBrowserApp)
-        Dim win1 As IWebBrowserApp = DirectCast(ieObject, IWebBrowserApp)
         ' The portal's address: itaxsite.ini [MDA] PORTAL beside the exe (stubs/portal on loopback here).
         Dim ini As New clsIniFile
         ini.INIFileName = Application.StartupPath & "\itaxsite.ini"
