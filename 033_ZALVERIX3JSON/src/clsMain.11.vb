@@ -40,7 +40,7 @@ Partial Public Class clsMain
             ' Column suffixes do not follow year order: _0 is 1999-00, _7 is 2000-01, _6 is
             ' 2001-02, down to _1 for 2006-07, and _8 is 2007-08. Keep this mapping when adding or
             ' moving a year.
-            If Val(rs.Fields("fig_3_0").Value) <> 0 Or Val(rs.Fields("fig_t_0").Value) <> 0 Or Val(rs.Fields("fig_c_0").Value) <> 0 Or Val(rs.Fields("fig_9_0").Value) <> 0 Then
+            If Val(rs.Fields("fig_3_0").Value) <> 0 Or Val(rs.Fields("fig_t_0").Value) <> 0 Or Val(rs.Fields("fig_c_0").Value) <> 0 Or Val(rs.Fields("fig_9_0").Value) <> 0 Or (Val(Mid(Glyear, 1, 4)) < 2018 AndAlso Val(rs.Fields("fig_b_0").Value) <> 0) Then
                 Dim dts15 As New DataTable
                 dts15 = das.Tables("Yr1999-00")
                 Dim drs15 As DataRow
