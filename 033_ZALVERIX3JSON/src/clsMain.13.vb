@@ -249,7 +249,7 @@ Partial Public Class clsMain
                         ' From 2019, add_bank2 is mapped to a head code instead of being written
                         ' as nature of income. Any text not listed here maps to "OS".
                         If Val(Mid(Glyear, 1, 4)) >= 2019 Then
-                            Select Case RsRetTaxes.Fields("add_bank2").Value
+                            Select Case (RsRetTaxes.Fields("add_bank2").Value & "")
                                 Case "Other Sources"
                                     drWX1("HeadIncIncluded") = "OS"
                                 Case "House Property Income"
