@@ -307,8 +307,8 @@ nextrow12:
                 If rs("sec_3").Value & "" = "5A1a" Then GoTo addrow3
                 If rs("sec_4").Value & "" = "5A1a" Then GoTo addrow4
 nextrow13:
-                ' i = 14 has no Case in exitrow. A DTAA/DTAAOS match here adds its row and then
-                ' falls through to endrow, so the 2020+ 5BBDA row below is not added in that case.
+                ' A DTAA/DTAAOS match at i = 14 adds its row and resumes at nextrow14, so the 2020+
+                ' 5BBDA row below is still added in that case.
                 i = 14
 
                 If Val(Mid(Glyear, 1, 4)) >= 2019 Then
@@ -342,6 +342,7 @@ nextrow13:
                 End If
 
 
+nextrow14:
                 If Val(Mid(Glyear, 1, 4)) >= 2020 Then
                     If DI17INC <> 0 Then
                         dtrSplRate = tblSplRate.NewRow
@@ -473,6 +474,8 @@ exitrow:
                         GoTo nextrow12
                     Case 13
                         GoTo nextrow13
+                    Case 14
+                        GoTo nextrow14
 
                 End Select
 endrow:
