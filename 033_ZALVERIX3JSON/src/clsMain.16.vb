@@ -24,6 +24,7 @@ Partial Public Class clsMain
         ' Exits before the parent ScheduleFA row is added, so an empty schedule leaves every FA
         ' table untouched.
         If rs.RecordCount = 0 Then
+            rs.Close()
             Exit Sub
         End If
 
@@ -448,7 +449,7 @@ Partial Public Class clsMain
                             ' The amount and schedule fields are filled only when the flag is "Y".
                             If drDetailsOfTrustOutIndiaTrustee("IncDrvTaxFlag") = "Y" Then
                                 ' Rounded to a whole number, as in the signing-authority section.
-                                drDetailsOfTrustOutIndiaTrustee("IncDrvFromTrust") = Format(Val(rs.Fields("state").Value & "" & ""), "###0")
+                                drDetailsOfTrustOutIndiaTrustee("IncDrvFromTrust") = Format(Val(rs.Fields("amt_recd").Value & "" & ""), "###0")
                                 drDetailsOfTrustOutIndiaTrustee("IncOfferedAmt") = Format(Val(rs.Fields("fig_tot1").Value & "" & ""), "###0")
 
                                 drDetailsOfTrustOutIndiaTrustee("IncOfferedSch") = rs.Fields("fig_tot2").Value & ""
