@@ -50,9 +50,10 @@ Partial Public Class clsMain
             ' Null fields into empty text before Val.
             rsRecordSet.Open("select * from ret_taxes where nat_payment<>'Sale of Property' and (val(bank_amt & '')<>'0' or val(circle & '')<>'0') and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TDS'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic, -1)
         Else
-            rsRecordSet.Open("select * from ret_taxes where bank_amt<>'0' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TDS'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic, -1)
+            rsRecordSet.Open("select * from ret_taxes where val(bank_amt & '')<>'0' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TDS'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic, -1)
         End If
 
+        Try
         If rsRecordSet.RecordCount > 0 Then
             rsRecordSet.MoveFirst()
 
@@ -137,7 +138,7 @@ Partial Public Class clsMain
                         drwtemp("TAN") = rsRecordSet.Fields("tan").Value
                         ' UTN is written only for 2009 and only when it is not blank.
                         If Val(Mid((Glyear), 1, 4)) = 2009 Then
-                            If Trim(rsRecordSet.Fields("utn").Value) <> "" Then
+                            If Trim(rsRecordSet.Fields("utn").Value & "") <> "" Then
                                 drwtemp("UTN") = rsRecordSet.Fields("utn").Value
                             End If
                         End If
@@ -178,8 +179,10 @@ Partial Public Class clsMain
             End If
         End If
 
-        rsRecordSet.Close()
-        rsRecordSet = Nothing
+        Finally
+            rsRecordSet.Close()
+            rsRecordSet = Nothing
+        End Try
 
     End Sub
 
