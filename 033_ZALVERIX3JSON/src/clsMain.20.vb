@@ -67,6 +67,7 @@ Partial Public Class clsMain
         ASSTSSSS.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Doubling single quotes keeps the code from closing the SQL string literal early.
         ASSTSSSS.Open("select * from ret_prevloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        Try
         ' Only the first ret_prevloss row for the code is used. If there is none, no row is added
         ' to any of these tables.
         If ASSTSSSS.RecordCount > 0 Then
@@ -152,6 +153,7 @@ Partial Public Class clsMain
 
             Dim ASSTSSSSsP As New ADODB.Recordset
             ASSTSSSSsP.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+            Try
             ' The num6 letter picks the capital-gains category: A feeds the 15% row, C the
             ' applicable-rate row, D the 10% row and E the 20% row. The fields are read with no
             ' EOF check, so a matching efile row must exist for each letter used.
@@ -235,9 +237,14 @@ Partial Public Class clsMain
             End If
             daTotalBFLossSetOff("ScheduleBFLA_Id") = Val("32")
             dtTotalBFLossSetOff.Rows.Add(daTotalBFLossSetOff)
+            Finally
+                If ASSTSSSSsP.State = 1 Then ASSTSSSSsP.Close()
+            End Try
         End If
+        Finally
         ASSTSSSS.Close()
         ASSTSSSS = Nothing
+        End Try
     End Sub
 
     Public Sub ScheduleTDS3_Details(ByRef das As DataSet)
