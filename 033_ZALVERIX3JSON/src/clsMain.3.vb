@@ -38,7 +38,7 @@ Partial Public Class clsMain
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
 
-            If Val(rs.Fields("bank_amt").Value & "") = 0 Then
+            If Not HasNonzeroBankAmt(rs) Then
 
             Else
 
@@ -98,6 +98,18 @@ Partial Public Class clsMain
 
 
     End Sub
+
+    Private Function HasNonzeroBankAmt(ByVal rs As Recordset) As Boolean
+        Do While Not rs.EOF
+            If Val(rs.Fields("bank_amt").Value & "") <> 0 Then
+                rs.MoveFirst()
+                Return True
+            End If
+            rs.MoveNext()
+        Loop
+        rs.MoveFirst()
+        Return False
+    End Function
 
     ''' <summary>
     ''' Uses only the first zalverix_1 record for this client; with none, no table gets a row.
