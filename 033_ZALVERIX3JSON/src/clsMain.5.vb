@@ -27,7 +27,7 @@ Partial Public Class clsMain
         cmd.Parameters.Append(cmd.CreateParameter("code", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(1, Len(Trim(Glcode))), Trim(Glcode)))
         rs.Open(cmd, , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         ' When the taxpayer has no firms, no ScheduleIF row and no firm rows are added.
-        If rs.RecordCount = 0 Then Exit Sub
+        If rs.RecordCount = 0 Then rs.Close() : Exit Sub
 
         Dim ss As Double
         ss = 17
@@ -109,7 +109,7 @@ Partial Public Class clsMain
         cmd.CommandText = "select * from zalverix_firm where code = ? and name_f<>'' order by srno"
         cmd.Parameters.Append(cmd.CreateParameter("code", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, Math.Max(1, Len(Trim(Glcode))), Trim(Glcode)))
         rs.Open(cmd, , CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
-        If rs.RecordCount = 0 Then Exit Sub
+        If rs.RecordCount = 0 Then rs.Close() : Exit Sub
 
         Dim ss As Double
         ss = 17
