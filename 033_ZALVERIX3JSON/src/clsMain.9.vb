@@ -246,11 +246,13 @@ Partial Public Class clsMain
                 DRowIncCYLA = DTColIncCYLA.NewRow
                 ' Appending "" turns a Null field into an empty string, so Val gives 0 instead of
                 ' failing.
-                DRowIncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
-                DRowIncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
-                If Val(Mid(Glyear, 1, 4)) < 2018 Then DRowIncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value)
-                DRowIncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
-                DRowIncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
+                If Not rs1.EOF Then
+                    DRowIncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
+                    DRowIncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
+                    If Val(Mid(Glyear, 1, 4)) < 2018 Then DRowIncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value & "")
+                    DRowIncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
+                    DRowIncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
+                End If
                 DRowIncCYLA("STCG15Per_Id") = Val("387")
                 DTColIncCYLA.Rows.Add(DRowIncCYLA)
                 ' rs1 is reused for the next query and must be closed before it is opened again.
@@ -277,11 +279,13 @@ Partial Public Class clsMain
 
                 rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'C'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 DRowIncCYLA = DTColIncCYLA.NewRow
-                DRowIncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
-                DRowIncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
-                If Val(Mid(Glyear, 1, 4)) < 2018 Then DRowIncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value)
-                DRowIncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
-                DRowIncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
+                If Not rs1.EOF Then
+                    DRowIncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
+                    DRowIncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
+                    If Val(Mid(Glyear, 1, 4)) < 2018 Then DRowIncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value & "")
+                    DRowIncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
+                    DRowIncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
+                End If
                 DRowIncCYLA("STCGAppRate_Id") = Val("389")
                 DTColIncCYLA.Rows.Add(DRowIncCYLA)
                 rs1.Close()
@@ -293,11 +297,13 @@ Partial Public Class clsMain
 
                 rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'D'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 DRowIncCYLA = DTColIncCYLA.NewRow
-                DRowIncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
-                DRowIncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
-                If Val(Mid(Glyear, 1, 4)) < 2018 Then DRowIncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value)
-                DRowIncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
-                DRowIncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
+                If Not rs1.EOF Then
+                    DRowIncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
+                    DRowIncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
+                    If Val(Mid(Glyear, 1, 4)) < 2018 Then DRowIncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value & "")
+                    DRowIncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
+                    DRowIncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
+                End If
                 DRowIncCYLA("LTCG10Per_Id") = Val("390")
                 DTColIncCYLA.Rows.Add(DRowIncCYLA)
                 rs1.Close()
@@ -309,11 +315,13 @@ Partial Public Class clsMain
 
                 rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'E'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 DRowIncCYLA = DTColIncCYLA.NewRow
-                DRowIncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
-                DRowIncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
-                If Val(Mid(Glyear, 1, 4)) < 2018 Then DRowIncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value)
-                DRowIncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
-                DRowIncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
+                If Not rs1.EOF Then
+                    DRowIncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
+                    DRowIncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
+                    If Val(Mid(Glyear, 1, 4)) < 2018 Then DRowIncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value & "")
+                    DRowIncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
+                    DRowIncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
+                End If
                 DRowIncCYLA("LTCG20Per_Id") = Val("391")
                 DTColIncCYLA.Rows.Add(DRowIncCYLA)
                 rs1.Close()
