@@ -307,6 +307,7 @@ Partial Public Class clsMain
             End If
             dt1.Rows.Add(dr1)
 
+            rs.MoveFirst()
             Do Until rs.EOF = True
                 If Val(rs.Fields("last_amt").Value & "") = 0 Then
                 Else
