@@ -291,7 +291,7 @@ Partial Public Class clsMain
       ' For 2012 to 2018 the tax status comes from the first TAXS row.
       If Val(Mid(Glyear, 1, 4)) >= 2012 And Val(Mid(Glyear, 1, 4)) < 2019 Then
         rs_lineno.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='TAXS'", Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic, -1)
-        INSERTRow_FilingStatus.Item("TaxStatus") = rs_lineno.Fields("txt1").Value
+        If rs_lineno.RecordCount > 0 Then INSERTRow_FilingStatus.Item("TaxStatus") = rs_lineno.Fields("txt1").Value
         rs_lineno.Close()
       End If
 
@@ -373,6 +373,7 @@ Partial Public Class clsMain
 
 
 
+        rs_other136.Close()
       End If
 
 
