@@ -154,10 +154,10 @@ Partial Public Class frmZALVERIX3
         WriteJSON("{")
         Jsw.WriteLine("""DeductSec48"":")
         WriteJSON("{")
-        Jsw.WriteLine("""AquisitCost""" & ":" & Val(RecLand.Fields("fig_609").Value & "") & ",")
-        Jsw.WriteLine("""ImproveCost""" & ":" & Val(RecLand.Fields("fig_610").Value & "") & ",")
-        Jsw.WriteLine("""ExpOnTrans""" & ":" & Val(RecLand.Fields("fig_611").Value & "") & ",")
-        Jsw.WriteLine("""TotalDedn""" & ":" & Val(RecLand.Fields("fig_biv").Value & ""))
+        Jsw.WriteLine("""AquisitCost""" & ":" & RowFieldVal(RecLand, "fig_609") & ",")
+        Jsw.WriteLine("""ImproveCost""" & ":" & RowFieldVal(RecLand, "fig_610") & ",")
+        Jsw.WriteLine("""ExpOnTrans""" & ":" & RowFieldVal(RecLand, "fig_611") & ",")
+        Jsw.WriteLine("""TotalDedn""" & ":" & RowFieldVal(RecLand, "fig_biv"))
         WriteJSON("},")
 
 
@@ -180,15 +180,15 @@ Partial Public Class frmZALVERIX3
         ' Stored figures are reduced by the short-term deemed amount and the applicable-rate
         ' pass-through, which are reported separately below. For example, 1,000,000 - 50,000 -
         ' 20,000 = 930,000.
-        Jsw.WriteLine("""FullConsideration""" & ":" & Val(RecLand.Fields("fig_607").Value & "") - LLESS - NUM3 & ",")
-        Jsw.WriteLine("""BalanceCG""" & ":" & Val(RecLand.Fields("fig_616").Value & "") - LLESS - NUM3 & ",")
-        Jsw.WriteLine("""LossSec94of7Or94of8""" & ":" & Val(RecLand.Fields("fig_947").Value & "") & ",")
-        Jsw.WriteLine("""CapgainonAssets""" & ":" & Val(RecLand.Fields("fig_2f").Value & "") - LLESS - NUM3)
+        Jsw.WriteLine("""FullConsideration""" & ":" & RowFieldVal(RecLand, "fig_607") - LLESS - NUM3 & ",")
+        Jsw.WriteLine("""BalanceCG""" & ":" & RowFieldVal(RecLand, "fig_616") - LLESS - NUM3 & ",")
+        Jsw.WriteLine("""LossSec94of7Or94of8""" & ":" & RowFieldVal(RecLand, "fig_947") & ",")
+        Jsw.WriteLine("""CapgainonAssets""" & ":" & RowFieldVal(RecLand, "fig_2f") - LLESS - NUM3)
         WriteJSON("},")
         ' GSTCG takes fig_2f as stored, not the reduced figure written just above.
-        GSTCG = GSTCG + Val(RecLand.Fields("fig_2f").Value & "")
+        GSTCG = GSTCG + RowFieldVal(RecLand, "fig_2f")
         ' LLESS is added back here, having been taken out of the sale figures above.
-        Jsw.WriteLine("""TotalAmtDeemedStcg""" & ":" & Val(RecLand.Fields("fig_3255").Value & "") + LLESS & ",")
+        Jsw.WriteLine("""TotalAmtDeemedStcg""" & ":" & RowFieldVal(RecLand, "fig_3255") + LLESS & ",")
 
         ' The total is the 15% part plus the applicable-rate part. For example, 10,000 + 20,000 =
         ' 30,000. The 30% part is always 0.
@@ -198,8 +198,8 @@ Partial Public Class frmZALVERIX3
         Jsw.WriteLine("""PassThrIncNatureSTCGAppRate""" & ":" & NUM3 & ",")
         Jsw.WriteLine("""TotalAmtNotTaxUsDTAAStcg""" & ":0,")
         Jsw.WriteLine("""TotalAmtTaxUsDTAAStcg""" & ":0,")
-        Jsw.WriteLine("""TotalSTCG""" & ":" & Val(RecLand.Fields("fig_3260").Value & "") & "")
-        GSTCG = GSTCG + Val(RecLand.Fields("fig_3255").Value & "")
+        Jsw.WriteLine("""TotalSTCG""" & ":" & RowFieldVal(RecLand, "fig_3260") & "")
+        GSTCG = GSTCG + RowFieldVal(RecLand, "fig_3255")
         RecLand.Close()
         WriteJSON("},")
 
@@ -212,19 +212,19 @@ Partial Public Class frmZALVERIX3
         WriteJSON("{")
         Jsw.WriteLine("""DeductSec48"":")
         WriteJSON("{")
-        Jsw.WriteLine("""AquisitCost""" & ":" & Val(RecLand.Fields("num2").Value & "") & ",")
-        Jsw.WriteLine("""ImproveCost""" & ":" & Val(RecLand.Fields("num3").Value & "") & ",")
-        Jsw.WriteLine("""ExpOnTrans""" & ":" & Val(RecLand.Fields("num4").Value & "") & ",")
-        Jsw.WriteLine("""TotalDedn""" & ":" & Val(RecLand.Fields("num5").Value & ""))
+        Jsw.WriteLine("""AquisitCost""" & ":" & RowFieldVal(RecLand, "num2") & ",")
+        Jsw.WriteLine("""ImproveCost""" & ":" & RowFieldVal(RecLand, "num3") & ",")
+        Jsw.WriteLine("""ExpOnTrans""" & ":" & RowFieldVal(RecLand, "num4") & ",")
+        Jsw.WriteLine("""TotalDedn""" & ":" & RowFieldVal(RecLand, "num5"))
         WriteJSON("},")
-        Jsw.WriteLine("""FullConsideration""" & ":" & Val(RecLand.Fields("num1").Value & "") & ",")
-        Jsw.WriteLine("""BalanceCG""" & ":" & Val(RecLand.Fields("num6").Value & "") & ",")
-        Jsw.WriteLine("""DeductionUs54F""" & ":" & Val(RecLand.Fields("num7").Value & "") & ",")
-        Net54F = Net54F + Val(RecLand.Fields("num7").Value & "")
-        Jsw.WriteLine("""CapgainonAssets""" & ":" & Val(RecLand.Fields("num8").Value & ""))
+        Jsw.WriteLine("""FullConsideration""" & ":" & RowFieldVal(RecLand, "num1") & ",")
+        Jsw.WriteLine("""BalanceCG""" & ":" & RowFieldVal(RecLand, "num6") & ",")
+        Jsw.WriteLine("""DeductionUs54F""" & ":" & RowFieldVal(RecLand, "num7") & ",")
+        Net54F = Net54F + RowFieldVal(RecLand, "num7")
+        Jsw.WriteLine("""CapgainonAssets""" & ":" & RowFieldVal(RecLand, "num8"))
 
 
-        GLTCG = GLTCG + Val(RecLand.Fields("num8").Value & "")
+        GLTCG = GLTCG + RowFieldVal(RecLand, "num8")
         WriteJSON("},")
         RecLand.Close()
 
@@ -730,7 +730,7 @@ Partial Public Class frmZALVERIX3
             CYLS15 = CYLS15 + Val(RecLand.Fields("num3").Value & "")
             CYLS20 = CYLS20 + Val(RecLand.Fields("num5").Value & "")
             Jsw.WriteLine("""CurrYrCapGain""" & ":" & (((IIf(GLTAG > 0, GLTAG, 0) + GLTCG112) - (Val(RecLand.Fields("num1").Value & "") + NUM15)) - (Val(RecLand.Fields("num2").Value & "") + NUM16) - (Val(RecLand.Fields("num3").Value & "") + NUM17)) - Val(RecLand.Fields("num5").Value & ""))
-            CFIG4 = ((IIf(GLTAG > 0, GLTAG, 0) - (Val(RecLand.Fields("num1").Value & "") + NUM15)) - (Val(RecLand.Fields("num2").Value & "") + NUM16) - (Val(RecLand.Fields("num3").Value & "") + NUM19)) - Val(RecLand.Fields("num5").Value & "")
+            CFIG4 = (((IIf(GLTAG > 0, GLTAG, 0) + GLTCG112) - (Val(RecLand.Fields("num1").Value & "") + NUM15)) - (Val(RecLand.Fields("num2").Value & "") + NUM16) - (Val(RecLand.Fields("num3").Value & "") + NUM17)) - Val(RecLand.Fields("num5").Value & "")
         Else
             Jsw.WriteLine("""StclSetoff15Per""" & ":0,")
             Jsw.WriteLine("""StclSetoff30Per""" & ":0,")
@@ -933,4 +933,9 @@ Partial Public Class frmZALVERIX3
         WriteJSON("},")
 
     End Sub
+
+    Private Function RowFieldVal(ByVal Rs As Recordset, ByVal FieldName As String) As Double
+        If Rs.EOF Then Return 0
+        Return Val(Rs.Fields(FieldName).Value & "")
+    End Function
 End Class
