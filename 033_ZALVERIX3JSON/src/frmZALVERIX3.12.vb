@@ -123,8 +123,8 @@ Partial Public Class frmZALVERIX3
                 ' The first STCG25_B_1 row goes into the 15% bucket, and the STCG25_A_1 row below
                 ' goes into the 20% bucket. Both add to TotCapGainSTT, which is written once after
                 ' the two rows.
-                STCG15 = STCG15 + Val(rs("txt2").Value & "") - Val(rs("txt1").Value & "") - Val(rs("txt3").Value & "")
-                TotCapGainSTT = TotCapGainSTT + Val(rs("txt2").Value & "") - Val(rs("txt1").Value & "") - Val(rs("txt3").Value & "")
+                STCG15 = STCG15 + Val(rs("txt2").Value & "") - Val(rs("txt1").Value & "") + Val(rs("txt3").Value & "")
+                TotCapGainSTT = TotCapGainSTT + Val(rs("txt2").Value & "") - Val(rs("txt1").Value & "") + Val(rs("txt3").Value & "")
                 WriteJSON("},")
             Else
                 Jsw.WriteLine("""EquityMFonSTTDtls_BE"":")
@@ -450,7 +450,7 @@ Partial Public Class frmZALVERIX3
                 Do While rs.EOF = False
                     ' Any TXT15 value other than "BE", including an empty one, is counted in the
                     ' AE totals.
-                    If rs("TXT15").Value = "BE" Then
+                    If rs("TXT15").Value & "" = "BE" Then
                         TransNew112A_BE = TransNew112A_BE + Val(rs("txt14").Value & "")
                         BalCG112A_BE = BalCG112A_BE + Val(rs("txt16").Value & "")
                     Else
