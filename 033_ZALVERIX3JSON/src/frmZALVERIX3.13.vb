@@ -37,15 +37,15 @@ Partial Public Class frmZALVERIX3
                 If Rs2.RecordCount > 0 Then
                     Do While Not Rs2.EOF
                         WriteJSON("{")
-                        Jsw.WriteLine("""NameOfBuyer"":""" & Rs2("txt1").Value & """,")
-                        If Rs2("txt2").Value <> "" Then
-                            Jsw.WriteLine("""PANofBuyer"":""" & Rs2("txt2").Value & """,")
+                        Jsw.WriteLine("""NameOfBuyer"":""" & JsonText(Rs2("txt1").Value & "") & """,")
+                        If Rs2("txt2").Value & "" <> "" Then
+                            Jsw.WriteLine("""PANofBuyer"":""" & JsonText(Rs2("txt2").Value & "") & """,")
                         End If
                         ' Appending "" before Val turns a Null field into 0 instead of raising an
                         ' error.
                         Jsw.WriteLine("""PercentageShare"":" & Val(Rs2("txt3").Value & "") & ",")
                         Jsw.WriteLine("""Amount"":" & Val(Rs2("num1").Value & "") & ",")
-                        Jsw.WriteLine("""AddressOfProperty"":""" & Rs2("txtmem").Value & """,")
+                        Jsw.WriteLine("""AddressOfProperty"":""" & JsonText(Rs2("txtmem").Value & "") & """,")
                         If Val(Rs2("new3").Value & "") > 0 Then
                             Jsw.WriteLine("""StateCode"":""" & Rs2("new3").Value & """,")
                         End If
@@ -79,8 +79,8 @@ Partial Public Class frmZALVERIX3
                         WriteJSON("[")
                         Do While Not Rs2.EOF
                             WriteJSON("{")
-                            Jsw.WriteLine("""slno"":" & Rs2("txt1").Value & ",")
-                            Jsw.WriteLine("""ImproveCost"":" & Rs2("txt2").Value & ",")
+                            Jsw.WriteLine("""slno"":" & Val(Rs2("txt1").Value & "") & ",")
+                            Jsw.WriteLine("""ImproveCost"":" & Val(Rs2("txt2").Value & "") & ",")
                             ' From 2022 on, stored dates are written as they are; earlier years go
                             ' through MdaDate.
                             If Val(Mid(mdMain.Glyear, 1, 4)) >= 2022 Then
@@ -89,7 +89,7 @@ Partial Public Class frmZALVERIX3
                                 Jsw.WriteLine("""ImproveDate"":""" & MdaDate(Rs2("txt3").Value & "") & """,")
                             End If
 
-                            Jsw.WriteLine("""CostOfImpIndex"":" & Rs2("txt4").Value & "")
+                            Jsw.WriteLine("""CostOfImpIndex"":" & Val(Rs2("txt4").Value & ""))
                             Rs2.MoveNext()
                             If Rs2.EOF = True Then
                                 WriteJSON("}")
@@ -149,6 +149,10 @@ Partial Public Class frmZALVERIX3
             WriteJSON("},")
         End If
         Rs1.Close()
+    End Function
+
+    Private Function JsonText(ByVal s As String) As String
+        Return s.Replace("\", "\\").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace(vbTab, "\t")
     End Function
 
 End Class
