@@ -58,12 +58,12 @@ Partial Public Class frmZALVERIX3
                     Do While rsCapBe.EOF = False
                         WriteJSON("{")
                         Jsw.WriteLine("""NameOfBuyer"":""" & rsCapBe.Fields("txt1").Value & """" & ",")
-                        If rsCapBe.Fields("txt2").Value <> "" Then
+                        If rsCapBe.Fields("txt2").Value & "" <> "" Then
                             Jsw.WriteLine("""PANofBuyer"":""" & rsCapBe.Fields("txt2").Value & """" & ",")
                         End If
                         Jsw.WriteLine("""PercentageShare"":" & Val(rsCapBe.Fields("txt3").Value & "") & ",")
                         Jsw.WriteLine("""Amount"":" & Val(rsCapBe.Fields("num1").Value & "") & ",")
-                        Jsw.WriteLine("""AddressOfProperty"":""" & rsCapBe.Fields("txtmem").Value & """" & ",")
+                        Jsw.WriteLine("""AddressOfProperty"":""" & JsonText(rsCapBe.Fields("txtmem").Value & "") & """" & ",")
                         If Val(rsCapBe.Fields("new3").Value & "") > 0 Then
                             Jsw.WriteLine("""StateCode"":""" & rsCapBe.Fields("new3").Value & """" & ",")
                         End If
@@ -169,7 +169,7 @@ Partial Public Class frmZALVERIX3
 
                     ' Only "AF" counts as after. Any other value, blank included, goes to the BE
                     ' total.
-                    If rsCapS3.Fields("TXT6").Value = "AF" Then
+                    If rsCapS3.Fields("TXT6").Value & "" = "AF" Then
                         TotalLTCGAF = TotalLTCGAF + Val(rsCapS3.Fields("num10").Value & "")
                     Else
                         TotalLTCGBE = TotalLTCGBE + Val(rsCapS3.Fields("num10").Value & "")
