@@ -479,9 +479,9 @@ Partial Public Class frmZALVERIX3
                 clsIni = Nothing
 
                 _sourceStream = New System.IO.FileStream(ClientPath, System.IO.FileMode.Open)
-                ' Append mode keeps anything already in ClientPath_Dup. A copy left over from an
-                ' earlier run would end up ahead of the new lines in the final file.
-                Dim fs11 As New System.IO.FileStream(ClientPath & "_Dup", System.IO.FileMode.Append)
+                ' Create mode empties anything already in ClientPath_Dup, so a copy left over from
+                ' an earlier run does not end up in the final file.
+                Dim fs11 As New System.IO.FileStream(ClientPath & "_Dup", System.IO.FileMode.Create)
 
                 Dim st1 As New System.IO.StreamWriter(fs11)
                 Dim sr1 As New System.IO.StreamReader(_sourceStream)
