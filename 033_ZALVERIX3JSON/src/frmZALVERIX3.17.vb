@@ -27,6 +27,7 @@ Partial Public Class frmZALVERIX3
         rs.CursorLocation = CursorLocationEnum.adUseClient
         ' Only property-sale entries with a nonzero deducted or brought-forward amount are read.
         ' Quotes in Glcode are doubled so the code value stays inside the SQL literal.
+        Try
         rs.Open("select * from ret_taxes where nat_payment='Sale of Property' and (val(bank_amt & '')<>'0' or val(circle & '')<>'0') and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TDS'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         ' With no matching rows, nothing is written, not even the empty ScheduleTDS3 wrapper.
         If rs.RecordCount > 0 Then
@@ -82,8 +83,10 @@ Partial Public Class frmZALVERIX3
             Str = "</ScheduleTDS3>"
             sw.WriteLine(Str)
         End If
-        rs.Close()
-        sw.Close()
+        Finally
+            If rs.State = 1 Then rs.Close()
+            sw.Close()
+        End Try
     End Sub
     ''' <summary>
     ''' Same layout as FillTDS_3_2019, but for every nature of payment except property sales, keyed
@@ -97,6 +100,7 @@ Partial Public Class frmZALVERIX3
 
         Dim rs As New Recordset
         rs.CursorLocation = CursorLocationEnum.adUseClient
+        Try
         rs.Open("select * from ret_taxes where nat_payment<>'Sale of Property' and (val(bank_amt & '')<>'0' or val(circle & '')<>'0') and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TDS'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             Str = "<ScheduleTDS2>"
@@ -147,8 +151,10 @@ Partial Public Class frmZALVERIX3
             Str = "</ScheduleTDS2>"
             sw.WriteLine(Str)
         End If
-        rs.Close()
-        sw.Close()
+        Finally
+            If rs.State = 1 Then rs.Close()
+            sw.Close()
+        End Try
     End Sub
 
 #End Region
