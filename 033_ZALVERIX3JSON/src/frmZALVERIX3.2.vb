@@ -26,6 +26,7 @@ Partial Public Class frmZALVERIX3
                 rtemp.MoveNext()
             Loop
         End If
+        rtemp.Close()
         rtemp = Nothing
     End Sub
     Private Sub SAL_Allow_JSON(Optional TempNewRegime As Boolean = False)
