@@ -64,7 +64,7 @@ Partial Public Class frmZALVERIX3
                 strline = "<SalNatureDesc>" & Replace(rsCode!txt1.Value, "10(10B)", "10(10B)(i)") & "</SalNatureDesc>"
                 F2.WriteLine(strline)
                 ' The free-text nature line is written only for "OTH" rows.
-                If rsCode!txt1.Value = "OTH" Then strline = "<SalOthNatOfInc>" & rsCode!txt2.Value & "</SalOthNatOfInc>" : F2.WriteLine(strline)
+                If rsCode!txt1.Value = "OTH" Then strline = "<SalOthNatOfInc>" & System.Security.SecurityElement.Escape(rsCode!txt2.Value & "") & "</SalOthNatOfInc>" : F2.WriteLine(strline)
                 strline = "<SalOthAmount>" & rsCode!txt3.Value & "</SalOthAmount>"
                 F2.WriteLine(strline)
                 strline = "</AllwncExemptUs10Dtls>"
