@@ -227,12 +227,12 @@ CheckFiling:
 
                             ' Only the exact text "False" gives H, and any other value gives O. RF
                             ' and IRG below follow the same rule.
-                            If (rs3.Fields("txt4").Value = "False") Then
+                            If ((rs3.Fields("txt4").Value & "") = "False") Then
                                 sw.WriteLine("<AgriLandOwnedFlag>H</AgriLandOwnedFlag>")
                             Else
                                 sw.WriteLine("<AgriLandOwnedFlag>O</AgriLandOwnedFlag>")
                             End If
-                            If (rs3.Fields("txt5").Value = "False") Then
+                            If ((rs3.Fields("txt5").Value & "") = "False") Then
                                 sw.WriteLine("<AgriLandIrrigatedFlag>RF</AgriLandIrrigatedFlag>")
                             Else
                                 sw.WriteLine("<AgriLandIrrigatedFlag>IRG</AgriLandIrrigatedFlag>")
