@@ -155,7 +155,7 @@ Partial Public Class frmZALVERIX3
         ' The schedule is written only when some amount is set and the first four characters of
         ' Glyear read as 2017 or later. For example, a year string starting "2018" gives 2018.
         ' Otherwise the method only closes the writer and nothing is added.
-        If (r11 <> 0 Or r12 <> 0 Or r13 > 0 Or r14 <> 0 Or r15 <> 0 Or r16 <> 0 Or r17 <> 0 Or r18 <> 0 Or r19 <> 0 Or r20 <> 0 Or r21 <> 0 Or r22 <> 0) And Val(Mid(Glyear, 1, 4)) >= 2017 Then
+        If (r11 <> 0 Or r12 <> 0 Or r13 <> 0 Or r14 <> 0 Or r15 <> 0 Or r16 <> 0 Or r17 <> 0 Or r18 <> 0 Or r19 <> 0 Or r20 <> 0 Or r21 <> 0 Or r22 <> 0) And Val(Mid(Glyear, 1, 4)) >= 2017 Then
         Else
             GoTo LLL2
         End If
