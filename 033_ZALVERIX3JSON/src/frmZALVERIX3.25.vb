@@ -378,7 +378,7 @@ Partial Public Class frmZALVERIX3
                     sw1.WriteLine("<ImmovableDetails>")
                     ' A null descr2 yields an empty Description element rather than an error,
                     ' because of the join with "".
-                    sw1.WriteLine("<Description>" & rs4.Fields("descr2").Value & "" & "</Description>")
+                    sw1.WriteLine("<Description>" & System.Security.SecurityElement.Escape(rs4.Fields("descr2").Value & "") & "</Description>")
 
                     sw1.WriteLine("<AddressAL>")
                     ' Each address element is omitted when its field is empty or null, since a
