@@ -336,7 +336,7 @@ Partial Public Class frmZALVERIX3
                     Writer.WriteLine(LineStr)
                 End While
                 Writer.WriteLine("<!-- NOTES ON RETURN")
-                Writer.WriteLine("Notes: " & Trim(rsRet.Fields("Notes").Value & "") & "-->")
+                Writer.WriteLine("Notes: " & Replace(Replace(Trim(rsRet.Fields("Notes").Value & ""), "--", "- -"), "--", "- -") & " -->")
                 Reader.Close()
                 Writer.Close()
                 Dim srcDir As New System.IO.FileInfo(ClientPath & "_Dup")
