@@ -38,6 +38,7 @@ Partial Public Class frmZALVERIX3
         ' file.
         fs = New FileStream(Hfile, FileMode.Append)
         LogFile = New StreamWriter(fs)
+        Try
         sign = ""
 
         ' Doubling single quotes keeps a quote in the client code from ending the SQL string
@@ -247,7 +248,7 @@ Partial Public Class frmZALVERIX3
                 ADPP.Open("select * from efile where txt2<>'54B' and code = '" & CodeSql & _
                            "' and type = 'S_2015_DEEM' order by num1", Connection2, ADODB.CursorTypeEnum.adOpenStatic, _
                            ADODB.LockTypeEnum.adLockOptimistic)
-                ADPP.MoveFirst()
+                If ADPP.RecordCount > 0 Then ADPP.MoveFirst()
 
                 LogFile.WriteLine("<UnutilizedStcgFlag>Y</UnutilizedStcgFlag>")
                 LogFile.WriteLine("<UnutilizedCg>")
@@ -509,7 +510,7 @@ Partial Public Class frmZALVERIX3
                 ADPP.Open("select * from efile where txt2<>'54B' and code = '" & CodeSql & _
                            "' and type = 'L_2015_DEEM' order by num1", Connection2, ADODB.CursorTypeEnum.adOpenStatic, _
                            ADODB.LockTypeEnum.adLockOptimistic)
-                ADPP.MoveFirst()
+                If ADPP.RecordCount > 0 Then ADPP.MoveFirst()
 
                 LogFile.WriteLine("<UnutilizedLtcgFlag>Y</UnutilizedLtcgFlag>")
                 LogFile.WriteLine("<UnutilizedCg>")
@@ -720,11 +721,11 @@ Partial Public Class frmZALVERIX3
             CAT3 = CAT3 + Val(ADO_Riginal.Fields("num3").Value & "")
             ' A non-positive CapG15 counts as 0 before the set-off is taken off. Example: CapG15
             ' 50000 and num3 12000 give 38000.
-            LogFile.WriteLine("<CurrYrCapGain>" & IIf(CapG15 > 0, CapG15, 0) - Val(ADO_Riginal.Fields("num3").Value) & "</CurrYrCapGain>")
+            LogFile.WriteLine("<CurrYrCapGain>" & IIf(CapG15 > 0, CapG15, 0) - Val(ADO_Riginal.Fields("num3").Value & "") & "</CurrYrCapGain>")
             ' CFIG1 is not declared in this method, so its value outlives the call. It is set only
             ' when a BCap2014_1 row exists and otherwise keeps its previous value. The same holds
             ' for CFIG3, CFIG4 and CFIG5.
-            CFIG1 = IIf(CapG15 > 0, CapG15, 0) - Val(ADO_Riginal.Fields("num3").Value)
+            CFIG1 = IIf(CapG15 > 0, CapG15, 0) - Val(ADO_Riginal.Fields("num3").Value & "")
         Else
             LogFile.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             LogFile.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
@@ -762,9 +763,9 @@ Partial Public Class frmZALVERIX3
             LogFile.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
 
             ' Example: CapGAr 60000 and a 15-percent set-off in num1 of 10000 give 50000.
-            LogFile.WriteLine("<CurrYrCapGain>" & IIf(CapGAr > 0, CapGAr, 0) - Val(ADO_Riginal.Fields("num1").Value) & "</CurrYrCapGain>")
+            LogFile.WriteLine("<CurrYrCapGain>" & IIf(CapGAr > 0, CapGAr, 0) - Val(ADO_Riginal.Fields("num1").Value & "") & "</CurrYrCapGain>")
 
-            CFIG3 = IIf(CapGAr > 0, CapGAr, 0) - Val(ADO_Riginal.Fields("num1").Value)
+            CFIG3 = IIf(CapGAr > 0, CapGAr, 0) - Val(ADO_Riginal.Fields("num1").Value & "")
 
         Else
             LogFile.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
@@ -930,11 +931,14 @@ Partial Public Class frmZALVERIX3
         LogFile.WriteLine("</DateRange>")
         LogFile.WriteLine("</LongTermUnder20Per>")
         LogFile.WriteLine("</AccruOrRecOfCG>")
+        ADO_Riginal.Close()
         '*****************************************
         LogFile.WriteLine("</ScheduleCGFor23>")
         ' Closing the writer flushes any tags still buffered and closes the underlying file
         ' stream.
-        LogFile.Close()
+        Finally
+            LogFile.Close()
+        End Try
     End Sub
 
 End Class
