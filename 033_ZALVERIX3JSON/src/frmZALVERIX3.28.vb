@@ -62,6 +62,7 @@ Partial Public Class frmZALVERIX3
         Dim FW As New System.IO.FileStream(ClientPath & "_Dup", System.IO.FileMode.Append)
         Dim SW As New System.IO.StreamWriter(FW)
         Dim ll As String = ""
+        Try
 
         ' The year is the first four characters of Glyear. A non-numeric value reads as 0, so
         ' every "from year" branch is skipped.
@@ -229,7 +230,7 @@ Partial Public Class frmZALVERIX3
             If Rs2.RecordCount > 0 Then
                 Rs2.Close()
                 Rs2.Open(CodeCommand("select * from efile where txt2<>'54B' and code = ? and type = 'S_2015_DEEM' order by num1"), , adOpenStatic, adLockOptimistic)
-                Rs2.MoveFirst()
+                If Rs2.RecordCount > 0 Then Rs2.MoveFirst()
                 SW.WriteLine("<UnutilizedStcgFlag>Y</UnutilizedStcgFlag>")
                 SW.WriteLine("<UnutilizedCg>")
                 Do Until Rs2.EOF
@@ -551,7 +552,7 @@ Partial Public Class frmZALVERIX3
             If Rs2.RecordCount > 0 Then
                 Rs2.Close()
                 Rs2.Open(CodeCommand("select * from efile where txt2<>'54B' and code = ? and type = 'L_2015_DEEM' order by num1"), , adOpenStatic, adLockOptimistic)
-                Rs2.MoveFirst()
+                If Rs2.RecordCount > 0 Then Rs2.MoveFirst()
                 SW.WriteLine("<UnutilizedLtcgFlag>Y</UnutilizedLtcgFlag>")
                 SW.WriteLine("<UnutilizedCg>")
                 Do Until Rs2.EOF
@@ -804,7 +805,7 @@ Partial Public Class frmZALVERIX3
             ltcg20 = ltcg20 + Val(Rs1.Fields("num5").Value & "")
             ' For example, 100000 + 20000 - 5000 - 0 - 3000 - 2000 = 110000.
             SW.WriteLine("<CurrYrCapGain>" & IIf(Ltt_1 > 0, Ltt_1, 0) + LtCgAmount1 - Val(Rs1.Fields("num1").Value & "") - Val(Rs1.Fields("num2").Value & "") - Val(Rs1.Fields("num3").Value & "") - Val(Rs1.Fields("num5").Value & "") & "</CurrYrCapGain>")
-            CFIG4 = IIf(Ltt_1 > 0, Ltt_1, 0) - Val(Rs1.Fields("num1").Value & "") - Val(Rs1.Fields("num2").Value & "") - Val(Rs1.Fields("num3").Value & "") - Val(Rs1.Fields("num5").Value & "")
+            CFIG4 = IIf(Ltt_1 > 0, Ltt_1, 0) + LtCgAmount1 - Val(Rs1.Fields("num1").Value & "") - Val(Rs1.Fields("num2").Value & "") - Val(Rs1.Fields("num3").Value & "") - Val(Rs1.Fields("num5").Value & "")
         Else
             SW.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
             SW.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
@@ -989,7 +990,9 @@ Partial Public Class frmZALVERIX3
         End If
         Rs1.Close()
 
-        ' Closing the writer flushes it and also closes the underlying FileStream.
-        SW.Close()
+        Finally
+            ' Closing the writer flushes it and also closes the underlying FileStream.
+            SW.Close()
+        End Try
     End Sub
 End Class
