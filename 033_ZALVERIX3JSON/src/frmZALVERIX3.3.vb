@@ -62,8 +62,8 @@ Partial Public Class frmZALVERIX3
                     strbName = rsNew("notes").Value & ""
                     strbAddress = ""
                 End If
-                WriteJSON("""Bankname"":""" & strbName & """,")
-                WriteJSON("""AddressOfBank"":""" & strbAddress & """,")
+                WriteJSON("""Bankname"":""" & JsonText(strbName) & """,")
+                WriteJSON("""AddressOfBank"":""" & JsonText(strbAddress) & """,")
                 WriteJSON("""ZipCode"":""" & rsNew("utn").Value & "" & Chr(34) & ",")
                 WriteJSON("""ForeignAccountNumber"":""" & rsNew("state").Value & "" & Chr(34) & ",")
                 ' Upper-cases and turns spaces into underscores, so "Beneficial owner" becomes
@@ -74,7 +74,7 @@ Partial Public Class frmZALVERIX3
                 ' written unquoted.
                 WriteJSON("""PeakBalanceDuringYear"":" & Val(rsNew("bank_amt").Value & "") & ",")
                 WriteJSON("""ClosingBalance"":" & Val(rsNew("srno").Value & "") & ",")
-                WriteJSON("""IntrstAccured"":" & rsNew("nat_payment").Value & "" & "")
+                WriteJSON("""IntrstAccured"":" & Val(rsNew("nat_payment").Value & "") & "")
                 rsNew.MoveNext()
                 ' MoveNext runs before this test so the last object closes without a comma and the
                 ' array stays valid JSON.
@@ -167,7 +167,7 @@ Partial Public Class frmZALVERIX3
                 WriteJSON("""ZipCode"":""" & rsNew("utn").Value & "" & Chr(34) & ",")
                 ' The whole notes field is written as the address here, without the name and
                 ' address split.
-                WriteJSON("""AddressOfProperty"":""" & rsNew("notes").Value & "" & Chr(34) & ",")
+                WriteJSON("""AddressOfProperty"":""" & Replace(rsNew("notes").Value & "", vbCrLf, "") & Chr(34) & ",")
                 WriteJSON("""Ownership"":""" & Replace(UCase(rsNew("nat_payment").Value & ""), " ", "_") & """,")
                 WriteJSON("""DateOfAcq"":""" & MdaDate(rsNew("circle").Value & "") & """,")
                 WriteJSON("""TotalInvestment"":" & Val(rsNew("bank_amt").Value & "") & ",")
@@ -270,7 +270,7 @@ Partial Public Class frmZALVERIX3
                 End If
 
                 WriteJSON("""ZipCode"":""" & rsNew("utn").Value & "" & Chr(34) & ",")
-                WriteJSON("""NatureOfAsset"":""" & rsNew("notes").Value & "" & Chr(34) & ",")
+                WriteJSON("""NatureOfAsset"":""" & Replace(rsNew("notes").Value & "", vbCrLf, "") & Chr(34) & ",")
                 WriteJSON("""Ownership"":""" & Replace(UCase(rsNew("nat_payment").Value & ""), " ", "_") & """,")
                 WriteJSON("""DateOfAcq"":""" & MdaDate(rsNew("circle").Value & "") & """,")
                 WriteJSON("""TotalInvestment"":" & Val(rsNew("bank_amt").Value & "") & ",")
@@ -317,7 +317,7 @@ Partial Public Class frmZALVERIX3
             Do While Not rsNew.EOF
                 WriteJSON("{")
                 WriteJSON("""NameOfInstitution"":""" & rsNew("name_bank").Value & "" & Chr(34) & ",")
-                WriteJSON("""AddressOfInstitution"":""" & rsNew("notes").Value & "" & Chr(34) & ",")
+                WriteJSON("""AddressOfInstitution"":""" & Replace(rsNew("notes").Value & "", vbCrLf, "") & Chr(34) & ",")
                 ' For signing authority the country name comes from nat_payment, because name_bank
                 ' holds the institution name.
                 WriteJSON("""CountryName"":""" & rsNew("nat_payment").Value & "" & Chr(34) & ",")
