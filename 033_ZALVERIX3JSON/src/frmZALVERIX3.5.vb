@@ -128,14 +128,21 @@ Partial Public Class frmZALVERIX3
                 WriteJSON("[")
                 rsEFlng.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EXEMSPE' and (txt1='10(10D)' or txt1='10(11)' or txt1='10(12)' or txt1='10(12C)' or txt1='10(13)' or txt1='10(16)' or txt1='10(17)' or txt1='10(18)' or txt1='10(19)' or txt1='10(26)')", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rsEFlng.RecordCount > 0 Then
-                    WriteJSON("{")
-                    WriteJSON(Chr(34) & "NatureDesc" & Chr(34) & ":" & Chr(34) & rsEFlng.Fields("txt1").Value & "" & Chr(34) & ",")
-                    ' The "###0" format rounds to a whole number without grouping separators, so
-                    ' 1234.6 becomes 1235. The residual and dividend amounts below are written
-                    ' unformatted.
-                    WriteJSON(Chr(34) & "OthAmount" & Chr(34) & ":" & Format(Val(rsEFlng.Fields("txt2").Value & ""), "###0") & "")
-                    WriteJSON("}")
-                    OthersTDS = OthersTDS + Val(rsEFlng.Fields("txt2").Value & "")
+                    rsEFlng.MoveFirst()
+                    Do While Not rsEFlng.EOF
+                        WriteJSON("{")
+                        WriteJSON(Chr(34) & "NatureDesc" & Chr(34) & ":" & Chr(34) & rsEFlng.Fields("txt1").Value & "" & Chr(34) & ",")
+                        ' The "###0" format rounds to a whole number without grouping separators, so
+                        ' 1234.6 becomes 1235. The residual and dividend amounts below are written
+                        ' unformatted.
+                        WriteJSON(Chr(34) & "OthAmount" & Chr(34) & ":" & Format(Val(rsEFlng.Fields("txt2").Value & ""), "###0") & "")
+                        WriteJSON("}")
+                        OthersTDS = OthersTDS + Val(rsEFlng.Fields("txt2").Value & "")
+                        rsEFlng.MoveNext()
+                        If Not rsEFlng.EOF Then
+                            WriteJSON(",")
+                        End If
+                    Loop
                     ' This condition matches the one that writes the residual "Others" entry
                     ' below. The comma is written only when that entry will follow.
                     If Val(rs.Fields("Fig_5504").Value & "") - OthersTDS > 0 Then
