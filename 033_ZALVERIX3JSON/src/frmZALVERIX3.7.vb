@@ -117,7 +117,7 @@ L0:
                 ' Written only when no slot holds 111A.
                 WriteJSON(cSeparator & "{")
                 WriteJSON("""SecCode"":""1A"",")
-                WriteJSON("""SplRatePercent"":20,")
+                WriteJSON("""SplRatePercent"":15,")
                 WriteJSON("""SplRateInc"":0,")
                 WriteJSON("""SplRateIncTax"":0")
                 WriteJSON("}")
@@ -186,6 +186,7 @@ L4:
                 WriteJSON("""SplRateIncTax"":0")
                 WriteJSON("}")
                 cSeparator = ","
+L4b:
                 splCode1 = 5
                 If Val(Mid(Glyear, 1, 4)) >= 2024 Then
                     ' For 2024 onward the first SIBBJ row supplies the 5BBJ-type row, or a zero
@@ -339,6 +340,7 @@ L13:
                     cSeparator = ","
                 End If
 
+L13b:
                 ' For 2021 onward the 5BBDA row is written only when DAPPTRate is non-zero; in
                 ' 2020 a zero row is written otherwise.
                 If Val(Mid(Glyear, 1, 4)) >= 2020 Then
@@ -502,6 +504,10 @@ L18:
                         GoTo L12
                     Case 13
                         GoTo L13
+                    Case 14
+                        GoTo L4b
+                    Case 15
+                        GoTo L13b
                 End Select
 L19:
             Else
@@ -608,12 +614,12 @@ L21:
             WriteJSON("""SplRatePercent"":10,")
             WriteJSON("""SplRateInc"":" & rltcg10p & ",")
             ' The PTI tax is 10% of rltcg10p plus the carried adjustment, unless total
-            ' special-rate tax is smaller, in which case it is TAxonSCG plus the adjustment.
-            ' Example: rltcg10p 50000, TAxonSCG 3000 gives 3000 + ltcgTaxAdj.
+            ' special-rate tax is smaller, in which case it is TAxonSCG.
+            ' Example: rltcg10p 50000, TAxonSCG 3000 gives 3000.
             If TAxonSCG >= rltcg10p * 10 / 100 Then
                 WriteJSON("""SplRateIncTax"":" & Format(rltcg10p * 10 / 100 + ltcgTaxAdj, "###0") & "" & "")
             Else
-                WriteJSON("""SplRateIncTax"":" & Format(TAxonSCG + ltcgTaxAdj, "###0") & "" & "")
+                WriteJSON("""SplRateIncTax"":" & Format(TAxonSCG, "###0") & "" & "")
             End If
             WriteJSON("}")
             cSeparator = ","
