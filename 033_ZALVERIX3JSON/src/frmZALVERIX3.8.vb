@@ -264,6 +264,7 @@ Chk115BB:
                 WriteJSON("""SplRateIncTax"":0")
                 WriteJSON("}")
                 sec12 = ","
+Chk5BBJ:
                 ReturnStep = 5
                 If Val(Mid(Glyear, 1, 4)) >= 2024 Then
                     rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SIBBJ'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -418,6 +419,7 @@ ChkDTAA:
                     WriteJSON("}")
                     sec12 = ","
                 End If
+ChkDiv:
                 ' From 2020 the dividend row is written after the DTAA rows. With no dividend,
                 ' a zero row is written only for 2020.
                 If Val(Mid(Glyear, 1, 4)) >= 2020 Then
@@ -479,7 +481,8 @@ WriteSec1:
                         WriteSPI("2A_BE", "10", SI_LTCG1 - TAXLTCG10, ABCL - Val(Format(TAXLTCG10 * 0.1, "###0")))
                     ' Any code that ChkSecCode does not map to a fixed pair is written from
                     ' the slot itself, and a negative stored tax is shown as 0. Only the
-                    ' income is added here, since the slot tax is already in TaxPayable.
+                    ' income is added here, since the slot tax is already in TaxPayable,
+                    ' and not for 2020 to 2024, whose base already holds the slot income.
                     Case Else
                         Dim SchSICG1Rate As Double = Val(rs1("rate_1").Value & "")
                         Dim SchSICG1amtin As Double = Val(rs1("amtin_1").Value & "")
@@ -490,7 +493,7 @@ WriteSec1:
                         WriteJSON("""SplRateInc"":" & SchSICG1amtin & ",")
                         WriteJSON("""SplRateIncTax"":" & IIf(SchSICG1amttax > 0, SchSICG1amttax, 0) & "")
                         WriteJSON("}")
-                        TotalTaxPayable = TotalTaxPayable + SchSICG1amtin
+                        If Val(Mid(Glyear, 1, 4)) < 2020 Or Val(Mid(Glyear, 1, 4)) >= 2025 Then TotalTaxPayable = TotalTaxPayable + SchSICG1amtin
                 End Select
                 sec12 = ","
                 GoTo ResumeChecks
@@ -528,7 +531,7 @@ WriteSec2:
                         WriteJSON("}")
                         sec12 = ","
 
-                        TotalTaxPayable = TotalTaxPayable + SchSICG2amtin
+                        If Val(Mid(Glyear, 1, 4)) < 2020 Or Val(Mid(Glyear, 1, 4)) >= 2025 Then TotalTaxPayable = TotalTaxPayable + SchSICG2amtin
                 End Select
                 sec12 = ","
                 GoTo ResumeChecks
@@ -561,7 +564,7 @@ WriteSec3:
                         WriteJSON("""SplRateInc"":" & SchSICG3amtin & ",")
                         WriteJSON("""SplRateIncTax"":" & IIf(SchSICG3amttax > 0, SchSICG3amttax, 0) & "")
                         WriteJSON("}")
-                        TotalTaxPayable = TotalTaxPayable + SchSICG3amtin
+                        If Val(Mid(Glyear, 1, 4)) < 2020 Or Val(Mid(Glyear, 1, 4)) >= 2025 Then TotalTaxPayable = TotalTaxPayable + SchSICG3amtin
                 End Select
                 sec12 = ","
                 GoTo ResumeChecks
@@ -594,7 +597,7 @@ WriteSec4:
                         WriteJSON("""SplRateInc"":" & SchSICG4amtin & ",")
                         WriteJSON("""SplRateIncTax"":" & IIf(SchSICG4amttax > 0, SchSICG4amttax, 0) & "")
                         WriteJSON("}")
-                        TotalTaxPayable = TotalTaxPayable + SchSICG4amtin
+                        If Val(Mid(Glyear, 1, 4)) < 2020 Or Val(Mid(Glyear, 1, 4)) >= 2025 Then TotalTaxPayable = TotalTaxPayable + SchSICG4amtin
                 End Select
                 sec12 = ","
 
@@ -633,6 +636,10 @@ ResumeChecks:
                         GoTo Chk5A1a
                     Case 13
                         GoTo ChkDTAA
+                    Case 14
+                        GoTo Chk5BBJ
+                    Case 15
+                        GoTo ChkDiv
                 End Select
 SplCodeDone:
             ElseIf Val(Mid(Glyear, 1, 4)) >= 2016 Then
@@ -640,6 +647,8 @@ SplCodeDone:
 
             End If
         Else
+            WriteJSON("""SplCodeRateTax"":")
+            WriteJSON("[")
             If Val(Mid(Glyear, 1, 4)) >= 2016 Then GoTo WriteNilCodes
         End If
 
