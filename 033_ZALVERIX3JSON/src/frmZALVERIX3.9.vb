@@ -196,9 +196,8 @@ Partial Public Class frmZALVERIX3
             WriteJSON("""TotalHPPTILossCF"":" & Val(rs.Fields("fig_3_tot").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs.Fields("fig_t_tot").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs.Fields("fig_c_tot").Value) & ",")
-            ' The race-horse summary figure is always 0, even when the yearly fig_9 values are
-            ' not.
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0"))
+            ' The race-horse total here is the sum of the yearly fig_9 values written above.
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & (Val(rs.Fields("fig_9_1").Value) + Val(rs.Fields("fig_9_2").Value) + Val(rs.Fields("fig_9_3").Value) + Val(rs.Fields("fig_9_4").Value)))
             WriteJSON("}")
             WriteJSON("},")
 
