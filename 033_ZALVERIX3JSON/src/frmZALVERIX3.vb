@@ -379,31 +379,31 @@ Partial Public Class frmZALVERIX3
                     ' Empty or Null address parts are left out. Each written part ends with a
                     ' comma because PinCode is always written last, without one.
                     If ((Rs1.Fields("Add1").Value & "") <> "") Then
-                        WriteJSON(Chr(34) & "ResidenceNo" & Chr(34) & ":" & Chr(34) & Rs1.Fields("Add1").Value & Chr(34) & ",")
+                        WriteJSON(Chr(34) & "ResidenceNo" & Chr(34) & ":" & Chr(34) & JsonText(Rs1.Fields("Add1").Value & "") & Chr(34) & ",")
                     End If
                     If ((Rs1.Fields("Add2").Value & "") <> "") Then
-                        WriteJSON(Chr(34) & "ResidenceName" & Chr(34) & ":" & Chr(34) & Rs1.Fields("Add2").Value & Chr(34) & ",")
+                        WriteJSON(Chr(34) & "ResidenceName" & Chr(34) & ":" & Chr(34) & JsonText(Rs1.Fields("Add2").Value & "") & Chr(34) & ",")
                     End If
                     If ((Rs1.Fields("Add3").Value & "") <> "") Then
-                        WriteJSON(Chr(34) & "RoadOrStreet" & Chr(34) & ":" & Chr(34) & Rs1.Fields("Add3").Value & Chr(34) & ",")
+                        WriteJSON(Chr(34) & "RoadOrStreet" & Chr(34) & ":" & Chr(34) & JsonText(Rs1.Fields("Add3").Value & "") & Chr(34) & ",")
                     End If
                     If ((Rs1.Fields("Add4").Value & "") <> "") Then
-                        WriteJSON(Chr(34) & "LocalityOrArea" & Chr(34) & ":" & Chr(34) & Rs1.Fields("Add4").Value & Chr(34) & ",")
+                        WriteJSON(Chr(34) & "LocalityOrArea" & Chr(34) & ":" & Chr(34) & JsonText(Rs1.Fields("Add4").Value & "") & Chr(34) & ",")
                     End If
                     If ((Rs1.Fields("Add5").Value & "") <> "") Then
-                        WriteJSON(Chr(34) & "CityOrTownOrDistrict" & Chr(34) & ":" & Chr(34) & Rs1.Fields("Add5").Value & Chr(34) & ",")
+                        WriteJSON(Chr(34) & "CityOrTownOrDistrict" & Chr(34) & ":" & Chr(34) & JsonText(Rs1.Fields("Add5").Value & "") & Chr(34) & ",")
                     End If
                     If ((Rs1.Fields("Add6").Value & "") <> "") Then
-                        WriteJSON(Chr(34) & "StateCode" & Chr(34) & ":" & Chr(34) & Rs1.Fields("Add6").Value & Chr(34) & ",")
+                        WriteJSON(Chr(34) & "StateCode" & Chr(34) & ":" & Chr(34) & JsonText(Rs1.Fields("Add6").Value & "") & Chr(34) & ",")
                     End If
                     If ((Rs1.Fields("Add7").Value & "") <> "") Then
-                        WriteJSON(Chr(34) & "CountryCode" & Chr(34) & ":" & Chr(34) & Rs1.Fields("Add7").Value & Chr(34) & ",")
+                        WriteJSON(Chr(34) & "CountryCode" & Chr(34) & ":" & Chr(34) & JsonText(Rs1.Fields("Add7").Value & "") & Chr(34) & ",")
                     End If
                     ' A blank or non-numeric Add8 is written as PinCode 0.
                     WriteJSON(Chr(34) & "PinCode" & Chr(34) & ":" & Val(Rs1.Fields("Add8").Value & "") & "")
                     WriteJSON("},")
                     ' Description is always written; a Null descr2 becomes an empty string.
-                    WriteJSON(Chr(34) & "Description" & Chr(34) & ":" & Chr(34) & Rs1.Fields("descr2").Value & Chr(34) & ",")
+                    WriteJSON(Chr(34) & "Description" & Chr(34) & ":" & Chr(34) & JsonText(Rs1.Fields("descr2").Value & "") & Chr(34) & ",")
                     WriteJSON(Chr(34) & "Amount" & Chr(34) & ":" & Val(sno) & "")
                     WriteJSON("}")
                     lastcomma1 = ","
