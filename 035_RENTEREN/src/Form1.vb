@@ -31,7 +31,6 @@ Public Class Form1
         WB1.Height = Me.Height - 50
         WB1.Width = Me.Width - 50
         FirstRun = True
-        Dim II As New SHDocVw.InternetExplorer
         Dim LoginUrl As String = "https://incometaxindiaefiling.gov.in/e-Filing/UserLogin/LoginHome.html?nextPage=efile"
         WB1.Navigate(LoginUrl)
 
