@@ -126,8 +126,8 @@ Partial Public Class ZalverixJsonForm
         ' This ret_1 recordset stays open until after the auditor particulars, which read
         ' A_NAME, A_MEMNO, A_FIRM, nat_oth, A_PAN and Q_44AB_A_DATE from it.
         Rs.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
-        WriteJSON("""LiableSec44ABflg"":""" & IIf(Val(Rs.Fields("Q_44AB_A").Value & "") = 1, "Y", "N") & """,")
-        If (Val(Mid(GlYear, 1, 4)) >= 2024 And Val(Rs.Fields("Q_44AB_A").Value & "") = 1) Then
+        WriteJSON("""LiableSec44ABflg"":""" & IIf(Rs.RecordCount > 0 AndAlso Val(Rs.Fields("Q_44AB_A").Value & "") = 1, "Y", "N") & """,")
+        If (Val(Mid(GlYear, 1, 4)) >= 2024 AndAlso Rs.RecordCount > 0 AndAlso Val(Rs.Fields("Q_44AB_A").Value & "") = 1) Then
             Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'R_TA'", con, 3, 3)
             If Rs1.RecordCount > 0 Then
                 ' Num1 to Num3 hold boolean values and are compared with their "True" text,
@@ -172,11 +172,11 @@ Partial Public Class ZalverixJsonForm
         AgrOFAllAmtsRcvd = "N"
         AgrOFAllPayMade = "N"
 
-        If Val(Rs.Fields("Q_44AB_A").Value & "") = 1 Then
+        If Rs.RecordCount > 0 AndAlso Val(Rs.Fields("Q_44AB_A").Value & "") = 1 Then
             IncDclrdUs = "N"
         End If
 
-        If Rs.Fields("Q_44AB_A").Value & "" = 1 And
+        If Rs.RecordCount > 0 AndAlso Val(Rs.Fields("Q_44AB_A").Value & "") = 1 AndAlso
                     Rs.Fields("A_NAME").Value & "" <> "" Then
             IncDclrdUs = "Y"
         End If
@@ -184,7 +184,7 @@ Partial Public Class ZalverixJsonForm
         IncDclrdUs = "N"
         ' Auditor particulars are written only when audit under 44AB applies and an auditor
         ' name is present, the same rule that set AuditAccountantFlg.
-        If Val(Rs.Fields("Q_44AB_A").Value & "") = 1 And
+        If Rs.RecordCount > 0 AndAlso Val(Rs.Fields("Q_44AB_A").Value & "") = 1 AndAlso
                    Rs.Fields("A_NAME").Value & "" <> "" Then
             Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_Furn'", con, 3, 3)
             If Rs1.RecordCount > 0 Then
@@ -205,10 +205,10 @@ Partial Public Class ZalverixJsonForm
                 End If
                 Rs1.Close()
             End If
-            WriteJSON("""AuditorName"":""" & Rs.Fields("A_NAME").Value & "" & Chr(34) & ",")
+            WriteJSON("""AuditorName"":""" & JsonText(Rs.Fields("A_NAME").Value & "") & Chr(34) & ",")
             WriteJSON("""AuditorMemNo"":""" & Rs.Fields("A_MEMNO").Value & "" & Chr(34) & ",")
             WriteJSON("""AudFrmName"":""" & Rs.Fields("A_FIRM").Value & "" & Chr(34) & ",")
-            If Rs.Fields("nat_oth").Value <> "" Then
+            If Rs.Fields("nat_oth").Value & "" <> "" Then
                 ' A seven-character registration number gets one leading zero, so "1234567" is
                 ' written as "01234567".
                 WriteJSON("""AudFrmRegNo"":""" & IIf(Len(Rs.Fields("nat_oth").Value & "") = 7, "0", "") & Rs.Fields("nat_oth").Value & Chr(34) & ",")
@@ -260,7 +260,7 @@ Partial Public Class ZalverixJsonForm
                 WriteJSON("{")
                 WriteJSON("""Code"":""" & Rs2.Fields("FIG_1").Value & "" & Chr(34) & "")
                 If Not Rs2.Fields("DESCR").Value & "" = "" Then
-                    WriteJSON(",""TradeName1"":""" & Rs2.Fields("Descr").Value & "" & Chr(34) & "")
+                    WriteJSON(",""TradeName1"":""" & JsonText(Rs2.Fields("Descr").Value & "") & Chr(34) & "")
                 End If
                 Rs2.MoveNext()
                 If Rs2.EOF = True Then
