@@ -38,15 +38,15 @@ Partial Public Class ZalverixJsonForm
                 WriteJSON("{")
                 ' Appending "" turns a Null field into an empty string, and Val of an empty string
                 ' gives 0. A missing value therefore prints as "" or 0 rather than failing.
-                WriteJSON("""CountryName"":""" & (rs.Fields("name_bank").Value & "") & Chr(34) & ",")
+                WriteJSON("""CountryName"":""" & Replace(Replace(rs.Fields("name_bank").Value & "", "\", "\\"), Chr(34), "\" & Chr(34)) & Chr(34) & ",")
                 ' The key name depends on the first four characters of GlYear. Below 2022 it is
                 ' CountryCode, and from 2022 on it is CountryCodeExcludingIndia.
                 If Val(Mid(GlYear, 1, 4)) < 2022 Then
-                    WriteJSON("""CountryCode"":""" & (rs.Fields("add_bank1").Value & "") & Chr(34) & ",")
+                    WriteJSON("""CountryCode"":""" & Replace(Replace(rs.Fields("add_bank1").Value & "", "\", "\\"), Chr(34), "\" & Chr(34)) & Chr(34) & ",")
                 Else
-                    WriteJSON("""CountryCodeExcludingIndia"":""" & (rs.Fields("add_bank1").Value & "") & Chr(34) & ",")
+                    WriteJSON("""CountryCodeExcludingIndia"":""" & Replace(Replace(rs.Fields("add_bank1").Value & "", "\", "\\"), Chr(34), "\" & Chr(34)) & Chr(34) & ",")
                 End If
-                WriteJSON("""TaxIdentificationNo"":""" & (rs.Fields("add_bank2").Value & "") & Chr(34) & ",")
+                WriteJSON("""TaxIdentificationNo"":""" & Replace(Replace(rs.Fields("add_bank2").Value & "", "\", "\\"), Chr(34), "\" & Chr(34)) & Chr(34) & ",")
                 WriteJSON("""IncFromSal"":")
                 WriteJSON("{")
                 ' A head with income of zero or less is written as four zero fields with no DTAA
