@@ -280,13 +280,13 @@ Partial Public Class ZalverixJsonForm
 
 
                 WriteJSON("" & """Others" & """" & ":" & "0" & ",")
-                If Val(Mid(GlYear, 1, 14)) < 2022 Then
+                If Val(Mid(GlYear, 1, 14)) < 2021 Then
                     WriteJSON("" & """IncNotChrgblToTax" & """" & ":" & "0" & ",")
                 End If
-                WriteJSON("" & """PassThrIncNotChrgblTax" & """" & ":" & "0" & ",")
+                WriteJSON("" & """PassThrIncNotChrgblTax" & """" & ":" & Exetaxrate & ",")
                 ' TotDTAAInc can be non-zero here when DTAA rows exist without a ret_misc row.
                 WriteJSON("" & """IncChrgblAsPerDTAA" & """" & ":" & TotDTAAInc & ",")
-                WriteJSON("" & """TotalExemptInc" & """" & ":" & TotDTAAInc & "")
+                WriteJSON("" & """TotalExemptInc" & """" & ":" & TotDTAAInc + Exetaxrate & "")
 
             End If
 
