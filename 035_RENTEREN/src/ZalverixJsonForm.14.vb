@@ -140,9 +140,9 @@ Partial Public Class ZalverixJsonForm
         WriteJSON("""ScheduleSI"":")
         WriteJSON("{")
         rs.Open(SchSICmd("select * from ret_misc where code = ?"), , 3, 3)
+        WriteJSON("""SplCodeRateTax"":")
+        WriteJSON("[")
         If rs.RecordCount > 0 Then
-            WriteJSON("""SplCodeRateTax"":")
-            WriteJSON("[")
             rs.MoveFirst()
             ' The schedule is filled when the ret_misc taxes plus DivIncmTx and OIncuLTCG differ
             ' from zero, or, from 2019, the ret_misc incomes plus IncuLTCG and InvLTCGTot are
@@ -262,9 +262,9 @@ L4:
                 WriteJSON("""SplRateIncTax"":0")
                 WriteJSON("}")
                 PrevSplRateText = ","
+L39:
                 SinR = 5
-                ' Written only when no column holds 115BB at 30%, since a match at L4 ends the
-                ' scan before this point.
+                ' A match at L4 writes its own 115BB row and resumes here.
                 If Val(Mid(GlYear, 1, 4)) >= 2024 Then
                     ' When an SIBBJ row exists it replaces the 5BBJ placeholder. Its code, rate
                     ' and income go into the JSON as stored, and its tax is cut with Int, which
@@ -276,7 +276,7 @@ L4:
                         WriteJSON("""SplRatePercent"":" & rs1.Fields("txt3").Value & "" & ",")
                         WriteJSON("""SplRateInc"":" & rs1.Fields("txt4").Value & "" & ",")
                         ' No trailing comma, because this is the last member of the object.
-                        WriteJSON("""SplRateIncTax"":" & Int(rs1.Fields("txt5").Value & "") & "")
+                        WriteJSON("""SplRateIncTax"":" & Int(Val(rs1.Fields("txt5").Value & "")) & "")
 
                         ' Unlike the ret_misc rows, this row adds to both totals, using the same
                         ' truncated tax that was written.
@@ -412,6 +412,7 @@ L13:
                     WriteJSON("}")
                     PrevSplRateText = ","
                 End If
+L38:
                 ' From 2020 the dividend row comes last. With no dividend income a zero row is
                 ' written for 2020 only, and from 2021 the row is left out.
                 If Val(Mid(GlYear, 1, 4)) >= 2020 Then
@@ -471,8 +472,9 @@ L14:
                         ' negative.
                         WriteJSON("""SplRateIncTax"":" & IIf(AmtTax1 > 0, AmtTax1, 0) & "")
                         WriteJSON("}")
-                        ' Only the income is added here, because the tax is already in SIITax.
-                        SIIncome = SIIncome + AmtIn1
+                        ' Only the income is added here, outside 2020 to 2024 where it is already
+                        ' in SIIncome, because the tax is already in SIITax.
+                        If Val(Mid(GlYear, 1, 4)) < 2020 Or Val(Mid(GlYear, 1, 4)) >= 2025 Then SIIncome = SIIncome + AmtIn1
                 End Select
                 PrevSplRateText = ","
                 GoTo L34
@@ -505,7 +507,7 @@ L19:
                         WriteJSON("""SplRateIncTax"":" & IIf(AmtTax2 > 0, AmtTax2, 0) & "")
                         WriteJSON("}")
                         PrevSplRateText = ","
-                        SIIncome = SIIncome + AmtIn2
+                        If Val(Mid(GlYear, 1, 4)) < 2020 Or Val(Mid(GlYear, 1, 4)) >= 2025 Then SIIncome = SIIncome + AmtIn2
                 End Select
                 PrevSplRateText = ","
                 GoTo L34
@@ -531,7 +533,7 @@ L24:
                         WriteJSON("""SplRateInc"":" & AmtIn3 & ",")
                         WriteJSON("""SplRateIncTax"":" & IIf(AmtTax3 > 0, AmtTax3, 0) & "")
                         WriteJSON("}")
-                        SIIncome = SIIncome + AmtIn3
+                        If Val(Mid(GlYear, 1, 4)) < 2020 Or Val(Mid(GlYear, 1, 4)) >= 2025 Then SIIncome = SIIncome + AmtIn3
                 End Select
                 PrevSplRateText = ","
                 GoTo L34
@@ -557,16 +559,15 @@ L29:
                         WriteJSON("""SplRateInc"":" & AmtIn4 & ",")
                         WriteJSON("""SplRateIncTax"":" & IIf(AmtTax4 > 0, AmtTax4, 0) & "")
                         WriteJSON("}")
-                        SIIncome = SIIncome + AmtIn4
+                        If Val(Mid(GlYear, 1, 4)) < 2020 Or Val(Mid(GlYear, 1, 4)) >= 2025 Then SIIncome = SIIncome + AmtIn4
                 End Select
                 PrevSplRateText = ","
 L34:
                 ' Resumes the section scan after a match. Each label sets SinR to the key of the
                 ' label after it, so a hit at L1 (SinR 3) returns to L2, and 4.5 returns to L4.
-                ' SinR is a Double, and 4.5 is stored exactly, so that case matches. No case
-                ' exists for 14 or 15. A hit at L4 therefore drops through to L35 and skips every
-                ' later row in the scan, and a hit at L13 skips the DTAAOS placeholder and the
-                ' 2020+ 5BBDA row.
+                ' SinR is a Double, and 4.5 is stored exactly, so that case matches. A hit at L4
+                ' (SinR 14) resumes at L39, and a hit at L13 (SinR 15) skips the DTAAOS placeholder
+                ' and resumes at the 2020+ 5BBDA row.
                 Select Case SinR
                     Case 1
                         GoTo L0
@@ -596,6 +597,10 @@ L34:
                         GoTo L12
                     Case 13
                         GoTo L13
+                    Case 14
+                        GoTo L39
+                    Case 15
+                        GoTo L38
                 End Select
 L35:
             ElseIf Val(Mid(GlYear, 1, 4)) >= 2016 Then
