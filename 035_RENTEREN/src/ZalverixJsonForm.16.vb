@@ -144,8 +144,8 @@ Partial Public Class ZalverixJsonForm
                 _jsonWriter.WriteLine("""CapgainonAssets"":" & (Val(rsStc1.Fields("txt2").Value & "")) - Val(rsStc1.Fields("txt1").Value & "") + Val(rsStc1.Fields("txt3").Value & "") & "")
                 ' The before-date equity gain goes to the 15% STCG bucket; the after-date one goes
                 ' to the 20% bucket.
-                stcgacqcost = stcgacqcost + (Val(rsStc1.Fields("txt2").Value & "")) - (Val(rsStc1.Fields("txt1").Value & "")) - (Val(rsStc1.Fields("txt3").Value & ""))
-                stcglossset = stcglossset + (Val(rsStc1.Fields("txt2").Value & "")) - (Val(rsStc1.Fields("txt1").Value & "")) - (Val(rsStc1.Fields("txt3").Value & ""))
+                stcgacqcost = stcgacqcost + (Val(rsStc1.Fields("txt2").Value & "")) - (Val(rsStc1.Fields("txt1").Value & "")) + (Val(rsStc1.Fields("txt3").Value & ""))
+                stcglossset = stcglossset + (Val(rsStc1.Fields("txt2").Value & "")) - (Val(rsStc1.Fields("txt1").Value & "")) + (Val(rsStc1.Fields("txt3").Value & ""))
 
                 WriteJSON("},")
 
@@ -541,7 +541,7 @@ Partial Public Class ZalverixJsonForm
             If rsStc1.RecordCount > 0 Then
                 rsStc1.MoveFirst()
                 Do While Not rsStc1.EOF
-                    If rsStc1.Fields("TXT15").Value = "BE" Then
+                    If rsStc1.Fields("TXT15").Value & "" = "BE" Then
                         txtbe = txtbe + Val(rsStc1.Fields("txt14").Value & "")
                         d54fbe = d54fbe + Val(rsStc1.Fields("txt16").Value & "")
                     Else
@@ -711,16 +711,16 @@ Partial Public Class ZalverixJsonForm
                 ' loscom is empty for the first element and "," after it, so the separator is
                 ' written before each later element.
                 WriteJSON(loscom & "{")
-                ' txt1, txt2, num2 and num3 are written as stored, not through Val. So txt1 and
-                ' txt2 must hold text without double quotes, and num2 and num3 must hold numbers.
+                ' txt1 and txt2 are written as stored, not through Val, so they must hold text
+                ' without double quotes. num2 and num3 are read through Val.
                 _jsonWriter.WriteLine("""PrvYrInWhichAsstTrnsfrd"":""" & rsStc1.Fields("txt1").Value & "" & """,")
                 _jsonWriter.WriteLine("""SectionClmd"":""" & rsStc1.Fields("txt2").Value & "" & """,")
                 ' YrInWhichAssetAcq is written only when txt3 has text, using its first four
                 ' characters. DateofWithdrawalBE is added from 2025.
                 If Mid((rsStc1.Fields("txt3").Value & ""), 1, 4) <> "" Then _jsonWriter.WriteLine("""YrInWhichAssetAcq"":""" & Mid((rsStc1.Fields("txt3").Value & ""), 1, 4) & """,")
-                _jsonWriter.WriteLine("""AmtUtilized"":" & rsStc1.Fields("num2").Value & "" & ",")
+                _jsonWriter.WriteLine("""AmtUtilized"":" & Val(rsStc1.Fields("num2").Value & "") & ",")
                 If Val(Mid(GlYear, 1, 4)) >= 2025 Then _jsonWriter.WriteLine("""DateofWithdrawalBE"":""" & rsStc1.Fields("txt4").Value & "" & """,")
-                _jsonWriter.WriteLine("""AmtUnutilized"":" & rsStc1.Fields("num3").Value & "" & "")
+                _jsonWriter.WriteLine("""AmtUnutilized"":" & Val(rsStc1.Fields("num3").Value & "") & "")
                 WriteJSON("}")
                 rsStc1.MoveNext()
                 loscom = ","
@@ -1056,7 +1056,7 @@ Partial Public Class ZalverixJsonForm
             _jsonWriter.WriteLine("""StclSetoff30Per"":0,")
             _jsonWriter.WriteLine("""StclSetoffAppRate"":" & (Val(rsStc.Fields("num3").Value & "")) & ",")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
-            _jsonWriter.WriteLine("""CurrYrCapGain"":" & (IIf(stcgacqcost > 0, stcgacqcost, 0) - Val(rsStc.Fields("num3").Value) - Val(rsStc.Fields("num7").Value & "")))
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & (IIf(stcgacqcost > 0, stcgacqcost, 0) - Val(rsStc.Fields("num3").Value & "") - Val(rsStc.Fields("num7").Value & "")))
             STCLoss20 = STCLoss20 + Val(rsStc.Fields("num7").Value & "")
             STCLossApt = STCLossApt + Val(rsStc.Fields("num3").Value & "")
 
@@ -1080,7 +1080,7 @@ Partial Public Class ZalverixJsonForm
             _jsonWriter.WriteLine("""StclSetoff30Per"":0,")
             _jsonWriter.WriteLine("""StclSetoffAppRate"":" & (Val(rsStc.Fields("num3").Value & "")) & ",")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
-            _jsonWriter.WriteLine("""CurrYrCapGain"":" & (IIf(stcgacqcostp2 > 0, stcgacqcostp2, 0) - Val(rsStc.Fields("num1").Value) - Val(rsStc.Fields("num3").Value)))
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & (IIf(stcgacqcostp2 > 0, stcgacqcostp2, 0) - Val(rsStc.Fields("num1").Value & "") - Val(rsStc.Fields("num3").Value & "")))
             STCLoss15 = STCLoss15 + Val(rsStc.Fields("num1").Value & "")
             STCLossApt = STCLossApt + Val(rsStc.Fields("num3").Value & "")
 
@@ -1166,7 +1166,7 @@ Partial Public Class ZalverixJsonForm
             _jsonWriter.WriteLine("""StclSetoffAppRate"":" & (Val(rsStc.Fields("num3").Value & "")) & ",")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
             _jsonWriter.WriteLine("""LtclSetOff12_5Per"":" & (Val(rsStc.Fields("num8").Value & "") + Val(rsStc.Fields("num9").Value & "")) & ",")
-            _jsonWriter.WriteLine("""LtclSetOff20Per"":" & rsStc.Fields("num5").Value & ",")
+            _jsonWriter.WriteLine("""LtclSetOff20Per"":" & (Val(rsStc.Fields("num5").Value & "")) & ",")
             _jsonWriter.WriteLine("""LtclSetOffDTAARate"":0,")
             _jsonWriter.WriteLine("""CurrYrCapGain"":" & (IIf(stcgstkOT10p02 > 0, stcgstkOT10p02, 0) - Val(rsStc.Fields("num1").Value & "") - Val(rsStc.Fields("num2").Value & "") - Val(rsStc.Fields("num3").Value & "") - Val(rsStc.Fields("num5").Value & "") - Val(rsStc.Fields("num7").Value & "") - Val(rsStc.Fields("num8").Value & "") - Val(rsStc.Fields("num9").Value & "")))
 
@@ -1237,7 +1237,7 @@ Partial Public Class ZalverixJsonForm
             _jsonWriter.WriteLine("""StclSetoff30Per"":" & (Val(rsStc.Fields("num2").Value & "")) & ",")
             _jsonWriter.WriteLine("""StclSetoffAppRate"":" & (Val(rsStc.Fields("num3").Value & "")) & ",")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
-            _jsonWriter.WriteLine("""LtclSetOff10Per"":" & rsStc.Fields("num4").Value & ",")
+            _jsonWriter.WriteLine("""LtclSetOff10Per"":" & (Val(rsStc.Fields("num4").Value & "")) & ",")
             _jsonWriter.WriteLine("""LtclSetOff12_5Per"":" & (Val(rsStc.Fields("num8").Value & "") + Val(rsStc.Fields("num9").Value & "")) & ",")
             _jsonWriter.WriteLine("""LtclSetOffDTAARate"":0,")
             _jsonWriter.WriteLine("""CurrYrCapGain"":" & (IIf(stcgstkot22 > 0, stcgstkot22, 0) - Val(rsStc.Fields("num1").Value & "") - Val(rsStc.Fields("num2").Value & "") - Val(rsStc.Fields("num3").Value & "") - Val(rsStc.Fields("num4").Value & "") - Val(rsStc.Fields("num7").Value & "") - Val(rsStc.Fields("num8").Value & "") - Val(rsStc.Fields("num9").Value & "")))
