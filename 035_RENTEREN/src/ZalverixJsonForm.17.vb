@@ -52,12 +52,12 @@ Partial Public Class ZalverixJsonForm
                     While Not Rs1.EOF
                         WriteJSON("{")
                         _jsonWriter.WriteLine("""NameOfBuyer"":""" & Rs1.Fields("txt1").Value & """" & ",")
-                        If Rs1.Fields("txt2").Value <> "" Then
+                        If Rs1.Fields("txt2").Value & "" <> "" Then
                             _jsonWriter.WriteLine("""PANofBuyer"":""" & Rs1.Fields("txt2").Value & """" & ",")
                         End If
                         _jsonWriter.WriteLine("""PercentageShare"":" & Val(Rs1.Fields("txt3").Value & "") & ",")
                         _jsonWriter.WriteLine("""Amount"":" & Val(Rs1.Fields("num1").Value & "") & ",")
-                        _jsonWriter.WriteLine("""AddressOfProperty"":""" & Rs1.Fields("txtmem").Value & """" & ",")
+                        _jsonWriter.WriteLine("""AddressOfProperty"":""" & JsonText(Rs1.Fields("txtmem").Value) & """" & ",")
                         If Val(Rs1.Fields("new3").Value & "") > 0 Then
                             _jsonWriter.WriteLine("""StateCode"":""" & Rs1.Fields("new3").Value & """" & ",")
                         End If
@@ -95,10 +95,10 @@ Partial Public Class ZalverixJsonForm
                         WriteJSON("[")
                         While Not Rs1.EOF
                             WriteJSON("{")
-                            _jsonWriter.WriteLine("""slno"":" & Rs1.Fields("txt1").Value & ",")
-                            _jsonWriter.WriteLine("""ImproveCost"":" & Rs1.Fields("txt2").Value & ",")
+                            _jsonWriter.WriteLine("""slno"":" & Val(Rs1.Fields("txt1").Value & "") & ",")
+                            _jsonWriter.WriteLine("""ImproveCost"":" & Val(Rs1.Fields("txt2").Value & "") & ",")
                             _jsonWriter.WriteLine("""ImproveDate"":""" & Rs1.Fields("txt3").Value & "" & """" & ",")
-                            _jsonWriter.WriteLine("""CostOfImpIndex"":" & Rs1.Fields("txt4").Value & "")
+                            _jsonWriter.WriteLine("""CostOfImpIndex"":" & Val(Rs1.Fields("txt4").Value & ""))
                             TotalImpCost = TotalImpCost + Val(Rs1.Fields("txt2").Value & "")
                             TotalIndexCost = TotalIndexCost + Val(Rs1.Fields("txt4").Value & "")
 
@@ -180,7 +180,7 @@ Partial Public Class ZalverixJsonForm
                 End If
                 ' Only "AF" goes to the AF total. Any other value, including an empty one, counts
                 ' toward BE.
-                If Rs.Fields("TXT6").Value = "AF" Then
+                If Rs.Fields("TXT6").Value & "" = "AF" Then
                     TempAmtAF = TempAmtAF + Val(Rs.Fields("num10").Value & "")
                 Else
                     TempAmtBE = TempAmtBE + Val(Rs.Fields("num10").Value & "")
@@ -215,6 +215,10 @@ Partial Public Class ZalverixJsonForm
 
         Rs.Close()
         Return TempSTCG
+    End Function
+
+    Private Function JsonText(ByVal Value As Object) As String
+        Return (Value & "").Replace("\", "\\").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace(vbTab, "\t")
     End Function
 
 #End Region
