@@ -87,9 +87,9 @@ Partial Public Class ZalverixJsonForm
         WriteJSON("""ScheduleSI"":")
         WriteJSON("{")
         rstSchSI.Open("select * from ret_misc where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        WriteJSON("""SplCodeRateTax"":")
+        WriteJSON("[")
         If rstSchSI.RecordCount > 0 Then
-            WriteJSON("""SplCodeRateTax"":")
-            WriteJSON("[")
             rstSchSI.MoveFirst()
             ' The filled list is written when any tax is nonzero, when from 2019 the incomes
             ' sum above zero, or when an SIBBJ row exists. Otherwise, from 2016 on, the
@@ -337,13 +337,14 @@ Partial Public Class ZalverixJsonForm
                     WriteJSON("}")
                     CommaStr = ","
                     ' A DTAA or DTAAOS match leaves SecStep at 15, so once that column is
-                    ' written the list ends and the 5BBDA entry below, for 2020 onward, is not
-                    ' reached.
+                    ' written control resumes at label 13 with the 5BBDA entry below, for 2020
+                    ' onward.
                     If ((rstSchSI.Fields("sec_1").Value & "") = "DTAA" Or (rstSchSI.Fields("sec_1").Value & "") = "DTAAOS") Then GoTo 15
                     If ((rstSchSI.Fields("sec_2").Value & "") = "DTAA" Or (rstSchSI.Fields("sec_2").Value & "") = "DTAAOS") Then GoTo 16
                     If ((rstSchSI.Fields("sec_3").Value & "") = "DTAA" Or (rstSchSI.Fields("sec_3").Value & "") = "DTAAOS") Then GoTo 17
                     If ((rstSchSI.Fields("sec_4").Value & "") = "DTAA" Or (rstSchSI.Fields("sec_4").Value & "") = "DTAAOS") Then GoTo 18
                 End If
+13:
                 If Val(Mid(GlYear, 1, 4)) >= 2020 Then
                     If (divid_17 <> 0) Then
                         WriteJSON(CommaStr & "{")
@@ -404,7 +405,16 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""SecCode"":""" & ObjGenFun.ChkSecCode(rstSchSI.Fields("sec_1").Value, Val(rstSchSI.Fields("rate_1").Value & "")) & """,")
             WriteJSON("""SplRatePercent"":" & Val(rstSchSI.Fields("rate_1").Value & "") & ",")
             WriteJSON("""SplRateInc"":" & amtin_1 & ",")
-            WriteJSON("""SplRateIncTax"":" & amttax_1 & "")
+            If chksecVar = "2A" And rates_1 = 10 Then
+                If amttax_1 > 0 Then
+                    WriteJSON("""SplRateIncTax"":" & amttax_1 & "")
+                Else
+                    TaxExemptAmt = amttax_1
+                    WriteJSON("""SplRateIncTax"":0")
+                End If
+            Else
+                WriteJSON("""SplRateIncTax"":" & amttax_1 & "")
+            End If
             WriteJSON("}")
             CommaStr = ","
             GoTo 19
@@ -516,7 +526,7 @@ Partial Public Class ZalverixJsonForm
             ' SecStep names the block to resume after a column has been written by labels 15
             ' to 18. Each block sets it before its lookup, so each case sends control to the
             ' block after the one that jumped (4.5 resumes at label 5, 14 at label 6). Step
-            ' 15, set in the DTAA block, has no case and ends the list at label 155.
+            ' 15, set in the DTAA block, resumes at label 13 for the 5BBDA entry.
             Select Case SecStep
                 Case 1
                     GoTo 1
@@ -548,6 +558,8 @@ Partial Public Class ZalverixJsonForm
                     GoTo 12
                 Case 14
                     GoTo 6
+                Case 15
+                    GoTo 13
             End Select
             GoTo 155
         End If
