@@ -35,13 +35,13 @@ Partial Public Class ZalverixJsonForm
                         WriteJSON("{")
                         ' Only PinCode lacks a trailing comma, so the optional members written in
                         ' between can be left out without breaking the JSON.
-                        _jsonWriter.WriteLine("""NameOfBuyer"":""" & D.Fields("txt1").Value & """" & ",")
-                        If D.Fields("txt2").Value <> "" Then
-                            _jsonWriter.WriteLine("""PANofBuyer"":""" & D.Fields("txt2").Value & """" & ",")
+                        _jsonWriter.WriteLine("""NameOfBuyer"":""" & JsonText(D.Fields("txt1").Value & "") & """" & ",")
+                        If D.Fields("txt2").Value & "" <> "" Then
+                            _jsonWriter.WriteLine("""PANofBuyer"":""" & JsonText(D.Fields("txt2").Value & "") & """" & ",")
                         End If
                         _jsonWriter.WriteLine("""PercentageShare"":" & Val(D.Fields("txt3").Value & "") & ",")
                         _jsonWriter.WriteLine("""Amount"":" & Val(D.Fields("num1").Value & "") & ",")
-                        _jsonWriter.WriteLine("""AddressOfProperty"":""" & D.Fields("txtmem").Value & """" & ",")
+                        _jsonWriter.WriteLine("""AddressOfProperty"":""" & JsonText(D.Fields("txtmem").Value & "") & """" & ",")
                         If Val(D.Fields("new3").Value & "") > 0 Then
                             _jsonWriter.WriteLine("""StateCode"":""" & D.Fields("new3").Value & """" & ",")
                         End If
@@ -73,14 +73,14 @@ Partial Public Class ZalverixJsonForm
                         WriteJSON("[")
                         Do While Not D.EOF
                             WriteJSON("{")
-                            _jsonWriter.WriteLine("""slno"":" & D.Fields("txt1").Value & ",")
-                            _jsonWriter.WriteLine("""ImproveCost"":" & D.Fields("txt2").Value & ",")
+                            _jsonWriter.WriteLine("""slno"":" & Val(D.Fields("txt1").Value & "") & ",")
+                            _jsonWriter.WriteLine("""ImproveCost"":" & Val(D.Fields("txt2").Value & "") & ",")
                             If Val(Mid(GlYear, 1, 4)) >= 2022 Then
                                 _jsonWriter.WriteLine("""ImproveDate"":""" & D.Fields("txt3").Value & "" & """" & ",")
                             Else
                                 _jsonWriter.WriteLine("""ImproveDate"":""" & MdaDate(D.Fields("txt3").Value & "") & """,")
                             End If
-                            _jsonWriter.WriteLine("""CostOfImpIndex"":" & D.Fields("txt4").Value & "")
+                            _jsonWriter.WriteLine("""CostOfImpIndex"":" & Val(D.Fields("txt4").Value & ""))
                             D.MoveNext()
                             If D.EOF Then
                                 WriteJSON("}")
