@@ -780,8 +780,8 @@ STD1:
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffDTAARate" & Chr(34) & ":0,")
             ' The 15% gain after set-off is the positive bucket less the applicable-rate loss
             ' taken from BCap2014_1 num3. With no row, 0 is written.
-            _jsonWriter.WriteLine(Chr(34) & "CurrYrCapGain" & Chr(34) & ":" & IIf(SummCg1 > 0, SummCg1, 0) - Val(RS.Fields("num3").Value))  ' change 1.3
-            CFIG1 = IIf(SummCg1 > 0, SummCg1, 0) - Val(RS.Fields("num3").Value)  ' change 1.3
+            _jsonWriter.WriteLine(Chr(34) & "CurrYrCapGain" & Chr(34) & ":" & IIf(SummCg1 > 0, SummCg1, 0) - Val(RS.Fields("num3").Value & ""))  ' change 1.3
+            CFIG1 = IIf(SummCg1 > 0, SummCg1, 0) - Val(RS.Fields("num3").Value & "")  ' change 1.3
         Else
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffAppRate" & Chr(34) & ":0,")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffDTAARate" & Chr(34) & ":0,")
@@ -809,8 +809,8 @@ STD1:
             R7 = R7 + Val(RS.Fields("num1").Value & "")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoff30Per" & Chr(34) & ":0,")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffDTAARate" & Chr(34) & ":0,")
-            _jsonWriter.WriteLine(Chr(34) & "CurrYrCapGain" & Chr(34) & ":" & IIf(SummCg3 > 0, SummCg3, 0) - Val(RS.Fields("num1").Value))  ' change 1.3
-            CFIG3 = IIf(SummCg3 > 0, SummCg3, 0) - Val(RS.Fields("num1").Value)  ' change 1.3
+            _jsonWriter.WriteLine(Chr(34) & "CurrYrCapGain" & Chr(34) & ":" & IIf(SummCg3 > 0, SummCg3, 0) - Val(RS.Fields("num1").Value & ""))  ' change 1.3
+            CFIG3 = IIf(SummCg3 > 0, SummCg3, 0) - Val(RS.Fields("num1").Value & "")  ' change 1.3
         Else
             _jsonWriter.WriteLine(Chr(34) & "StclSetoff15Per" & Chr(34) & ":0,")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoff30Per" & Chr(34) & ":0,")
@@ -875,7 +875,7 @@ STD1:
             ' The 10% gain after set-off includes sumbal. Example: SummCg4 50000, sumbal 20000,
             ' set-offs 15000 and 5000 give CurrYrCapGain 50000.
             _jsonWriter.WriteLine(Chr(34) & "CurrYrCapGain" & Chr(34) & ":" & IIf(SummCg4 > 0, SummCg4, 0) + sumbal - (Val(RS.Fields("num1").Value & "") + R12) - (Val(RS.Fields("num2").Value & "") + R13) - (Val(RS.Fields("num3").Value & "") + R14) - Val(RS.Fields("num5").Value & ""))  ' change 1.3
-            CFIG4 = IIf(SummCg4 > 0, SummCg4, 0) - (Val(RS.Fields("num1").Value & "") + R12) - (Val(RS.Fields("num2").Value & "") + R13) - (Val(RS.Fields("num3").Value & "") + R15) - Val(RS.Fields("num5").Value & "")
+            CFIG4 = IIf(SummCg4 > 0, SummCg4, 0) - (Val(RS.Fields("num1").Value & "") + R12) - (Val(RS.Fields("num2").Value & "") + R13) - (Val(RS.Fields("num3").Value & "") + R14) - Val(RS.Fields("num5").Value & "")
         Else
             _jsonWriter.WriteLine(Chr(34) & "StclSetoff15Per" & Chr(34) & ":0,")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoff30Per" & Chr(34) & ":0,")
