@@ -808,7 +808,7 @@ Partial Public Class ZalverixJsonForm
                 _sourceStream = New FileStream(ClientPath, FileMode.Open)
                 ' The updated lines go to a side file named ClientPath & "_Dup" because the
                 ' original is still open for reading.
-                Dim FL As New FileStream(ClientPath & "_Dup", FileMode.Append)
+                Dim FL As New FileStream(ClientPath & "_Dup", FileMode.Create)
                 Dim sw As New StreamWriter(FL)
                 Dim sr As New StreamReader(_sourceStream)
 
