@@ -200,7 +200,7 @@ Partial Public Class ZalverixJsonForm
                 mySWriter.WriteLine(s)
                 ' The free-text nature is written only for OTH entries.
                 If Rsr.Fields("txt1").Value = "OTH" Then
-                    s = "<SalOthNatOfInc>" & Rsr.Fields("txt2").Value & "</SalOthNatOfInc>"
+                    s = "<SalOthNatOfInc>" & Replace(Replace(Replace(Rsr.Fields("txt2").Value & "", "&", "&amp;"), "<", "&lt;"), ">", "&gt;") & "</SalOthNatOfInc>"
                     mySWriter.WriteLine(s)
 
                 End If
@@ -352,7 +352,7 @@ Partial Public Class ZalverixJsonForm
                 ' Every non-empty entry must contain ^. Without it, ArrTmp(1) is out of range.
                 Dim ArrTmp() As String = Split(Arr(i), "^")
                 mySWriter.WriteLine("<OthersIncDtls>")
-                mySWriter.WriteLine("<OthNatOfInc>" & ArrTmp(0) & "</OthNatOfInc>")
+                mySWriter.WriteLine("<OthNatOfInc>" & Replace(Replace(Replace(ArrTmp(0), "&", "&amp;"), "<", "&lt;"), ">", "&gt;") & "</OthNatOfInc>")
                 mySWriter.WriteLine("<OthAmount>" & ArrTmp(1) & "</OthAmount>")
                 mySWriter.WriteLine("</OthersIncDtls>")
             End If
