@@ -11,6 +11,7 @@ Partial Public Class ZalverixJsonForm
         Dim FsZipWriter As New StreamWriter(fsZipFile)
         Dim strTemp As String = ""
         Dim rsTmp As New Recordset
+        Try
         rsTmp.CursorLocation = CursorLocationEnum.adUseClient
         ' Doubling quotes keeps Glcode inside its SQL literal. Only rows with a nonzero
         ' brought-forward (circle) or current (bank_amt) amount qualify.
@@ -73,8 +74,10 @@ Partial Public Class ZalverixJsonForm
             FsZipWriter.WriteLine(strTemp)
         End If
 
-        rsTmp.Close()
-        FsZipWriter.Close()
+        Finally
+            If rsTmp.State = ObjectStateEnum.adStateOpen Then rsTmp.Close()
+            FsZipWriter.Close()
+        End Try
     End Sub
 
     Private Sub edfunGeneral_80_2019(ByVal StartStr As String, ByVal EndStr As String)
@@ -84,6 +87,7 @@ Partial Public Class ZalverixJsonForm
         Dim fsZipFile As New FileStream(ClientPath + "_Dup", FileMode.Append)
         Dim FsZipWriter As New StreamWriter(fsZipFile)
         Dim FsZipReader As New StreamReader(_sourceStream)
+        Try
 
         Dim FoundDesc As String
         Dim DescStartStr As String
@@ -133,7 +137,7 @@ Partial Public Class ZalverixJsonForm
 
                     ' The test runs first on the last held line. If that line already closes the
                     ' address, nothing more is copied.
-                    Do Until InStr(strLine, "</AddressDetail>", CompareMethod.Text)
+                    Do Until strLine Is Nothing OrElse InStr(strLine, "</AddressDetail>", CompareMethod.Text)
                         strLine = FsZipReader.ReadLine
                         FsZipWriter.WriteLine(strLine)
                     Loop
@@ -149,7 +153,7 @@ Partial Public Class ZalverixJsonForm
                     ' writes at its top.
                     strLine = FsZipReader.ReadLine
 
-                    If InStr(strLine, EndStr, CompareMethod.Text) Then
+                    If strLine Is Nothing OrElse InStr(strLine, EndStr, CompareMethod.Text) Then
                         Exit Do
                     End If
                 Loop
@@ -166,7 +170,9 @@ Partial Public Class ZalverixJsonForm
             End If
 
         End While
-        FsZipReader.Close()
-        FsZipWriter.Close()
+        Finally
+            FsZipReader.Close()
+            FsZipWriter.Close()
+        End Try
     End Sub
 End Class
