@@ -92,7 +92,7 @@ Partial Public Class ZalverixJsonForm
                 WriteJSON("""PeakBalanceDuringYear"":" & Val(rs.Fields("bank_amt").Value & "") & ",")
                 WriteJSON("""ClosingBalance"":" & Val(rs.Fields("srno").Value & "") & ",")
                 ' This is the last member of the object, so it has no trailing comma.
-                WriteJSON("""IntrstAccured"":" & rs.Fields("nat_payment").Value & "" & "")
+                WriteJSON("""IntrstAccured"":" & Val(rs.Fields("nat_payment").Value & "") & "")
 
 
                 rs.MoveNext()
@@ -197,7 +197,7 @@ Partial Public Class ZalverixJsonForm
                 End If
 
                 WriteJSON("""ZipCode"":""" & rs.Fields("utn").Value & "" & """" & ",")
-                WriteJSON("""AddressOfProperty"":""" & rs.Fields("notes").Value & "" & """" & ",")
+                WriteJSON("""AddressOfProperty"":""" & Replace(Replace(Replace(rs.Fields("notes").Value & "", vbCrLf, " "), vbCr, " "), vbLf, " ") & """" & ",")
                 WriteJSON("""Ownership"":""" & Replace(UCase(rs.Fields("nat_payment").Value & ""), " ", "_") & """" & ",")
 
                 WriteJSON("""DateOfAcq"":""" & MdaDate(rs.Fields("circle").Value & "") & """" & ",")
@@ -311,7 +311,7 @@ Partial Public Class ZalverixJsonForm
                 End If
 
                 WriteJSON("""ZipCode"":""" & rs.Fields("utn").Value & "" & """" & ",")
-                WriteJSON("""NatureOfAsset"":""" & rs.Fields("notes").Value & "" & """" & ",")
+                WriteJSON("""NatureOfAsset"":""" & Replace(Replace(Replace(rs.Fields("notes").Value & "", vbCrLf, " "), vbCr, " "), vbLf, " ") & """" & ",")
                 WriteJSON("""Ownership"":""" & Replace(UCase(rs.Fields("nat_payment").Value & ""), " ", "_") & """" & ",")
 
                 WriteJSON("""DateOfAcq"":""" & MdaDate(rs.Fields("circle").Value & "") & """" & ",")
@@ -358,7 +358,7 @@ Partial Public Class ZalverixJsonForm
                 ' In FA5 the name_bank column holds the institution name, and the country name
                 ' comes from nat_payment.
                 WriteJSON("""NameOfInstitution"":""" & rs.Fields("name_bank").Value & "" & """" & ",")
-                WriteJSON("""AddressOfInstitution"":""" & rs.Fields("notes").Value & "" & """" & ",")
+                WriteJSON("""AddressOfInstitution"":""" & Replace(Replace(Replace(rs.Fields("notes").Value & "", vbCrLf, " "), vbCr, " "), vbLf, " ") & """" & ",")
                 WriteJSON("""CountryName"":""" & rs.Fields("nat_payment").Value & "" & """" & ",")
                 If Val(Mid(GlYear, 1, 4)) >= 2022 Then
                     WriteJSON("""CountryCodeExcludingIndia"":""" & rs.Fields("sno_chal").Value & "" & """" & ",")
@@ -483,7 +483,7 @@ Partial Public Class ZalverixJsonForm
                 ' value, including an empty one, gives "N".
                 WriteJSON("""IncDrvTaxFlag"":""" & IIf(UCase(rs.Fields("circle").Value & "") = "YES", "Y", "N") & """" & ",")
                 ' Format with "###0" rounds to a whole number. Non-numeric text gives "0".
-                WriteJSON("""IncDrvFromTrust"":" & Format(Val(rs.Fields("state").Value & "" & ""), "###0") & ",")
+                WriteJSON("""IncDrvFromTrust"":" & Format(Val(rs.Fields("amt_recd").Value & "" & ""), "###0") & ",")
                 WriteJSON("""IncOfferedAmt"":" & Format(Val(rs.Fields("fig_tot1").Value & "" & ""), "###0") & ",")
                 If rs.Fields("fig_tot2").Value & "" = "" Then
                     WriteJSON("""IncOfferedSch"":""OS"",")
