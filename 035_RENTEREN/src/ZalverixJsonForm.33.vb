@@ -12,6 +12,7 @@ Partial Public Class ZalverixJsonForm
         ' client writes the schedule twice.
         Dim mystream As New FileStream(ClientPath & "_Dup", FileMode.Append)
         Dim sw As New StreamWriter(mystream)
+        Try
 
         Dim RsXML As New Recordset
         ' A client-side cursor makes RecordCount below return the real row count. With a
@@ -310,10 +311,11 @@ Partial Public Class ZalverixJsonForm
         RsXML.Close()
         RsXML = Nothing
 
-        ' Closing the writer flushes its buffered text and closes the FileStream under it. An
-        ' exception earlier in the method skips this, which leaves the file open and partly
-        ' written.
+        Finally
+        ' Closing the writer flushes its buffered text and closes the FileStream under it. The
+        ' Finally block runs this even when an exception is raised earlier in the method.
         sw.Close()
+        End Try
 
     End Sub
 
