@@ -352,12 +352,12 @@ csr:
                             writestream1.WriteLine("<NameOfDistrict>" & RsE.Fields("txt1").Value & "" & "</NameOfDistrict>")
                             writestream1.WriteLine("<PinCode>" & RsE.Fields("txt2").Value & "" & "</PinCode>")
                             writestream1.WriteLine("<MeasurementOfLand>" & RsE.Fields("txt3").Value & "" & "</MeasurementOfLand>")
-                            If RsE.Fields("txt4").Value = "False" Then
+                            If (RsE.Fields("txt4").Value & "") = "False" Then
                                 writestream1.WriteLine("<AgriLandOwnedFlag>H</AgriLandOwnedFlag>")
                             Else
                                 writestream1.WriteLine("<AgriLandOwnedFlag>O</AgriLandOwnedFlag>")
                             End If
-                            If RsE.Fields("txt5").Value = "False" Then
+                            If (RsE.Fields("txt5").Value & "") = "False" Then
                                 writestream1.WriteLine("<AgriLandIrrigatedFlag>RF</AgriLandIrrigatedFlag>")
                             Else
                                 writestream1.WriteLine("<AgriLandIrrigatedFlag>IRG</AgriLandIrrigatedFlag>")
