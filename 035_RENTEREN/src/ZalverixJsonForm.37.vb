@@ -31,7 +31,7 @@ Partial Public Class ZalverixJsonForm
                 buf = rdr.ReadLine()
                 Dim TotalLine As String = buf
                 buf = rdr.ReadLine() : wtr.WriteLine(buf)
-                Do While (InStr(buf, "</CapGainSlumpSale>", CompareMethod.Text) = 0)
+                Do While (InStr(buf, "</CapGainSlumpSale>", CompareMethod.Text) = 0) AndAlso rdr.Peek() > -1
                     buf = rdr.ReadLine()
                     wtr.WriteLine(buf)
                 Loop
@@ -48,7 +48,7 @@ Partial Public Class ZalverixJsonForm
                 ' <AquisitCostIndexed>5</AquisitCostIndexed>. The loop ends at the closing
                 ' OtherAssetNoProviso112 line, which is consumed but not written, or after writing
                 ' a line that contains </DeductSec48>.
-                Do While InStr(buf, "</DeductSec48>", CompareMethod.Text) = 0
+                Do While InStr(buf, "</DeductSec48>", CompareMethod.Text) = 0 AndAlso rdr.Peek() > -1
                     buf = rdr.ReadLine()
                     If InStr(buf, "</OtherAssetNoProviso112>", CompareMethod.Text) <> 0 Then Exit Do
                     buf = Replace(buf, "AquisitCost", "AquisitCostIndexed")
