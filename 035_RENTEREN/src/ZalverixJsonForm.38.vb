@@ -168,6 +168,7 @@ Partial Public Class ZalverixJsonForm
                 Loop
 
             End If
+            rsDid.Close()
             xmlstr = "<TotAMTGross>" & AmtCreditFwd & "</TotAMTGross>"
             sw.WriteLine(xmlstr)
             xmlstr = "<TotSetOffEys>" & CreditYrs & "</TotSetOffEys>"
