@@ -31,7 +31,7 @@ Partial Public Class ZalverixJsonForm
             objStreamWriter.WriteLine("<ScheduleGST>")
             Do While Not rs.EOF
                 ' Rows with an empty registration number are skipped.
-                If rs.Fields("txt1").Value <> "" Then
+                If rs.Fields("txt1").Value & "" <> "" Then
                     objStreamWriter.WriteLine("<TurnoverGrsRcptForGSTIN>")
                     ' Appending "" turns a null field into an empty string.
                     objStreamWriter.WriteLine("<GSTINNo>" & rs.Fields("txt1").Value & "" & "</GSTINNo>")
