@@ -287,25 +287,25 @@ Partial Public Class ZalverixJsonForm
                             ' with a comma. This is valid JSON only because PinCode is always
                             ' written after these parts, without a comma.
                             If (rsAL.Fields("Add1").Value & "") <> "" Then
-                                WriteJSON("""ResidenceNo"":""" & rsAL.Fields("Add1").Value & """" & ",")
+                                WriteJSON("""ResidenceNo"":""" & JsonText(rsAL.Fields("Add1").Value & "") & """" & ",")
                             End If
                             If (rsAL.Fields("Add2").Value & "") <> "" Then
-                                WriteJSON("""ResidenceName"":""" & rsAL.Fields("Add2").Value & """" & ",")
+                                WriteJSON("""ResidenceName"":""" & JsonText(rsAL.Fields("Add2").Value & "") & """" & ",")
                             End If
                             If (rsAL.Fields("Add3").Value & "") <> "" Then
-                                WriteJSON("""RoadOrStreet"":""" & rsAL.Fields("Add3").Value & """" & ",")
+                                WriteJSON("""RoadOrStreet"":""" & JsonText(rsAL.Fields("Add3").Value & "") & """" & ",")
                             End If
                             If (rsAL.Fields("Add4").Value & "") <> "" Then
-                                WriteJSON("""LocalityOrArea"":""" & rsAL.Fields("Add4").Value & """" & ",")
+                                WriteJSON("""LocalityOrArea"":""" & JsonText(rsAL.Fields("Add4").Value & "") & """" & ",")
                             End If
                             If (rsAL.Fields("Add5").Value & "") <> "" Then
-                                WriteJSON("""CityOrTownOrDistrict"":""" & rsAL.Fields("Add5").Value & """" & ",")
+                                WriteJSON("""CityOrTownOrDistrict"":""" & JsonText(rsAL.Fields("Add5").Value & "") & """" & ",")
                             End If
                             If (rsAL.Fields("Add6").Value & "") <> "" Then
-                                WriteJSON("""StateCode"":""" & rsAL.Fields("Add6").Value & """" & ",")
+                                WriteJSON("""StateCode"":""" & JsonText(rsAL.Fields("Add6").Value & "") & """" & ",")
                             End If
                             If (rsAL.Fields("Add7").Value & "") <> "" Then
-                                WriteJSON("""CountryCode"":""" & rsAL.Fields("Add7").Value & """" & ",")
+                                WriteJSON("""CountryCode"":""" & JsonText(rsAL.Fields("Add7").Value & "") & """" & ",")
                             End If
                             ' PinCode is always present and written as a number. A Null or
                             ' empty Add8 gives 0.
@@ -314,7 +314,7 @@ Partial Public Class ZalverixJsonForm
                             ' The comma is needed because Description follows AddressAL.
                             WriteJSON("},")
                             ' The description comes from descr2 of the same row.
-                            WriteJSON("""Description"":""" & rsAL.Fields("descr2").Value & """" & ",")
+                            WriteJSON("""Description"":""" & JsonText(rsAL.Fields("descr2").Value & "") & """" & ",")
                             ' The amount comes from the reading loop, not from a field of this
                             ' row.
                             WriteJSON("""Amount"":" & Val(mval_tot1))
@@ -1610,8 +1610,8 @@ Partial Public Class ZalverixJsonForm
             ' Reset because mvarval may still be "," from the property list. From here it
             ' tracks the firm array only, so the first firm entry gets no leading comma.
             mvarval = ""
-            ' The firm array is opened only when the firm amounts add up to nonzero.
-            If (mval_16 + mval_17 + mval_18 + mval_19 + mval_20 + mval_21 + mval_22 + mval_23 + mval_24 + mval_25 + mval_26 + mval_27 + mval_28 + mval_29 + mval_30) <> 0 Then
+            ' The firm array is opened only when any firm amount is nonzero.
+            If (mval_16 <> 0 Or mval_17 <> 0 Or mval_18 <> 0 Or mval_19 <> 0 Or mval_20 <> 0 Or mval_21 <> 0 Or mval_22 <> 0 Or mval_23 <> 0 Or mval_24 <> 0 Or mval_25 <> 0 Or mval_26 <> 0 Or mval_27 <> 0 Or mval_28 <> 0 Or mval_29 <> 0 Or mval_30 <> 0) Then
 
                 WriteJSON("""InterestHeldInaAsset"":")
                 WriteJSON("[")
