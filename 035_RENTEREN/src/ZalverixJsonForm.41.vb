@@ -177,7 +177,7 @@ Partial Public Class ZalverixJsonForm
                                 Fss.WriteLine(Space(11) & "<MethodOfAcct>MERC</MethodOfAcct>")
                             End If
                             TmpRs.MoveNext()
-                            If Not IsDBNull(TmpRs.Fields("Figure").Value) Then
+                            If Not TmpRs.EOF AndAlso Not IsDBNull(TmpRs.Fields("Figure").Value) Then
                                 If TmpRs.Fields("Figure").Value = "Yes" Then
                                     Fss.WriteLine(Space(11) & "<ChangeInAcctMethFlg>Y</ChangeInAcctMethFlg>")
                                 Else
