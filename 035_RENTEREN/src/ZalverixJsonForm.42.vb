@@ -157,7 +157,7 @@ Partial Public Class ZalverixJsonForm
 
                 writer.WriteLine("<!-- NOTES ON RETURN")
                 ' The note is closed with "-->" so it stays an XML comment.
-                writer.WriteLine("Notes: " & Trim(rs.Fields("Notes").Value & "") & "-->")
+                writer.WriteLine("Notes: " & Replace(Replace(Trim(rs.Fields("Notes").Value & ""), "--", "- -"), "--", "- -") & " -->")
                 reader.Close()
                 writer.Close()
                 Dim existingFile As New IO.FileInfo(ClientPath & "_Dup")
