@@ -47,6 +47,7 @@ Partial Public Class ZalverixJsonForm
         ' call adds a full schedule, so running this twice on the same file writes it twice.
         Dim FS As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
         Dim Fin As StreamWriter = New StreamWriter(FS)
+        Try
         Dim Pre As String = ""
         Dim L_2015_DEEM As Double = 0
         Dim S_2015_DEEM As Double = 0
@@ -100,7 +101,7 @@ Partial Public Class ZalverixJsonForm
                 While Not rtit.EOF
                     Fin.WriteLine("<TrnsfImmblPrprtyDtls>")
                     Fin.WriteLine("<NameOfBuyer>" & rtit("txt1").Value & "</NameOfBuyer>")
-                    If rtit("txt2").Value <> "" Then
+                    If rtit("txt2").Value & "" <> "" Then
                         Fin.WriteLine("<PANofBuyer>" & rtit("txt2").Value & "</PANofBuyer>")
                     End If
                     Fin.WriteLine("<PercentageShare>" & rtit("txt3").Value & "</PercentageShare>")
@@ -258,9 +259,10 @@ Partial Public Class ZalverixJsonForm
                 Fin.WriteLine("</AmtDeemedCGSec54Dtls>")
             Else
                 ' A nonzero fig_3255 shows a message, and End stops the whole application at once.
-                ' Fin is never closed, so the file keeps only what was already flushed. The later
+                ' Fin is closed first, so the lines written so far are kept. The later
                 ' message in the 2015-onward branch behaves the same way.
                 MsgBox("Please contact JALRIVIA for Deemed gain u/s 54")
+                Fin.Close()
                 End
             End If
         Else
@@ -271,8 +273,9 @@ Partial Public Class ZalverixJsonForm
             If rtit.RecordCount > 0 Then
                 rtit.Close()
                 rtit.Open("select * from efile where txt2<>'54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
-                rtit.MoveFirst()
                 Fin.WriteLine("<UnutilizedStcgFlag>Y</UnutilizedStcgFlag>")
+                If rtit.RecordCount > 0 Then
+                rtit.MoveFirst()
                 Fin.WriteLine("<UnutilizedCg>")
                 While Not rtit.EOF
                     Fin.WriteLine("<UnutilizedCgPrvYrDtls>")
@@ -287,6 +290,7 @@ Partial Public Class ZalverixJsonForm
                 End While
 
                 Fin.WriteLine("</UnutilizedCg>")
+                End If
 
                 rtit.Close()
 
@@ -337,6 +341,7 @@ Partial Public Class ZalverixJsonForm
                 End If
             Else
                 MsgBox("Please contact JALRIVIA for Deemed gain u/s 54")
+                Fin.Close()
                 End
             End If
         End If
@@ -385,7 +390,7 @@ Partial Public Class ZalverixJsonForm
 
                     Fin.WriteLine("<TrnsfImmblPrprtyDtls>")
                     Fin.WriteLine("<NameOfBuyer>" & rtit("txt1").Value & "</NameOfBuyer>")
-                    If rtit("txt2").Value <> "" Then
+                    If rtit("txt2").Value & "" <> "" Then
                         Fin.WriteLine("<PANofBuyer>" & rtit("txt2").Value & "</PANofBuyer>")
                     End If
                     Fin.WriteLine("<PercentageShare>" & rtit("txt3").Value & "</PercentageShare>")
@@ -1146,6 +1151,8 @@ Partial Public Class ZalverixJsonForm
         Rs.Close()
         ' Closing the writer flushes buffered lines and closes the underlying FileStream; until
         ' then, lines may still be held in the buffer.
+        Finally
         Fin.Close()
+        End Try
     End Sub
 End Class
