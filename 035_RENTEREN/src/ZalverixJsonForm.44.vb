@@ -900,6 +900,7 @@ Partial Public Class ZalverixJsonForm
         sw.WriteLine("</LongTermUnder20Per>")
         sw.WriteLine("</AccruOrRecOfCG>")
         sw.WriteLine("</ScheduleCGFor23>")
+        rs_efile.Close()
 
         ' Closing the writer also closes the FileStream and flushes the appended schedule to disk.
         sw.Close()
