@@ -18,6 +18,7 @@ Partial Public Class ZalverixJsonForm
                 rs3.MoveNext()
             Loop
         End If
+        rs3.Close()
         rs3 = Nothing
     End Sub
     Private Sub FillCYLA_2014()
@@ -26,6 +27,7 @@ Partial Public Class ZalverixJsonForm
         Dim StreamScreen As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
         Dim SW As StreamWriter = New StreamWriter(StreamScreen)
         Dim rsTTemp As New ADODB.Recordset
+        Try
         rsTTemp.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Expects a row for this client. Only the first row is read.
         rsTTemp.Open("select * from ret_curloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -47,9 +49,11 @@ Partial Public Class ZalverixJsonForm
         SW.WriteLine("<OthSrcLossNoRaceHorseSetoff>" & Val(rsTTemp.Fields("Fig_sp35_4").Value) & "</OthSrcLossNoRaceHorseSetoff>")
         SW.WriteLine("<IncOfCurYrAfterSetOff>" & Val(rsTTemp.Fields("Fig_sp35_5").Value) & "</IncOfCurYrAfterSetOff>")
         SW.WriteLine("</IncCYLA>")
-        rsTTemp.Close()
+        Finally
+        If rsTTemp.State = ADODB.ObjectStateEnum.adStateOpen Then rsTTemp.Close()
         SW.Close()
         StreamScreen.Close()
+        End Try
     End Sub
     Private Sub FillBFLA_2014(ByVal SW As StreamWriter)
         Dim rsTTemp As New ADODB.Recordset
