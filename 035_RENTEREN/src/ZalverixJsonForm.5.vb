@@ -19,7 +19,7 @@ Partial Public Class ZalverixJsonForm
       con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
       ' Without a ret_PGBP row nothing at all is written, so the ZALVERIX3ScheduleBP key is absent from
       ' the output rather than present with zeros.
-      If rs.RecordCount = 0 Then Exit Sub
+      If rs.RecordCount = 0 Then rsm.Close() : rs.Close() : Exit Sub
       Dim Rs1 As New Recordset
       Rs1.CursorLocation = CursorLocationEnum.adUseClient
 
@@ -61,6 +61,8 @@ Partial Public Class ZalverixJsonForm
           WriteJSON(q & "HouseProperty" & q & ":" & "0" & ",")
           WriteJSON(q & "CapitalGains" & q & ":" & "0" & ",")
           WriteJSON(q & "OtherSources" & q & ":" & "0" & ",")
+          WriteJSON(q & "Dividend" & q & ":" & "0" & ",")
+          WriteJSON(q & "OtherThanDividend" & q & ":" & "0" & ",")
           WriteJSON(q & "Us115BBF" & q & ":" & "0" & ",")
           WriteJSON(q & "Us115BBG" & q & ":" & "0")
       End If
@@ -151,7 +153,7 @@ Partial Public Class ZalverixJsonForm
               Rs1.MoveFirst()
               While Rs1.EOF = False
                   WriteJSON("{")
-                  WriteJSON(q & "OperatingRevenueName" & q & ":" & q & Rs1.Fields("txt1").Value & "" & q & ",")
+                  WriteJSON(q & "OperatingRevenueName" & q & ":" & q & JsonText(Rs1.Fields("txt1").Value & "") & q & ",")
                   WriteJSON(q & "OperatingRevenueAmt" & q & ":" & Val(Rs1.Fields("num1").Value & ""))
                   ' Moving to the next row before testing EOF lets the last element close without
                   ' a comma.
@@ -172,7 +174,7 @@ Partial Public Class ZalverixJsonForm
               Rs1.MoveFirst()
               While Rs1.EOF = False
                   WriteJSON("{")
-                  WriteJSON(q & "OperatingRevenueName" & q & ":" & q & Rs1.Fields("txt1").Value & "" & q & ",")
+                  WriteJSON(q & "OperatingRevenueName" & q & ":" & q & JsonText(Rs1.Fields("txt1").Value & "") & q & ",")
                   WriteJSON(q & "OperatingRevenueAmt" & q & ":" & Val(Rs1.Fields("num1").Value & ""))
                   Rs1.MoveNext()
                   If Rs1.EOF = True Then
@@ -419,7 +421,7 @@ Partial Public Class ZalverixJsonForm
                   WriteJSON(q & "DedUs35ADSubSec5Dtls" & q & ":")
                   WriteJSON("[")
                   WriteJSON("{")
-                  WriteJSON(q & "DedUs35ADSubSec5" & q & ":" & q & Rs1.Fields("Txt1").Value & "" & q & "")
+                  WriteJSON(q & "DedUs35ADSubSec5" & q & ":" & q & JsonText(Rs1.Fields("Txt1").Value & "") & q & "")
                   WriteJSON("}")
                   WriteJSON("],")
               End If
