@@ -14,7 +14,10 @@ Partial Public Class ZalverixJsonForm
         Dim safeCode As String = Replace(Trim(Glcode), "'", "''")
         rs.Open("select * from ret_fassets where code = '" & safeCode & "' and ret_fassets.desc<>'Machinery & Plant'", con, 3, 3)
         ' With no non-Machinery rows, nothing is written, not even the ScheduleDOA key.
-        If rs.RecordCount = 0 Then Exit Sub
+        If rs.RecordCount = 0 Then
+            rs.Close()
+            Exit Sub
+        End If
         rs.Close()
         Dim varrate As Double = 5
 
