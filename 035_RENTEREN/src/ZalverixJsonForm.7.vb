@@ -23,7 +23,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("[")
             Do While Not RsJSON.EOF
                 WriteJSON("{")
-                WriteJSON("""NameOfBusiness"":""" & RsJSON.Fields("descr").Value & """" & ",")
+                WriteJSON("""NameOfBusiness"":""" & Replace(Replace(RsJSON.Fields("descr").Value & "", "\", "\\"), """", "\""") & """" & ",")
                 WriteJSON("""CodeAD"":""" & RsJSON.Fields("fig_1").Value & """")
                 RsJSON.MoveNext()
                 ' The separator is chosen after MoveNext, so the last object gets no trailing
@@ -76,7 +76,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("[")
             Do While Not RsJSON.EOF
                 WriteJSON("{")
-                WriteJSON("""NameOfBusiness"":""" & RsJSON.Fields("descr").Value & """" & ",")
+                WriteJSON("""NameOfBusiness"":""" & Replace(Replace(RsJSON.Fields("descr").Value & "", "\", "\\"), """", "\""") & """" & ",")
                 WriteJSON("""CodeADA"":""" & RsJSON.Fields("fig_1").Value & """")
                 RsJSON.MoveNext()
                 If (RsJSON.EOF) Then WriteJSON("}") Else WriteJSON("},")
@@ -120,7 +120,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("[")
             Do While Not RsJSON.EOF
                 WriteJSON("{")
-                WriteJSON("""NameOfBusiness"":""" & RsJSON.Fields("descr").Value & """" & ",")
+                WriteJSON("""NameOfBusiness"":""" & Replace(Replace(RsJSON.Fields("descr").Value & "", "\", "\\"), """", "\""") & """" & ",")
                 WriteJSON("""CodeAE"":""" & RsJSON.Fields("fig_1").Value & """")
                 RsJSON.MoveNext()
                 If (RsJSON.EOF) Then WriteJSON("}") Else WriteJSON("},")
@@ -166,10 +166,10 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""TurnverFrmSpecActivity"":0,")
             WriteJSON("""NetIncomeFrmSpecActivity"":0,")
         Else
-            WriteJSON("""TurnverFrmSpecActivity"":" & RsJSON.Fields("txt1").Value & "" & ",")
-            WriteJSON("""GrossProfit"":" & RsJSON.Fields("txt2").Value & "" & ",")
-            WriteJSON("""Expenditure"":" & RsJSON.Fields("txt3").Value & "" & ",")
-            WriteJSON("""NetIncomeFrmSpecActivity"":" & RsJSON.Fields("txt4").Value & "" & ",")
+            WriteJSON("""TurnverFrmSpecActivity"":" & Val(RsJSON.Fields("txt1").Value & "") & ",")
+            WriteJSON("""GrossProfit"":" & Val(RsJSON.Fields("txt2").Value & "") & ",")
+            WriteJSON("""Expenditure"":" & Val(RsJSON.Fields("txt3").Value & "") & ",")
+            WriteJSON("""NetIncomeFrmSpecActivity"":" & Val(RsJSON.Fields("txt4").Value & "") & ",")
         End If
         RsJSON.Close()
         RsJSON = Nothing
