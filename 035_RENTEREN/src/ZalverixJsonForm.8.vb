@@ -75,7 +75,7 @@ Partial Public Class ZalverixJsonForm
                             WriteJSON("{")
                             ' "__" marks a row with no description, and it is sent as "Others".
                             If Not (rsSub.Fields("descr3").Value & "") = "__" Then
-                                WriteJSON("""OperatingRevenueName""" & ":" & """" & rsSub.Fields("descr3").Value & """" & ",")
+                                WriteJSON("""OperatingRevenueName""" & ":" & """" & Replace(Replace(rsSub.Fields("descr3").Value & "", "\", "\\"), """", "\""") & """" & ",")
                             Else
                                 WriteJSON("""OperatingRevenueName""" & ":" & """" & "Others" & """" & ",")
                             End If
@@ -222,8 +222,8 @@ Partial Public Class ZalverixJsonForm
                         WriteJSON(("""" & rsPL.Fields("J_Field").Value & """" & ":" & rsPL.Fields("J_Brac").Value & "") & IIf((rsPL.Fields("J_val_Text").Value & "") = "T", """", "") & PLText & "" & IIf((rsPL.Fields("J_val_Text").Value & "") = "T", """", ""))
                         rsSub.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'PLNew3_23'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         If rsSub.RecordCount > 0 Then
-                            WriteJSON("," & """TurnoverIntradayTrd""" & ":" & rsSub.Fields("txt1").Value & ",")
-                            WriteJSON("""IncomeIntradayTrd""" & ":" & rsSub.Fields("txt2").Value & rsPL.Fields("J_comma").Value & "")
+                            WriteJSON("," & """TurnoverIntradayTrd""" & ":" & Val(rsSub.Fields("txt1").Value & "") & ",")
+                            WriteJSON("""IncomeIntradayTrd""" & ":" & Val(rsSub.Fields("txt2").Value & "") & rsPL.Fields("J_comma").Value & "")
                         Else
                             WriteJSON((rsPL.Fields("J_comma").Value & ""))
                         End If
@@ -309,6 +309,7 @@ NextRecord:
             ' by some row's J_comma text.
             WriteJSON("},")
         End If
+        rsPL.Close()
         rsPL = Nothing
     End Sub
 
