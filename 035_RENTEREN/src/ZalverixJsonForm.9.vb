@@ -30,7 +30,7 @@ Partial Public Class ZalverixJsonForm
                     ' 12, and a blank gives 0.
                     pcnsltfgures = IIf((OIFigures.Fields("J_val_Text").Value.ToString = "V"), Val(OIFigures.Fields("figure").Value.ToString), OIFigures.Fields("figure").Value.ToString)
                     If OIFigures.Fields("J_val_Text").Value.ToString = "V" Or OIFigures.Fields("J_val_Text").Value.ToString = "T" Then
-                        WriteJSON("""" & OIFigures.Fields("J_Field").Value.ToString & """:" & OIFigures.Fields("J_Brac").Value.ToString & IIf((OIFigures.Fields("J_val_Text").Value.ToString = "T"), Chr(34), "") & pcnsltfgures & "" & IIf((OIFigures.Fields("J_val_Text").Value.ToString = "T"), Chr(34), "") & OIFigures.Fields("J_comma").Value.ToString & "")
+                        WriteJSON("""" & OIFigures.Fields("J_Field").Value.ToString & """:" & OIFigures.Fields("J_Brac").Value.ToString & IIf((OIFigures.Fields("J_val_Text").Value.ToString = "T"), Chr(34), "") & Replace(Replace(pcnsltfgures, "\", "\\"), """", "\""") & "" & IIf((OIFigures.Fields("J_val_Text").Value.ToString = "T"), Chr(34), "") & OIFigures.Fields("J_comma").Value.ToString & "")
                     Else
                         ' Rows with any other J_val_Text write only the key and the J_Brac text,
                         ' with no figure.
@@ -57,6 +57,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""ScheduleTPSAFlg"":""N""")
             WriteJSON("},")
         End If
+        OIFigures.Close()
         OIFigures = Nothing
     End Sub
 
@@ -91,6 +92,7 @@ Partial Public Class ZalverixJsonForm
             Loop
             WriteJSON("},")
         End If
+        BSFigures.Close()
         BSFigures = Nothing
     End Sub
 
