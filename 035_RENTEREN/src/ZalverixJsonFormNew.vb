@@ -55,8 +55,8 @@ Partial Public Class ZalverixJsonForm
             rs3.MoveFirst()
             WriteJSON("""Schedule5A2014"":")
             WriteJSON("{")
-            WriteJSON("""NameOfSpouse"":" & """" & rs3.Fields("txt1").Value & "" & """" & ",")
-            WriteJSON("""PANOfSpouse"":" & """" & rs3.Fields("txt2").Value & "" & """" & ",")
+            WriteJSON("""NameOfSpouse"":" & """" & JsonText(rs3.Fields("txt1").Value & "") & """" & ",")
+            WriteJSON("""PANOfSpouse"":" & """" & JsonText(rs3.Fields("txt2").Value & "") & """" & ",")
 
             ' Only the first character is kept, so "Yes" becomes "Y", and an empty field gives "".
             WriteJSON("""BooksSpouse44ABFlg"":" & """" & Mid(rs3.Fields("txt3").Value & "", 1, 1) & """" & ",")
