@@ -273,6 +273,12 @@ ImportFailed:
                     Else
                         If dt.Columns(iCol).DataType.Name = "String" Then
                             Rst_Name = "Text"
+                        ElseIf dt.Columns(iCol).DataType.Name = "DateTime" Then
+                            Rst_Name = "DateTime"
+                        ElseIf dt.Columns(iCol).DataType.Name = "Decimal" Or dt.Columns(iCol).DataType.Name = "Double" Then
+                            Rst_Name = "Number"
+                        Else
+                            Rst_Name = "Text"
                         End If
                     End If
 
@@ -401,6 +407,12 @@ ImportFailed:
                     Rst_Name = "Number"
                 Else
                     If dt.Columns(iCol).DataType.Name = "String" Then
+                        Rst_Name = "Text"
+                    ElseIf dt.Columns(iCol).DataType.Name = "DateTime" Then
+                        Rst_Name = "DateTime"
+                    ElseIf dt.Columns(iCol).DataType.Name = "Decimal" Or dt.Columns(iCol).DataType.Name = "Double" Then
+                        Rst_Name = "Number"
+                    Else
                         Rst_Name = "Text"
                     End If
                 End If
