@@ -294,7 +294,7 @@ ImportFailed:
                 CretStr = Replace(CretStr, "-", "_")
                 CretStr = Replace(CretStr, "Date", "Date1")
                 cmd.Connection = CnnTemp
-                PrintName = IIf(InStr(dt.TableName, "-") > 0, Replace(dt.TableName, "-", "_"), Replace(dt.TableName, "Date", "Date1"))
+                PrintName = IIf(InStr(dt.TableName, "-") > 0, Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1"), Replace(dt.TableName, "Date", "Date1"))
                 cmd.CommandText = "Drop table   " & QuoteName(PrintName)
                 On Error Resume Next
                 cmd.ExecuteNonQuery()
@@ -330,7 +330,7 @@ ImportFailed:
 
 
                     Rst_Name = ""
-                    Rst_Name = IIf(InStr(dt.TableName, "-") > 0, Replace(dt.TableName, "-", "_"), Replace(dt.TableName, "Date", "Date1"))
+                    Rst_Name = IIf(InStr(dt.TableName, "-") > 0, Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1"), Replace(dt.TableName, "Date", "Date1"))
 
                     cmd.CommandText = "Insert Into " & QuoteName(Rst_Name) & " values (" & sqlString & ")"
                     cmd.ExecuteNonQuery()
@@ -430,7 +430,7 @@ ImportFailed:
             CretStr = Replace(CretStr, "-", "_")
             CretStr = Replace(CretStr, "Date", "Date1")
             cmd.Connection = CnnTemp
-            PrintName = IIf(InStr(dt.TableName, "-") > 0, Replace(dt.TableName, "-", "_"), Replace(dt.TableName, "Date", "Date1"))
+            PrintName = IIf(InStr(dt.TableName, "-") > 0, Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1"), Replace(dt.TableName, "Date", "Date1"))
             cmd.CommandText = "Drop table   " & QuoteName(PrintName)
             cmd.ExecuteNonQuery()
             cmd.CommandText = CretStr
@@ -466,7 +466,7 @@ ImportFailed:
                 sqlString = sqlString & sno
 
                 Rst_Name = ""
-                Rst_Name = IIf(InStr(dt.TableName, "-") > 0, Replace(dt.TableName, "-", "_"), Replace(dt.TableName, "Date", "Date1"))
+                Rst_Name = IIf(InStr(dt.TableName, "-") > 0, Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1"), Replace(dt.TableName, "Date", "Date1"))
 
                 cmd.CommandText = "Insert Into " & QuoteName(Rst_Name) & " values (" & sqlString & ")"
                 cmd.ExecuteNonQuery()
