@@ -76,7 +76,7 @@ Partial Public Class clsMain
                 dts1.Rows.Add(drs1)
 
             End If
-            If Val(rs.Fields("fig_3_7").Value) <> 0 Or Val(rs.Fields("fig_t_7").Value) <> 0 Or Val(rs.Fields("fig_c_7").Value) <> 0 Or Val(rs.Fields("fig_9_7").Value) <> 0 Then
+            If Val(rs.Fields("fig_3_7").Value) <> 0 Or Val(rs.Fields("fig_t_7").Value) <> 0 Or Val(rs.Fields("fig_c_7").Value) <> 0 Or Val(rs.Fields("fig_9_7").Value) <> 0 Or (Val(Mid(Glyear, 1, 4)) < 2018 AndAlso Val(rs.Fields("fig_b_7").Value) <> 0) Then
                 Dim dts14 As New DataTable
                 dts14 = das.Tables("Yr2000-01")
                 Dim drs14 As DataRow
@@ -106,7 +106,7 @@ Partial Public Class clsMain
 
 
             End If
-            If Val(rs.Fields("fig_3_6").Value) <> 0 Or Val(rs.Fields("fig_t_6").Value) <> 0 Or Val(rs.Fields("fig_c_6").Value) <> 0 Or Val(rs.Fields("fig_9_6").Value) <> 0 Then
+            If Val(rs.Fields("fig_3_6").Value) <> 0 Or Val(rs.Fields("fig_t_6").Value) <> 0 Or Val(rs.Fields("fig_c_6").Value) <> 0 Or Val(rs.Fields("fig_9_6").Value) <> 0 Or (Val(Mid(Glyear, 1, 4)) < 2018 AndAlso Val(rs.Fields("fig_b_6").Value) <> 0) Then
                 Dim dts13 As New DataTable
                 dts13 = das.Tables("Yr2001-02")
                 Dim drs13 As DataRow
@@ -134,7 +134,7 @@ Partial Public Class clsMain
                 drs1("Yr2001-02_Id") = Val("36")
                 dts1.Rows.Add(drs1)
             End If
-            If Val(rs.Fields("fig_3_5").Value) <> 0 Or Val(rs.Fields("fig_t_5").Value) <> 0 Or Val(rs.Fields("fig_c_5").Value) <> 0 Or Val(rs.Fields("fig_9_5").Value) <> 0 Then
+            If Val(rs.Fields("fig_3_5").Value) <> 0 Or Val(rs.Fields("fig_t_5").Value) <> 0 Or Val(rs.Fields("fig_c_5").Value) <> 0 Or Val(rs.Fields("fig_9_5").Value) <> 0 Or (Val(Mid(Glyear, 1, 4)) < 2018 AndAlso Val(rs.Fields("fig_b_5").Value) <> 0) Then
                 Dim dts12 As New DataTable
                 dts12 = das.Tables("Yr2002-03")
                 Dim drs12 As DataRow
@@ -162,7 +162,7 @@ Partial Public Class clsMain
                 drs1("Yr2002-03_Id") = Val("37")
                 dts1.Rows.Add(drs1)
             End If
-            If Val(rs.Fields("fig_3_4").Value) <> 0 Or Val(rs.Fields("fig_t_4").Value) <> 0 Or Val(rs.Fields("fig_c_4").Value) <> 0 Or Val(rs.Fields("fig_9_4").Value) <> 0 Then
+            If Val(rs.Fields("fig_3_4").Value) <> 0 Or Val(rs.Fields("fig_t_4").Value) <> 0 Or Val(rs.Fields("fig_c_4").Value) <> 0 Or Val(rs.Fields("fig_9_4").Value) <> 0 Or (Val(Mid(Glyear, 1, 4)) < 2018 AndAlso Val(rs.Fields("fig_b_4").Value) <> 0) Then
                 Dim dts11 As New DataTable
                 dts11 = das.Tables("Yr2003-04")
                 Dim drs11 As DataRow
@@ -190,7 +190,7 @@ Partial Public Class clsMain
                 drs1("Yr2003-04_Id") = Val("38")
                 dts1.Rows.Add(drs1)
             End If
-            If Val(rs.Fields("fig_3_3").Value) <> 0 Or Val(rs.Fields("fig_t_3").Value) <> 0 Or Val(rs.Fields("fig_c_3").Value) <> 0 Or Val(rs.Fields("fig_9_3").Value) <> 0 Then
+            If Val(rs.Fields("fig_3_3").Value) <> 0 Or Val(rs.Fields("fig_t_3").Value) <> 0 Or Val(rs.Fields("fig_c_3").Value) <> 0 Or Val(rs.Fields("fig_9_3").Value) <> 0 Or (Val(Mid(Glyear, 1, 4)) < 2018 AndAlso Val(rs.Fields("fig_b_3").Value) <> 0) Then
                 Dim dts10 As New DataTable
                 dts10 = das.Tables("Yr2004-05")
                 Dim drs10 As DataRow
@@ -218,7 +218,7 @@ Partial Public Class clsMain
                 drs1("Yr2004-05_Id") = Val("39")
                 dts1.Rows.Add(drs1)
             End If
-            If Val(rs.Fields("fig_3_2").Value) <> 0 Or Val(rs.Fields("fig_t_2").Value) <> 0 Or Val(rs.Fields("fig_c_2").Value) <> 0 Or Val(rs.Fields("fig_9_2").Value) <> 0 Then
+            If Val(rs.Fields("fig_3_2").Value) <> 0 Or Val(rs.Fields("fig_t_2").Value) <> 0 Or Val(rs.Fields("fig_c_2").Value) <> 0 Or Val(rs.Fields("fig_9_2").Value) <> 0 Or (Val(Mid(Glyear, 1, 4)) < 2018 AndAlso Val(rs.Fields("fig_b_2").Value) <> 0) Then
                 Dim dts9 As New DataTable
                 dts9 = das.Tables("Yr2005-06")
                 Dim drs9 As DataRow
@@ -246,7 +246,7 @@ Partial Public Class clsMain
                 drs1("Yr2005-06_Id") = Val("40")
                 dts1.Rows.Add(drs1)
             End If
-            If Val(rs.Fields("fig_3_1").Value) <> 0 Or Val(rs.Fields("fig_t_1").Value) <> 0 Or Val(rs.Fields("fig_c_1").Value) <> 0 Or Val(rs.Fields("fig_9_1").Value) <> 0 Then
+            If Val(rs.Fields("fig_3_1").Value) <> 0 Or Val(rs.Fields("fig_t_1").Value) <> 0 Or Val(rs.Fields("fig_c_1").Value) <> 0 Or Val(rs.Fields("fig_9_1").Value) <> 0 Or (Val(Mid(Glyear, 1, 4)) < 2018 AndAlso Val(rs.Fields("fig_b_1").Value) <> 0) Then
                 Dim dts8 As New DataTable
                 dts8 = das.Tables("Yr2006-07")
                 Dim drs8 As DataRow
@@ -334,7 +334,7 @@ Partial Public Class clsMain
 
             ' Unlike the earlier years, 2007-08 goes into LossSummaryDetail keyed by Yr2007-08_Id,
             ' not into CarryFwdLossDetail, and carries no DateOfFiling.
-            If Val(rs.Fields("fig_3_8").Value) <> 0 Or Val(rs.Fields("fig_t_8").Value) <> 0 Or Val(rs.Fields("fig_c_8").Value) <> 0 Or Val(rs.Fields("fig_9_8").Value) <> 0 Then
+            If Val(rs.Fields("fig_3_8").Value) <> 0 Or Val(rs.Fields("fig_t_8").Value) <> 0 Or Val(rs.Fields("fig_c_8").Value) <> 0 Or Val(rs.Fields("fig_9_8").Value) <> 0 Or (Val(Mid(Glyear, 1, 4)) < 2018 AndAlso Val(rs.Fields("fig_b_8").Value) <> 0) Then
                 Dim dts5 As New DataTable
                 dts5 = das.Tables("Yr2007-08")
                 Dim drs5 As DataRow
