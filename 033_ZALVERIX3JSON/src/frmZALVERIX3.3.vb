@@ -428,7 +428,7 @@ Partial Public Class frmZALVERIX3
                 ' Gives "Y" only when circle equals "YES" in any case, and "N" for anything else,
                 ' including empty. The same field also feeds DateHeld above.
                 WriteJSON("""IncDrvTaxFlag"":""" & IIf(UCase(rsNew("circle").Value & "") = "YES", "Y", "N") & """,")
-                WriteJSON("""IncDrvFromTrust"":" & Format(Val(rsNew("state").Value & "" & ""), "###0") & ",")
+                WriteJSON("""IncDrvFromTrust"":" & Format(Val(rsNew("amt_recd").Value & "" & ""), "###0") & ",")
                 WriteJSON("""IncOfferedAmt"":" & Format(Val(rsNew("fig_tot1").Value & "" & ""), "###0") & ",")
                 If rsNew("fig_tot2").Value & "" = "" Then
                     WriteJSON("""IncOfferedSch"":""OS"",")
