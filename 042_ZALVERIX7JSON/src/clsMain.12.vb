@@ -363,7 +363,7 @@ Partial Public Class clsMain
                         ' The flag is read back from the row, so this test must come after the
                         ' assignment above. The income fields are filled only for "Y".
                         If DetailsOfTrustOutIndiaTrusteerow("IncDrvTaxFlag") = "Y" Then
-                            DetailsOfTrustOutIndiaTrusteerow("IncDrvFromTrust") = Format(Val(rs.Fields("state").Value & "" & ""), "###0")
+                            DetailsOfTrustOutIndiaTrusteerow("IncDrvFromTrust") = Format(Val(rs.Fields("amt_recd").Value & "" & ""), "###0")
                             DetailsOfTrustOutIndiaTrusteerow("IncOfferedAmt") = Format(Val(rs.Fields("fig_tot1").Value & "" & ""), "###0")
                             DetailsOfTrustOutIndiaTrusteerow("IncOfferedSch") = rs.Fields("fig_tot2").Value & ""
                             DetailsOfTrustOutIndiaTrusteerow("IncOfferedSchNo") = rs.Fields("tds_sec").Value & ""
