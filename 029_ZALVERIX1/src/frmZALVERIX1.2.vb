@@ -85,7 +85,7 @@ Partial Public Class frmZALVERIX1
                 retstr = sr.ReadLine
                 sf = sr.ReadLine
                 lnstr = sr.ReadLine
-                Do While True
+                Do While InStr(lnstr, EndStr, CompareMethod.Text) = 0
                     sw.WriteLine(lnstr)
                     lnstr = sr.ReadLine
                     sw.WriteLine(lnstr)
@@ -95,10 +95,11 @@ Partial Public Class frmZALVERIX1
                     ss = lnstr
                     lnstr = sr.ReadLine
                     Ssn = lnstr
-                    Do While InStr(lnstr, "</ZALVERIXForm:AddressDetail>", CompareMethod.Text) = 0
+                    Do While lnstr IsNot Nothing AndAlso InStr(lnstr, "</ZALVERIXForm:AddressDetail>", CompareMethod.Text) = 0
                         lnstr = sr.ReadLine
                         sw.WriteLine(lnstr)
                     Loop
+                    If lnstr Is Nothing Then Exit Do
                     sw.WriteLine(ss)
                     sw.WriteLine(Ssn)
                     lnstr = sr.ReadLine
@@ -146,7 +147,7 @@ Partial Public Class frmZALVERIX1
                 retstr2 = sr.ReadLine
                 retstr3 = sr.ReadLine
                 lnstr = sr.ReadLine
-                Do While True
+                Do While InStr(lnstr, EndStr, CompareMethod.Text) = 0
                     sw.WriteLine(lnstr)
                     lnstr = sr.ReadLine
                     sw.WriteLine(lnstr)
@@ -160,10 +161,11 @@ Partial Public Class frmZALVERIX1
                     sStName = lnstr
                     lnstr = sr.ReadLine
                     sAreaLocality = lnstr
-                    Do While InStr(lnstr, "</ZALVERIXForm:AddressDetail>", CompareMethod.Text) = 0
+                    Do While lnstr IsNot Nothing AndAlso InStr(lnstr, "</ZALVERIXForm:AddressDetail>", CompareMethod.Text) = 0
                         lnstr = sr.ReadLine
                         sw.WriteLine(lnstr)
                     Loop
+                    If lnstr Is Nothing Then Exit Do
                     sw.WriteLine(sFlatNo)
                     sw.WriteLine(sPremises)
                     sw.WriteLine(sStName)

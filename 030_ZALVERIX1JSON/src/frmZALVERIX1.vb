@@ -50,7 +50,7 @@ Partial Public Class frmZALVERIX1
                 XmlStr = fr.ReadLine()
 
 
-                Do
+                Do While InStr(XmlStr, EndStr) = 0
 
                     sw.WriteLine(XmlStr)
 
@@ -71,13 +71,15 @@ Partial Public Class frmZALVERIX1
                     Dim XmlStrPinCode As String
                     XmlStrPinCode = XmlStr
 
-                    ' The loop has no other exit, so every block must reach a line with this tag.
-                    While InStr(XmlStr, "</ZALVERIXForm:AddressDetail>") = 0
+                    ' The loop ends on a line with this tag, or at the end of the file, which also
+                    ' ends the section.
+                    While XmlStr IsNot Nothing AndAlso InStr(XmlStr, "</ZALVERIXForm:AddressDetail>") = 0
 
                         XmlStr = fr.ReadLine()
                         sw.WriteLine(XmlStr)
 
                     End While
+                    If XmlStr Is Nothing Then Exit Do
 
 
                     sw.WriteLine(XmlStr00)
@@ -156,7 +158,7 @@ Partial Public Class frmZALVERIX1
                 XmlStr = fr.ReadLine()
 
 
-                Do
+                Do While InStr(XmlStr, EndStr) = 0
 
                     sw.WriteLine(XmlStr)
 
@@ -186,12 +188,13 @@ Partial Public Class frmZALVERIX1
                     Dim XmlStrNextLine As String
                     XmlStrNextLine = XmlStr
 
-                    While InStr(XmlStr, "</ZALVERIXForm:AddressDetail>") = 0
+                    While XmlStr IsNot Nothing AndAlso InStr(XmlStr, "</ZALVERIXForm:AddressDetail>") = 0
 
                         XmlStr = fr.ReadLine()
                         sw.WriteLine(XmlStr)
 
                     End While
+                    If XmlStr Is Nothing Then Exit Do
 
 
                     sw.WriteLine(XmlStr00)
