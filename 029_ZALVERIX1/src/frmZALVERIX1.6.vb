@@ -91,7 +91,7 @@ Partial Public Class frmZALVERIX1
                     While rs1.EOF = False
                         sw.WriteLine("<ZALVERIXForm:OthersIncDtls>")
                         sw.WriteLine("<ZALVERIXForm:NatureDesc>" & rs1("txt1").Value & "" & "</ZALVERIXForm:NatureDesc>")
-                        If rs1("txt1").Value & "" = "OTH" Then sw.WriteLine("<ZALVERIXForm:OthNatOfInc>" & rs1("txt2").Value & "</ZALVERIXForm:OthNatOfInc>")
+                        If rs1("txt1").Value & "" = "OTH" Then sw.WriteLine("<ZALVERIXForm:OthNatOfInc>" & System.Security.SecurityElement.Escape(rs1("txt2").Value & "") & "</ZALVERIXForm:OthNatOfInc>")
                         ' The raw txt3 text is written, but the total uses Val. For rows 1500 and
                         ' 250 the total is 1750.
                         sw.WriteLine("<ZALVERIXForm:OthAmount>" & rs1("txt3").Value & "" & "</ZALVERIXForm:OthAmount>")

@@ -45,7 +45,7 @@ Partial Public Class frmZALVERIX1
                     sw.WriteLine("<ZALVERIXForm:ExemptIncAgriOthUs10Dtls>")
                     sw.WriteLine("<ZALVERIXForm:NatureDesc>" & Replace((RsChk.Fields("txt1").Value & ""), "10(10B)", "10(10B)(i)") & "</ZALVERIXForm:NatureDesc>")
                     If (RsChk.Fields("txt1").Value & "") = "OTH" Then
-                        sw.WriteLine("<ZALVERIXForm:OthNatOfInc>" & RsChk.Fields("txt2").Value & "</ZALVERIXForm:OthNatOfInc>")
+                        sw.WriteLine("<ZALVERIXForm:OthNatOfInc>" & System.Security.SecurityElement.Escape(RsChk.Fields("txt2").Value & "") & "</ZALVERIXForm:OthNatOfInc>")
                     End If
                     sw.WriteLine("<ZALVERIXForm:OthAmount>" & RsChk.Fields("txt3").Value & "" & "</ZALVERIXForm:OthAmount>")
                     sw.WriteLine("</ZALVERIXForm:ExemptIncAgriOthUs10Dtls>")
