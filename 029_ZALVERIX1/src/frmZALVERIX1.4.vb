@@ -227,7 +227,7 @@ Partial Public Class frmZALVERIX1
 
         Dim fsTemp As New System.IO.FileStream(ClientPath + "_Dup",
                                                IO.FileMode.Append)
-        Dim sw As New System.IO.StreamWriter(fsTemp)
+        Dim sw As New System.IO.StreamWriter(fsTemp, System.Text.Encoding.GetEncoding("ISO-8859-1"))
 
         Dim sr As New System.IO.StreamReader(fs)
         Dim vData As String

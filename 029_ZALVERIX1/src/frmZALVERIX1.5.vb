@@ -48,7 +48,7 @@ Partial Public Class frmZALVERIX1
         Dim fi2 As System.IO.FileInfo
         Dim Line As String
         Dim fs1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
-        Dim sw As New System.IO.StreamWriter(fs1)
+        Dim sw As New System.IO.StreamWriter(fs1, System.Text.Encoding.GetEncoding("ISO-8859-1"))
         Dim sr As System.IO.StreamReader
         sr = New System.IO.StreamReader(fs)
         Line = sr.ReadLine()
