@@ -57,9 +57,9 @@ Partial Public Class frmZALVERIX3
                 If rsCapBe.RecordCount > 0 Then
                     Do While rsCapBe.EOF = False
                         WriteJSON("{")
-                        Jsw.WriteLine("""NameOfBuyer"":""" & rsCapBe.Fields("txt1").Value & """" & ",")
+                        Jsw.WriteLine("""NameOfBuyer"":""" & JsonText(rsCapBe.Fields("txt1").Value & "") & """" & ",")
                         If rsCapBe.Fields("txt2").Value & "" <> "" Then
-                            Jsw.WriteLine("""PANofBuyer"":""" & rsCapBe.Fields("txt2").Value & """" & ",")
+                            Jsw.WriteLine("""PANofBuyer"":""" & JsonText(rsCapBe.Fields("txt2").Value & "") & """" & ",")
                         End If
                         Jsw.WriteLine("""PercentageShare"":" & Val(rsCapBe.Fields("txt3").Value & "") & ",")
                         Jsw.WriteLine("""Amount"":" & Val(rsCapBe.Fields("num1").Value & "") & ",")
