@@ -220,7 +220,7 @@ Partial Public Class frmZALVERIX1
     ''' </summary>
     Private Sub edfunGeneral_ZALVERIX()
         fs = New System.IO.FileStream(ClientPath, IO.FileMode.Open)
-        Dim sw As New System.IO.StreamWriter(New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append))
+        Dim sw As New System.IO.StreamWriter(New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Create))
         Dim sr As IO.StreamReader = New IO.StreamReader(fs)
         Dim lnstr As String
         lnstr = sr.ReadLine
@@ -248,7 +248,7 @@ Partial Public Class frmZALVERIX1
     ''' </summary>
     Private Sub edfunGeneral_ZALVERIX_2009()
         fs = New System.IO.FileStream(ClientPath, IO.FileMode.Open)
-        Dim sw As New System.IO.StreamWriter(New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append))
+        Dim sw As New System.IO.StreamWriter(New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Create))
         Dim sr As IO.StreamReader = New IO.StreamReader(fs)
         Dim lnstr As String
         lnstr = sr.ReadLine
@@ -281,7 +281,7 @@ Partial Public Class frmZALVERIX1
         rs.CursorLocation = adUseClient
         rs1.CursorLocation = adUseClient
         fs = New System.IO.FileStream(ClientPath, IO.FileMode.Open)
-        Dim sw As New System.IO.StreamWriter(New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append))
+        Dim sw As New System.IO.StreamWriter(New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Create))
         Dim sr As IO.StreamReader = New IO.StreamReader(fs)
         Dim lnstr As String
         lnstr = ""

@@ -226,7 +226,7 @@ Partial Public Class frmZALVERIX1
         fs = New System.IO.FileStream(ClientPath, IO.FileMode.Open)
 
         Dim fsTemp As New System.IO.FileStream(ClientPath + "_Dup",
-                                               IO.FileMode.Append)
+                                               IO.FileMode.Create)
         Dim sw As New System.IO.StreamWriter(fsTemp, System.Text.Encoding.GetEncoding("ISO-8859-1"))
 
         Dim sr As New System.IO.StreamReader(fs)
@@ -280,7 +280,7 @@ Partial Public Class frmZALVERIX1
         fs = New System.IO.FileStream(ClientPath, IO.FileMode.Open)
 
         Dim fsTemp As New System.IO.FileStream(ClientPath + "_Dup",
-                                               IO.FileMode.Append)
+                                               IO.FileMode.Create)
         Dim sw As New System.IO.StreamWriter(fsTemp)
 
         Dim sr As New System.IO.StreamReader(fs)

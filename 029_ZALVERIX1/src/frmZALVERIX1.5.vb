@@ -11,9 +11,8 @@ Partial Public Class frmZALVERIX1
         Dim fi1 As System.IO.FileInfo
         Dim fi2 As System.IO.FileInfo
         Dim Line As String
-        ' Append mode: if a temp file is left over from an earlier run, the new output goes after
-        ' its old content.
-        Dim fs1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
+        ' Create mode replaces any _Dup file already present.
+        Dim fs1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Create)
         Dim sw As New System.IO.StreamWriter(fs1)
         Dim sr As System.IO.StreamReader
         sr = New System.IO.StreamReader(fs)
@@ -47,7 +46,7 @@ Partial Public Class frmZALVERIX1
         Dim fi1 As System.IO.FileInfo
         Dim fi2 As System.IO.FileInfo
         Dim Line As String
-        Dim fs1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
+        Dim fs1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Create)
         Dim sw As New System.IO.StreamWriter(fs1, System.Text.Encoding.GetEncoding("ISO-8859-1"))
         Dim sr As System.IO.StreamReader
         sr = New System.IO.StreamReader(fs)
@@ -78,7 +77,7 @@ Partial Public Class frmZALVERIX1
         Dim fi1 As System.IO.FileInfo
         Dim fi2 As System.IO.FileInfo
         Dim Line As String
-        Dim fs1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
+        Dim fs1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Create)
         Dim sw As New System.IO.StreamWriter(fs1)
         Dim sr As System.IO.StreamReader
         sr = New System.IO.StreamReader(fs)

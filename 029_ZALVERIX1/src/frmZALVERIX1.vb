@@ -328,8 +328,8 @@ Partial Public Class frmZALVERIX1
                 ' The file is copied line by line into the working copy with the digest filled in.
                 ' Both the prefixed and unprefixed placeholder forms are replaced.
                 fs = New System.IO.FileStream(ClientPath, IO.FileMode.Open)
-                ' Append mode adds to whatever the working copy already holds.
-                Dim fstream1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
+                ' Create mode replaces any _Dup file already present.
+                Dim fstream1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Create)
                 Dim myStream As StreamWriter
                 myStream = New StreamWriter(fstream1)
                 Dim myReader As System.IO.StreamReader

@@ -294,7 +294,7 @@ Partial Public Class frmZALVERIX1
 
 
         fs = New FileStream(ClientPath, FileMode.Open)
-        Dim fs1 As New FileStream(ClientPath + "_Dup", FileMode.Append)
+        Dim fs1 As New FileStream(ClientPath + "_Dup", FileMode.Create)
         Dim sw As New StreamWriter(fs1)
 
         Dim fr As New StreamReader(fs)
@@ -335,7 +335,7 @@ Partial Public Class frmZALVERIX1
 
 
         fs = New FileStream(ClientPath, FileMode.Open)
-        Dim fs1 As New FileStream(ClientPath + "_Dup", FileMode.Append)
+        Dim fs1 As New FileStream(ClientPath + "_Dup", FileMode.Create)
         Dim sw As New StreamWriter(fs1)
 
         Dim fr As New StreamReader(fs)
@@ -379,7 +379,7 @@ Partial Public Class frmZALVERIX1
         rs_Salary2.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         fs = New FileStream(ClientPath, FileMode.Open)
-        Dim fs1 As New FileStream(ClientPath + "_Dup", FileMode.Append)
+        Dim fs1 As New FileStream(ClientPath + "_Dup", FileMode.Create)
         Dim sw As New StreamWriter(fs1)
 
         Dim fr As New StreamReader(fs)
