@@ -371,9 +371,9 @@ Partial Public Class frmZALVERIX3
                 ' can be put in. The placeholder is only replaced when the whole
                 ' "<ZALVERIXForm:Digest>-</ZALVERIXForm:Digest>" element sits on one line.
                 _sourceStream = New FileStream(ClientPath, FileMode.Open)
-                ' FileMode.Append adds after any content already in "_Dup" rather than starting a
-                ' new file.
-                Dim fsnew As New FileStream(ClientPath & "_Dup", FileMode.Append)
+                ' FileMode.Create empties anything already in "_Dup", so a copy left over from an
+                ' earlier run does not end up in the final file.
+                Dim fsnew As New FileStream(ClientPath & "_Dup", FileMode.Create)
                 Dim swnew As New StreamWriter(fsnew)
                 Dim srnew As New StreamReader(_sourceStream)
                 Dim txtline As String
