@@ -65,4 +65,11 @@ Public Class XMLReadTests
         Assert.False(File.Exists(Dump))
         Assert.Equal(mdb, File.ReadAllBytes(Path.Combine(Install, "Data", "Temp.mdb")))
     End Sub
+
+    <Fact>
+    Public Sub AMissingXmlFileStopsAtTheErrorMessage()
+        WriteIni("[Total]", "TotalFile=1", "[FName]", "File1=" & Path.Combine(NewFolder(), "ITR1.xml"))
+        ' The error box waits for the user, so the program does not end as if the import succeeded.
+        Assert.Equal(-1, RunProgram("XMLRead.exe", 10))
+    End Sub
 End Class
