@@ -53,7 +53,7 @@ Partial Public Class frmZALVERIX3
                 Else
                     WriteJSON("""SalNatureDesc"":""" & Replace(Replace((rsTmp.Fields.Item("txt1").Value), "10(10B)", "10(10B)(i)"), "10(14)", "10(14)(i)") & """,")
                 End If
-                If rsTmp.Fields.Item("txt1").Value = "OTH" Then WriteJSON("""SalOthNatOfInc"":""" & rsTmp.Fields.Item("txt2").Value & """" & ",")
+                If rsTmp.Fields.Item("txt1").Value = "OTH" Then WriteJSON("""SalOthNatOfInc"":""" & JsonText(rsTmp.Fields.Item("txt2").Value & "") & """" & ",")
                 WriteJSON("""SalOthAmount"":" & rsTmp.Fields.Item("txt3").Value)
                 rsTmp.MoveNext()
                 ' The last element gets no comma, which keeps the array valid JSON.
