@@ -51,6 +51,7 @@ INSERT INTO ret_other (code, fig_intt1) VALUES ('Z1012020-21', '8000');
 INSERT INTO ret_misc (code, fig_5505) VALUES ('Z1012020-21', '3000');
 INSERT INTO ret_dep1 (code, d_type, name, fig_1) VALUES ('Z1012020-21', 'OTHS1', 'Family Pension', '20000');
 INSERT INTO ret_dep1 (code, d_type, descr, fig_1, fig_2, fig_3) VALUES ('Z1012020-21', 'NEWBA', 'YES', 'HDFC0000123', 'HDFC BANK', '112233445566');
+INSERT INTO ret_dep1 (code, d_type, descr, fig_1, fig_2, fig_3) VALUES ('Z1012020-21', 'NEWBA', 'NO', 'JAKA0SRINGR', 'JAMMU & KASHMIR BANK', '0110040100001234');
 INSERT INTO ret_dep1 (code, d_type, descr, fig_1, fig_2, fig_3, fig_4) VALUES ('Z1022016-17', 'NEWBA', 'YES', 'FDRL0001234', 'FEDERAL BANK', '556677889900', 'Savings');
 INSERT INTO ret_dep1 (code, d_type, name, fig_1, fig_2, fig_3, fig_12, "add", city, state, pin) VALUES ('Z1022016-17', '80GA', 'CHIEF MINISTER RELIEF FUND', '10000', '10000', '0', 'AAAGC1234R', 'Secretariat', 'Thiruvananthapuram', 'KERALA', '695001');
 INSERT INTO ret_taxes (code, d_type, srno, bsr_bank, date_dep, sno_chal, bank_amt) VALUES ('Z1022016-17', 'ADVTAX', 1, '0240123', '15/03/2016', '00045', '12000');

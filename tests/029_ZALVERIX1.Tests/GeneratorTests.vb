@@ -78,7 +78,8 @@ Public Class GeneratorTests
         XDocument.Load(xml)
         For Each s In {"<TotalAllwncExemptUs10>24000</TotalAllwncExemptUs10>", "<OthSrcNatureDesc>FAP</OthSrcNatureDesc>",
                        "<DeductionUs57iia>10000</DeductionUs57iia>", "<EligibleAmountDedTotal>175000</EligibleAmountDedTotal>",
-                       "<ExemptIncAgriOthUs10Total>3000</ExemptIncAgriOthUs10Total>", "<BankAccountNo>112233445566</BankAccountNo>"}
+                       "<ExemptIncAgriOthUs10Total>3000</ExemptIncAgriOthUs10Total>", "<BankAccountNo>112233445566</BankAccountNo>",
+                       "<BankName>JAMMU &amp; KASHMIR BANK</BankName>"}
             Assert.Contains(s, t)
         Next
         ' VI-A capped to fig_ded 160000: 80C 150000 stays, 80D 25000 becomes 10000 (the Usr block keeps it).
