@@ -535,9 +535,7 @@ Partial Public Class ZalverixJsonForm
                 inti = Nothing
 
                 _sourceStream = New System.IO.FileStream(ClientPath, IO.FileMode.Open)
-                ' Append mode keeps anything already in the _Dup file ahead of the rewritten
-                ' lines, so that file must be absent or empty at this point.
-                Dim F As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
+                Dim F As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Create)
                 Dim sw As New System.IO.StreamWriter(F)
                 Dim sr As New System.IO.StreamReader(_sourceStream)
                 Dim line1 As String
