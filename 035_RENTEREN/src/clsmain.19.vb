@@ -477,7 +477,7 @@ Partial Public Class clsMain
                             ' The flag is read back from the row, so this test always matches the
                             ' value written just above it.
                             If dr6("IncDrvTaxFlag") = "Y" Then
-                                dr6("IncDrvFromTrust") = Format(Val(rs.Fields("state").Value & "" & ""), "###0")
+                                dr6("IncDrvFromTrust") = Format(Val(rs.Fields("amt_recd").Value & "" & ""), "###0")
                                 dr6("IncOfferedAmt") = Format(Val(rs.Fields("fig_tot1").Value & "" & ""), "###0")
                                 dr6("IncOfferedSch") = rs.Fields("fig_tot2").Value & ""
                                 dr6("IncOfferedSchNo") = rs.Fields("tds_sec").Value & ""
