@@ -249,7 +249,7 @@ Partial Module ModMain
                     LstrSQL = "Insert Into Misc_Items (Code,Type,Linking,Name1,Name2,Name3,Name4,date1)" & _
                         " Values ('" & EscapeSqlText(LstrCode) & "','MDA_STAT2','\Final\F143_1\" & EscapeSqlText(LstrExtractedname2) & "','" & EscapeSqlText(LstrPAN) & "','" & EscapeSqlText(LstrAssessmentyear) & _
                         "','" & EscapeSqlText(LstrYear) & _
-                          "','143(1)',#" & MDADate1(Format(Now(), "dd-MM-yyyy")) & "#)"
+                          "','143(1)',#" & MDADate1(Format(Now(), "dd-MM-yyyy")).ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#)"
                 End If
 
                 Cmd.CommandText = LstrSQL
@@ -333,7 +333,7 @@ Partial Module ModMain
                         LstrSQL = "Insert Into Misc_Items (Code,Type,Linking,Name1,Name2,Name3,Name4,date1)" & _
                             " Values ('" & EscapeSqlText(LstrCode) & "','MDA_STAT2','\Final\F154\" & EscapeSqlText(LstrExtractedname16) & "','" & EscapeSqlText(LstrPAN) & "','" & EscapeSqlText(LstrAssessmentyear) & _
                             "','" & EscapeSqlText(LstrYear) & _
-                              "','154',#" & MDADate1(Format(Now(), "dd-MM-yyyy")) & "#)"
+                              "','154',#" & MDADate1(Format(Now(), "dd-MM-yyyy")).ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#)"
                     End If
 
                     Cmd.CommandText = LstrSQL
@@ -400,7 +400,7 @@ Partial Module ModMain
                             LstrSQL = "Insert Into Misc_Items (Code,Type,Linking,Name1,Name2,Name3,Name4,date1)" & _
                                 " Values ('" & EscapeSqlText(LstrCode) & "','MDA_STAT2','\Final\RectReje\" & EscapeSqlText(LstrExtractedname16) & "','" & EscapeSqlText(LstrPAN) & "','" & EscapeSqlText(LstrAssessmentyear) & _
                                 "','" & EscapeSqlText(LstrYear) & _
-                                  "','RectReje',#" & MDADate1(Format(Now(), "dd-MM-yyyy")) & "#)"
+                                  "','RectReje',#" & MDADate1(Format(Now(), "dd-MM-yyyy")).ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#)"
                         End If
 
                         Cmd.CommandText = LstrSQL
@@ -464,7 +464,7 @@ Partial Module ModMain
                                 LstrSQL = "Insert Into Misc_Items (Code,Type,Linking,Name1,Name2,Name3,Name4,date1)" & _
                                     " Values ('" & EscapeSqlText(LstrCode) & "','MDA_STAT2','\Final\F245\" & EscapeSqlText(LstrExtractedname16) & "','" & EscapeSqlText(LstrPAN) & "','" & EscapeSqlText(LstrAssessmentyear) & _
                                     "','" & EscapeSqlText(LstrYear) & _
-                                      "','245',#" & MDADate1(Format(Now(), "dd-MM-yyyy")) & "#)"
+                                      "','245',#" & MDADate1(Format(Now(), "dd-MM-yyyy")).ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#)"
                             End If
 
                             Cmd.CommandText = LstrSQL
@@ -536,7 +536,7 @@ Partial Module ModMain
                                     If GlPackage = False Then
                                         ' Slashes in LstrCode3 are stored as dashes. A serial
                                         ' that IsDate rejects is passed on as "".
-                                        LstrQry = "insert into misc_items (code,type,date1,name1,name2,name4,name3) values ('" & EscapeSqlText(LstrCode2) & "','DIGIT',#" & MDADate1(DateTextOrEmpty(LstrSerial)) & "#,'" & EscapeSqlText(LstrDeductor) & "','" & EscapeSqlText(LstrSerial) & "','" & EscapeSqlText(LstrItemID) & "','" & EscapeSqlText(Replace(LstrCode3, "/", "-")) & "')"
+                                        LstrQry = "insert into misc_items (code,type,date1,name1,name2,name4,name3) values ('" & EscapeSqlText(LstrCode2) & "','DIGIT',#" & MDADate1(DateTextOrEmpty(LstrSerial)).ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#,'" & EscapeSqlText(LstrDeductor) & "','" & EscapeSqlText(LstrSerial) & "','" & EscapeSqlText(LstrItemID) & "','" & EscapeSqlText(Replace(LstrCode3, "/", "-")) & "')"
                                     Else
                                         LstrQry = "insert into misc_items (code,type,date1,name1,name2,name4,name3) values ('" & EscapeSqlText(LstrCode2) & "','DIGIT'," & SQLDate(DateTextOrEmpty(LstrSerial)) & ",'" & EscapeSqlText(LstrDeductor) & "','" & EscapeSqlText(LstrSerial) & "','" & EscapeSqlText(LstrItemID) & "','" & EscapeSqlText(Replace(LstrCode3, "/", "-")) & "')"
                                     End If
@@ -600,7 +600,7 @@ Partial Module ModMain
                                     ' receipt, is left as it is.
                                     If LMdaTable1.Rows.Count = 0 Then
                                         If GlPackage = False Then
-                                            LstrQry1 = "insert into misc_items (code,type,date1,name1) values ('" & EscapeSqlText(LstrCode2) & "','DIGIT',#" & MDADate1(DateTextOrEmpty(LstrSerial)) & "#,'" & EscapeSqlText(LstrDeductor) & "')"
+                                            LstrQry1 = "insert into misc_items (code,type,date1,name1) values ('" & EscapeSqlText(LstrCode2) & "','DIGIT',#" & MDADate1(DateTextOrEmpty(LstrSerial)).ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#,'" & EscapeSqlText(LstrDeductor) & "')"
                                         Else
                                             LstrQry1 = "insert into misc_items (code,type,date1,name1) values ('" & EscapeSqlText(LstrCode2) & "','DIGIT'," & SQLDate(DateTextOrEmpty(LstrSerial)) & ",'" & EscapeSqlText(LstrDeductor) & "')"
                                         End If
@@ -671,7 +671,7 @@ Partial Module ModMain
                                             LstrSQL = "Insert Into Misc_Items (Code,Type,Linking,Name1,Name2,Name3,Name4,date1)" & _
                                                 " Values ('" & EscapeSqlText(LstrCode) & "','MDA_STAT2','\Final\F139_9\" & EscapeSqlText(LstrExtractedname16) & "','" & EscapeSqlText(LstrPAN) & "','" & EscapeSqlText(LstrAssessmentyear) & _
                                                 "','" & EscapeSqlText(LstrYear) & _
-                                                  "','139_9',#" & MDADate1(Format(Now(), "dd-MM-yyyy")) & "#)"
+                                                  "','139_9',#" & MDADate1(Format(Now(), "dd-MM-yyyy")).ToString("MM/dd/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "#)"
                                         End If
 
                                         Cmd.CommandText = LstrSQL
