@@ -205,8 +205,8 @@ Partial Public Class FrmImportMaster_Ledger_Day
                       " and OrgVno<>'' and OrgVno in (Select OrgVno from Trvchr where code='" & GlCode & "' and OrgVno<>'' Group by OrgVno Having Count(OrgVno)>1) ", CnnSQL)
                 If RsTrvchr.Rows.Count > 0 Then
                     RsTrvchrName.OpenTable("Select * from Trvchr where code='" & GlCode & "'" & _
-                          " and OrgVno='" & RsTrvchr.Rows(0)("OrgVno").ToString & "'" & _
-                          " and Name='" & RsTrvchr.Rows(0)("Name").ToString & "'" & _
+                          " and OrgVno='" & RsTrvchr.Rows(0)("OrgVno").ToString.Replace("'", "''") & "'" & _
+                          " and Name='" & RsTrvchr.Rows(0)("Name").ToString.Replace("'", "''") & "'" & _
                           " and Date1='" & RsTrvchr.Rows(0)("Date1") & "'" & _
                           " and Amount=" & Val(RsTrvchr.Rows(0)("Amount").ToString) & "", CnnSQL)
 
@@ -329,8 +329,8 @@ Partial Public Class FrmImportMaster_Ledger_Day
                    " and OrgVno<>'' and OrgVno in (Select OrgVno from Trvchr where code='" & GlCode & "' and OrgVno<>'' Group by OrgVno Having Count(OrgVno)>1) ", CnnSQL)
                 If RsTrvchr.Rows.Count > 0 Then
                     RsTrvchrName.OpenTable("Select * from Trvchr where code='" & GlCode & "'" & _
-                          " and OrgVno='" & RsTrvchr.Rows(0)("OrgVno").ToString & "'" & _
-                          " and Name='" & RsTrvchr.Rows(0)("Name").ToString & "'" & _
+                          " and OrgVno='" & RsTrvchr.Rows(0)("OrgVno").ToString.Replace("'", "''") & "'" & _
+                          " and Name='" & RsTrvchr.Rows(0)("Name").ToString.Replace("'", "''") & "'" & _
                           " and Date1='" & RsTrvchr.Rows(0)("Date1") & "'" & _
                           " and Amount=" & Val(RsTrvchr.Rows(0)("Amount").ToString) & "", CnnSQL)
 
