@@ -151,12 +151,12 @@ Partial Public Class FrmImportMaster_Ledger_Day
         PB3.Visible = True
         objRa = New JALRIVIATable
         For lEsi = 0 To lT.Rows.Count - 1
+            CRO = 0
+            lCrOp = 0
             Try
                 CRO = Val(llT.Rows(lEsi)("DSPOPDRAMTA"))
                 lCrOp = Val(dt_Op.Rows(lEsi)("DSPOPCRAMTA"))
             Catch ex As Exception
-                CRO = Val(llT.Rows(lEsi)("DSPOPDRAMTA"))
-                lCrOp = Val(dt_Op.Rows(lEsi)("DSPOPCRAMTA"))
             End Try
             If Val(CRO) <> 0 And Val(lCrOp) = 0 Then AmtMethod = 1
             If Val(lCrOp) <> 0 And Val(CRO) = 0 Then AmtMethod = 0
