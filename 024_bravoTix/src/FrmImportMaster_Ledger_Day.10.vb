@@ -90,6 +90,8 @@ Partial Public Class FrmImportMaster_Ledger_Day
             End If
             Pb1.Value = Pb1.Value + 1
         Next
+        excel.Application.Workbooks.Close()
+        excel.Quit()
 
         If lsql <> "" Then
             lsql = Mid(lsql, 1, Len(lsql) - 1)
