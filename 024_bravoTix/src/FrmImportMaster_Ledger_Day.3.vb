@@ -91,6 +91,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
         'ACCOUNT DATA FROM EXCEL INTO DGV5
 
         Dim ExcelObj5 = CreateObject("Excel.Application")
+        Try
         ExcelObj5.Workbooks.Open(TxtPath.Text)
 
         Dim ExcelWB5 = ExcelObj5.ActiveWorkbook
@@ -116,8 +117,10 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
             End If
         Next
+        Finally
         ExcelObj5.Application.Workbooks.Close()
         ExcelObj5.Quit()
+        End Try
 
         ExcelObj5 = Nothing
 
