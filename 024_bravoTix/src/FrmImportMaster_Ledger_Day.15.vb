@@ -211,7 +211,9 @@ Partial Public Class FrmImportMaster_Ledger_Day
                     vval = Mid(line, lPos, fPos - lPos)
                     vval = Replace((vval), "&amp;", "&")
                 Else
-                    vval = Replace(Mid(line, lPos), "&amp;", "&")
+                    fPos = InStr(lPos, line, """")
+                    If fPos < lPos Then fPos = Len(line) + 1
+                    vval = Replace(Mid(line, lPos, fPos - lPos), "&amp;", "&")
 
                 End If
                 vval = Replace((vval), "&apos;", "")
