@@ -101,6 +101,15 @@ Public Class GeneratorTests
         End Using
     End Function
 
+    ' Runs SQL on the sample database (statements given on stdin).
+    Private Shared Sub Sql(command As String)
+        Using p = Process.Start(New ProcessStartInfo("sqlite3", """" & Path.Combine(Install, "Data", "MDATempN.mdb") & """") With {.UseShellExecute = False, .RedirectStandardInput = True})
+            p.StandardInput.Write(command)
+            p.StandardInput.Close()
+            p.WaitForExit()
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Generates2019Itr2XmlWithSalaryHouseDigestAndTable1Row()
         Dim xml = Run("Z3012019-20", "ZALVERIX-2")
@@ -148,5 +157,30 @@ Public Class GeneratorTests
             Assert.NotNull(ret.Elements().SingleOrDefault(Function(e) e.Attribute("item")?.Value = k OrElse e.Name.LocalName = k))
         Next
         AssertDigest(json, """Digest"":""", """")
+    End Sub
+
+    <Fact>
+    Public Sub AnAllowanceNamedWithAnAmpersandStaysValidXml()
+        Sql("insert into efile (code, type, txt1, txt2, txt3, txt4, txt5) values ('Z3012019-20', 'SCHS_2018', 'OTH', 'Uniform & conveyance', '12000', '', 'MAllow');")
+        Try
+            Dim xml = Run("Z3012019-20", "ZALVERIX-2")
+            Assert.Contains("Uniform &amp; conveyance", File.ReadAllText(xml))
+            XDocument.Load(xml)
+        Finally
+            Sql("delete from efile where code = 'Z3012019-20' and type = 'SCHS_2018' and txt1 = 'OTH';")
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnAssetAddressWithQuotesStaysValidJson()
+        Sql("insert into ret_taxauditnew (code, d_type, slno, figure, add1, add5, add6, add7, add8, descr2) values ('Z3032024-25', 'Sch_AL', 3, '2500000', 'Flat 4 ""Sea View""', 'Mumbai', '19', '91', '400050', 'Flat');")
+        Try
+            Dim json = Run("Z3032024-25", "ZALVERIX-2")
+            Using r = JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(json), New Xml.XmlDictionaryReaderQuotas())
+                Assert.Equal("Flat 4 ""Sea View""", XDocument.Load(r).Descendants("ResidenceNo").Single().Value)
+            End Using
+        Finally
+            Sql("delete from ret_taxauditnew where code = 'Z3032024-25';")
+        End Try
     End Sub
 End Class
