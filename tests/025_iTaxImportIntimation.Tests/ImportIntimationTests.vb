@@ -114,7 +114,7 @@ Public Class ImportIntimationTests
                      "2514|245|\Final\F245\C245_AAAPM1234Q.PDF|2011-12^2012-13",
                      Sql(company, "select code, name4, linking, ifnull(add1,'') from Misc_Items where type='MDA_STAT2' order by code, name4"))
         Assert.Equal("2513|281234567010813| ; 2514|281234567050814|5550001", Sql(company, "select code, ifnull(name1,''), ifnull(name4,'') from Misc_Items where type='DIGIT' order by code"))
-        Assert.Equal("2513|281234567010813 ; 2514|281234567050814", Sql(company, "select code, name1 from Misc_Items where type='FILING' and code between 2500 and 2599 order by code"))
+        Assert.Equal("2513|281234567010813|2013-08-01 ; 2514|281234567050814|2014-08-05", Sql(company, "select code, name1, date1 from Misc_Items where type='FILING' and code between 2500 and 2599 order by code"))
         Assert.Equal("281234567050814|20/08/2014|ZALVERIX-1", Sql(company, "select name1, name4, add1 from Misc_Items where type='MDA_STAT' and code between 2500 and 2599"))
         Assert.Equal("2514|AAAPM1234Q", Sql(company, "select code, name2 from Misc_Items where type='MDA_STAT1' and code between 2500 and 2599"))
     End Sub
@@ -123,6 +123,7 @@ Public Class ImportIntimationTests
     Public Sub AllFilesEachNoticeTypeFromAccessDatabases()
         Dim data = Setup("MDB")
         FilesEveryNotice(data, Path.Combine(data, "company.mdb"), Path.Combine(data, "balance.mdb"))
+        Assert.Equal("2013-08-01", Sql(Path.Combine(data, "company.mdb"), "select date1 from Misc_Items where type='DIGIT' and code='2513'")) ' #date# read month first
     End Sub
 
     <Fact>
