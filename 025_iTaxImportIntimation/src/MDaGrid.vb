@@ -29,7 +29,7 @@ Friend Class MDAGrid
         GObj.SelectionMode = windows.forms.DataGridViewSelectionMode.CellSelect
         GObj.ReadOnly = False
         For X = 0 To GObj.Columns.Count - 1
-            GObj.Columns(X).ReadOnly = CBool(IIf(rReadOnly, False, True))
+            GObj.Columns(X).ReadOnly = rReadOnly
         Next
         For i = 0 To (rReadOnlyCols.Length - 1)
             X = rReadOnlyCols(i)
