@@ -183,7 +183,8 @@ Friend Class MDAGrid
         RowNewIndex = GObj.NewRowIndex
     End Function
     Public Sub RowRemove(Optional ByVal Row As Integer = -1)
-        ' A negative row means the current row. RowIndex falls back to 0 when there is none.
+        ' A negative row means the current row; with none, nothing is removed.
+        If Row < 0 AndAlso GObj.CurrentRow Is Nothing Then Exit Sub
         If Row < 0 Then Row = RowIndex()
         GObj.Rows.RemoveAt(Row)
         GObj.Refresh()
