@@ -78,9 +78,8 @@ Public Class clsIniFile
 
                                 Exit Do
                             End If
-                            ' ReadLine returns Nothing at end of file, which equals vbNullString,
-                            ' so this also stops at end of file as well as at a blank line.
-                            If s = vbNullString Then
+                            ' The search ends at end of file or at the next section header.
+                            If s Is Nothing OrElse Left(LTrim(s), 1) = "[" Then
                                 Exit Do
                             End If
                         Loop
