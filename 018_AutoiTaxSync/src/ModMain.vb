@@ -331,7 +331,7 @@ ErrNew:
                            "'" & IIf(IsDBNull(ds.Tables("b").Rows(J).Item("pin_o")), "", ds.Tables("b").Rows(J).Item("pin_o") & "") & "',"
 
 
-                Tsql = Tsql & "" & IIf(ds.Tables("b").Rows(J).Item("comm") = False, 0, 1) & "," & _
+                Tsql = Tsql & "" & IIf(IsDBNull(ds.Tables("b").Rows(J).Item("comm")) OrElse ds.Tables("b").Rows(J).Item("comm") = False, 0, 1) & "," & _
                               "" & Val(IIf(IsDBNull(ds.Tables("b").Rows(J).Item("tel_r1")), "", ds.Tables("b").Rows(J).Item("tel_r1") & "")) & "," & _
                               "" & Val(IIf(IsDBNull(ds.Tables("b").Rows(J).Item("tel_r2")), "", ds.Tables("b").Rows(J).Item("tel_r2") & "")) & "," & _
                               "" & Val(IIf(IsDBNull(ds.Tables("b").Rows(J).Item("tel_o1")), "", ds.Tables("b").Rows(J).Item("tel_o1") & "")) & "," & _
@@ -354,7 +354,7 @@ ErrNew:
                               "'" & IIf(IsDBNull(ds.Tables("b").Rows(J).Item("pan")), "", ds.Tables("b").Rows(J).Item("pan") & "") & "'," & _
                               "" & Val(IIf(IsDBNull(ds.Tables("b").Rows(J).Item("company")), "", ds.Tables("b").Rows(J).Item("company") & "")) & "," & _
                               "'" & IIf(IsDBNull(ds.Tables("b").Rows(J).Item("pass")), "", ds.Tables("b").Rows(J).Item("pass") & "") & "'," & _
-                              "" & IIf(ds.Tables("b").Rows(J).Item("flag") = False, 0, 1) & "," & _
+                              "" & IIf(IsDBNull(ds.Tables("b").Rows(J).Item("flag")) OrElse ds.Tables("b").Rows(J).Item("flag") = False, 0, 1) & "," & _
                               "" & IIf(IsDBNull(ds.Tables("b").Rows(J).Item("H_rebate")), 0, IIf(ds.Tables("b").Rows(J).Item("H_rebate") = False, 0, 1)) & "," & _
                               "" & Val(IIf(IsDBNull(ds.Tables("b").Rows(J).Item("a_status")), "", ds.Tables("b").Rows(J).Item("a_status") & "")) & "," & _
                               "'" & IIf(IsDBNull(ds.Tables("b").Rows(J).Item("fileno")), "", ds.Tables("b").Rows(J).Item("fileno") & "") & "'," & _
@@ -412,7 +412,7 @@ ErrNew:
                                "'" & IIf(IsDBNull(ds.Tables("bb").Rows(J).Item("OffName")), "", ds.Tables("bb").Rows(J).Item("OffName") & "") & "'," & _
                                "'" & IIf(IsDBNull(ds.Tables("bb").Rows(J).Item("OffDesig")), "", ds.Tables("bb").Rows(J).Item("OffDesig") & "") & "'," & _
                                "'" & IIf(IsDBNull(ds.Tables("bb").Rows(J).Item("Fact")), "", ds.Tables("bb").Rows(J).Item("Fact") & "") & "'," & _
-                               "" & IIf(ds.Tables("bb").Rows(J).Item("Locked") = True, 1, 0) & "," & _
+                               "" & IIf(Not IsDBNull(ds.Tables("bb").Rows(J).Item("Locked")) AndAlso ds.Tables("bb").Rows(J).Item("Locked") = True, 1, 0) & "," & _
                                "'" & IIf(IsDBNull(ds.Tables("bb").Rows(J).Item("Ldate")), "", TempDDD(ds.Tables("bb").Rows(J).Item("Ldate"))) & "'" & _
                                ")"
                 cmd.Connection = Cnn
