@@ -183,4 +183,19 @@ Public Class GeneratorTests
             Sql("delete from ret_taxauditnew where code = 'Z3032024-25';")
         End Try
     End Sub
+
+    <Fact>
+    Public Sub LotteryWinningsKeepTheLaterSpecialRateCodes()
+        Sql("update ret_misc set sec_1 = '115BB', rate_1 = '30', amtin_1 = '100000', amttax_1 = '30000' where code = 'Z3032024-25';")
+        Try
+            Dim json = Run("Z3032024-25", "ZALVERIX-2")
+            Using r = JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(json), New Xml.XmlDictionaryReaderQuotas())
+                Dim codes = XDocument.Load(r).Descendants("SecCode").Select(Function(e) e.Value).ToList()
+                Assert.Contains("5BB", codes)
+                Assert.Contains("5ADii", codes)
+            End Using
+        Finally
+            Sql("update ret_misc set sec_1 = '', rate_1 = '0', amtin_1 = '0', amttax_1 = '0' where code = 'Z3032024-25';")
+        End Try
+    End Sub
 End Class
