@@ -25,11 +25,11 @@ Class JALRIVIAGrid
         GObj.ReadOnly = False
         Dim i, k As Integer
         For i = 0 To GObj.Columns.Count - 1
-            GObj.Columns(i).ReadOnly = IIf(rReadOnly, False, True)
+            GObj.Columns(i).ReadOnly = rReadOnly
         Next
         For k = 0 To rReadOnlyCols.Length - 1
             i = rReadOnlyCols(k)
-            If i > -1 And i < GObj.Columns.Count Then GObj.Columns(i).ReadOnly = False
+            If i > -1 And i < GObj.Columns.Count Then GObj.Columns(i).ReadOnly = True
         Next
     End Sub
     

@@ -61,13 +61,13 @@ Class JALRIVIAGrid
         ' no effect.
         GObj.ReadOnly = False
         For Col = 0 To GObj.Columns.Count - 1
-            GObj.Columns.Item(Col).ReadOnly = IIf(rReadOnly, False, True)
+            GObj.Columns.Item(Col).ReadOnly = rReadOnly
         Next
         For Col = 0 To rReadOnlyCols.Length - 1
             ROCol = rReadOnlyCols(Col)
             ' Indexes outside 0 to Columns.Count - 1 are skipped silently rather than throwing.
             If (ROCol > -1 And ROCol < GObj.Columns.Count) Then
-                GObj.Columns.Item(ROCol).ReadOnly = False
+                GObj.Columns.Item(ROCol).ReadOnly = True
             End If
         Next
     End Sub
