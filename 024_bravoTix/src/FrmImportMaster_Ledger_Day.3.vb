@@ -17,6 +17,10 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
         Dim grandtotal As Double
 
+        Dim ExcelObj4 = CreateObject("Excel.Application")
+        Try
+        ExcelObj4.Workbooks.Open(TxtMaster.Text)
+
         ' Every table holding data for GlCode is cleared first, so the import always starts from
         ' an empty ledger for this company.
         ExecuteSQL("Delete from Maacct Where Code='" & GlCode & "'", CnnSQL)
@@ -34,10 +38,6 @@ Partial Public Class FrmImportMaster_Ledger_Day
         ExecuteSQL("Delete from ProcessRSF Where Code='" & GlCode & "'", CnnSQL)
 
         SetDGV4()
-
-        Dim ExcelObj4 = CreateObject("Excel.Application")
-        Try
-        ExcelObj4.Workbooks.Open(TxtMaster.Text)
 
         Dim ExcelWB4 = ExcelObj4.ActiveWorkbook
         Dim ExcelWS4 As Object = ExcelWB4.ActiveSheet

@@ -6,6 +6,14 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
     Public Sub MDAxlsImport()
 
+        Dim ExcelAppz As Object
+        ExcelAppz = CreateObject("Excel.Application") 'Create Excel application'
+
+        ExcelAppz.Workbooks.Open(TxtMaster.Text)
+        Dim WorkBookz As Object = ExcelAppz.ActiveWorkbook
+        Dim WorkSheetz As Object = WorkBookz.ActiveSheet
+        WorkSheetz = WorkBookz.Worksheets.Item(1)
+
         ExecuteSQL("Delete from Maacct Where Code='" & GlCode & "'", CnnSQL)
         ExecuteSQL("Delete from Maacct2 Where Code='" & GlCode & "'", CnnSQL)
         ExecuteSQL("Delete from Maacct22 Where Code='" & GlCode & "'", CnnSQL)
@@ -26,14 +34,6 @@ Partial Public Class FrmImportMaster_Ledger_Day
         ExecuteSQL("Delete from U_Misc Where Code='" & GlCode & "'", CnnSQL)
         ExecuteSQL("Delete from U_GSTR2 Where Code='" & GlCode & "'", CnnSQL)
         ExecuteSQL("Delete from ProcessRSF Where Code='" & GlCode & "'", CnnSQL)
-
-        Dim ExcelAppz As Object
-        ExcelAppz = CreateObject("Excel.Application") 'Create Excel application'
-
-        ExcelAppz.Workbooks.Open(TxtMaster.Text)
-        Dim WorkBookz As Object = ExcelAppz.ActiveWorkbook
-        Dim WorkSheetz As Object = WorkBookz.ActiveSheet
-        WorkSheetz = WorkBookz.Worksheets.Item(1)
 
         PB2.Maximum = WorkSheetz.UsedRange.Rows.Count()
         PB2.Minimum = 11

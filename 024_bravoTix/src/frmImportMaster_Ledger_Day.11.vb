@@ -52,6 +52,16 @@ Partial Public Class FrmImportMaster_Ledger_Day
     End Sub
 
     Public Sub Fill_DGV4_DGV5()
+        Dim xlApp As Object
+        Dim xlwbk As Object
+        Dim xlSheet As Object
+        xlApp = CreateObject("Excel.Application")
+
+        xlApp.Workbooks.Open(TxtMaster.Text)
+        xlwbk = xlApp.ActiveWorkbook
+
+        xlSheet = xlwbk.ActiveSheet
+        xlSheet = xlwbk.Worksheets.Item(1)
         ExecuteSQL("Delete from Maacct Where Code='" & GlCode & "'", CnnSQL)
         ExecuteSQL("Delete from Maacct2 Where Code='" & GlCode & "'", CnnSQL)
         ExecuteSQL("Delete from Maacct22 Where Code='" & GlCode & "'", CnnSQL)
@@ -67,16 +77,6 @@ Partial Public Class FrmImportMaster_Ledger_Day
         ExecuteSQL("Delete from ProcessRSF Where Code='" & GlCode & "'", CnnSQL)
 
         SetDGV4()
-        Dim xlApp As Object
-        Dim xlwbk As Object
-        Dim xlSheet As Object
-        xlApp = CreateObject("Excel.Application")
-
-        xlApp.Workbooks.Open(TxtMaster.Text)
-        xlwbk = xlApp.ActiveWorkbook
-
-        xlSheet = xlwbk.ActiveSheet
-        xlSheet = xlwbk.Worksheets.Item(1)
 
         Dim i As Integer
         Dim TotRows As Double
