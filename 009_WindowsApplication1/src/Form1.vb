@@ -175,6 +175,7 @@ Class JALRIVIAGrid
         Return GObj.NewRowIndex
     End Function
     Public Sub RowRemove(Optional ByVal Row As Integer = -1)
+        If Row < 0 AndAlso GObj.CurrentRow Is Nothing Then Exit Sub
         If Row < 0 Then Row = RowIndex()
         GObj.Rows.RemoveAt(Row)
         GObj.Refresh()

@@ -270,8 +270,8 @@ Class JALRIVIAGrid
 
 
     Public Sub RowRemove(Optional ByVal Row As Integer = -1)
-        ' A negative row means the current row. RowIndex gives 0 when there is none, so the first
-        ' row is removed.
+        ' A negative row means the current row; with none, nothing is removed.
+        If Row < 0 AndAlso GObj.CurrentRow Is Nothing Then Exit Sub
         If Row < 0 Then Row = RowIndex()
         GObj.Rows.RemoveAt(Row)
         GObj.Refresh()
