@@ -514,6 +514,8 @@ again:
                     End If
                 End If
                 xTrans.Rollback()
+            Finally
+                cmd.Dispose()
             End Try
             DeleteStatus = False
             ttyear = ttyear + 1
