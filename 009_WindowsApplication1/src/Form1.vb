@@ -309,8 +309,9 @@ Class JALRIVIAGrid
             Else
                 GObj.Columns(n).DefaultCellStyle.Font = FNT
             End If
-        Finally
+        Catch
             FNT.Dispose()
+            Throw
         End Try
     End Sub
     Public Sub ColAlignment(ByVal col As Integer, ByVal Aling As DataGridViewContentAlignment)

@@ -468,8 +468,9 @@ Class JALRIVIAGrid
             Else
                 GObj.Columns(n).DefaultCellStyle.Font = F
             End If
-        Finally
+        Catch
             F.Dispose()
+            Throw
         End Try
     End Sub
 
