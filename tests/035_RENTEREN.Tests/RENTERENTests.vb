@@ -83,6 +83,7 @@ Public Class RENTERENTests
         End Using
         Dim itr3 = x.Root.Element("ITR").Element("ITR3")
         Assert.Equal("09028", itr3.Element("PartA_GEN2").Descendants("NatureOfBusiness").Descendants("Code").First().Value)
+        Assert.Equal("Rentala ""Sri"" Consultancy", itr3.Element("PartA_GEN2").Descendants("TradeName1").First().Value) ' quotes in a name stay inside the JSON string
         Assert.NotNull(itr3.Element("PartB-TI"))
         Assert.Null(itr3.Element("TotalNumOfMonths")) ' presumptive figures stand only inside PARTA_PL
         Assert.Equal("Asha Rentala", itr3.Element("ScheduleSPI").Descendants("SpecifiedPersonName").FirstOrDefault()?.Value)
