@@ -75,14 +75,14 @@ Partial Public Class ZalverixJsonForm
 
                     WriteJSON("" & """MeasurementOfLand" & """" & ":" & Val(rsAgriDIS.Fields("txt3").Value & "") & ",")
 
-                    If rsAgriDIS.Fields("txt4").Value = "False" Then
+                    If rsAgriDIS.Fields("txt4").Value & "" = "False" Then
                         WriteJSON("" & """AgriLandOwnedFlag" & """:" & """H" & ""","  & "")
 
                     Else
                         WriteJSON("" & """AgriLandOwnedFlag" & """:" & """O" & ""","  & "")
                     End If
 
-                    If rsAgriDIS.Fields("txt5").Value = "False" Then
+                    If rsAgriDIS.Fields("txt5").Value & "" = "False" Then
                         ' This is the last property of the element, so it has no trailing
                         ' comma.
                         WriteJSON("" & """AgriLandIrrigatedFlag" & """:" & """RF" & """" & "")
