@@ -155,7 +155,7 @@ Partial Public Class ZalverixJsonForm
                             SW1.WriteLine("           <MethodOfAcct>MERC</MethodOfAcct>")
                         End If
                         rs_form.MoveNext()
-                        If Not IsDBNull(rs_form("Figure").Value) = True Then
+                        If Not rs_form.EOF AndAlso Not IsDBNull(rs_form("Figure").Value) = True Then
                             If rs_form("Figure").Value = "Yes" Then
                                 SW1.WriteLine("           <ChangeInAcctMethFlg>Y</ChangeInAcctMethFlg>")
                             Else

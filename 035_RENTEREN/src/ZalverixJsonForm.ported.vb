@@ -1950,7 +1950,7 @@ L2:
                             ' The change flag is "Y" only for the exact text "Yes"; NULL or any
                             ' other value gives "N".
                             rsitr5.MoveNext()
-                            If IsDBNull(rsitr5.Fields("Figure").Value) = False Then
+                            If Not rsitr5.EOF AndAlso IsDBNull(rsitr5.Fields("Figure").Value) = False Then
                                 If rsitr5.Fields("Figure").Value = "Yes" Then
                                     F2.WriteLine(Space(11) & "<ChangeInAcctMethFlg>Y</ChangeInAcctMethFlg>")
                                 Else
