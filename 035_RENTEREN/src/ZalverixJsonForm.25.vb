@@ -457,8 +457,8 @@ Partial Public Class ZalverixJsonForm
                 ' four characters.
                 If Mid(rsdeem.Fields("txt3").Value & "", 1, 4) <> "" Then _jsonWriter.WriteLine(Chr(34) & "YrInWhichAssetAcq" & Chr(34) & ":" & Chr(34) & Mid(rsdeem.Fields("txt3").Value & "", 1, 4) & Chr(34) & ",")
 
-                _jsonWriter.WriteLine(Chr(34) & "AmtUtilized" & Chr(34) & ":" & rsdeem.Fields("num2").Value & "" & ",")
-                _jsonWriter.WriteLine(Chr(34) & "AmtUnutilized" & Chr(34) & ":" & rsdeem.Fields("num3").Value & "" & "")
+                _jsonWriter.WriteLine(Chr(34) & "AmtUtilized" & Chr(34) & ":" & Val(rsdeem.Fields("num2").Value & "") & ",")
+                _jsonWriter.WriteLine(Chr(34) & "AmtUnutilized" & Chr(34) & ":" & Val(rsdeem.Fields("num3").Value & "") & "")
                 WriteJSON("}")
                 rsdeem.MoveNext()
                 str = ","
@@ -775,7 +775,7 @@ STD1:
         _jsonWriter.WriteLine(Chr(34) & "StclSetoff30Per" & Chr(34) & ":0,")
         RS.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If RS.RecordCount > 0 Then
-            _jsonWriter.WriteLine(Chr(34) & "StclSetoffAppRate" & Chr(34) & ":" & RS.Fields("num3").Value & "" & ",")
+            _jsonWriter.WriteLine(Chr(34) & "StclSetoffAppRate" & Chr(34) & ":" & Val(RS.Fields("num3").Value & "") & ",")
             R9 = R9 + Val(RS.Fields("num3").Value & "")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffDTAARate" & Chr(34) & ":0,")
             ' The 15% gain after set-off is the positive bucket less the applicable-rate loss
@@ -805,7 +805,7 @@ STD1:
         _jsonWriter.WriteLine(Chr(34) & "CurrYearIncome" & Chr(34) & ":" & IIf(SummCg3 > 0, SummCg3, 0) & ",")
         RS.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If RS.RecordCount > 0 Then
-            _jsonWriter.WriteLine(Chr(34) & "StclSetoff15Per" & Chr(34) & ":" & RS.Fields("num1").Value & "" & ",")
+            _jsonWriter.WriteLine(Chr(34) & "StclSetoff15Per" & Chr(34) & ":" & Val(RS.Fields("num1").Value & "") & ",")
             R7 = R7 + Val(RS.Fields("num1").Value & "")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoff30Per" & Chr(34) & ":0,")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffDTAARate" & Chr(34) & ":0,")
@@ -866,7 +866,7 @@ STD1:
             _jsonWriter.WriteLine(Chr(34) & "StclSetoff30Per" & Chr(34) & ":" & Val(RS.Fields("num2").Value & "") + R13 & "" & ",")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffAppRate" & Chr(34) & ":" & Val(RS.Fields("num3").Value & "") + R14 & "" & ",")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffDTAARate" & Chr(34) & ":0,")
-            _jsonWriter.WriteLine(Chr(34) & "LtclSetOff20Per" & Chr(34) & ":" & RS.Fields("num5").Value & "" & ",")
+            _jsonWriter.WriteLine(Chr(34) & "LtclSetOff20Per" & Chr(34) & ":" & Val(RS.Fields("num5").Value & "") & ",")
             _jsonWriter.WriteLine(Chr(34) & "LtclSetOffDTAARate" & Chr(34) & ":0,")
             R7 = R7 + Val(RS.Fields("num1").Value & "")
             R8 = R8 + Val(RS.Fields("num2").Value & "")
@@ -899,7 +899,7 @@ STD1:
             _jsonWriter.WriteLine(Chr(34) & "StclSetoff30Per" & Chr(34) & ":" & Val(RS.Fields("num2").Value & "") - R13 & "" & ",")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffAppRate" & Chr(34) & ":" & Val(RS.Fields("num3").Value & "") - R14 & "" & ",")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffDTAARate" & Chr(34) & ":0,")
-            _jsonWriter.WriteLine(Chr(34) & "LtclSetOff10Per" & Chr(34) & ":" & RS.Fields("num4").Value & "" & ",")
+            _jsonWriter.WriteLine(Chr(34) & "LtclSetOff10Per" & Chr(34) & ":" & Val(RS.Fields("num4").Value & "") & ",")
             _jsonWriter.WriteLine(Chr(34) & "LtclSetOffDTAARate" & Chr(34) & ":0,")
             ' "- num1 + R12" equals -(num1 - R12), so the gain is reduced by exactly the set-off
             ' figures written above.
