@@ -214,7 +214,7 @@ Partial Public Class ZalverixJsonForm
                         WriteJSON("""SecCode"":""" & rstSchSISBBJ.Fields("txt2").Value & "" & """,")
                         WriteJSON("""SplRatePercent"":" & rstSchSISBBJ.Fields("txt3").Value & "" & ",")
                         WriteJSON("""SplRateInc"":" & rstSchSISBBJ.Fields("txt4").Value & "" & ",")
-                        WriteJSON("""SplRateIncTax"":" & rstSchSISBBJ.Fields("txt5").Value & "" & "")
+                        WriteJSON("""SplRateIncTax"":" & Val(rstSchSISBBJ.Fields("txt5").Value & "") & "")
                         TotTaxInc = TotTaxInc + Val(rstSchSISBBJ.Fields("txt4").Value & "")
                         TotTax = TotTax + Val(rstSchSISBBJ.Fields("txt5").Value & "")
                         WriteJSON("}")
