@@ -10,7 +10,7 @@ Public Class FrmXMLRead
         TxtPath.Text = OFD.FileName
     End Sub
     Public Sub NXML_Read()
-        On Error Resume Next
+        On Error GoTo ImportFailed
         CnnTemp.ConnectionString = "DBQ=" & Application.StartupPath & "\data\TempXML.mdb" & _
         ";DefaultDir=" & Application.StartupPath & _
         ";Driver={Microsoft Access Driver (*.mdb)}" & _
@@ -50,6 +50,8 @@ Public Class FrmXMLRead
         CnnTemp.Open()
         Dim strDBpath As String
         strDBpath = "Provider=Microsoft.jet.oledb.4.0;Data Source=" & Application.StartupPath & "\data\TempXML.mdb"
+        ' Only listing and dropping the old tables may fail; any later error stops the import.
+        On Error Resume Next
         Dim tbl As New System.Data.DataTable
         Dim objADOdb As New OdbcDataAdapter("SELECT Name AS Table_Name FROM MSysObjects WHERE Type=1 AND Flags=0", CnnTemp)
         objADOdb.Fill(tbl)
@@ -61,6 +63,7 @@ Public Class FrmXMLRead
             cmdsr.CommandText = strDBpath
             cmdsr.ExecuteNonQuery()
         Next
+        On Error GoTo ImportFailed
         Dim mystrIns As String = ""
         Dim vnTbl As String = ""
         Dim vsrcTbl As String = ""
@@ -87,7 +90,9 @@ Public Class FrmXMLRead
             cmdsr.Connection = CnnTemp
             vtblName = Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1")
             cmdsr.CommandText = "Drop table   " & QuoteName(vtblName)
+            On Error Resume Next
             cmdsr.ExecuteNonQuery()
+            On Error GoTo ImportFailed
 
             cmdsr.CommandText = strQ
             cmdsr.ExecuteNonQuery()
@@ -114,6 +119,8 @@ Public Class FrmXMLRead
             Next
         Next
         End
+ImportFailed:
+        MsgBox(Err.Description, vbCritical)
     End Sub
 
 
