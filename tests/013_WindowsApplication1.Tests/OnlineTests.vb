@@ -9,11 +9,11 @@ Public Class OnlineTests
     Private Shared ReadOnly Echo As String = Path.Combine(Install, "eReturn", "Online", "Echo.txt")
 
     ' Puts this program's [MDA] section first in the shared Settings.ini (the one it put there before goes).
-    Private Shared Sub Settings(iis As String)
+    Private Shared Sub Settings(iis As String, Optional note As String = "")
         Dim ini = Path.Combine(Install, "Settings.ini")
         Dim rest = If(File.Exists(ini), File.ReadAllText(ini), "")
         If rest.StartsWith("[MDA]" & vbLf) Then rest = rest.Substring(rest.IndexOf(vbLf & vbLf) + 2)
-        File.WriteAllText(ini, "[MDA]" & vbLf & "IIS=" & iis & vbLf & "Browser=browser.sh" & vbLf & vbLf & rest)
+        File.WriteAllText(ini, "[MDA]" & vbLf & "IIS=" & iis & vbLf & note & "Browser=browser.sh" & vbLf & vbLf & rest)
         File.Delete(Echo)
     End Sub
 
@@ -84,6 +84,18 @@ Public Class OnlineTests
                                 End Try
                             End Function, 10))
         Settings("0")
+    End Sub
+
+    ' A comment line in the section that names a key but has no "=" is passed over.
+    <Fact>
+    Public Sub PassesOverACommentThatNamesTheKey()
+        Settings("0", "; Browser: the program that opens the pages" & vbLf)
+        Dim done = Path.Combine(NewFolder(), "done.txt")
+        Dim run = Task.Run(Function() RunProgram("pjtonline1.exe", 120, "Echo.aspx?a=1", done))
+        Assert.True(WaitFor(Function() File.Exists(Echo), 60))
+        File.WriteAllText(done, "")
+        Assert.True(CloseMessage(30))
+        Assert.Equal(0, run.Result)
     End Sub
 
     ' Form2's upload start (041 Form2.vb:64-67) with its tokens for % # & in the password, one quoted argument
