@@ -85,6 +85,30 @@ Public Class BravoTixTests
     End Sub
 
     <Fact>
+    Public Sub BusyMasterThatCannotBeOpenedLeavesTheLedgerAsItWas()
+        OnUi(Sub(f)
+                 SetText(f, "TxtMaster", Sample("busy_master.csv"))
+                 f.BUSYxlsImport()
+                 Dim before = Rows("select count(*) from Maacct where Code='C1'")
+                 SetText(f, "TxtMaster", Sample("no_such_master.csv"))
+                 Assert.ThrowsAny(Of Exception)(Sub() f.BUSYxlsImport())
+                 Assert.Equal(before, Rows("select count(*) from Maacct where Code='C1'"))
+             End Sub, "BUSYXLS")
+    End Sub
+
+    <Fact>
+    Public Sub BusyDayBookRowWithoutVoucherTypeTakesTheOneAbove()
+        Dim book = Path.Combine(Path.GetTempPath(), "busy_daybook_notype.csv")
+        File.WriteAllText(book, File.ReadAllText(Sample("busy_daybook.csv")).Replace(",Sale,,Sales,", ",,,Sales,"))
+        OnUi(Sub(f)
+                 SetText(f, "TxtPath1", book)
+                 f.BUSYXlsImport_DayBook()
+                 NoSqlErrors()
+                 Assert.Equal({"ABC Traders|Sale", "Sales|Sale", "Cash|Rcpt"}, Rows("select Name, OrgVType from Trvchr where Code='C1' order by m_id").Take(3))
+             End Sub, "BUSYXLS")
+    End Sub
+
+    <Fact>
     Public Sub MdaExcelMasterAndDayBook()
         OnUi(Sub(f)
                  SetText(f, "TxtMaster", Sample("mda_master.csv"))
