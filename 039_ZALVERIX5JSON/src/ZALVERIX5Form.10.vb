@@ -147,13 +147,13 @@ Partial Public Class frmZALVERIX5
 
                     ' Only the exact text "False" gives H, and any other value gives O. txt5 works
                     ' the same way for RF and IRG.
-                    If AgriRs.Fields("txt4").Value = "False" Then
+                    If AgriRs.Fields("txt4").Value & "" = "False" Then
                         WriteJSON("""AgriLandOwnedFlag"":""H"",")
                     Else
                         WriteJSON("""AgriLandOwnedFlag"":""O"",")
                     End If
 
-                    If AgriRs.Fields("txt5").Value = "False" Then
+                    If AgriRs.Fields("txt5").Value & "" = "False" Then
                         WriteJSON("""AgriLandIrrigatedFlag"":""RF""")
                     Else
                         WriteJSON("""AgriLandIrrigatedFlag"":""IRG""")

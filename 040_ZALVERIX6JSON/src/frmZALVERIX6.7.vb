@@ -50,12 +50,12 @@ Partial Public Class frmZALVERIX6
                     WriteJSON(Chr(34) & "MeasurementOfLand" & Chr(34) + ":" & Val(rs.Fields("txt3").Value & "") & ",")
                     ' Only the exact text "False" gives "H". Any other stored value gives "O". The
                     ' same rule applies to txt5 below.
-                    If rs.Fields("txt4").Value = "False" Then
+                    If rs.Fields("txt4").Value & "" = "False" Then
                         WriteJSON(Chr(34) & "AgriLandOwnedFlag" & Chr(34) + ":" & Chr(34) & "H" & Chr(34) & ",")
                     Else
                         WriteJSON(Chr(34) & "AgriLandOwnedFlag" & Chr(34) + ":" & Chr(34) & "O" & Chr(34) & ",")
                     End If
-                    If rs.Fields("txt5").Value = "False" Then
+                    If rs.Fields("txt5").Value & "" = "False" Then
                         WriteJSON(Chr(34) & "AgriLandIrrigatedFlag" & Chr(34) + ":" & Chr(34) & "RF" & Chr(34))
                     Else
                         WriteJSON(Chr(34) & "AgriLandIrrigatedFlag" & Chr(34) + ":" & Chr(34) & "IRG" & Chr(34))
