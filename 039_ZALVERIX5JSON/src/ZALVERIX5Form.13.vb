@@ -89,9 +89,9 @@ Partial Public Class frmZALVERIX5
 		'8E of ZALVERIX5
 		cmdCode.CommandText = "select * from ret_misc where code = ?"
 		RSEF.Open(cmdCode, , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+		WriteJSON("""SplCodeRateTax"":")
+		WriteJSON("[")
 		If RSEF.RecordCount > 0 Then
-			WriteJSON("""SplCodeRateTax"":")
-			WriteJSON("[")
 			RSEF.MoveFirst()
 			' And binds tighter than Or here. The block runs if the tax sum is non-zero, or, from
 			' 2019, if the income sum is positive. VB And/Or evaluate every operand. The year is
