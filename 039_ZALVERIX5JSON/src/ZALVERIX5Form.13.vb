@@ -405,6 +405,7 @@ CmbPart8ehead8:
 					WriteJSON("}")
 					lcomma = ","
 				End If
+CmbPart8ehead9: 
 				If Val(Mid(mdMain.GlYear, 1, 4)) >= 2020 Then
 					' With stcca zero, the 2020-onward 5BBDA row is written as zeros only in 2020.
 					If (stcca <> 0) Then
@@ -594,6 +595,8 @@ NextPt8ERowDone:
 						GoTo CmbPart8ehead7
 					Case 13
 						GoTo CmbPart8ehead8
+					Case 14
+						GoTo CmbPart8ehead9
 				End Select
 Pt8EEnd: 
 			ElseIf Val(Mid(mdMain.GlYear, 1, 4)) >= 2016 Then 
