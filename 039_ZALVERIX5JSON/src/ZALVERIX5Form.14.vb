@@ -159,9 +159,9 @@ Partial Public Class frmZALVERIX5
             .Open("select * from ret_misc where code = " &
                 "'" & Replace(Trim(mdMain.Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
+            WriteJSON("""SplCodeRateTax"":")
+            WriteJSON("[")
             If .RecordCount > 0 Then
-                WriteJSON("""SplCodeRateTax"":")
-                WriteJSON("[")
                 .MoveFirst()
                 ' The array gets real rows in three cases: any stored tax is non-zero; from
                 ' 2019, the stored incomes are positive; or any SP_ gain figure is positive.
