@@ -294,6 +294,7 @@ CONTI3:
                     WriteJSON("}")
                     Comma = ","
 
+CONTI16:
                     i = 5
                     ' From 2024 the stored SIBBJ text fields are copied into the JSON as they
                     ' stand: txt2 as the code, and txt3 to txt5 as bare numbers. Its income
@@ -480,9 +481,8 @@ CONTI12:
                         WriteJSON("}")
                         Comma = ","
 
-                        ' A slot marked DTAA or DTAAOS replaces the zero DTAAOS row. Because i
-                        ' = 15 has no Case in NEXTSEC, control then goes to CONTI13, and the
-                        ' 5BBDA row below is not written.
+                        ' A slot marked DTAA or DTAAOS replaces the zero DTAAOS row. With i
+                        ' = 15, NEXTSEC then resumes at CONTI17 for the 5BBDA row below.
                         If .Fields("sec_1").Value & "" = "DTAA" Or .Fields("sec_1").Value & "" = "DTAAOS" Then
                             GoTo SEC1
                         ElseIf .Fields("sec_2").Value & "" = "DTAA" Or .Fields("sec_2").Value & "" = "DTAAOS" Then
@@ -501,6 +501,7 @@ CONTI12:
 
                         Comma = ","
                     End If
+CONTI17:
                     ' From 2020 the 5BBDA row comes last. When tCG is 0, a zero row is written
                     ' only in 2020; from 2021 the row is left out.
                     If Val(Mid(GlYear, 1, 4)) >= 2020 Then
@@ -668,8 +669,7 @@ SEC4:
                     Comma = ","
 ' Dispatcher for the section walk. Before jumping to SEC1 to SEC4, each stage sets i to the number
 ' of the stage that follows it, and this Select sends control back there once the row is written.
-' Example: a 111A match at LOOP1 leaves i = 2, so control resumes at CONTI. A value with no Case
-' here, such as 15, drops through to CONTI13 and ends the array.
+' Example: a 111A match at LOOP1 leaves i = 2, so control resumes at CONTI.
 NEXTSEC:
                     Select Case i
                         Case 1
@@ -700,6 +700,10 @@ NEXTSEC:
                             GoTo CONTI11
                         Case 13
                             GoTo CONTI12
+                        Case 14
+                            GoTo CONTI16
+                        Case 15
+                            GoTo CONTI17
                     End Select
 CONTI13:
                 Else
