@@ -554,7 +554,8 @@ SEC1:
                             Comma = ","
                             WriteSPI("2A_BE", "10", OtherCG, OtherSTCGTax, Comma)
                         ' A negative stored tax is written as 0, but ColDollar1 already holds
-                        ' the raw amttax sum. Income is added to ColValue1 here; tax is not.
+                        ' the raw amttax sum. Income is added to ColValue1 here outside 2020 to
+                        ' 2024, where the amtin sum already holds it; tax is not.
                         Case Else
                             Dim Rate1 As Double = Val(.Fields("rate_1").Value & "")
                             Dim Amt1 As Double = Val(.Fields("amtin_1").Value & "")
@@ -565,7 +566,7 @@ SEC1:
                             WriteJSON("""SplRateInc"":" & Amt1 & ",")
                             WriteJSON("""SplRateIncTax"":" & IIf(Tax1 > 0, Tax1, 0) & "")
                             WriteJSON("}")
-                            ColValue1 = ColValue1 + Amt1
+                            If Val(Mid(GlYear, 1, 4)) < 2020 Or Val(Mid(GlYear, 1, 4)) >= 2025 Then ColValue1 = ColValue1 + Amt1
                     End Select
                     Comma = ","
                     GoTo NEXTSEC
@@ -604,7 +605,7 @@ SEC2:
                             WriteJSON("""SplRateIncTax"":" & IIf(Tax2 > 0, Tax2, 0) & "")
                             WriteJSON("}")
                             Comma = ","
-                            ColValue1 = ColValue1 + Amt2
+                            If Val(Mid(GlYear, 1, 4)) < 2020 Or Val(Mid(GlYear, 1, 4)) >= 2025 Then ColValue1 = ColValue1 + Amt2
                     End Select
                     Comma = ","
                     GoTo NEXTSEC
@@ -634,7 +635,7 @@ SEC3:
                             WriteJSON("""SplRateInc"":" & Amt3 & ",")
                             WriteJSON("""SplRateIncTax"":" & IIf(Tax3 > 0, Tax3, 0) & "")
                             WriteJSON("}")
-                            ColValue1 = ColValue1 + Amt3
+                            If Val(Mid(GlYear, 1, 4)) < 2020 Or Val(Mid(GlYear, 1, 4)) >= 2025 Then ColValue1 = ColValue1 + Amt3
                     End Select
                     Comma = ","
                     GoTo NEXTSEC
@@ -664,7 +665,7 @@ SEC4:
                             WriteJSON("""SplRateInc"":" & Amt4 & ",")
                             WriteJSON("""SplRateIncTax"":" & IIf(Tax4 > 0, Tax4, 0) & "")
                             WriteJSON("}")
-                            ColValue1 = ColValue1 + Amt4
+                            If Val(Mid(GlYear, 1, 4)) < 2020 Or Val(Mid(GlYear, 1, 4)) >= 2025 Then ColValue1 = ColValue1 + Amt4
                     End Select
                     Comma = ","
 ' Dispatcher for the section walk. Before jumping to SEC1 to SEC4, each stage sets i to the number
