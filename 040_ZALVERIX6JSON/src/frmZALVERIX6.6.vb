@@ -330,8 +330,9 @@ nxt13:
                 End If
 
                 ' From 2021 the zero-income 5BBDA row is left out, and the row appears only
-                ' when the DIV17 gross amount is non-zero. This block is not reached after a
-                ' DTAA slot match, because that path ends at nxtDone.
+                ' when the DIV17 gross amount is non-zero. After a DTAA slot match, nxtVal
+                ' resumes here.
+nxt20:
                 If Val(Mid(GlYear, 1, 4)) >= 2020 Then
                     If oSchDIV17GrsAmt <> 0 Then
                         WriteJSON(trmSep & "{")
@@ -477,8 +478,7 @@ nxtVal:
                 ' Cnt holds the stage to resume after a slot row is written. Each stage sets
                 ' it to the number of the next stage, so a match skips the rest of its own
                 ' stage, including any default rows that follow its checks. Cnt is a Double so
-                ' 4.5 can sit between 4 and 5, and Select Case compares it exactly. No case
-                ' handles 14, so a match in the DTAA stage goes straight on to nxtDone.
+                ' 4.5 can sit between 4 and 5, and Select Case compares it exactly.
                 Select Case Cnt
                     Case 1
                         GoTo nxt0
@@ -508,6 +508,8 @@ nxtVal:
                         GoTo nxt12
                     Case 13
                         GoTo nxt13
+                    Case 14
+                        GoTo nxt20
                 End Select
 nxtDone:
             ElseIf Val(Mid(GlYear, 1, 4)) >= 2016 Then
