@@ -270,6 +270,7 @@ LOOP5:
                 WriteJSON("}")
 
                 Str = ","
+LOOP40:
                 ' No slot check follows before LOOP7, so J only needs to change again there.
                 J = 5
                 If Val(Mid(GlYear, 1, 4)) >= 2024 Then
@@ -432,6 +433,7 @@ LOOP15:
                     Str = ","
                 End If
 
+LOOP41:
                 ' From 2021 a zero DIV17 leaves the 5BBDA row out, while for 2020 it is still
                 ' written with zeros.
                 If (Val(Mid(GlYear, 1, 4)) >= 2020) Then
@@ -595,9 +597,8 @@ LOOP38:
                         TTIN = TTIN + Amt4
                 End Select
                 Str = ","
-' J values 1 to 13 resume at the step after the one that jumped. Case 4.5 matches exactly because
-' J is a Double. A J with no Case here, as set at LOOP5 (14) and LOOP15 (15), falls through to
-' LOOP14 and ends the list.
+' J values 1 to 15 resume at the step after the one that jumped. Case 4.5 matches exactly because
+' J is a Double. A match at LOOP5 (14) resumes at LOOP40 and one at LOOP15 (15) at LOOP41.
 LOOP99:
                 Select Case J
                     Case 1
@@ -628,6 +629,10 @@ LOOP99:
                         GoTo LOOP13
                     Case 13
                         GoTo LOOP15
+                    Case 14
+                        GoTo LOOP40
+                    Case 15
+                        GoTo LOOP41
                 End Select
 LOOP14:
             ElseIf Val(Mid(GlYear, 1, 4)) >= 2016 Then
