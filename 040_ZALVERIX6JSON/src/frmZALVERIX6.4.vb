@@ -485,7 +485,8 @@ LOOP17:
                         Str = ","
                         WriteSPI("2A_BE", "10", CStr(SIBBJ112A), CStr(SIBBJTAX112A), Str)
                     Case Else
-                        ' A negative slot tax is written as 0. The slot income is added to TTIN.
+                        ' A negative slot tax is written as 0. The slot income is added to TTIN
+                        ' outside 2020 to 2024, where the amtin sum already holds it.
                         Dim Rate1 As Double = Val(rsSPI("rate_1").Value & "")
                         Dim Amt1 As Double = Val(rsSPI("amtin_1").Value & "")
                         Dim Tax1 As Double = Val(rsSPI("amttax_1").Value & "")
@@ -496,7 +497,7 @@ LOOP17:
                         WriteJSON("""SplRateIncTax"":" & IIf(Tax1 > 0, Tax1, 0) & "")
                         WriteJSON("}")
 
-                        TTIN = TTIN + Amt1
+                        If Val(Mid(GlYear, 1, 4)) < 2020 Or Val(Mid(GlYear, 1, 4)) >= 2025 Then TTIN = TTIN + Amt1
                 End Select
 
                 Str = ","
@@ -534,7 +535,7 @@ LOOP24:
                         WriteJSON("}")
                         Str = ","
 
-                        TTIN = TTIN + Amt2
+                        If Val(Mid(GlYear, 1, 4)) < 2020 Or Val(Mid(GlYear, 1, 4)) >= 2025 Then TTIN = TTIN + Amt2
                 End Select
                 Str = ","
                 GoTo LOOP99
@@ -564,7 +565,7 @@ LOOP31:
                         WriteJSON("""SplRateIncTax"":" & IIf(Tax3 > 0, Tax3, 0) & "")
                         WriteJSON("}")
 
-                        TTIN = TTIN + Amt3
+                        If Val(Mid(GlYear, 1, 4)) < 2020 Or Val(Mid(GlYear, 1, 4)) >= 2025 Then TTIN = TTIN + Amt3
                 End Select
                 Str = ","
                 GoTo LOOP99
@@ -594,7 +595,7 @@ LOOP38:
                         WriteJSON("""SplRateIncTax"":" & IIf(Tax4 > 0, Tax4, 0) & "")
                         WriteJSON("}")
 
-                        TTIN = TTIN + Amt4
+                        If Val(Mid(GlYear, 1, 4)) < 2020 Or Val(Mid(GlYear, 1, 4)) >= 2025 Then TTIN = TTIN + Amt4
                 End Select
                 Str = ","
 ' J values 1 to 15 resume at the step after the one that jumped. Case 4.5 matches exactly because
