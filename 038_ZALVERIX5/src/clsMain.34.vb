@@ -361,7 +361,7 @@ Partial Public Class clsMain
                             DRW6("DateHeld") = MdaDate(ADO.Fields("circle").Value & "")
                             DRW6("IncDrvTaxFlag") = IIf(UCase(ADO.Fields("circle").Value & "") = "YES", "Y", "N")
                             If DRW6("IncDrvTaxFlag") = "Y" Then
-                                DRW6("IncDrvFromTrust") = Format(Val(ADO.Fields("state").Value & "" & ""), "###0")
+                                DRW6("IncDrvFromTrust") = Format(Val(ADO.Fields("amt_recd").Value & "" & ""), "###0")
                                 DRW6("IncOfferedAmt") = Format(Val(ADO.Fields("fig_tot1").Value & "" & ""), "###0")
                                 DRW6("IncOfferedSch") = ADO.Fields("fig_tot2").Value & ""
                                 DRW6("IncOfferedSchNo") = ADO.Fields("tds_sec").Value & ""
