@@ -364,7 +364,7 @@ Partial Public Class clsMain
                         drDetailsOfTrustOutIndiaTrustee("DateHeld") = MdaDate(rs_tax.Fields("circle").Value & "")
                         drDetailsOfTrustOutIndiaTrustee("IncDrvTaxFlag") = IIf(UCase(rs_tax.Fields("circle").Value & "") = "YES", "Y", "N")
                         If drDetailsOfTrustOutIndiaTrustee("IncDrvTaxFlag") = "Y" Then
-                            drDetailsOfTrustOutIndiaTrustee("IncDrvFromTrust") = Format(Val(rs_tax.Fields("state").Value & "" & ""), "###0")
+                            drDetailsOfTrustOutIndiaTrustee("IncDrvFromTrust") = Format(Val(rs_tax.Fields("amt_recd").Value & "" & ""), "###0")
                             drDetailsOfTrustOutIndiaTrustee("IncOfferedAmt") = Format(Val(rs_tax.Fields("fig_tot1").Value & "" & ""), "###0")
                             drDetailsOfTrustOutIndiaTrustee("IncOfferedSch") = rs_tax.Fields("fig_tot2").Value & ""
                             drDetailsOfTrustOutIndiaTrustee("IncOfferedSchNo") = rs_tax.Fields("tds_sec").Value & ""
