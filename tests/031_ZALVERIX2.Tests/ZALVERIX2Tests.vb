@@ -65,6 +65,15 @@ Public Class ZALVERIX2Tests
         Return prog.Result
     End Function
 
+    ' Runs SQL on the sample database (statements given on stdin).
+    Private Shared Sub Sql(command As String)
+        Using p = Process.Start(New ProcessStartInfo("sqlite3", """" & Path.Combine(Install, "Data", "MDATempN.mdb") & """") With {.UseShellExecute = False, .RedirectStandardInput = True})
+            p.StandardInput.Write(command)
+            p.StandardInput.Close()
+            p.WaitForExit()
+        End Using
+    End Sub
+
     Private Shared Function Table1(code As String) As String
         Using p = Process.Start(New ProcessStartInfo("sqlite3", Path.Combine(Install, "Data", "MDATempN.mdb") & " ""select filename from Table1 where code = '" & code & "'""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
             Return p.StandardOutput.ReadToEnd().Trim()
@@ -90,6 +99,23 @@ Public Class ZALVERIX2Tests
         Dim before = Text.Encoding.UTF8.GetBytes(t.Replace(">" & d & "<", ">-<"))
         Assert.Equal(Convert.ToBase64String(SHA256.Create().ComputeHash(before)), d)
         Assert.Equal(xml, Table1("Z2012016-17"))
+    End Sub
+
+    ' A TCS entry keeps its collector block whole; a bank name with "&" stays well-formed XML.
+    <Fact>
+    Public Sub Generates2016ReturnWithTcsAndAmpersandInBankName()
+        Sql("insert into ret_taxes (code, d_type, tan, name_bank, bank_amt, last_amt) values ('Z2012016-17', 'TCS', 'MUMT12345A', 'Motor Dealers', '1500', '1500');" &
+            "update ret_dep1 set fig_2 = 'HDFC BANK & CO' where code = 'Z2012016-17' and d_type = 'NEWBA';")
+        Try
+            Dim xml = Path.Combine(Data, "xml", "2016-17", "CCCPZ2016E_ZALVERIX2.xml")
+            Assert.Equal(0, Run("Z2012016-17", "Generate", "No"))
+            Dim t = XDocument.Load(xml).ToString()
+            Assert.Contains("<ZALVERIXForm:TAN>MUMT12345A</ZALVERIXForm:TAN>", t)
+            Assert.Contains("<ZALVERIXForm:BankName>HDFC BANK &amp; CO</ZALVERIXForm:BankName>", t)
+        Finally
+            Sql("delete from ret_taxes where code = 'Z2012016-17' and d_type = 'TCS';" &
+                "update ret_dep1 set fig_2 = 'HDFC BANK' where code = 'Z2012016-17' and d_type = 'NEWBA';")
+        End Try
     End Sub
 
     ' AY 2013-14: the 2013 header, ScheduleCGFor23 and the FSI of the data set, no digest.
