@@ -203,7 +203,10 @@ Partial Public Class clsMain
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
 
-            If Val(rs.Fields("bank_amt").Value & "") <> 0 Or Val(rs.Fields("last_amt").Value & "") <> 0 Then
+            While rs.EOF = False AndAlso Val(rs.Fields("bank_amt").Value & "") = 0 AndAlso Val(rs.Fields("last_amt").Value & "") = 0
+                rs.MoveNext()
+            End While
+            If rs.EOF = False Then
                 dr = dt.NewRow()
                 dr("ScheduleTDS3_Id") = Val("5700")
                 dr("ZALVERIX2_Id") = Val("1")
