@@ -395,7 +395,10 @@ Partial Public Class clsMain
 
             rslt.MoveFirst()
 
-            If Val(rslt.Fields("bank_amt").Value & "") <> 0 Then
+            While rslt.EOF = False AndAlso Val(rslt.Fields("bank_amt").Value & "") = 0
+                rslt.MoveNext()
+            End While
+            If rslt.EOF = False Then
 
                 drow = dttcs.NewRow()
 
