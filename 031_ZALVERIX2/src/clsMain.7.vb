@@ -131,10 +131,11 @@ Partial Public Class clsMain
             rs3.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             rs3.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'A'", con, _
                  ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
-            ' Fields are read without an end-of-file check, so an efile row of type BFLA_1 with
-            ' num6 'A' must exist for this client. Appending "" turns a Null field into an empty
-            ' string, which Val reads as 0.
-            dr = dt.NewRow() : dr("IncOfCurYrUndHeadFromCYLA") = Val(rs3.Fields("num1").Value & "") : dr("BFlossPrevYrUndSameHeadSetoff") = Val(rs3.Fields("num2").Value & "") : dr("IncOfCurYrAfterSetOffBFLosses") = Val(rs3.Fields("num5").Value & "") : dr("STCG15Per_Id") = Val("310") : dr("IncOfCurYrUnderThatHead") = "0" : dt.Rows.Add(dr)
+            ' Without an efile row of type BFLA_1 with num6 'A' the figures are zero. Appending
+            ' "" turns a Null field into an empty string, which Val reads as 0.
+            dr = dt.NewRow()
+            If rs3.EOF Then dr("IncOfCurYrUndHeadFromCYLA") = 0 : dr("BFlossPrevYrUndSameHeadSetoff") = 0 : dr("IncOfCurYrAfterSetOffBFLosses") = 0 Else dr("IncOfCurYrUndHeadFromCYLA") = Val(rs3.Fields("num1").Value & "") : dr("BFlossPrevYrUndSameHeadSetoff") = Val(rs3.Fields("num2").Value & "") : dr("IncOfCurYrAfterSetOffBFLosses") = Val(rs3.Fields("num5").Value & "")
+            dr("STCG15Per_Id") = Val("310") : dr("IncOfCurYrUnderThatHead") = "0" : dt.Rows.Add(dr)
             rs3.Close()
 
             dr_stcg_30per = dt_stcg_30per.NewRow()
@@ -155,11 +156,12 @@ Partial Public Class clsMain
             dr_stcg_appli("ScheduleBFLA_Id") = Val("32")
             dt_stcg_appli.Rows.Add(dr_stcg_appli)
 
-            ' Category 'C' fills the applicable-rate row. The same single-row requirement applies
-            ' to 'D' and 'E' below.
+            ' Category 'C' fills the applicable-rate row, as 'D' and 'E' do below.
             rs3.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'C'", con, _
                  ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
-            dr = dt.NewRow() : dr("IncOfCurYrUndHeadFromCYLA") = Val(rs3.Fields("num1").Value & "") : dr("BFlossPrevYrUndSameHeadSetoff") = Val(rs3.Fields("num2").Value & "") : dr("IncOfCurYrAfterSetOffBFLosses") = Val(rs3.Fields("num5").Value & "") : dr("STCGAppRate_Id") = Val("312") : dr("IncOfCurYrUnderThatHead") = "0" : dt.Rows.Add(dr)
+            dr = dt.NewRow()
+            If rs3.EOF Then dr("IncOfCurYrUndHeadFromCYLA") = 0 : dr("BFlossPrevYrUndSameHeadSetoff") = 0 : dr("IncOfCurYrAfterSetOffBFLosses") = 0 Else dr("IncOfCurYrUndHeadFromCYLA") = Val(rs3.Fields("num1").Value & "") : dr("BFlossPrevYrUndSameHeadSetoff") = Val(rs3.Fields("num2").Value & "") : dr("IncOfCurYrAfterSetOffBFLosses") = Val(rs3.Fields("num5").Value & "")
+            dr("STCGAppRate_Id") = Val("312") : dr("IncOfCurYrUnderThatHead") = "0" : dt.Rows.Add(dr)
             rs3.Close()
 
             dr_ltcg_10per = dt_ltcg_10per.NewRow()
@@ -169,7 +171,9 @@ Partial Public Class clsMain
 
             rs3.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'D'", con, _
                  ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
-            dr = dt.NewRow() : dr("IncOfCurYrUndHeadFromCYLA") = Val(rs3.Fields("num1").Value & "") : dr("BFlossPrevYrUndSameHeadSetoff") = Val(rs3.Fields("num2").Value & "") : dr("IncOfCurYrAfterSetOffBFLosses") = Val(rs3.Fields("num5").Value & "") : dr("LTCG10Per_Id") = Val("313") : dr("IncOfCurYrUnderThatHead") = "0" : dt.Rows.Add(dr)
+            dr = dt.NewRow()
+            If rs3.EOF Then dr("IncOfCurYrUndHeadFromCYLA") = 0 : dr("BFlossPrevYrUndSameHeadSetoff") = 0 : dr("IncOfCurYrAfterSetOffBFLosses") = 0 Else dr("IncOfCurYrUndHeadFromCYLA") = Val(rs3.Fields("num1").Value & "") : dr("BFlossPrevYrUndSameHeadSetoff") = Val(rs3.Fields("num2").Value & "") : dr("IncOfCurYrAfterSetOffBFLosses") = Val(rs3.Fields("num5").Value & "")
+            dr("LTCG10Per_Id") = Val("313") : dr("IncOfCurYrUnderThatHead") = "0" : dt.Rows.Add(dr)
             rs3.Close()
 
             dr_ltcg_20per = dt_ltcg_20per.NewRow()
@@ -179,7 +183,9 @@ Partial Public Class clsMain
 
             rs3.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'E'", con, _
                  ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
-            dr = dt.NewRow() : dr("IncOfCurYrUndHeadFromCYLA") = Val(rs3.Fields("num1").Value & "") : dr("BFlossPrevYrUndSameHeadSetoff") = Val(rs3.Fields("num2").Value & "") : dr("IncOfCurYrAfterSetOffBFLosses") = Val(rs3.Fields("num5").Value & "") : dr("LTCG20Per_Id") = Val("314") : dr("IncOfCurYrUnderThatHead") = "0" : dt.Rows.Add(dr)
+            dr = dt.NewRow()
+            If rs3.EOF Then dr("IncOfCurYrUndHeadFromCYLA") = 0 : dr("BFlossPrevYrUndSameHeadSetoff") = 0 : dr("IncOfCurYrAfterSetOffBFLosses") = 0 Else dr("IncOfCurYrUndHeadFromCYLA") = Val(rs3.Fields("num1").Value & "") : dr("BFlossPrevYrUndSameHeadSetoff") = Val(rs3.Fields("num2").Value & "") : dr("IncOfCurYrAfterSetOffBFLosses") = Val(rs3.Fields("num5").Value & "")
+            dr("LTCG20Per_Id") = Val("314") : dr("IncOfCurYrUnderThatHead") = "0" : dt.Rows.Add(dr)
             rs3.Close()
 
             dr_tot = dt_tot.NewRow()
