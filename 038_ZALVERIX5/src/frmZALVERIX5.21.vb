@@ -63,7 +63,7 @@ L:
                     cy.WriteLine(c)
                 End While
                 cy.WriteLine("<!-- NOTES ON RETURN")
-                cy.WriteLine("Notes: " & Trim(rs_XML.Fields("Notes").Value & "") & "-->")
+                cy.WriteLine("Notes: " & Replace(Replace(Trim(rs_XML.Fields("Notes").Value & ""), "--", "- -"), "--", "- -") & " -->")
                 XMLReader.Close()
                 cy.Close()
                 Dim SourceFile As New FileInfo(ClientPath & "_Dup")
