@@ -62,7 +62,7 @@ Partial Public Class ZALVERIX5Form
                     strEnty = sr.ReadLine()
                     sw.WriteLine(strEnty)
                 Loop
-                sw.WriteLine("<!-- NOTES ON RETURN") : sw.WriteLine("Notes: " & Trim(Rs.Fields("Notes").Value & "") & "-->")
+                sw.WriteLine("<!-- NOTES ON RETURN") : sw.WriteLine("Notes: " & Replace(Replace(Trim(Rs.Fields("Notes").Value & ""), "--", "- -"), "--", "- -") & " -->")
                 sr.Close() : sw.Close()
 
                 ' Windows paths ignore case, so this is the _Dup file written above. It overwrites
