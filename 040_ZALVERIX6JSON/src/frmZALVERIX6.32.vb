@@ -211,7 +211,7 @@ Partial Public Class frmZALVERIX6
                     Sw.WriteLine(sData)
                 End While
                 Sw.WriteLine("<!-- NOTES ON RETURN")
-                Sw.WriteLine("Notes: " & Trim(Adoremark.Fields("Notes").Value & "") & "-->")
+                Sw.WriteLine("Notes: " & Replace(Replace(Trim(Adoremark.Fields("Notes").Value & ""), "--", "- -"), "--", "- -") & " -->")
                 sr.Close()
                 Sw.Close()
                 Dim DriveFileInfo As New FileInfo(ClientPath & "_Dup")
