@@ -203,7 +203,7 @@ Partial Public Class frmZALVERIX7
 				Loop
 				' The notes go after the last line of the file as an XML comment.
 				sw2.WriteLine("<!-- NOTES ON RETURN")
-				sw2.WriteLine("Notes: " & Trim(Rs.Fields("Notes").Value & "") & "-->")
+				sw2.WriteLine("Notes: " & Replace(Replace(Trim(Rs.Fields("Notes").Value & ""), "--", "- -"), "--", "- -") & " -->")
 				sr.Close()
 				sw2.Close()
 				Dim fii As New FileInfo(ClientPath & "_Dup")
