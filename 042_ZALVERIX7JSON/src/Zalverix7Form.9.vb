@@ -382,7 +382,7 @@ Partial Public Class Zalverix7Form
                     sw.WriteLine(sRead)
                 Loop
                 sw.WriteLine("<!-- NOTES ON RETURN")
-                sw.WriteLine("Notes: " & Trim(TempRstRemarks.Fields("Notes").Value & "") & "-->")
+                sw.WriteLine("Notes: " & Replace(Replace(Trim(TempRstRemarks.Fields("Notes").Value & ""), "--", "- -"), "--", "- -") & " -->")
                 srd.Close()
                 sw.Close()
                 ' Windows file names are not case-sensitive, so "_dup" names the same file as
