@@ -13,7 +13,7 @@ Public Class Form2
         IniLocation &= "Drive.txt"
         FileRead = New System.IO.FileInfo(IniLocation)
         If FileRead.Exists Then
-            Dim ipro As New System.IO.FileStream(IniLocation, System.IO.FileMode.Open)
+            Dim ipro As New System.IO.FileStream(IniLocation, System.IO.FileMode.Open, System.IO.FileAccess.Read)
             Dim verdt As New System.IO.StreamReader(ipro)
             ' The last line of Drive.txt wins; an empty file leaves C:\.
             While verdt.Peek > -1

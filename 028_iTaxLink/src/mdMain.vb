@@ -178,7 +178,7 @@ Module mdMain
         FilName = FilName & "Drive.txt"
         Dim fI As New FileInfo(FilName)
         If fI.Exists = True Then
-            fs = New FileStream(FilName, FileMode.Open)
+            fs = New FileStream(FilName, FileMode.Open, FileAccess.Read)
             s = New StreamReader(fs)
             ' The last line of Drive.txt wins. Without the file C:\ is used.
             While s.Peek() > -1

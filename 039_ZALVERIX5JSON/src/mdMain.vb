@@ -104,7 +104,7 @@ Module mdMain
     
         Dim FSO As New System.IO.FileInfo(mdatapath)
         If FSO.Exists = True Then
-            Dim fs As New FileStream(mdatapath, FileMode.Open)
+            Dim fs As New FileStream(mdatapath, FileMode.Open, FileAccess.Read)
             Dim sread As New StreamReader((fs))
             ' Each line overwrites the last, so only the final line of Drive.txt counts. An empty
             ' file leaves the earlier value, with only a backslash added.
@@ -133,7 +133,7 @@ Module mdMain
         If FSO.Exists = True Then
 
 
-            Dim fs As New FileStream(fpath, FileMode.Open)
+            Dim fs As New FileStream(fpath, FileMode.Open, FileAccess.Read)
             Dim sread As New StreamReader((fs))
             ' Only the last line of the file is kept as the code. A missing file gives an empty
             ' code.

@@ -96,7 +96,7 @@ Module mdMain
 
         If fi.Exists Then
 
-            Dim fs As New FileStream(SupPath, FileMode.Open)
+            Dim fs As New FileStream(SupPath, FileMode.Open, FileAccess.Read)
             Dim sr As New StreamReader(fs)
 
 
@@ -130,7 +130,7 @@ Module mdMain
 
         If fi.Exists Then
 
-            Dim fs As New FileStream(SupPath, FileMode.Open)
+            Dim fs As New FileStream(SupPath, FileMode.Open, FileAccess.Read)
             Dim sr As New StreamReader(fs)
 
 

@@ -409,7 +409,7 @@ Module mdMain
         Temp = Temp & "Drive.txt"
         Dim fileIN As New FileInfo(Temp)
         If fileIN.Exists Then
-            Dim fs As New System.IO.FileStream(Temp, FileMode.Open)
+            Dim fs As New System.IO.FileStream(Temp, FileMode.Open, FileAccess.Read)
             Dim sr As New System.IO.StreamReader(fs)
             Do While sr.Peek() > -1
                 GlDrive = sr.ReadLine()
@@ -432,7 +432,7 @@ Module mdMain
         Temp = GlDrive & "itax.net"
         Dim fileIN As New FileInfo(Temp)
         If fileIN.Exists Then
-            Dim fs As New System.IO.FileStream(Temp, FileMode.Open)
+            Dim fs As New System.IO.FileStream(Temp, FileMode.Open, FileAccess.Read)
             Dim sr As New System.IO.StreamReader(fs)
             Do While sr.Peek() > -1
                 Glcode = sr.ReadLine()
