@@ -118,6 +118,23 @@ Public Class ZALVERIX2Tests
         End Try
     End Sub
 
+    ' Three 80GA donees and one 80GB donee each get their own donee id.
+    <Fact>
+    Public Sub Generates2016ReturnWithThree80GADoneesAndAn80GBDonee()
+        Sql("insert into ret_dep1 (code, d_type, name, fig_1, fig_2, fig_12, ""add"", city, state, pin) values " &
+            "('Z2012016-17', '80GA', 'Relief Fund A', '1000', '1000', 'AAATA1111A', '1 Road', 'MUMBAI', 'MAHARASHTRA', '400001'), ('Z2012016-17', '80GA', 'Relief Fund B', '2000', '2000', 'AAATB2222B', '2 Road', 'MUMBAI', 'MAHARASHTRA', '400001'), " &
+            "('Z2012016-17', '80GA', 'Relief Fund C', '3000', '3000', 'AAATC3333C', '3 Road', 'MUMBAI', 'MAHARASHTRA', '400001'), ('Z2012016-17', '80GB', 'Temple Trust', '4000', '2000', 'AAATD4444D', '4 Road', 'PUNE', 'MAHARASHTRA', '411001');")
+        Try
+            Dim xml = Path.Combine(Data, "xml", "2016-17", "CCCPZ2016E_ZALVERIX2.xml")
+            Assert.Equal(0, Run("Z2012016-17", "Generate", "No"))
+            Dim t = XDocument.Load(xml).ToString()
+            Assert.Contains("<ZALVERIXForm:DoneeWithPanName>Relief Fund C</ZALVERIXForm:DoneeWithPanName>", t)
+            Assert.Contains("<ZALVERIXForm:DoneeWithPanName>Temple Trust</ZALVERIXForm:DoneeWithPanName>", t)
+        Finally
+            Sql("delete from ret_dep1 where code = 'Z2012016-17' and d_type in ('80GA', '80GB');")
+        End Try
+    End Sub
+
     ' AY 2013-14: the 2013 header, ScheduleCGFor23 and the FSI of the data set, no digest.
     <Fact>
     Public Sub Generates2013ReturnWithOldHeaderCapitalGainsAndFsiWithoutDigest()
