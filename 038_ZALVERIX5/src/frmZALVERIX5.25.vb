@@ -195,7 +195,7 @@ Partial Public Class frmZALVERIX5
                 LStr = "<IFSCCode>" & MyRS.Fields("Fig_1").Value & "" & "</IFSCCode>"
                 sw.WriteLine(LStr)
 
-                LStr = "<BankName>" & MyRS.Fields("Fig_2").Value & "" & "</BankName>"
+                LStr = "<BankName>" & System.Security.SecurityElement.Escape(MyRS.Fields("Fig_2").Value & "") & "</BankName>"
                 sw.WriteLine(LStr)
 
                 LStr = "<BankAccountNo>" & MyRS.Fields("Fig_3").Value & "" & "</BankAccountNo>"
@@ -269,7 +269,7 @@ Partial Public Class frmZALVERIX5
                 LStr = "<IFSCCode>" & MyRS.Fields("Fig_1").Value & "" & "</IFSCCode>"
                 sw.WriteLine(LStr)
 
-                LStr = "<BankName>" & MyRS.Fields("Fig_2").Value & "" & "</BankName>"
+                LStr = "<BankName>" & System.Security.SecurityElement.Escape(MyRS.Fields("Fig_2").Value & "") & "</BankName>"
                 sw.WriteLine(LStr)
 
                 LStr = "<BankAccountNo>" & MyRS.Fields("Fig_3").Value & "" & "</BankAccountNo>"

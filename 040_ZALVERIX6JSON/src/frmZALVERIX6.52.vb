@@ -122,7 +122,7 @@ Partial Public Class frmZALVERIX6
                 SW.WriteLine(tempstr)
                 tempstr = "<IFSCCode>" & Trim(RSDEP!Fig_1.Value & "") & "</IFSCCode>"
                 SW.WriteLine(tempstr)
-                tempstr = "<BankName>" & RSDEP!Fig_2.Value & "" & "</BankName>"
+                tempstr = "<BankName>" & System.Security.SecurityElement.Escape(RSDEP!Fig_2.Value & "") & "</BankName>"
                 SW.WriteLine(tempstr)
                 tempstr = "<BankAccountNo>" & RSDEP!Fig_3.Value & "" & "</BankAccountNo>"
                 SW.WriteLine(tempstr)
@@ -187,7 +187,7 @@ Partial Public Class frmZALVERIX6
                 SW.WriteLine(tempstr)
                 tempstr = "<IFSCCode>" & Trim(RSDEP!Fig_1.Value & "") & "</IFSCCode>"
                 SW.WriteLine(tempstr)
-                tempstr = "<BankName>" & RSDEP!Fig_2.Value & "" & "</BankName>"
+                tempstr = "<BankName>" & System.Security.SecurityElement.Escape(RSDEP!Fig_2.Value & "") & "</BankName>"
                 SW.WriteLine(tempstr)
                 tempstr = "<BankAccountNo>" & RSDEP!Fig_3.Value & "" & "</BankAccountNo>"
                 SW.WriteLine(tempstr)

@@ -477,7 +477,7 @@ LastEnd:
                 StrTemp1 = "<IFSCCode>" & Stemp2.Fields("Fig_1").Value & "" & "</IFSCCode>"
 
                 sw.WriteLine(StrTemp1)
-                StrTemp1 = "<BankName>" & Stemp2.Fields("Fig_2").Value & "" & "</BankName>"
+                StrTemp1 = "<BankName>" & System.Security.SecurityElement.Escape(Stemp2.Fields("Fig_2").Value & "") & "</BankName>"
 
                 sw.WriteLine(StrTemp1)
                 StrTemp1 = "<BankAccountNo>" & Stemp2.Fields("Fig_3").Value & "" & "</BankAccountNo>"
@@ -541,7 +541,7 @@ LastEnd:
                 StrTemp1 = "<IFSCCode>" & Stemp2.Fields("Fig_1").Value & "" & "</IFSCCode>"
 
                 sw.WriteLine(StrTemp1)
-                StrTemp1 = "<BankName>" & Stemp2.Fields("Fig_2").Value & "" & "</BankName>"
+                StrTemp1 = "<BankName>" & System.Security.SecurityElement.Escape(Stemp2.Fields("Fig_2").Value & "") & "</BankName>"
 
                 sw.WriteLine(StrTemp1)
                 StrTemp1 = "<BankAccountNo>" & Stemp2.Fields("Fig_3").Value & "" & "</BankAccountNo>"

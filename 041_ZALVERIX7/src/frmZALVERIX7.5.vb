@@ -81,7 +81,7 @@ Partial Public Class frmZALVERIX7
                     temp = "<IFSCCode>" & rsEmp1!Fig_1 & "" & "</IFSCCode>"
                     srmWrite_File.WriteLine(temp)
 
-                    temp = "<BankName>" & rsEmp1!Fig_2 & "" & "</BankName>"
+                    temp = "<BankName>" & System.Security.SecurityElement.Escape(rsEmp1!Fig_2 & "") & "</BankName>"
                     srmWrite_File.WriteLine(temp)
 
                     temp = "<BankAccountNo>" & rsEmp1!Fig_3 & "" & "</BankAccountNo>"
@@ -141,7 +141,7 @@ Partial Public Class frmZALVERIX7
                     temp = "<IFSCCode>" & rsEmp1!Fig_1 & "" & "</IFSCCode>"
                     srmWrite_File.WriteLine(temp)
 
-                    temp = "<BankName>" & rsEmp1!Fig_2 & "" & "</BankName>"
+                    temp = "<BankName>" & System.Security.SecurityElement.Escape(rsEmp1!Fig_2 & "") & "</BankName>"
                     srmWrite_File.WriteLine(temp)
 
                     temp = "<BankAccountNo>" & rsEmp1!Fig_3 & "" & "</BankAccountNo>"
