@@ -1328,7 +1328,7 @@ Public Class clsMain
                         NRowEMP = TBEMP.NewRow
                         NRowEMP("TAN") = rsTemp1.Fields("tan").Value
                         If Val(Mid(GlYear, 1, 4)) = 2009 Then
-                            If Trim(rsTemp1.Fields("utn").Value) <> "" Then NRowEMP("UTN") = rsTemp1.Fields("utn").Value
+                            If Trim(rsTemp1.Fields("utn").Value & "") <> "" Then NRowEMP("UTN") = rsTemp1.Fields("utn").Value
                         End If
 
                         NRowEMP("EmployerOrDeductorOrCollecterName") = rsTemp1.Fields("name_bank").Value & ""
