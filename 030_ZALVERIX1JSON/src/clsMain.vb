@@ -1283,9 +1283,12 @@ Public Class clsMain
         rsTemp1.Open("select * from ret_taxes where bank_amt<>'0' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TDS'", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsTemp1.RecordCount > 0 Then
             rsTemp1.MoveFirst()
-            ' If the first matching row has a zero Val amount, the whole schedule is skipped, even
-            ' when later rows carry amounts.
-            If Val(rsTemp1.Fields("bank_amt").Value & "") <> 0 Then
+            ' Leading rows with a zero Val amount are passed over; the schedule is added only if
+            ' some row remains.
+            While rsTemp1.EOF = False AndAlso Val(rsTemp1.Fields("bank_amt").Value & "") = 0
+                rsTemp1.MoveNext()
+            End While
+            If rsTemp1.EOF = False Then
                 NRow = tb.NewRow
                 NRow("TDSonOthThanSals_Id") = Val("57")
                 NRow("ZALVERIX1_Id") = Val("1")
@@ -1385,7 +1388,10 @@ Public Class clsMain
         rsTemp1.Open("select * from ret_taxes where bank_amt<>'0' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TCS'", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsTemp1.RecordCount > 0 Then
             rsTemp1.MoveFirst()
-            If Val(rsTemp1.Fields("bank_amt").Value & "") <> 0 Then
+            While rsTemp1.EOF = False AndAlso Val(rsTemp1.Fields("bank_amt").Value & "") = 0
+                rsTemp1.MoveNext()
+            End While
+            If rsTemp1.EOF = False Then
                 NRow = tb.NewRow
                 ' The TCS schedule reuses id 57, the value also used for TDSonOthThanSals.
                 NRow("ScheduleTCS_Id") = Val("57")
