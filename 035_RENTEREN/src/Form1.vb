@@ -38,9 +38,10 @@ Public Class Form1
 
 
     Private Sub WB1_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs) Handles WB1.DocumentCompleted
-        ' Only the first completed document is handled as the login page. Later loads fall through
-        ' and do nothing.
+        ' Only the first completed document that has the login field is handled as the login page.
+        ' Later loads fall through and do nothing.
         If FirstRun = True Then
+            If WB1.Document.GetElementById("Login_userName") Is Nothing Then Exit Sub
             FirstRun = False
             FirstRun1 = True
             Dim htmlDoc As HtmlDocument = WB1.Document
@@ -57,12 +58,13 @@ Public Class Form1
 
             Dim Tags As HtmlElementCollection = WB1.Document.GetElementsByTagName("input")
 
-            ' SendKeys goes to the focused control, so each submit input is focused before Enter
+            ' SendKeys goes to the focused control, so the first submit input is focused before Enter
             ' is sent.
             For Each Tag As HtmlElement In Tags
                 If Tag.GetAttribute("type") = "submit" Then
                     Tag.Focus()
                     SendKeys.Send("{ENTER}")
+                    Exit For
                 End If
             Next
             ' Timer2 re-runs the title handler every second until the upload page appears.
