@@ -81,7 +81,7 @@ Module mdMain
         Dim RS As IO.StreamReader
         Dim FS As IO.FileStream
         If FF2.Exists Then
-            FS = New IO.FileStream(tmp, IO.FileMode.Open)
+            FS = New IO.FileStream(tmp, IO.FileMode.Open, IO.FileAccess.Read)
             RS = New IO.StreamReader(FS)
             ' When the file has several lines, the last one wins.
             Do While RS.Peek() > -1
@@ -102,7 +102,7 @@ Module mdMain
         Dim RS As IO.StreamReader
         Dim FS As IO.FileStream
         If FF1.Exists Then
-            FS = New IO.FileStream(tmp, IO.FileMode.Open)
+            FS = New IO.FileStream(tmp, IO.FileMode.Open, IO.FileAccess.Read)
             RS = New IO.StreamReader(FS)
             ' Glcode, GlYear and TempZALVERIX end up reflecting only the file's last line.
             Do While RS.Peek() > -1
