@@ -39,8 +39,9 @@ Public Class Form1
 
 
     Private Sub WB1_DocumentCompleted(sender As System.Object, e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs) Handles Browser.DocumentCompleted
-        ' The login fields are filled only on the first completed page load.
+        ' The login fields are filled only on the first completed page load that has the login field.
         If FirstRun = True Then
+            If Browser.Document.GetElementById("Login_userName") Is Nothing Then Exit Sub
             FirstRun = False
             FirstRun1 = True
             Dim mhtmlDoc As HtmlDocument = Browser.Document
@@ -56,6 +57,7 @@ Public Class Form1
                 If mbutt.GetAttribute("type") = "submit" Then
                     mbutt.Focus()
                     SendKeys.Send("{ENTER}")
+                    Exit For
                 End If
             Next
             Timer2.Enabled = True
