@@ -79,7 +79,7 @@ Module mdMain
         myFileInfo = New FileInfo(myFinalPath)
         If myFileInfo.Exists Then
             'Create a new stream to read from a file
-            myFileStream = New FileStream(myFinalPath, FileMode.Open)
+            myFileStream = New FileStream(myFinalPath, FileMode.Open, FileAccess.Read)
             myReader = New StreamReader(myFileStream)
             ' Only the last line of Drive.txt is kept as the drive.
             Do Until myReader.Peek() = -1
@@ -106,7 +106,7 @@ Module mdMain
         myFileInfo = New FileInfo(myFinalPath)
         If myFileInfo.Exists Then
             'Create a new stream to read from a file
-            myFileStream = New FileStream(myFinalPath, FileMode.Open)
+            myFileStream = New FileStream(myFinalPath, FileMode.Open, FileAccess.Read)
             myReader = New StreamReader(myFileStream)
             ' Each line overwrites Glcode and TempZALVERIX, so only the last line of the file counts.
             Do Until myReader.Peek() = -1
