@@ -2327,7 +2327,7 @@ ExitLoopOfBS:
 
             Do While rs.EOF = False
                 oSW.WriteLine("<ScheduleFsiAy2014>")
-                oSW.WriteLine("<CountryName>" & rs.Fields("name_bank").Value & "" & "</CountryName>")
+                oSW.WriteLine("<CountryName>" & System.Security.SecurityElement.Escape(rs.Fields("name_bank").Value & "") & "</CountryName>")
                 oSW.WriteLine("<CountryCode>" & rs.Fields("add_bank1").Value & "" & "</CountryCode>")
                 oSW.WriteLine("<TaxIdentificationNo>" & rs.Fields("add_bank2").Value & "" & "</TaxIdentificationNo>")
                 oSW.WriteLine("<IncFromSal>")
