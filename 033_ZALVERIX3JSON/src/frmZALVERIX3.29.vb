@@ -57,9 +57,9 @@ Partial Public Class frmZALVERIX3
                 ' Appending "" turns the field value into a string before it is written.
                 TempSTR = "<IFSCCode>" & gblRecordSet.Fields("Fig_1").Value & "" & "</IFSCCode>"
                 ts.WriteLine(TempSTR)
-                TempSTR = "<BankName>" & gblRecordSet.Fields("Fig_2").Value & "" & "</BankName>"
+                TempSTR = "<BankName>" & System.Security.SecurityElement.Escape(gblRecordSet.Fields("Fig_2").Value & "") & "</BankName>"
                 ts.WriteLine(TempSTR)
-                ' Only the account number is trimmed; IFSC and bank name are written as stored.
+                ' Only the account number is trimmed; IFSC and bank name are not.
                 TempSTR = "<BankAccountNo>" & Trim(gblRecordSet.Fields("Fig_3").Value & "") & "</BankAccountNo>"
                 ts.WriteLine(TempSTR)
 
@@ -111,7 +111,7 @@ Partial Public Class frmZALVERIX3
 
                 TempSTR = "<IFSCCode>" & gblRecordSet.Fields("Fig_1").Value & "" & "</IFSCCode>"
                 ts.WriteLine(TempSTR)
-                TempSTR = "<BankName>" & gblRecordSet.Fields("Fig_2").Value & "" & "</BankName>"
+                TempSTR = "<BankName>" & System.Security.SecurityElement.Escape(gblRecordSet.Fields("Fig_2").Value & "") & "</BankName>"
                 ts.WriteLine(TempSTR)
                 TempSTR = "<BankAccountNo>" & Trim(gblRecordSet.Fields("Fig_3").Value & "") & "</BankAccountNo>"
                 ts.WriteLine(TempSTR)
