@@ -70,7 +70,7 @@ Partial Public Class frmZALVERIX3
 
             Do While rs.EOF = False
                 oSW.WriteLine("<ScheduleFsiAy2014>")
-                oSW.WriteLine("<CountryName>" & rs.Fields("name_bank").Value & "" & "</CountryName>")
+                oSW.WriteLine("<CountryName>" & System.Security.SecurityElement.Escape(rs.Fields("name_bank").Value & "") & "</CountryName>")
                 oSW.WriteLine("<CountryCode>" & rs.Fields("add_bank1").Value & "" & "</CountryCode>")
                 oSW.WriteLine("<TaxIdentificationNo>" & rs.Fields("add_bank2").Value & "" & "</TaxIdentificationNo>")
                 oSW.WriteLine("<IncFromSal>")
