@@ -252,9 +252,12 @@ Partial Public Class clsMain
 
         If rsQ.RecordCount > 0 Then
             rsQ.MoveFirst()
-            ' Same first-row gate: no header and no detail rows unless the first TDS row has a
-            ' nonzero bank_amt or circle.
-            If (Val(rsQ.Fields("bank_amt").Value & "") <> 0) Or (Val(rsQ.Fields("circle").Value & "") <> 0) Then
+            ' Leading TDS rows with zero bank_amt and circle are passed over; the header is added
+            ' only if some row remains.
+            While rsQ.EOF = False AndAlso Val(rsQ.Fields("bank_amt").Value & "") = 0 AndAlso Val(rsQ.Fields("circle").Value & "") = 0
+                rsQ.MoveNext()
+            End While
+            If rsQ.EOF = False Then
                 newRow = dtScheduleTDS2.NewRow
                 newRow("ScheduleTDS2_Id") = Val("57")
                 newRow("ZALVERIX7_Id") = Val("1")

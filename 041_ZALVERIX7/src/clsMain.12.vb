@@ -57,9 +57,12 @@ Partial Public Class clsMain
         If rstcs.RecordCount > 0 Then
             rstcs.MoveFirst()
 
-            ' Only the first record is checked. If its amount is zero, the header row and all
-            ' details are skipped.
-            If Val(rstcs("bank_amt").Value & "") <> 0 Then
+            ' Leading records with a zero amount are passed over; the header row is added only
+            ' if some record remains.
+            While rstcs.EOF = False AndAlso Val(rstcs("bank_amt").Value & "") = 0
+                rstcs.MoveNext()
+            End While
+            If rstcs.EOF = False Then
                 drowScheduleFD = dtScheduleFD.NewRow
                 drowScheduleFD("ScheduleTCS_Id") = Val("955")
                 drowScheduleFD("ZALVERIX7_Id") = Val("1")
