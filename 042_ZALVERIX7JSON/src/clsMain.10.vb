@@ -250,8 +250,12 @@ Partial Public Class clsMain
         End If
         If rs01.RecordCount > 0 Then
             rs01.MoveFirst()
-            ' The ScheduleTDS2 parent row (id 57) is added only if the first record qualifies.
-            If Val(rs01!bank_amt.Value & "") <> 0 Or Val(rs01!circle.Value & "") <> 0 Then
+            ' Leading records with zero bank_amt and circle are passed over; the ScheduleTDS2
+            ' parent row (id 57) is added only if some record remains.
+            While rs01.EOF = False AndAlso Val(rs01!bank_amt.Value & "") = 0 AndAlso Val(rs01!circle.Value & "") = 0
+                rs01.MoveNext()
+            End While
+            If rs01.EOF = False Then
                 drow7 = dt7.NewRow()
                 drow7("ScheduleTDS2_Id") = Val("57")
                 drow7("ZALVERIX7_Id") = Val("1")

@@ -33,7 +33,10 @@ Partial Public Class clsMain
         rs.Open(cmd, , 3, 3)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
-            If Val(rs.Fields("bank_amt").Value & "") = 0 Then GoTo line12345
+            While rs.EOF = False AndAlso Val(rs.Fields("bank_amt").Value & "") = 0
+                rs.MoveNext()
+            End While
+            If rs.EOF Then GoTo line12345
 
             RowsceduleTCS = ScheduleTCS.NewRow
 
