@@ -337,18 +337,21 @@ Partial Public Class clsMain
                 dr_STCG15Per("ScheduleCYLA_Id") = Val("28")
                 dt_STCG15Per.Rows.Add(dr_STCG15Per)
 
-                ' At least one efile row must match. Reading Fields on an empty recordset raises
-                ' an error.
+                ' Without a matching efile row the band's figures are zero.
                 rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'A'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
 
                 dr_IncCYLA = dt_IncCYLA.NewRow
+                If Not rs1.EOF Then
                 ' Appending "" turns a Null field into an empty string, which Val reads as 0.
                 dr_IncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
                 dr_IncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
                 dr_IncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value)
                 dr_IncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
                 dr_IncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
+                Else
+                dr_IncCYLA("IncOfCurYrUnderThatHead") = 0 : dr_IncCYLA("HPlossCurYrSetoff") = 0 : dr_IncCYLA("BusLossSetoff") = 0 : dr_IncCYLA("OthSrcLossNoRaceHorseSetoff") = 0 : dr_IncCYLA("IncOfCurYrAfterSetOff") = 0
+                End If
                 dr_IncCYLA("STCG15Per_Id") = Val("387")
                 dt_IncCYLA.Rows.Add(dr_IncCYLA)
                 ' rs1 is reused for each band and must be closed before the next Open, since
@@ -381,11 +384,15 @@ Partial Public Class clsMain
                 rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'C'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
                 dr_IncCYLA = dt_IncCYLA.NewRow
+                If Not rs1.EOF Then
                 dr_IncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
                 dr_IncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
                 dr_IncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value)
                 dr_IncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
                 dr_IncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
+                Else
+                dr_IncCYLA("IncOfCurYrUnderThatHead") = 0 : dr_IncCYLA("HPlossCurYrSetoff") = 0 : dr_IncCYLA("BusLossSetoff") = 0 : dr_IncCYLA("OthSrcLossNoRaceHorseSetoff") = 0 : dr_IncCYLA("IncOfCurYrAfterSetOff") = 0
+                End If
                 dr_IncCYLA("STCGAppRate_Id") = Val("389")
                 dt_IncCYLA.Rows.Add(dr_IncCYLA)
                 rs1.Close()
@@ -399,11 +406,15 @@ Partial Public Class clsMain
 
 
                 dr_IncCYLA = dt_IncCYLA.NewRow
+                If Not rs1.EOF Then
                 dr_IncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
                 dr_IncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
                 dr_IncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value)
                 dr_IncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
                 dr_IncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
+                Else
+                dr_IncCYLA("IncOfCurYrUnderThatHead") = 0 : dr_IncCYLA("HPlossCurYrSetoff") = 0 : dr_IncCYLA("BusLossSetoff") = 0 : dr_IncCYLA("OthSrcLossNoRaceHorseSetoff") = 0 : dr_IncCYLA("IncOfCurYrAfterSetOff") = 0
+                End If
                 dr_IncCYLA("LTCG10Per_Id") = Val("390")
                 dt_IncCYLA.Rows.Add(dr_IncCYLA)
                 rs1.Close()
@@ -417,11 +428,15 @@ Partial Public Class clsMain
 
 
                 dr_IncCYLA = dt_IncCYLA.NewRow
+                If Not rs1.EOF Then
                 dr_IncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
                 dr_IncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
                 dr_IncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value)
                 dr_IncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
                 dr_IncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
+                Else
+                dr_IncCYLA("IncOfCurYrUnderThatHead") = 0 : dr_IncCYLA("HPlossCurYrSetoff") = 0 : dr_IncCYLA("BusLossSetoff") = 0 : dr_IncCYLA("OthSrcLossNoRaceHorseSetoff") = 0 : dr_IncCYLA("IncOfCurYrAfterSetOff") = 0
+                End If
                 dr_IncCYLA("LTCG20Per_Id") = Val("391")
                 dt_IncCYLA.Rows.Add(dr_IncCYLA)
                 rs1.Close()

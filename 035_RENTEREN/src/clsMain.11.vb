@@ -135,18 +135,21 @@ Partial Public Class clsMain
             drSTCG15("ScheduleBFLA_Id") = Val("32")
             dtSTCG15.Rows.Add(drSTCG15)
 
-            ' One matching efile row of type BFLA_1 is expected for each of A, C, D and E, because
-            ' fields are read without an EOF check.
+            ' Without an efile row of type BFLA_1 for A, C, D or E that band's figures are zero.
             Dim rsSTCG15EFILE As New ADODB.Recordset
             rsSTCG15EFILE.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             rsSTCG15EFILE.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'A'", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
             drDtl = dtIncCYLA.NewRow
 
+            If Not rsSTCG15EFILE.EOF Then
             ' Appending "" turns a Null field into an empty string, and Val("") gives 0.
             drDtl("IncOfCurYrUndHeadFromCYLA") = Val(rsSTCG15EFILE.Fields("num1").Value & "")
             drDtl("BFlossPrevYrUndSameHeadSetoff") = Val(rsSTCG15EFILE.Fields("num2").Value & "")
             drDtl("IncOfCurYrAfterSetOffBFLosses") = Val(rsSTCG15EFILE.Fields("num5").Value & "")
+            Else
+            drDtl("IncOfCurYrUndHeadFromCYLA") = 0 : drDtl("BFlossPrevYrUndSameHeadSetoff") = 0 : drDtl("IncOfCurYrAfterSetOffBFLosses") = 0
+            End If
 
             drDtl("STCG15Per_Id") = Val("310")
             drDtl("IncOfCurYrUnderThatHead") = "0"
@@ -181,9 +184,13 @@ Partial Public Class clsMain
 
             drDtl = dtIncCYLA.NewRow
 
+            If Not rsSTCG15EFILE.EOF Then
             drDtl("IncOfCurYrUndHeadFromCYLA") = Val(rsSTCG15EFILE.Fields("num1").Value & "")
             drDtl("BFlossPrevYrUndSameHeadSetoff") = Val(rsSTCG15EFILE.Fields("num2").Value & "")
             drDtl("IncOfCurYrAfterSetOffBFLosses") = Val(rsSTCG15EFILE.Fields("num5").Value & "")
+            Else
+            drDtl("IncOfCurYrUndHeadFromCYLA") = 0 : drDtl("BFlossPrevYrUndSameHeadSetoff") = 0 : drDtl("IncOfCurYrAfterSetOffBFLosses") = 0
+            End If
 
             drDtl("STCGAppRate_Id") = Val("312")
             drDtl("IncOfCurYrUnderThatHead") = "0"
@@ -198,9 +205,13 @@ Partial Public Class clsMain
 
             drDtl = dtIncCYLA.NewRow
 
+            If Not rsSTCG15EFILE.EOF Then
             drDtl("IncOfCurYrUndHeadFromCYLA") = Val(rsSTCG15EFILE.Fields("num1").Value & "")
             drDtl("BFlossPrevYrUndSameHeadSetoff") = Val(rsSTCG15EFILE.Fields("num2").Value & "")
             drDtl("IncOfCurYrAfterSetOffBFLosses") = Val(rsSTCG15EFILE.Fields("num5").Value & "")
+            Else
+            drDtl("IncOfCurYrUndHeadFromCYLA") = 0 : drDtl("BFlossPrevYrUndSameHeadSetoff") = 0 : drDtl("IncOfCurYrAfterSetOffBFLosses") = 0
+            End If
 
             drDtl("LTCG10Per_Id") = Val("313")
             drDtl("IncOfCurYrUnderThatHead") = "0"
@@ -218,9 +229,13 @@ Partial Public Class clsMain
 
             drDtl = dtIncCYLA.NewRow
 
+            If Not rsSTCG15EFILE.EOF Then
             drDtl("IncOfCurYrUndHeadFromCYLA") = Val(rsSTCG15EFILE.Fields("num1").Value & "")
             drDtl("BFlossPrevYrUndSameHeadSetoff") = Val(rsSTCG15EFILE.Fields("num2").Value & "")
             drDtl("IncOfCurYrAfterSetOffBFLosses") = Val(rsSTCG15EFILE.Fields("num5").Value & "")
+            Else
+            drDtl("IncOfCurYrUndHeadFromCYLA") = 0 : drDtl("BFlossPrevYrUndSameHeadSetoff") = 0 : drDtl("IncOfCurYrAfterSetOffBFLosses") = 0
+            End If
 
             drDtl("LTCG20Per_Id") = Val("314")
             drDtl("IncOfCurYrUnderThatHead") = "0"
