@@ -155,14 +155,18 @@ Partial Public Class clsMain
             ASSTSSSSsP.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             Try
             ' The num6 letter picks the capital-gains category: A feeds the 15% row, C the
-            ' applicable-rate row, D the 10% row and E the 20% row. The fields are read with no
-            ' EOF check, so a matching efile row must exist for each letter used.
+            ' applicable-rate row, D the 10% row and E the 20% row. Without a matching efile row
+            ' the figures are zero.
             ASSTSSSSsP.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'A'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             daIncCYLA = dtIncCYLA.NewRow
             ' Appending "" turns a Null field into an empty string, which Val reads as 0.
-            daIncCYLA("IncOfCurYrUndHeadFromCYLA") = Val(ASSTSSSSsP!num1.Value & "")
-            daIncCYLA("BFlossPrevYrUndSameHeadSetoff") = Val(ASSTSSSSsP!num2.Value & "")
-            daIncCYLA("IncOfCurYrAfterSetOffBFLosses") = Val(ASSTSSSSsP!num5.Value & "")
+            If ASSTSSSSsP.EOF Then
+                daIncCYLA("IncOfCurYrUndHeadFromCYLA") = 0 : daIncCYLA("BFlossPrevYrUndSameHeadSetoff") = 0 : daIncCYLA("IncOfCurYrAfterSetOffBFLosses") = 0
+            Else
+                daIncCYLA("IncOfCurYrUndHeadFromCYLA") = Val(ASSTSSSSsP!num1.Value & "")
+                daIncCYLA("BFlossPrevYrUndSameHeadSetoff") = Val(ASSTSSSSsP!num2.Value & "")
+                daIncCYLA("IncOfCurYrAfterSetOffBFLosses") = Val(ASSTSSSSsP!num5.Value & "")
+            End If
             daIncCYLA("STCG15Per_Id") = Val("310")
             daIncCYLA("IncOfCurYrUnderThatHead") = "0"
             dtIncCYLA.Rows.Add(daIncCYLA)
@@ -190,9 +194,13 @@ Partial Public Class clsMain
             ' closed after the previous query.
             ASSTSSSSsP.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'C'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             daIncCYLA = dtIncCYLA.NewRow
-            daIncCYLA("IncOfCurYrUndHeadFromCYLA") = Val(ASSTSSSSsP!num1.Value & "")
-            daIncCYLA("BFlossPrevYrUndSameHeadSetoff") = Val(ASSTSSSSsP!num2.Value & "")
-            daIncCYLA("IncOfCurYrAfterSetOffBFLosses") = Val(ASSTSSSSsP!num5.Value & "")
+            If ASSTSSSSsP.EOF Then
+                daIncCYLA("IncOfCurYrUndHeadFromCYLA") = 0 : daIncCYLA("BFlossPrevYrUndSameHeadSetoff") = 0 : daIncCYLA("IncOfCurYrAfterSetOffBFLosses") = 0
+            Else
+                daIncCYLA("IncOfCurYrUndHeadFromCYLA") = Val(ASSTSSSSsP!num1.Value & "")
+                daIncCYLA("BFlossPrevYrUndSameHeadSetoff") = Val(ASSTSSSSsP!num2.Value & "")
+                daIncCYLA("IncOfCurYrAfterSetOffBFLosses") = Val(ASSTSSSSsP!num5.Value & "")
+            End If
             daIncCYLA("STCGAppRate_Id") = Val("312")
             daIncCYLA("IncOfCurYrUnderThatHead") = "0"
             dtIncCYLA.Rows.Add(daIncCYLA)
@@ -205,9 +213,13 @@ Partial Public Class clsMain
 
             ASSTSSSSsP.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'D'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             daIncCYLA = dtIncCYLA.NewRow
-            daIncCYLA("IncOfCurYrUndHeadFromCYLA") = Val(ASSTSSSSsP!num1.Value & "")
-            daIncCYLA("BFlossPrevYrUndSameHeadSetoff") = Val(ASSTSSSSsP!num2.Value & "")
-            daIncCYLA("IncOfCurYrAfterSetOffBFLosses") = Val(ASSTSSSSsP!num5.Value & "")
+            If ASSTSSSSsP.EOF Then
+                daIncCYLA("IncOfCurYrUndHeadFromCYLA") = 0 : daIncCYLA("BFlossPrevYrUndSameHeadSetoff") = 0 : daIncCYLA("IncOfCurYrAfterSetOffBFLosses") = 0
+            Else
+                daIncCYLA("IncOfCurYrUndHeadFromCYLA") = Val(ASSTSSSSsP!num1.Value & "")
+                daIncCYLA("BFlossPrevYrUndSameHeadSetoff") = Val(ASSTSSSSsP!num2.Value & "")
+                daIncCYLA("IncOfCurYrAfterSetOffBFLosses") = Val(ASSTSSSSsP!num5.Value & "")
+            End If
             daIncCYLA("LTCG10Per_Id") = Val("313")
             daIncCYLA("IncOfCurYrUnderThatHead") = "0"
             dtIncCYLA.Rows.Add(daIncCYLA)
@@ -220,9 +232,13 @@ Partial Public Class clsMain
 
             ASSTSSSSsP.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'E'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             daIncCYLA = dtIncCYLA.NewRow
-            daIncCYLA("IncOfCurYrUndHeadFromCYLA") = Val(ASSTSSSSsP!num1.Value & "")
-            daIncCYLA("BFlossPrevYrUndSameHeadSetoff") = Val(ASSTSSSSsP!num2.Value & "")
-            daIncCYLA("IncOfCurYrAfterSetOffBFLosses") = Val(ASSTSSSSsP!num5.Value & "")
+            If ASSTSSSSsP.EOF Then
+                daIncCYLA("IncOfCurYrUndHeadFromCYLA") = 0 : daIncCYLA("BFlossPrevYrUndSameHeadSetoff") = 0 : daIncCYLA("IncOfCurYrAfterSetOffBFLosses") = 0
+            Else
+                daIncCYLA("IncOfCurYrUndHeadFromCYLA") = Val(ASSTSSSSsP!num1.Value & "")
+                daIncCYLA("BFlossPrevYrUndSameHeadSetoff") = Val(ASSTSSSSsP!num2.Value & "")
+                daIncCYLA("IncOfCurYrAfterSetOffBFLosses") = Val(ASSTSSSSsP!num5.Value & "")
+            End If
             daIncCYLA("LTCG20Per_Id") = Val("314")
             daIncCYLA("IncOfCurYrUnderThatHead") = "0"
             dtIncCYLA.Rows.Add(daIncCYLA)
