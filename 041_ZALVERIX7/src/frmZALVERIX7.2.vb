@@ -404,9 +404,9 @@ Partial Public Class frmZALVERIX7
                 ' replaces the original, so the digest goes into the final file.
                 fs = New FileStream(ClientPath, FileMode.Open)
 
-                ' FileMode.Append creates the file if it does not exist. If the file already
-                ' exists, the new lines are added after its current content.
-                Dim Fsa As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
+                ' FileMode.Create empties anything already in "_Dup", so a copy left over from an
+                ' earlier run does not end up in the final file.
+                Dim Fsa As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Create)
                 Dim sWriter As StreamWriter = New StreamWriter(Fsa)
                 Dim sReader As StreamReader = New StreamReader(fs)
                 Dim stringa As String

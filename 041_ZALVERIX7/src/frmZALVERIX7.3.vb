@@ -271,7 +271,7 @@ Partial Public Class frmZALVERIX7
 				objIniFile = Nothing
 
 				fs = New FileStream(ClientPath, FileMode.Open)
-				Dim fsDup = New FileStream(ClientPath & "_Dup", FileMode.Append)
+				Dim fsDup = New FileStream(ClientPath & "_Dup", FileMode.Create)
 				Dim sWriterDup As New StreamWriter(fsDup)
 				Dim sReader As StreamReader = New StreamReader(fs)
 				Dim sLine As String
