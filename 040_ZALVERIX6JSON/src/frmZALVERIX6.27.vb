@@ -849,7 +849,7 @@ Partial Public Class frmZALVERIX6
                     End If
                 Loop
                 fs = New FileStream(ClientPath, FileMode.Open)
-                fswrite = New FileStream(ClientPath & "_Dup", FileMode.Append)
+                fswrite = New FileStream(ClientPath & "_Dup", FileMode.Create)
                 fswriter = New StreamWriter(fswrite)
                 fsreader = New StreamReader(fs)
                 While fsreader.Peek() > -1

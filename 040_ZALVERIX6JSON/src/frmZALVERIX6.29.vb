@@ -697,7 +697,7 @@ Partial Public Class frmZALVERIX6
                 fs = New System.IO.FileStream(ClientPath, System.IO.FileMode.Open)
                 ' Rewritten lines go to a side file named after ClientPath with "_Dup" appended.
                 ' It is copied over ClientPath and deleted only after both streams are closed.
-                Dim fs1 As New System.IO.FileStream(ClientPath & "_Dup", System.IO.FileMode.Append)
+                Dim fs1 As New System.IO.FileStream(ClientPath & "_Dup", System.IO.FileMode.Create)
                 Dim t1 As New System.IO.StreamWriter(fs1)
                 Dim t2 As New System.IO.StreamReader(fs)
 

@@ -473,10 +473,9 @@ Partial Public Class Zalverix7Form
                 dig = Replace(ini1.GetValue("ZALVERIX", Replace(ClientPath, " ", "")), "###1234###", "=")
                 ini1 = Nothing
                 ' The file is copied line by line into ClientPath & "_Dup" and then copied back.
-                ' The file is opened in Append mode, so any lines already in a leftover _Dup file
-                ' stay in front of the new ones.
+                ' Create mode empties a leftover _Dup file, so it does not end up in the return.
                 _sourceStream = New FileStream(ClientPath, FileMode.Open)
-                Dim fs2 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
+                Dim fs2 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Create)
                 Dim sw As StreamWriter = New StreamWriter(fs2)
                 Dim sr As StreamReader = New StreamReader(_sourceStream)
                 Dim sLine As String = ""

@@ -353,7 +353,7 @@ Partial Public Class Zalverix7Form
                 ' The written file is copied line by line into ClientPath & "_Dup" with the digest
                 ' inserted. The copy then overwrites ClientPath and is deleted.
                 _sourceStream = New FileStream(ClientPath, FileMode.Open)
-                Dim oWriter As New System.IO.FileStream(ClientPath & "_Dup", System.IO.FileMode.Append)
+                Dim oWriter As New System.IO.FileStream(ClientPath & "_Dup", System.IO.FileMode.Create)
                 Dim oSw As New System.IO.StreamWriter(oWriter)
 
                 Dim sr As New StreamReader(_sourceStream) ' reader is the stream object i.e. a file
