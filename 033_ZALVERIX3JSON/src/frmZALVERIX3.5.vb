@@ -52,12 +52,12 @@ Partial Public Class frmZALVERIX3
                     WriteJSON(Chr(34) & "MeasurementOfLand" & Chr(34) & ":" & Val(rsEFlng.Fields("txt3").Value & "") & ",")
                     ' Only the exact text "False" gives "H". Any other text gives "O". The
                     ' irrigation flag below follows the same rule.
-                    If rsEFlng.Fields("txt4").Value = "False" Then
+                    If rsEFlng.Fields("txt4").Value & "" = "False" Then
                         WriteJSON(Chr(34) & "AgriLandOwnedFlag" & Chr(34) & ":" & Chr(34) & "H" & Chr(34) & ",")
                     Else
                         WriteJSON(Chr(34) & "AgriLandOwnedFlag" & Chr(34) & ":" & Chr(34) & "O" & Chr(34) & ",")
                     End If
-                    If rsEFlng.Fields("txt5").Value = "False" Then
+                    If rsEFlng.Fields("txt5").Value & "" = "False" Then
                         WriteJSON(Chr(34) & "AgriLandIrrigatedFlag" & Chr(34) & ":" & Chr(34) & "RF" & Chr(34))
                     Else
                         WriteJSON(Chr(34) & "AgriLandIrrigatedFlag" & Chr(34) & ":" & Chr(34) & "IRG" & Chr(34))
