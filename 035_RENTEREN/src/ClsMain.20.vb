@@ -41,9 +41,12 @@ Partial Public Class clsMain
         rs.Open(cmd, , ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
-            ' The single parent row, id 5700, is added only when the first record has a nonzero
-            ' amount. Every child row points back to it.
-            If Val(rs.Fields("bank_amt").Value & "") <> 0 Or Val(rs.Fields("circle").Value & "") <> 0 Then
+            ' Leading records with zero amounts are passed over first; the single parent row, id
+            ' 5700, is added only if some record remains. Every child row points back to it.
+            While rs.EOF = False AndAlso Val(rs.Fields("bank_amt").Value & "") = 0 AndAlso Val(rs.Fields("circle").Value & "") = 0
+                rs.MoveNext()
+            End While
+            If rs.EOF = False Then
                 dr3 = tdsotherthan.NewRow
                 dr3("ScheduleTDS3_Id") = Val("5700")
                 dr3(ITRNO & "_Id") = Val("1")

@@ -707,8 +707,10 @@ Partial Public Class clsMain
         rs.Open("select * from ret_taxes where bank_amt <> '0' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TCS'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
-
-            If Val(rs.Fields("bank_amt").Value & "") = 0 Then
+            While rs.EOF = False AndAlso Val(rs.Fields("bank_amt").Value & "") = 0
+                rs.MoveNext()
+            End While
+            If rs.EOF Then
 
             Else
 
