@@ -292,15 +292,19 @@ Public Partial Class clsMain
 
                 ' Each rate-wise capital gains row comes from the first efile row of type
                 ' CYLA_1 whose num6 letter picks the head: A for 15%, C for the applicable
-                ' rate, D for LTCG at 10% and E for LTCG at 20%. Appending "" turns a Null
-                ' field into an empty string, so Val yields 0.
+                ' rate, D for LTCG at 10% and E for LTCG at 20%; without such a row the head
+                ' is zero. Appending "" turns a Null field into an empty string, so Val yields 0.
                 RsCYLA.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'A'", con, 3, 3)
                 r1 = dtIncCYLA.NewRow
+                If Not RsCYLA.EOF Then
                 r1.Item("IncOfCurYrUnderThatHead") = Val(RsCYLA.Fields("num1").Value & "")
                 r1.Item("HPlossCurYrSetoff") = Val(RsCYLA.Fields("num2").Value & "")
                 r1.Item("BusLossSetoff") = Val(RsCYLA.Fields("num3").Value)
                 r1.Item("OthSrcLossNoRaceHorseSetoff") = Val(RsCYLA.Fields("num4").Value & "")
                 r1.Item("IncOfCurYrAfterSetOff") = Val(RsCYLA.Fields("num5").Value & "")
+                Else
+                r1.Item("IncOfCurYrUnderThatHead") = 0 : r1.Item("HPlossCurYrSetoff") = 0 : r1.Item("BusLossSetoff") = 0 : r1.Item("OthSrcLossNoRaceHorseSetoff") = 0 : r1.Item("IncOfCurYrAfterSetOff") = 0
+                End If
                 r1.Item("STCG15Per_Id") = Val("387")
 
                 dtIncCYLA.Rows.Add(r1)
@@ -331,11 +335,15 @@ Public Partial Class clsMain
                 RsCYLA.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'C'", con, 3, 3)
 
                 r1 = dtIncCYLA.NewRow
+                If Not RsCYLA.EOF Then
                 r1.Item("IncOfCurYrUnderThatHead") = Val(RsCYLA.Fields("num1").Value & "")
                 r1.Item("HPlossCurYrSetoff") = Val(RsCYLA.Fields("num2").Value & "")
                 r1.Item("BusLossSetoff") = Val(RsCYLA.Fields("num3").Value)
                 r1.Item("OthSrcLossNoRaceHorseSetoff") = Val(RsCYLA.Fields("num4").Value & "")
                 r1.Item("IncOfCurYrAfterSetOff") = Val(RsCYLA.Fields("num5").Value & "")
+                Else
+                r1.Item("IncOfCurYrUnderThatHead") = 0 : r1.Item("HPlossCurYrSetoff") = 0 : r1.Item("BusLossSetoff") = 0 : r1.Item("OthSrcLossNoRaceHorseSetoff") = 0 : r1.Item("IncOfCurYrAfterSetOff") = 0
+                End If
                 r1.Item("STCGAppRate_Id") = Val("389")
                 dtIncCYLA.Rows.Add(r1)
                 RsCYLA.Close()
@@ -349,11 +357,15 @@ Public Partial Class clsMain
                 RsCYLA.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'D'", con, 3, 3)
 
                 r1 = dtIncCYLA.NewRow
+                If Not RsCYLA.EOF Then
                 r1.Item("IncOfCurYrUnderThatHead") = Val(RsCYLA.Fields("num1").Value & "")
                 r1.Item("HPlossCurYrSetoff") = Val(RsCYLA.Fields("num2").Value & "")
                 r1.Item("BusLossSetoff") = Val(RsCYLA.Fields("num3").Value)
                 r1.Item("OthSrcLossNoRaceHorseSetoff") = Val(RsCYLA.Fields("num4").Value & "")
                 r1.Item("IncOfCurYrAfterSetOff") = Val(RsCYLA.Fields("num5").Value & "")
+                Else
+                r1.Item("IncOfCurYrUnderThatHead") = 0 : r1.Item("HPlossCurYrSetoff") = 0 : r1.Item("BusLossSetoff") = 0 : r1.Item("OthSrcLossNoRaceHorseSetoff") = 0 : r1.Item("IncOfCurYrAfterSetOff") = 0
+                End If
                 r1.Item("LTCG10Per_Id") = Val("390")
                 dtIncCYLA.Rows.Add(r1)
                 RsCYLA.Close()
@@ -365,11 +377,15 @@ Public Partial Class clsMain
 
                 RsCYLA.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'E'", con, 3, 3)
                 r1 = dtIncCYLA.NewRow
+                If Not RsCYLA.EOF Then
                 r1.Item("IncOfCurYrUnderThatHead") = Val(RsCYLA.Fields("num1").Value & "")
                 r1.Item("HPlossCurYrSetoff") = Val(RsCYLA.Fields("num2").Value & "")
                 r1.Item("BusLossSetoff") = Val(RsCYLA.Fields("num3").Value)
                 r1.Item("OthSrcLossNoRaceHorseSetoff") = Val(RsCYLA.Fields("num4").Value & "")
                 r1.Item("IncOfCurYrAfterSetOff") = Val(RsCYLA.Fields("num5").Value & "")
+                Else
+                r1.Item("IncOfCurYrUnderThatHead") = 0 : r1.Item("HPlossCurYrSetoff") = 0 : r1.Item("BusLossSetoff") = 0 : r1.Item("OthSrcLossNoRaceHorseSetoff") = 0 : r1.Item("IncOfCurYrAfterSetOff") = 0
+                End If
                 r1.Item("LTCG20Per_Id") = Val("391")
                 dtIncCYLA.Rows.Add(r1)
                 RsCYLA.Close()

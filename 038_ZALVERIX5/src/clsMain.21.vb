@@ -283,7 +283,7 @@ Partial Public Class clsMain
 
             ' From 2014 on, there are five capital-gain rows by rate (310 to 314). Their figures
             ' come from the efile table, type BFLA_1, where num6 picks the row. Row 311 takes no
-            ' efile record and is filled with zeros.
+            ' efile record and is filled with zeros, as is a row whose efile record is missing.
             If Val(Mid(GlYear, 1, 4)) >= 2014 Then
                 dtrSTCG15Per = dtbSTCG15Per.NewRow
                 dtrSTCG15Per.Item("STCG15Per_Id") = Val("310")
@@ -297,11 +297,15 @@ Partial Public Class clsMain
                 rsefile.Open("select * from efile where code = '" & Replace(VB.Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'A'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 dtrIncCYLA = dtbIncCYLA.NewRow
                 ' These fields also use & "" so that a DBNull becomes 0.
+                If Not rsefile.EOF Then
                 dtrIncCYLA.Item("IncOfCurYrUndHeadFromCYLA") = Val(rsefile!num1 & "")
                 dtrIncCYLA.Item("BFlossPrevYrUndSameHeadSetoff") = Val(rsefile!num2 & "")
                 dtrIncCYLA.Item("BFUnabsorbedDeprSetoff") = Val(rsefile!num3 & "")
                 dtrIncCYLA.Item("BFAllUs35Cl4Setoff") = Val(rsefile!num4 & "")
                 dtrIncCYLA.Item("IncOfCurYrAfterSetOffBFLosses") = Val(rsefile!num5 & "")
+                Else
+                dtrIncCYLA.Item("IncOfCurYrUndHeadFromCYLA") = 0 : dtrIncCYLA.Item("BFlossPrevYrUndSameHeadSetoff") = 0 : dtrIncCYLA.Item("BFUnabsorbedDeprSetoff") = 0 : dtrIncCYLA.Item("BFAllUs35Cl4Setoff") = 0 : dtrIncCYLA.Item("IncOfCurYrAfterSetOffBFLosses") = 0
+                End If
                 dtrIncCYLA.Item("STCG15Per_Id") = Val("310")
                 ' IncOfCurYrUnderThatHead is set only on the rate-split capital gain rows, always
                 ' to zero.
@@ -330,11 +334,15 @@ Partial Public Class clsMain
                 ' num6 = 'C' feeds the row with id 312.
                 rsefile.Open("select * from efile where code = '" & Replace(VB.Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'C'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 dtrIncCYLA = dtbIncCYLA.NewRow
+                If Not rsefile.EOF Then
                 dtrIncCYLA.Item("IncOfCurYrUndHeadFromCYLA") = Val(rsefile!num1 & "")
                 dtrIncCYLA.Item("BFlossPrevYrUndSameHeadSetoff") = Val(rsefile!num2 & "")
                 dtrIncCYLA.Item("BFUnabsorbedDeprSetoff") = Val(rsefile!num3 & "")
                 dtrIncCYLA.Item("BFAllUs35Cl4Setoff") = Val(rsefile!num4 & "")
                 dtrIncCYLA.Item("IncOfCurYrAfterSetOffBFLosses") = Val(rsefile!num5 & "")
+                Else
+                dtrIncCYLA.Item("IncOfCurYrUndHeadFromCYLA") = 0 : dtrIncCYLA.Item("BFlossPrevYrUndSameHeadSetoff") = 0 : dtrIncCYLA.Item("BFUnabsorbedDeprSetoff") = 0 : dtrIncCYLA.Item("BFAllUs35Cl4Setoff") = 0 : dtrIncCYLA.Item("IncOfCurYrAfterSetOffBFLosses") = 0
+                End If
                 dtrIncCYLA.Item("STCGAppRate_Id") = Val("312")
                 dtrIncCYLA.Item("IncOfCurYrUnderThatHead") = "0"
                 dtbIncCYLA.Rows.Add(dtrIncCYLA)
@@ -347,11 +355,15 @@ Partial Public Class clsMain
                 ' num6 = 'D' feeds the row with id 313.
                 rsefile.Open("select * from efile where code = '" & Replace(VB.Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'D'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 dtrIncCYLA = dtbIncCYLA.NewRow
+                If Not rsefile.EOF Then
                 dtrIncCYLA.Item("IncOfCurYrUndHeadFromCYLA") = Val(rsefile!num1 & "")
                 dtrIncCYLA.Item("BFlossPrevYrUndSameHeadSetoff") = Val(rsefile!num2 & "")
                 dtrIncCYLA.Item("BFUnabsorbedDeprSetoff") = Val(rsefile!num3 & "")
                 dtrIncCYLA.Item("BFAllUs35Cl4Setoff") = Val(rsefile!num4 & "")
                 dtrIncCYLA.Item("IncOfCurYrAfterSetOffBFLosses") = Val(rsefile!num5 & "")
+                Else
+                dtrIncCYLA.Item("IncOfCurYrUndHeadFromCYLA") = 0 : dtrIncCYLA.Item("BFlossPrevYrUndSameHeadSetoff") = 0 : dtrIncCYLA.Item("BFUnabsorbedDeprSetoff") = 0 : dtrIncCYLA.Item("BFAllUs35Cl4Setoff") = 0 : dtrIncCYLA.Item("IncOfCurYrAfterSetOffBFLosses") = 0
+                End If
                 dtrIncCYLA.Item("LTCG10Per_Id") = Val("313")
                 dtrIncCYLA.Item("IncOfCurYrUnderThatHead") = "0"
                 dtbIncCYLA.Rows.Add(dtrIncCYLA)
@@ -364,11 +376,15 @@ Partial Public Class clsMain
                 ' num6 = 'E' feeds the row with id 314.
                 rsefile.Open("select * from efile where code = '" & Replace(VB.Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'E'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 dtrIncCYLA = dtbIncCYLA.NewRow
+                If Not rsefile.EOF Then
                 dtrIncCYLA.Item("IncOfCurYrUndHeadFromCYLA") = Val(rsefile!num1 & "")
                 dtrIncCYLA.Item("BFlossPrevYrUndSameHeadSetoff") = Val(rsefile!num2 & "")
                 dtrIncCYLA.Item("BFUnabsorbedDeprSetoff") = Val(rsefile!num3 & "")
                 dtrIncCYLA.Item("BFAllUs35Cl4Setoff") = Val(rsefile!num4 & "")
                 dtrIncCYLA.Item("IncOfCurYrAfterSetOffBFLosses") = Val(rsefile!num5 & "")
+                Else
+                dtrIncCYLA.Item("IncOfCurYrUndHeadFromCYLA") = 0 : dtrIncCYLA.Item("BFlossPrevYrUndSameHeadSetoff") = 0 : dtrIncCYLA.Item("BFUnabsorbedDeprSetoff") = 0 : dtrIncCYLA.Item("BFAllUs35Cl4Setoff") = 0 : dtrIncCYLA.Item("IncOfCurYrAfterSetOffBFLosses") = 0
+                End If
                 dtrIncCYLA.Item("LTCG20Per_Id") = Val("314")
                 dtrIncCYLA.Item("IncOfCurYrUnderThatHead") = "0"
                 dtbIncCYLA.Rows.Add(dtrIncCYLA)
