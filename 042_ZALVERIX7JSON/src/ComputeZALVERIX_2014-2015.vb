@@ -252,7 +252,7 @@ Partial Public Class Zalverix7Form
                 ' Appending "" turns a DBNull field into an empty string.
                 Gen = "<IFSCCode>" & df_rs.Fields("Fig_1").Value & "" & "</IFSCCode>"
                 wrTemp.WriteLine(Gen)
-                Gen = "<BankName>" & df_rs.Fields("Fig_2").Value & "" & "</BankName>"
+                Gen = "<BankName>" & System.Security.SecurityElement.Escape(df_rs.Fields("Fig_2").Value & "") & "</BankName>"
                 wrTemp.WriteLine(Gen)
                 Gen = "<BankAccountNo>" & df_rs.Fields("Fig_3").Value & "" & "</BankAccountNo>"
                 wrTemp.WriteLine(Gen)
@@ -292,7 +292,7 @@ Partial Public Class Zalverix7Form
                 wrTemp.WriteLine(Gen)
                 Gen = "<IFSCCode>" & df_rs.Fields("Fig_1").Value & "" & "</IFSCCode>"
                 wrTemp.WriteLine(Gen)
-                Gen = "<BankName>" & df_rs.Fields("Fig_2").Value & "" & "</BankName>"
+                Gen = "<BankName>" & System.Security.SecurityElement.Escape(df_rs.Fields("Fig_2").Value & "") & "</BankName>"
                 wrTemp.WriteLine(Gen)
                 Gen = "<BankAccountNo>" & df_rs.Fields("Fig_3").Value & "" & "</BankAccountNo>"
                 wrTemp.WriteLine(Gen)

@@ -82,7 +82,7 @@ Partial Public Class Zalverix7Form
                     str1 = "<IFSCCode>" & rsbank("Fig_1").Value & "" & "</IFSCCode>"
                     sw.WriteLine(str1)
 
-                    str1 = "<BankName>" & rsbank("Fig_2").Value & "" & "</BankName>"
+                    str1 = "<BankName>" & System.Security.SecurityElement.Escape(rsbank("Fig_2").Value & "") & "</BankName>"
                     sw.WriteLine(str1)
 
                     str1 = "<BankAccountNo>" & rsbank("Fig_3").Value & "" & "</BankAccountNo>"
@@ -141,7 +141,7 @@ Partial Public Class Zalverix7Form
                     str1 = "<IFSCCode>" & rsbank("Fig_1").Value & "" & "</IFSCCode>"
                     sw.WriteLine(str1)
 
-                    str1 = "<BankName>" & rsbank("Fig_2").Value & "" & "</BankName>"
+                    str1 = "<BankName>" & System.Security.SecurityElement.Escape(rsbank("Fig_2").Value & "") & "</BankName>"
                     sw.WriteLine(str1)
 
                     str1 = "<BankAccountNo>" & rsbank("Fig_3").Value & "" & "</BankAccountNo>"
