@@ -52,7 +52,10 @@ Partial Public Class clsMain
         If rsTCS.RecordCount > 0 Then
             rsTCS.MoveFirst()
 
-            If (Val(rsTCS.Fields("bank_amt").Value & "") <> 0) Or (Val(rsTCS.Fields("circle").Value & "") <> 0) Then
+            While rsTCS.EOF = False AndAlso Val(rsTCS.Fields("bank_amt").Value & "") = 0 AndAlso Val(rsTCS.Fields("circle").Value & "") = 0
+                rsTCS.MoveNext()
+            End While
+            If rsTCS.EOF = False Then
                 ' One schedule header is added before any detail rows. Detail rows refer to it by
                 ' id 955.
                 dtrowScheduleTCS = dtScheduleTCS.NewRow

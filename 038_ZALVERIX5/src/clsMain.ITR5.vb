@@ -325,7 +325,10 @@ Partial Public Class clsMain
         rs.Open("select * from ret_taxes where nat_payment='Sale of Property' and bank_amt<>'0' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TDS'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
-            If Val(rs.Fields("bank_amt").Value & "") <> 0 Then
+            While rs.EOF = False AndAlso Val(rs.Fields("bank_amt").Value & "") = 0
+                rs.MoveNext()
+            End While
+            If rs.EOF = False Then
                 dr_ScheduleTDS3 = dt_ScheduleTDS3.NewRow
                 dr_ScheduleTDS3.Item("ScheduleTDS3_Id") = Val("5700")
                 dr_ScheduleTDS3.Item("ZALVERIX5_Id") = Val("1")
