@@ -319,9 +319,10 @@ Partial Public Class frmZALVERIX6
                 StrAddress1 = asr.ReadLine
 
                 str = asr.ReadLine
-                ' The loop ends only on a line holding EndStr. Any other line read at the bottom
-                ' is taken as the first line of the next entry and written at the top.
-                Do
+                ' The loop ends on a line holding EndStr, or at the end of the file. Any other line
+                ' read at the bottom is taken as the first line of the next entry and written at
+                ' the top.
+                Do While InStr(str, EndStr, CompareMethod.Text) = 0
                     aswr.WriteLine(str)
                     str = asr.ReadLine
                     aswr.WriteLine(str)
@@ -334,10 +335,11 @@ Partial Public Class frmZALVERIX6
                     Dim StrAddress4 As String = str
 
 
-                    While InStr(str, "</AddressDetail>", CompareMethod.Text) = 0
+                    While str IsNot Nothing AndAlso InStr(str, "</AddressDetail>", CompareMethod.Text) = 0
                         str = asr.ReadLine
                         aswr.WriteLine(str)
                     End While
+                    If str Is Nothing Then Exit Do
                     aswr.WriteLine(StrAddress3)
                     aswr.WriteLine(StrAddress4)
                     str = asr.ReadLine
@@ -383,7 +385,7 @@ Partial Public Class frmZALVERIX6
                 str = asr.ReadLine
                 StrAddress = str
                 str = asr.ReadLine
-                Do
+                Do While InStr(str, EndStr, CompareMethod.Text) = 0
                     aswr.WriteLine(str)
                     str = asr.ReadLine
                     aswr.WriteLine(str)
@@ -392,20 +394,18 @@ Partial Public Class frmZALVERIX6
                     Dim StrAddress3 As String = str
 
 
-                    While InStr(str, "</AddressDetail>", CompareMethod.Text) = 0
+                    While str IsNot Nothing AndAlso InStr(str, "</AddressDetail>", CompareMethod.Text) = 0
                         str = asr.ReadLine
                         aswr.WriteLine(str)
                     End While
+                    If str Is Nothing Then Exit Do
                     aswr.WriteLine(StrAddress3)
                     str = asr.ReadLine
                     aswr.WriteLine(str)
                     str = asr.ReadLine
-                    If InStr(str, EndStr, CompareMethod.Text) Then
-                        aswr.WriteLine(StrAddress)
-                        aswr.WriteLine(str)
-                        Exit Do
-                    End If
                 Loop
+                aswr.WriteLine(StrAddress)
+                If InStr(str, EndStr, CompareMethod.Text) Then aswr.WriteLine(str)
                 Index = 1
             End If
         End While
@@ -430,7 +430,7 @@ Partial Public Class frmZALVERIX6
                 str = asr.ReadLine
                 StrAddress = str
                 str = asr.ReadLine
-                Do
+                Do While InStr(str, EndStr, CompareMethod.Text) = 0
                     aswr.WriteLine(str)
                     str = asr.ReadLine
                     aswr.WriteLine(str)
@@ -441,20 +441,18 @@ Partial Public Class frmZALVERIX6
                     Dim StrAddress3 As String = str
 
 
-                    While InStr(str, "</AddressDetail>", CompareMethod.Text) = 0
+                    While str IsNot Nothing AndAlso InStr(str, "</AddressDetail>", CompareMethod.Text) = 0
                         str = asr.ReadLine
                         aswr.WriteLine(str)
                     End While
+                    If str Is Nothing Then Exit Do
                     aswr.WriteLine(StrAddress3)
                     str = asr.ReadLine
                     aswr.WriteLine(str)
                     str = asr.ReadLine
-                    If InStr(str, EndStr, CompareMethod.Text) Then
-                        aswr.WriteLine(StrAddress)
-                        aswr.WriteLine(str)
-                        Exit Do
-                    End If
                 Loop
+                aswr.WriteLine(StrAddress)
+                If InStr(str, EndStr, CompareMethod.Text) Then aswr.WriteLine(str)
 
                 Index = 1
             End If
