@@ -729,9 +729,9 @@ Partial Public Class frmZALVERIX5
 
                 ' Read File Write File
                 fs = New FileStream(ClientPath, IO.FileMode.Open)
-                ' FileMode.Append creates the file if it is missing; otherwise it writes after
-                ' whatever the file already holds.
-                Dim fsn As New FileStream(ClientPath & "_Dup", IO.FileMode.Append)
+                ' FileMode.Create starts a new file, so a copy left over from an earlier run does
+                ' not end up in the return.
+                Dim fsn As New FileStream(ClientPath & "_Dup", IO.FileMode.Create)
                 Dim sw As New StreamWriter(fsn)
                 Dim sr As New StreamReader(fs)
                 Dim s As String

@@ -578,10 +578,10 @@ Partial Public Class frmZALVERIX5
 				' "=", and it is turned back here.
 				_strManualTotalDigest = Replace(ObjINI.GetValue("ZALVERIX", Replace(ClientPath, " ", "")), "###1234###", "=")
 				ObjINI = Nothing
-				' The rewrite goes to ClientPath & "_Dup". FileMode.Append means a _Dup file left
-				' from an earlier run would be added to, not replaced.
+				' The rewrite goes to ClientPath & "_Dup". FileMode.Create means a _Dup file left
+				' from an earlier run is replaced, not added to.
 				fs = New FileStream(ClientPath, FileMode.Open)
-				Dim Fout As New FileStream(ClientPath & "_Dup", FileMode.Append)
+				Dim Fout As New FileStream(ClientPath & "_Dup", FileMode.Create)
 				Dim sw As New StreamWriter(Fout)
 				Dim sr As New StreamReader(fs)
 				Dim strarray As String

@@ -52,9 +52,8 @@ Partial Public Class frmZALVERIX5
             End If
 
             _sourceStream = New FileStream(ClientPath, FileMode.Open)
-            ' Opened in Append mode, so no "_Dup" file may be left behind, or its lines end up in
-            ' the return.
-            Dim fs2 As New FileStream(ClientPath + "_Dup", FileMode.Append)
+            ' FileMode.Create starts a new "_Dup", so a file left behind does not end up in the return.
+            Dim fs2 As New FileStream(ClientPath + "_Dup", FileMode.Create)
             Dim swd As New StreamWriter(fs2)
             Dim sr As New StreamReader(_sourceStream)
             Dim str As String
@@ -84,7 +83,7 @@ Partial Public Class frmZALVERIX5
     End Sub
     Private Sub CheckSpe()
         _sourceStream = New FileStream(ClientPath, FileMode.Open)
-        Dim fs2 As New FileStream(ClientPath + "_Dup", FileMode.Append)
+        Dim fs2 As New FileStream(ClientPath + "_Dup", FileMode.Create)
         Dim swd As New StreamWriter(fs2)
         Dim sr As New StreamReader(_sourceStream)
         Dim Strg As String
