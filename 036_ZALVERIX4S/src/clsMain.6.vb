@@ -33,7 +33,10 @@ Partial Public Class clsMain
         rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TCS'", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
-            If Val(rs.Fields("bank_amt").Value & "") <> 0 Then
+            While rs.EOF = False AndAlso Val(rs.Fields("bank_amt").Value & "") = 0
+                rs.MoveNext()
+            End While
+            If rs.EOF = False Then
                 RowDt1 = dt1.NewRow()
 
                 RowDt1("ScheduleTCS_Id") = Val("955") ' Int ID for TCS

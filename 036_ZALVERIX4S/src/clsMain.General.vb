@@ -176,10 +176,12 @@ Partial Public Class clsMain
         If rst_TdsSal.RecordCount > 0 Then
 
             rst_TdsSal.MoveFirst()
-            ' Only the first record decides whether the schedule is written at all. If its
-            ' bank_amt evaluates to zero, no parent or detail rows are added, even when later
-            ' records hold non-zero amounts.
-            If (Val(rst_TdsSal.Fields("bank_amt").Value & "") <> 0) Then
+            ' Leading records with zero amounts are passed over first; the schedule row is added
+            ' only if some record remains.
+            While rst_TdsSal.EOF = False AndAlso Val(rst_TdsSal.Fields("bank_amt").Value & "") = 0
+                rst_TdsSal.MoveNext()
+            End While
+            If rst_TdsSal.EOF = False Then
 
 
                 Dim TDSonOthThanSalsRow As System.Data.DataRow
@@ -318,7 +320,7 @@ Partial Public Class clsMain
         If rst_TdsSal.RecordCount > 0 Then
 
             rst_TdsSal.MoveFirst()
-            ' As in ScheduleTDS2_Details, a zero first amount means nothing is written for any
+            ' A zero first amount means nothing is written for any
             ' record.
             If (Val(rst_TdsSal.Fields("bank_amt").Value & "") <> 0) Then
 
