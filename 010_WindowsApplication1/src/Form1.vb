@@ -32,7 +32,7 @@ Public Class Form1
         tempPath = tempPath & "Drive.txt"
         Dim fi As New IO.FileInfo(tempPath)
         If fi.Exists Then
-            Dim fs As New IO.FileStream(tempPath, IO.FileMode.Open)
+            Dim fs As New IO.FileStream(tempPath, IO.FileMode.Open, IO.FileAccess.Read)
             Dim sr As New IO.StreamReader(fs)
             ' If there are several lines, the last one wins. An empty file leaves "C:\".
             While sr.Peek > -1
