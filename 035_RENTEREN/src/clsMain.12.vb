@@ -302,13 +302,17 @@ Partial Public Class clsMain
                 rs7a.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 rs7a.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = '" & "BFLA_1" & "' and num6 = '" & "A" & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 rowIncCYLA = dtlIncCYLA.NewRow
+                If Not rs7a.EOF Then
                 ' Appending "" turns a Null field into an empty string, and Val then returns 0 for
-                ' it. Each query is expected to return at least one row.
+                ' it. Without a matching row the rate's figures are zero.
                 rowIncCYLA("IncOfCurYrUndHeadFromCYLA") = Val(rs7a!num1.Value & "")
                 rowIncCYLA("BFlossPrevYrUndSameHeadSetoff") = Val(rs7a!num2.Value & "")
                 rowIncCYLA("BFUnabsorbedDeprSetoff") = Val(rs7a!num3.Value & "")
                 rowIncCYLA("BFAllUs35Cl4Setoff") = Val(rs7a!num4.Value & "")
                 rowIncCYLA("IncOfCurYrAfterSetOffBFLosses") = Val(rs7a!num5.Value & "")
+                Else
+                rowIncCYLA("IncOfCurYrUndHeadFromCYLA") = 0 : rowIncCYLA("BFlossPrevYrUndSameHeadSetoff") = 0 : rowIncCYLA("BFUnabsorbedDeprSetoff") = 0 : rowIncCYLA("BFAllUs35Cl4Setoff") = 0 : rowIncCYLA("IncOfCurYrAfterSetOffBFLosses") = 0
+                End If
                 rowIncCYLA("STCG15Per_Id") = Val("310")
                 ' IncOfCurYrUnderThatHead is not added at the top of this method. It must already
                 ' exist in the IncCYLA schema.
@@ -339,11 +343,15 @@ Partial Public Class clsMain
 
                 rs7a.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = '" & "BFLA_1" & "' and num6 = '" & "C" & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 rowIncCYLA = dtlIncCYLA.NewRow
+                If Not rs7a.EOF Then
                 rowIncCYLA("IncOfCurYrUndHeadFromCYLA") = Val(rs7a!num1.Value & "")
                 rowIncCYLA("BFlossPrevYrUndSameHeadSetoff") = Val(rs7a!num2.Value & "")
                 rowIncCYLA("BFUnabsorbedDeprSetoff") = Val(rs7a!num3.Value & "")
                 rowIncCYLA("BFAllUs35Cl4Setoff") = Val(rs7a!num4.Value & "")
                 rowIncCYLA("IncOfCurYrAfterSetOffBFLosses") = Val(rs7a!num5.Value & "")
+                Else
+                rowIncCYLA("IncOfCurYrUndHeadFromCYLA") = 0 : rowIncCYLA("BFlossPrevYrUndSameHeadSetoff") = 0 : rowIncCYLA("BFUnabsorbedDeprSetoff") = 0 : rowIncCYLA("BFAllUs35Cl4Setoff") = 0 : rowIncCYLA("IncOfCurYrAfterSetOffBFLosses") = 0
+                End If
                 rowIncCYLA("STCGAppRate_Id") = Val("312")
                 rowIncCYLA("IncOfCurYrUnderThatHead") = "0"
                 dtlIncCYLA.Rows.Add(rowIncCYLA)
@@ -355,11 +363,15 @@ Partial Public Class clsMain
                 dtlLTCG10percent.Rows.Add(rowLTCG10percent)
                 rs7a.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = '" & "BFLA_1" & "' and num6 = '" & "D" & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 rowIncCYLA = dtlIncCYLA.NewRow
+                If Not rs7a.EOF Then
                 rowIncCYLA("IncOfCurYrUndHeadFromCYLA") = Val(rs7a!num1.Value & "")
                 rowIncCYLA("BFlossPrevYrUndSameHeadSetoff") = Val(rs7a!num2.Value & "")
                 rowIncCYLA("BFUnabsorbedDeprSetoff") = Val(rs7a!num3.Value & "")
                 rowIncCYLA("BFAllUs35Cl4Setoff") = Val(rs7a!num4.Value & "")
                 rowIncCYLA("IncOfCurYrAfterSetOffBFLosses") = Val(rs7a!num5.Value & "")
+                Else
+                rowIncCYLA("IncOfCurYrUndHeadFromCYLA") = 0 : rowIncCYLA("BFlossPrevYrUndSameHeadSetoff") = 0 : rowIncCYLA("BFUnabsorbedDeprSetoff") = 0 : rowIncCYLA("BFAllUs35Cl4Setoff") = 0 : rowIncCYLA("IncOfCurYrAfterSetOffBFLosses") = 0
+                End If
                 rowIncCYLA("LTCG10Per_Id") = Val("313")
                 rowIncCYLA("IncOfCurYrUnderThatHead") = "0"
                 dtlIncCYLA.Rows.Add(rowIncCYLA)
@@ -371,11 +383,15 @@ Partial Public Class clsMain
                 dtlLTCG20percent.Rows.Add(rowLTCG20percent)
                 rs7a.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = '" & "BFLA_1" & "' and num6 = '" & "E" & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 rowIncCYLA = dtlIncCYLA.NewRow
+                If Not rs7a.EOF Then
                 rowIncCYLA("IncOfCurYrUndHeadFromCYLA") = Val(rs7a!num1.Value & "")
                 rowIncCYLA("BFlossPrevYrUndSameHeadSetoff") = Val(rs7a!num2.Value & "")
                 rowIncCYLA("BFUnabsorbedDeprSetoff") = Val(rs7a!num3.Value & "")
                 rowIncCYLA("BFAllUs35Cl4Setoff") = Val(rs7a!num4.Value & "")
                 rowIncCYLA("IncOfCurYrAfterSetOffBFLosses") = Val(rs7a!num5.Value & "")
+                Else
+                rowIncCYLA("IncOfCurYrUndHeadFromCYLA") = 0 : rowIncCYLA("BFlossPrevYrUndSameHeadSetoff") = 0 : rowIncCYLA("BFUnabsorbedDeprSetoff") = 0 : rowIncCYLA("BFAllUs35Cl4Setoff") = 0 : rowIncCYLA("IncOfCurYrAfterSetOffBFLosses") = 0
+                End If
                 rowIncCYLA("LTCG20Per_Id") = Val("314")
                 rowIncCYLA("IncOfCurYrUnderThatHead") = "0"
                 dtlIncCYLA.Rows.Add(rowIncCYLA)
