@@ -47,6 +47,7 @@ Public Class RENTERENTests
     End Function
 
     ' FillMainForm: ITR-4 up to AY 2016-17, ITR-3 from 2017-18 (other root, BP and UD tables, passes).
+    ' R35A has no CYLA_1/BFLA_1 efile rows: set-off bands without a row are written as zeros.
     <Theory>
     <InlineData("R35A2016-17", "ZALVERIX4FORM:ZALVERIX4")>
     <InlineData("R35B2018-19", "ZALVERIX3FORM:ZALVERIX3")>
