@@ -172,6 +172,18 @@ Public Class GeneratorTests
     End Sub
 
     <Fact>
+    Public Sub ABankNamedWithAnAmpersandStaysValidXml()
+        Sql("insert into ret_dep1 (code, d_type, descr, fig_1, fig_2, fig_3) values ('Z3012019-20', 'NEWBA', 'YES', 'JAKA0CITY01', 'Jammu & Kashmir Bank', '0123456789');")
+        Try
+            Dim xml = Run("Z3012019-20", "ZALVERIX-2")
+            Assert.Contains("Jammu &amp; Kashmir Bank", File.ReadAllText(xml))
+            XDocument.Load(xml)
+        Finally
+            Sql("delete from ret_dep1 where code = 'Z3012019-20' and d_type = 'NEWBA';")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnAssetAddressWithQuotesStaysValidJson()
         Sql("insert into ret_taxauditnew (code, d_type, slno, figure, add1, add5, add6, add7, add8, descr2) values ('Z3032024-25', 'Sch_AL', 3, '2500000', 'Flat 4 ""Sea View""', 'Mumbai', '19', '91', '400050', 'Flat');")
         Try
