@@ -245,7 +245,7 @@ Partial Public Class frmZALVERIX5
                 newLine = re.ReadLine
                 ' Each pass handles one entry. The line read at the end of a pass is written as
                 ' the first line of the next entry, unless it carries EndStr.
-                Do While True
+                Do While InStr(newLine, EndStr, CompareMethod.Text) = 0
                     sw.WriteLine(newLine)
                     newLine = re.ReadLine
                     sw.WriteLine(newLine)
@@ -256,10 +256,11 @@ Partial Public Class frmZALVERIX5
                     newLine = re.ReadLine
                     Dim StrSco2 = newLine
                     ' If the second held line is already </AddressDetail>, nothing is copied here.
-                    Do While InStr(newLine, "</AddressDetail>", CompareMethod.Text) = 0
+                    Do While newLine IsNot Nothing AndAlso InStr(newLine, "</AddressDetail>", CompareMethod.Text) = 0
                         newLine = re.ReadLine
                         sw.WriteLine(newLine)
                     Loop
+                    If newLine Is Nothing Then Exit Do
                     sw.WriteLine(StrSco1)
                     sw.WriteLine(StrSco2)
                     newLine = re.ReadLine
@@ -274,8 +275,8 @@ Partial Public Class frmZALVERIX5
                 sw.WriteLine(newLine4)
 
 
-                ' The loop only exits on a line containing EndStr, so that line is written here,
-                ' after the moved header lines.
+                ' The loop exits on a line containing EndStr, which is written here after the moved
+                ' header lines, or at the end of the file.
                 If InStr(newLine, EndStr, CompareMethod.Text) = 0 Then
                 Else
                     sw.WriteLine(newLine)
@@ -317,7 +318,7 @@ Partial Public Class frmZALVERIX5
                 newLine6 = re.ReadLine
 
                 newLine = re.ReadLine
-                Do While True
+                Do While InStr(newLine, EndStr, CompareMethod.Text) = 0
                     sw.WriteLine(newLine)
                     newLine = re.ReadLine
                     sw.WriteLine(newLine)
@@ -332,10 +333,11 @@ Partial Public Class frmZALVERIX5
                     Dim StrSco3 = newLine
                     newLine = re.ReadLine
                     Dim StrSco4 = newLine
-                    Do While InStr(newLine, "</AddressDetail>", CompareMethod.Text) = 0
+                    Do While newLine IsNot Nothing AndAlso InStr(newLine, "</AddressDetail>", CompareMethod.Text) = 0
                         newLine = re.ReadLine
                         sw.WriteLine(newLine)
                     Loop
+                    If newLine Is Nothing Then Exit Do
                     sw.WriteLine(StrSco1)
                     sw.WriteLine(StrSco2)
                     sw.WriteLine(StrSco3)
@@ -395,10 +397,11 @@ Partial Public Class frmZALVERIX5
                     sw.WriteLine(newLine)
                     newLine = re.ReadLine
                     StrSco2 = newLine
-                    Do While InStr(newLine, "</AddressDetail>", CompareMethod.Text) = 0
+                    Do While newLine IsNot Nothing AndAlso InStr(newLine, "</AddressDetail>", CompareMethod.Text) = 0
                         newLine = re.ReadLine
                         sw.WriteLine(newLine)
                     Loop
+                    If newLine Is Nothing Then Exit Do
                     sw.WriteLine(StrSco2)
                     newLine = re.ReadLine
                     sw.WriteLine(newLine)
@@ -446,10 +449,11 @@ Partial Public Class frmZALVERIX5
                     sw.WriteLine(newLine)
                     newLine = re.ReadLine
                     StrSco2 = newLine
-                    Do While InStr(newLine, "</AddressDetail>", CompareMethod.Text) = 0
+                    Do While newLine IsNot Nothing AndAlso InStr(newLine, "</AddressDetail>", CompareMethod.Text) = 0
                         newLine = re.ReadLine
                         sw.WriteLine(newLine)
                     Loop
+                    If newLine Is Nothing Then Exit Do
                     sw.WriteLine(StrSco2)
                     newLine = re.ReadLine
                     sw.WriteLine(newLine)
