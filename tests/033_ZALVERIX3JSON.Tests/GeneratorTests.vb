@@ -184,6 +184,17 @@ Public Class GeneratorTests
     End Sub
 
     <Fact>
+    Public Sub ABroughtForwardLossWithoutRateBandRowsIsWritten()
+        Sql("insert into ret_prevloss (code, fig_1_1, fig_1_5, fig_2_1, fig_2_5, fig_5_1, fig_5_5, fig_8730, fig_sal_1, fig_sal_5, fig_tot_1, fig_tot_2, fig_tot_5, fig_tot_tot) values ('Z3022016-17', '0', '0', '0', '0', '0', '0', '390000', '0', '0', '0', '0', '0', '0');")
+        Try
+            Dim xml = Run("Z3022016-17", "ZALVERIX-3")
+            Assert.Contains("<ZALVERIXForm:IncomeOfCurrYrAftCYLABFLA>390000</ZALVERIXForm:IncomeOfCurrYrAftCYLABFLA>", File.ReadAllText(xml))
+        Finally
+            Sql("delete from ret_prevloss where code = 'Z3022016-17';")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub AnAssetAddressWithQuotesStaysValidJson()
         Sql("insert into ret_taxauditnew (code, d_type, slno, figure, add1, add5, add6, add7, add8, descr2) values ('Z3032024-25', 'Sch_AL', 3, '2500000', 'Flat 4 ""Sea View""', 'Mumbai', '19', '91', '400050', 'Flat');")
         Try
