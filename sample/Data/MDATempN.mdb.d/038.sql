@@ -67,6 +67,9 @@ INSERT INTO efile (code, type, num1, num8) VALUES ('Z5C2021-22', 'Cap2014_3', '0
 INSERT INTO ret_dep1 (code, d_type, name, "add", city, state, pin, descr, fig_1, fig_11) VALUES
  ('Z5C2021-22', 'PART', 'Mala Iyer', '9 Hill Street', 'Ooty', 'TAMILNADU', '643001', 'AAAPI1111M', '60', ''),
  ('Z5C2021-22', 'PART', 'Kiran Rao', '2 Lake Road', 'Ooty', 'TAMILNADU', '643001', 'AAAPR2222K', '40', '');
+-- An 80G category whose amount was entered as 0.00: it passes fig_1 <> '0', so Schedule80G gets the category
+-- with its totals and no donee.
+INSERT INTO ret_dep1 (code, d_type, fig_1, fig_3) VALUES ('Z5A2019-20', '80GA', '0.00', '0');
 
 
 
