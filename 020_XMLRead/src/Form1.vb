@@ -82,19 +82,7 @@ Public Class Form1
             dt = xmldoc.Tables(iRow)
             For iCol = 0 To dt.Columns.Count - 1
 
-                If Trim(dt.Columns(iCol).DataType.Name).ToString = "Int32" Then
-                    Rst_Name = "Number"
-                Else
-                    If dt.Columns(iCol).DataType.Name = "String" Then
-                        Rst_Name = "Text"
-                    ElseIf dt.Columns(iCol).DataType.Name = "DateTime" Then
-                        Rst_Name = "DateTime"
-                    ElseIf dt.Columns(iCol).DataType.Name = "Decimal" Or dt.Columns(iCol).DataType.Name = "Double" Then
-                        Rst_Name = "Number"
-                    Else
-                        Rst_Name = "Text"
-                    End If
-                End If
+                Rst_Name = ColumnType(dt.Columns(iCol).DataType.Name)
 
                 sqlString = sqlString & QuoteName(dt.Columns(iCol).ColumnName) & " " & Rst_Name & ","
 
@@ -113,7 +101,7 @@ Public Class Form1
             cmd.Connection = CnnTemp
             ' The Drop and Insert reach the created table only when this gives the same name as
             ' the Create statement built above.
-            PrintName = IIf(InStr(dt.TableName, "-") > 0, Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1"), Replace(dt.TableName, "Date", "Date1"))
+            PrintName = Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1")
             cmd.CommandText = "Drop table   " & QuoteName(PrintName)
             On Error Resume Next
             cmd.ExecuteNonQuery()
@@ -150,7 +138,7 @@ Public Class Form1
 
 
                 Rst_Name = ""
-                Rst_Name = IIf(InStr(dt.TableName, "-") > 0, Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1"), Replace(dt.TableName, "Date", "Date1"))
+                Rst_Name = Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1")
 
                 cmd.CommandText = "Insert Into " & QuoteName(Rst_Name) & " values (" & sqlString & ")"
                 cmd.ExecuteNonQuery()
@@ -268,19 +256,7 @@ ImportFailed:
             If dt.TableName = "OrgFirmInfo" Or dt.TableName = "AssesseeName" Or dt.TableName = "Address" Or dt.TableName = "DesigTaxOfficeInfo" Or dt.TableName = "Declaration" Or dt.TableName = "PersonalInfo" Or dt.TableName = "FilingStatus" Or dt.TableName = "TDSonSalary" Then
                 For iCol = 0 To dt.Columns.Count - 1
 
-                    If Trim(dt.Columns(iCol).DataType.Name).ToString = "Int32" Then
-                        Rst_Name = "Number"
-                    Else
-                        If dt.Columns(iCol).DataType.Name = "String" Then
-                            Rst_Name = "Text"
-                        ElseIf dt.Columns(iCol).DataType.Name = "DateTime" Then
-                            Rst_Name = "DateTime"
-                        ElseIf dt.Columns(iCol).DataType.Name = "Decimal" Or dt.Columns(iCol).DataType.Name = "Double" Then
-                            Rst_Name = "Number"
-                        Else
-                            Rst_Name = "Text"
-                        End If
-                    End If
+                    Rst_Name = ColumnType(dt.Columns(iCol).DataType.Name)
 
                     sqlString = sqlString & QuoteName(dt.Columns(iCol).ColumnName) & " " & Rst_Name & ","
 
@@ -294,7 +270,7 @@ ImportFailed:
                 CretStr = Replace(CretStr, "-", "_")
                 CretStr = Replace(CretStr, "Date", "Date1")
                 cmd.Connection = CnnTemp
-                PrintName = IIf(InStr(dt.TableName, "-") > 0, Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1"), Replace(dt.TableName, "Date", "Date1"))
+                PrintName = Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1")
                 cmd.CommandText = "Drop table   " & QuoteName(PrintName)
                 On Error Resume Next
                 cmd.ExecuteNonQuery()
@@ -330,7 +306,7 @@ ImportFailed:
 
 
                     Rst_Name = ""
-                    Rst_Name = IIf(InStr(dt.TableName, "-") > 0, Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1"), Replace(dt.TableName, "Date", "Date1"))
+                    Rst_Name = Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1")
 
                     cmd.CommandText = "Insert Into " & QuoteName(Rst_Name) & " values (" & sqlString & ")"
                     cmd.ExecuteNonQuery()
@@ -403,19 +379,7 @@ ImportFailed:
 
             For iCol = 0 To dt.Columns.Count - 1
 
-                If Trim(dt.Columns(iCol).DataType.Name).ToString = "Int32" Then
-                    Rst_Name = "Number"
-                Else
-                    If dt.Columns(iCol).DataType.Name = "String" Then
-                        Rst_Name = "Text"
-                    ElseIf dt.Columns(iCol).DataType.Name = "DateTime" Then
-                        Rst_Name = "DateTime"
-                    ElseIf dt.Columns(iCol).DataType.Name = "Decimal" Or dt.Columns(iCol).DataType.Name = "Double" Then
-                        Rst_Name = "Number"
-                    Else
-                        Rst_Name = "Text"
-                    End If
-                End If
+                Rst_Name = ColumnType(dt.Columns(iCol).DataType.Name)
 
                 sqlString = sqlString & QuoteName(dt.Columns(iCol).ColumnName) & " " & Rst_Name & ","
 
@@ -430,7 +394,7 @@ ImportFailed:
             CretStr = Replace(CretStr, "-", "_")
             CretStr = Replace(CretStr, "Date", "Date1")
             cmd.Connection = CnnTemp
-            PrintName = IIf(InStr(dt.TableName, "-") > 0, Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1"), Replace(dt.TableName, "Date", "Date1"))
+            PrintName = Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1")
             cmd.CommandText = "Drop table   " & QuoteName(PrintName)
             cmd.ExecuteNonQuery()
             cmd.CommandText = CretStr
@@ -466,7 +430,7 @@ ImportFailed:
                 sqlString = sqlString & sno
 
                 Rst_Name = ""
-                Rst_Name = IIf(InStr(dt.TableName, "-") > 0, Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1"), Replace(dt.TableName, "Date", "Date1"))
+                Rst_Name = Replace(Replace(dt.TableName, "-", "_"), "Date", "Date1")
 
                 cmd.CommandText = "Insert Into " & QuoteName(Rst_Name) & " values (" & sqlString & ")"
                 cmd.ExecuteNonQuery()
@@ -475,6 +439,21 @@ ImportFailed:
         Next iRow
 
     End Sub
+
+    ''' <summary>
+    ''' The Access column type for a DataSet column type: Int32, Decimal and Double give Number,
+    ''' DateTime gives DateTime, and every other type Text.
+    ''' </summary>
+    Private Function ColumnType(ByVal typeName As String) As String
+        Select Case typeName
+            Case "Int32", "Decimal", "Double"
+                Return "Number"
+            Case "DateTime"
+                Return "DateTime"
+            Case Else
+                Return "Text"
+        End Select
+    End Function
 
     Private Function QuoteName(ByVal name As String) As String
         ' Each bracket inside the name becomes an underscore, so the name cannot close the quoting
