@@ -144,15 +144,20 @@ Partial Public Class ZalverixJsonForm
                 WriteJSON("{")
                 WriteJSON("""SpecifiedPerson"":")
                 WriteJSON("[")
+                Dim firstEntry As Boolean = True
                 While rst.EOF = False
 
                     If Trim(rst.Fields("name_bank").Value & "") <> "" Then
+                        ' A comma goes before every entry but the first, so the array closes
+                        ' without a trailing comma.
+                        If Not firstEntry Then WriteJSON(",")
+                        firstEntry = False
                         WriteJSON("{")
-                        WriteJSON("""SpecifiedPersonName"":""" & rst.Fields("name_bank").Value & "" + """,")
+                        WriteJSON("""SpecifiedPersonName"":""" & JsonText(rst.Fields("name_bank").Value & "") & """,")
                         ' The PAN property is left out when TAN is empty; a TAN of only spaces
                         ' is still written.
-                        If rst.Fields("TAN").Value & "" <> "" Then WriteJSON("""PANofSpecPerson"":""" & rst.Fields("TAN").Value & "" + """,")
-                        WriteJSON("""ReltnShip"":""" & rst.Fields("add_bank1").Value & "" + """,")
+                        If rst.Fields("TAN").Value & "" <> "" Then WriteJSON("""PANofSpecPerson"":""" & JsonText(rst.Fields("TAN").Value & "") & """,")
+                        WriteJSON("""ReltnShip"":""" & JsonText(rst.Fields("add_bank1").Value & "") & """,")
                         WriteJSON("""AmtIncluded"":" & Val(rst.Fields("bank_amt").Value & "") & ",")
                         ' The match is exact and case-sensitive. Any other text, including an
                         ' empty value, is reported as "OS".
@@ -168,15 +173,9 @@ Partial Public Class ZalverixJsonForm
                             Case Else
                                 WriteJSON("""HeadIncIncluded"":""" & "OS" + """")
                         End Select
+                        WriteJSON("}")
                     End If
                     rst.MoveNext()
-                    ' The comma is left off after the last entry so the array closes without a
-                    ' trailing comma.
-                    If rst.EOF = True Then
-                        WriteJSON("}")
-                    Else
-                        WriteJSON("},")
-                    End If
                 End While
                 WriteJSON("]")
                 ' The trailing comma expects another property to follow in the JSON being
