@@ -129,7 +129,7 @@ Partial Public Class ZalverixJsonForm
                         ' strchr stays empty for the first element and becomes "," afterwards, so
                         ' elements are separated without a trailing comma.
                         WriteJSON(strchr & "{")
-                        WriteJSON("""OthNatOfInc"":" & """" & a(0) & """,")
+                        WriteJSON("""OthNatOfInc"":" & """" & JsonText(a(0)) & """,")
                         WriteJSON("""OthAmount"":" & a(1) & "")
                         WriteJSON("}")
                         strchr = ","
@@ -417,7 +417,7 @@ Partial Public Class ZalverixJsonForm
                 WriteJSON("{")
                 WriteJSON("""Upto15Of6"":" & 0 & ",")
 
-                WriteJSON("""Upto15Of9"":" & 0 & ",")
+                WriteJSON("""Up16Of6To15Of9"":" & 0 & ",")
 
                 WriteJSON("""Up16Of9To15Of12"":" & 0 & ",")
                 WriteJSON("""Up16Of12To15Of3"":" & 0 & ",")
