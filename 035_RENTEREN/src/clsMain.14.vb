@@ -277,21 +277,21 @@ Partial Public Class clsMain
             dtScheduleBP.Rows.Add(drScheduleBP)
 
             drDeductSEZ = dtDeductSEZ.NewRow
-            drDeductSEZ.Item("DeductSEZ_Id") = Val("940")
+            drDeductSEZ.Item("DeductSEZ_Id") = Val("9401")
             drDeductSEZ.Item("Schedule10AA_Id") = Val("941")
             dtDeductSEZ.Rows.Add(drDeductSEZ)
 
             drDedUs10Detail = dtDedUs10Detail.NewRow
             drDedUs10Detail.Item("TotalDedUs10Sub") = Val(total)
-            drDedUs10Detail.Item("DedUs10Detail_Id") = Val("936")
-            drDedUs10Detail.Item("DeductSEZ_Id") = Val("940")
+            drDedUs10Detail.Item("DedUs10Detail_Id") = Val("9367")
+            drDedUs10Detail.Item("DeductSEZ_Id") = Val("9401")
             dtDedUs10Detail.Rows.Add(drDedUs10Detail)
 
             rsdep.MoveFirst()
             While rsdep.EOF = False
                 drUndertaking = dtUndertaking.NewRow
                 drUndertaking.Item("DedFromUndertaking") = Val(rsdep.Fields("fig_1").Value & "")
-                drUndertaking.Item("DedUs10Detail_Id") = Val("936")
+                drUndertaking.Item("DedUs10Detail_Id") = Val("9367")
                 dtUndertaking.Rows.Add(drUndertaking)
                 rsdep.MoveNext()
             End While
