@@ -16,7 +16,10 @@ Partial Public Class clsMain
         ' Single quotes in Glcode are doubled so the code stays inside one SQL string literal.
         rs_d.Open("select * from zalverix_firm where code = '" & Replace(Trim(Glcode), "'", "''") & "' and name_f <> '' order by srno", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         ' No parent or firm rows are written when the taxpayer has no firm with a name.
-        If rs_d.RecordCount = 0 Then Exit Sub
+        If rs_d.RecordCount = 0 Then
+            rs_d.Close()
+            Exit Sub
+        End If
         Dim pMidCnt As Double = 17
         Dim dt As New DataTable
         dt = das.Tables("ScheduleIF")
