@@ -13,6 +13,8 @@ Partial Public Class clsMain
         rs_PGBP.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         rs_PGBP.Open("select * from ret_PGBP where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_PGBP.RecordCount = 0 Then
+            rs_PGBP.Close()
+            res.Close()
             Exit Sub
         End If
         Dim rs_rdPGBP As ADODB.Recordset
@@ -148,7 +150,7 @@ Partial Public Class clsMain
                 ' With 2018 or later, the figure for FIG_23 is split into three parts, and
                 ' "Others" gets what is left after salary and interest. For example, FIG_23 10000
                 ' with txt1 3000 and txt2 2000 gives 5000.
-                dRow_PGBP("AnyOthIncNotInclInOthers") = Val(rs_PGBP.Fields("FIG_23").Value & "") - Val(dRow_PGBP("AnyOthIncNotInclInSalary")) - Val(dRow_PGBP("AnyOthIncNotInclInInterest") & "")
+                dRow_PGBP("AnyOthIncNotInclInOthers") = Val(rs_PGBP.Fields("FIG_23").Value & "") - Val(dRow_PGBP("AnyOthIncNotInclInSalary") & "") - Val(dRow_PGBP("AnyOthIncNotInclInInterest") & "")
             End If
             dRow_PGBP("AnyOthIncNotInclInExpDisallowPL") = Val(rs_PGBP.Fields("FIG_23").Value & "")
             If Val(Mid(GlYear, 1, 4)) >= 2018 And Val(rs_PGBP.Fields("FIG_icds").Value & "") >= 0 Then
@@ -169,7 +171,7 @@ Partial Public Class clsMain
             dRow_PGBP("TotDeductionAmts") = Val(rs_PGBP.Fields("FIG_31").Value & "")
             If Val(Mid(GlYear, 1, 4)) >= 2018 And Val(rs_PGBP.Fields("FIG_icds").Value & "") < 0 Then
                 dRow_PGBP("DecProfIncLossAccICDSAdj") = Val(rs_PGBP.Fields("FIG_icds").Value & "") * -1
-                dRow_PGBP("TotAfterAddToPLDeprOthSpecInc") = Val(dRow_PGBP("TotAfterAddToPLDeprOthSpecInc") & "") - Val(rs_PGBP.Fields("FIG_24").Value & "")
+                dRow_PGBP("TotAfterAddToPLDeprOthSpecInc") = Val(dRow_PGBP("TotAfterAddToPLDeprOthSpecInc") & "") - Val(rs_PGBP.Fields("FIG_icds").Value & "")
                 dRow_PGBP("TotDeductionAmts") = Val(dRow_PGBP("TotDeductionAmts") & "") + (Val(rs_PGBP.Fields("FIG_icds").Value & "") * -1)
             End If
             dRow_PGBP("PLAftAdjDedBusOthThanSpec") = Val(rs_PGBP.Fields("FIG_32").Value & "")
