@@ -9,7 +9,10 @@ Partial Public Class clsMain
         ' Single quotes in the client code are doubled to keep the SQL literal intact.
         rs.Open("select * from ret_fassets where code = '" + Replace(Trim(Glcode), "'", "''") + "' and ret_fassets.desc='Machinery & Plant'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' With no Machinery & Plant rows for this client, no table gets any row.
-        If rs.RecordCount = 0 Then Exit Sub
+        If rs.RecordCount = 0 Then
+            rs.Close()
+            Exit Sub
+        End If
 
         Dim dtScheduleDPM As New DataTable
         dtScheduleDPM = das.Tables("ScheduleDPM")
