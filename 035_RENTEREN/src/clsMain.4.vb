@@ -12,7 +12,10 @@ Partial Public Class clsMain
 
         ' With no fixed assets other than Machinery & Plant, the dataset is left without a
         ' ScheduleDOA row.
-        If (rsDep.RecordCount = 0) Then Exit Sub
+        If (rsDep.RecordCount = 0) Then
+            rsDep.Close()
+            Exit Sub
+        End If
         Dim dtscd, dtBlock, dtFurniture, dtAssets, dtShips, dtdep As DataTable
         Dim drscd, drblcok, drFurniture, drAssets, drShips, dr As DataRow
         dtscd = New DataTable()
