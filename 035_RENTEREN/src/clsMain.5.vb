@@ -22,7 +22,7 @@ Partial Public Class clsMain
 
         ' With no fixed-asset rows for the client, nothing is added to any table, including the
         ' ScheduleDEP row itself.
-        If RsAss.RecordCount = 0 Then Exit Sub
+        If RsAss.RecordCount = 0 Then RsAss.Close() : Exit Sub
         Dim tblES As New DataTable
         tblES = das.Tables("ScheduleDEP")
         Dim rowES As DataRow
@@ -117,7 +117,7 @@ Partial Public Class clsMain
         RsBuildSum.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         RsAss.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
-        If RsAss.RecordCount = 0 Then Exit Sub
+        If RsAss.RecordCount = 0 Then RsAss.Close() : Exit Sub
         Dim tblES As New DataTable
         tblES = das.Tables("ScheduleDCG")
         Dim rowES As DataRow
