@@ -26,7 +26,7 @@ Partial Public Class clsMain
 
         ' With no entries the method adds nothing at all, not even the schedule row or the zero
         ' rows for 2014 onwards.
-        If rs.RecordCount = 0 Then Exit Sub
+        If rs.RecordCount = 0 Then rs.Close() : Exit Sub
         Dim Id As Double = 17
         Dim TblESR As New DataTable
         TblESR = das.Tables("ScheduleESR")
