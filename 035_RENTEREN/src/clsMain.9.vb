@@ -217,7 +217,7 @@ Partial Public Class clsMain
                                     ' rows Gift 5000 and Misc 200 give "#Gift^5000#Misc^200". A
                                     ' 5BBDA row goes to GLOthIncSp instead, and BBDAInc keeps the
                                     ' last such amount.
-                                    If RsDep.Fields("name").Value = "5BBDA" Then
+                                    If RsDep.Fields("name").Value & "" = "5BBDA" Then
                                         GLOthIncSp = GLOthIncSp & "#" & RsDep.Fields("name").Value & "^" & "" & Val(RsDep.Fields("Fig_1").Value & "")
                                         BBDAInc = Val(RsDep.Fields("Fig_1").Value & "")
                                     Else
