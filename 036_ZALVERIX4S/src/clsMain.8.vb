@@ -139,6 +139,7 @@ Partial Public Class clsMain
                 ' be opened again for the next type.
                 rs1.Close()
 
+                TxnDonDon50PercentNoApprReqd_Id = Max(TxnDonDon50PercentNoApprReqd_Id, TxnDoneeWithPAN_Id)
                 rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GB') and fig_1 <> '0'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then
                     totdon = 0
@@ -182,6 +183,7 @@ Partial Public Class clsMain
                 End If
                 rs1.Close()
 
+                TxnDonDon100PercentApprReqd_Id = Max(TxnDonDon100PercentApprReqd_Id, TxnDonDon50PercentNoApprReqd_Id)
                 rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GC') and fig_1 <> '0'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then
                     totdon = 0
@@ -225,6 +227,7 @@ Partial Public Class clsMain
                 End If
                 rs1.Close()
 
+                TxnDonDon50PercentApprReqd_Id = Max(TxnDonDon50PercentApprReqd_Id, TxnDonDon100PercentApprReqd_Id)
                 rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GD') and fig_1 <> '0'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then
                     totdon = 0
