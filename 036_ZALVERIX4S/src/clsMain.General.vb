@@ -49,7 +49,7 @@ Partial Public Class clsMain
         If rst_TdsSal.RecordCount > 0 Then
             ' The year is the first four characters of GlYear, so "2015-16" gives 2015. A
             ' non-numeric start gives 0, which falls into every "< 2011" branch.
-            If Val(rst_TdsSal.Fields("fig_11").Value & "") <> 0 Or Val(Mid(GlYear, 1, 4)) >= 2015 Then
+            If AnyTdsSalNonZero(rst_TdsSal) Or Val(Mid(GlYear, 1, 4)) >= 2015 Then
                 Dim TDSonSalariesRow As System.Data.DataRow
            
                 TDSonSalariesRow = TDSonSalaries.NewRow
@@ -150,6 +150,12 @@ Partial Public Class clsMain
 
         Dim TDSonOthThanSal_Id As Double = 58
         Dim EmployerOrDeductorOrCollectDetl_Id As Double = 59
+        ' Before 2011 the salary employer rows share these ids, so they continue above those.
+        If Val(Mid(GlYear, 1, 4)) < 2011 Then
+            For Each DetlRw As System.Data.DataRow In das.Tables("EmployerOrDeductorOrCollectDetl").Rows
+                EmployerOrDeductorOrCollectDetl_Id = Math.Max(EmployerOrDeductorOrCollectDetl_Id, Val(DetlRw("EmployerOrDeductorOrCollectDetl_Id") & "") + 1)
+            Next
+        End If
 
 
         Dim TDSonOthThanSals As New System.Data.DataTable
@@ -361,5 +367,14 @@ Partial Public Class clsMain
         rst_TdsSal.Close()
         rst_TdsSal = Nothing
     End Sub
+
+    Private Function AnyTdsSalNonZero(ByVal rst As ADODB.Recordset) As Boolean
+        rst.MoveFirst()
+        Do While Not rst.EOF
+            If Val(rst.Fields("fig_11").Value & "") <> 0 Then Return True
+            rst.MoveNext()
+        Loop
+        Return False
+    End Function
 
 End Class
