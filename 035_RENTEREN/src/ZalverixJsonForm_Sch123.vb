@@ -59,7 +59,7 @@ Partial Public Class ZalverixJsonForm
                     Case Else
                         ' A name of 5BBDA goes to GLOthIncSp instead of OthersIncDtls. BBDAInc
                         ' keeps only the last such row's amount.
-                        If rsretdep.Fields("name").Value = "5BBDA" Then
+                        If rsretdep.Fields("name").Value & "" = "5BBDA" Then
                             GLOthIncSp = GLOthIncSp & "#" & rsretdep.Fields("name").Value & "^" & "" & Val(rsretdep.Fields("Fig_1").Value & "")
                             BBDAInc = Val(rsretdep.Fields("Fig_1").Value & "")
                         Else
