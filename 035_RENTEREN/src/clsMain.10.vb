@@ -346,7 +346,7 @@ Partial Public Class clsMain
                 ' Appending "" turns a Null field into an empty string, which Val reads as 0.
                 dr_IncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
                 dr_IncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
-                dr_IncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value)
+                dr_IncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value & "")
                 dr_IncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
                 dr_IncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
                 Else
@@ -387,7 +387,7 @@ Partial Public Class clsMain
                 If Not rs1.EOF Then
                 dr_IncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
                 dr_IncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
-                dr_IncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value)
+                dr_IncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value & "")
                 dr_IncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
                 dr_IncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
                 Else
@@ -409,7 +409,7 @@ Partial Public Class clsMain
                 If Not rs1.EOF Then
                 dr_IncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
                 dr_IncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
-                dr_IncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value)
+                dr_IncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value & "")
                 dr_IncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
                 dr_IncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
                 Else
@@ -431,7 +431,7 @@ Partial Public Class clsMain
                 If Not rs1.EOF Then
                 dr_IncCYLA("IncOfCurYrUnderThatHead") = Val(rs1.Fields("num1").Value & "")
                 dr_IncCYLA("HPlossCurYrSetoff") = Val(rs1.Fields("num2").Value & "")
-                dr_IncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value)
+                dr_IncCYLA("BusLossSetoff") = Val(rs1.Fields("num3").Value & "")
                 dr_IncCYLA("OthSrcLossNoRaceHorseSetoff") = Val(rs1.Fields("num4").Value & "")
                 dr_IncCYLA("IncOfCurYrAfterSetOff") = Val(rs1.Fields("num5").Value & "")
                 Else
