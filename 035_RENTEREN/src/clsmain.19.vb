@@ -21,7 +21,7 @@ Partial Public Class clsMain
         ' This checks whether any FA1 to FA8 entry exists for the client. If none does, the jump
         ' skips everything, so neither the ScheduleFA parent row nor any child row is added.
         rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type = 'FA1' or d_type = 'FA2' or d_type = 'FA3' or d_type = 'FA4' or d_type = 'FA5' or d_type = 'FA6' or d_type = 'FA7' or d_type = 'FA8')", con, 3, 3)
-        If rs.RecordCount = 0 Then GoTo skipFA
+        If rs.RecordCount = 0 Then rs.Close() : GoTo skipFA
 
 
         ' Only one parent row is ever created, and its Id is fixed at 1. Every child row below
@@ -273,7 +273,7 @@ Partial Public Class clsMain
                     dr7("CountryName") = rs.Fields("name_bank").Value & ""
                     dr7("CountryCode") = rs.Fields("sno_chal").Value & ""
                     dr7("NameOfEntity") = rs.Fields("tds_sec").Value & ""
-                    dr7("AddressOfEntity") = Val(rs.Fields("notes").Value & "")
+                    dr7("AddressOfEntity") = rs.Fields("notes").Value & ""
                     dr7("ZipCode") = rs.Fields("utn").Value & ""
                     dr7("NatureOfEntity") = rs.Fields("Nat_Payment").Value & ""
                     dr7("InterestAcquiringDate") = MdaDate(rs.Fields("circle").Value & "")
