@@ -88,5 +88,7 @@ Public Class RENTERENTests
         Assert.NotNull(itr3.Element("PartB-TI"))
         Assert.Null(itr3.Element("TotalNumOfMonths")) ' presumptive figures stand only inside PARTA_PL
         Assert.Equal("Asha Rentala", itr3.Element("ScheduleSPI").Descendants("SpecifiedPersonName").FirstOrDefault()?.Value)
+        Assert.Equal("Kiran ""Chinnu"" Rentala", itr3.Element("ScheduleSPI").Descendants("SpecifiedPersonName").Last().Value) ' quotes in a specified person's name
+        Assert.Equal("Rent of ""Sai"" hall", itr3.Element("ScheduleOS").Descendants("OthNatOfInc").First().Value) ' and in an other-income description
     End Sub
 End Class

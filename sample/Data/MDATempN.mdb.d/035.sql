@@ -762,6 +762,8 @@ INSERT INTO ret_sal (code,fig_201,fig_220,sal4) VALUES ('R35A2016-17',600000,600
 INSERT INTO ret_sal (code,name,pan,emp_cate,add1,city,state,pin,fig_201,fig_220) SELECT code||'A','Lakshmi Software Ltd','BLRL35012A','OTH','12 MG Road','Bengaluru','KARNATAKA','560001',fig_201,fig_220 FROM ret_sal WHERE code LIKE 'R35_20%' AND length(code)=11;
 INSERT INTO ret_house (code,add_h1,add_h2,city,state,pin,country,ten_name,fig_3_h1,fig_5_h1,fig_7_h1,fig_8_h1,fig_9_h1,fig_11_h1,fig_347) SELECT code,'7 Park Street','1','Mysuru','KARNATAKA','570001','91','Suresh Naidu',150000,30000,120000,36000,0,84000,84000 FROM zalverix_1 WHERE code LIKE 'R35%';
 INSERT INTO ret_taxes (code,d_type,srno,name_bank,tan,add_bank1,add_bank2,bank_amt) SELECT code,'CLUB',1,'Asha Rentala','AAAPR3502S','Spouse','Other Sources',12000 FROM zalverix_1 WHERE code LIKE 'R35%';
+INSERT INTO ret_taxes (code,d_type,srno,name_bank,tan,add_bank1,add_bank2,bank_amt) VALUES ('R35D2024-25','CLUB',2,'Kiran "Chinnu" Rentala','','Minor child','Other Sources',3000);
+INSERT INTO ret_dep1 (code,d_type,slno,name,city,fig_1) VALUES ('R35D2024-25','OTHS1',1,'Rent of "Sai" hall','',5000);
 INSERT INTO ret_dep1 (code,d_type,slno,fig_1,fig_2,descr) SELECT code,'NAT',1,'09028','','Rentala Consultancy' FROM zalverix_1 WHERE code LIKE 'R35%';
 UPDATE ret_dep1 SET descr='Rentala "Sri" Consultancy' WHERE code='R35D2024-25' AND d_type='NAT';
 -- ret_taxauditnew: the balance sheet, P&L and other-information heads F_BSXML/ExportZalverix4Xml/F_BSXML_2019 write (xmlhead;
