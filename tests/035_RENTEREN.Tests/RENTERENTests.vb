@@ -72,6 +72,7 @@ Public Class RENTERENTests
         Assert.Contains("<ZALVERIX3FORM:ZALVERIX3>", x)
         Assert.Contains("<ZALVERIXForm:NameOfEmployer>Lakshmi Software Ltd</ZALVERIXForm:NameOfEmployer>", x)
         Assert.Contains("<ZALVERIXForm:TotalIncome>809000</ZALVERIXForm:TotalIncome>", x)
+        Assert.Contains("<ZALVERIXForm:TotAfterAddToPLDeprOthSpecInc>23000</ZALVERIXForm:TotAfterAddToPLDeprOthSpecInc>", x) ' additions 20000 without the ICDS adjustment of -3000, which is a deduction
         Assert.Matches("<ZALVERIXForm:Digest>[A-Za-z0-9+/=]{20,}</ZALVERIXForm:Digest>", x)
     End Sub
 

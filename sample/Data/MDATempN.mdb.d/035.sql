@@ -758,6 +758,7 @@ UPDATE ret_1 SET ver_date='31/07/2024' WHERE code='R35D2024-25';
 UPDATE zalverix_1 SET fig_sal=600000,fig_hp=84000,fig_pgbp=300000,fig_3i=300000,fig_tot_heads=984000,fig_gti=984000,fig_ded=175000,fig_ti=809000,fig_total=809000,bank_acc_no='001122334455',bank_micr='CNRB0001234',bank_acc_type='1' WHERE code LIKE 'R35%';
 UPDATE ret_misc SET fig_262=150000,fig_236=25000,fig_240=40000,fig_747=215000 WHERE code LIKE 'R35%';
 UPDATE ret_pgbp SET fig_a37=300000 WHERE code LIKE 'R35%';
+UPDATE ret_pgbp SET fig_24=20000,fig_icds=-3000 WHERE code='R35C2019-20'; -- a negative ICDS adjustment
 INSERT INTO ret_sal (code,fig_201,fig_220,sal4) VALUES ('R35A2016-17',600000,600000,0),('R35B2018-19',640000,600000,40000),('R35C2019-20',650000,600000,50000),('R35D2024-25',650000,600000,50000);
 INSERT INTO ret_sal (code,name,pan,emp_cate,add1,city,state,pin,fig_201,fig_220) SELECT code||'A','Lakshmi Software Ltd','BLRL35012A','OTH','12 MG Road','Bengaluru','KARNATAKA','560001',fig_201,fig_220 FROM ret_sal WHERE code LIKE 'R35_20%' AND length(code)=11;
 INSERT INTO ret_house (code,add_h1,add_h2,city,state,pin,country,ten_name,fig_3_h1,fig_5_h1,fig_7_h1,fig_8_h1,fig_9_h1,fig_11_h1,fig_347) SELECT code,'7 Park Street','1','Mysuru','KARNATAKA','570001','91','Suresh Naidu',150000,30000,120000,36000,0,84000,84000 FROM zalverix_1 WHERE code LIKE 'R35%';
