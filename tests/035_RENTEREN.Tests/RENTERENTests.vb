@@ -66,12 +66,14 @@ Public Class RENTERENTests
     End Sub
 
     ' R35C's P&L has no GrossReceipt(Prf) row: the no-books passes must still copy the return to its last line.
+    ' R35C has no PGBP_FI row: all of the other income not in the P&L counts as others.
     <Fact>
     Public Sub GeneratesTheAy2019Itr3XmlReturn()
         Dim x = Generate("R35C2019-20", ".xml")
         Assert.Contains("<ZALVERIX3FORM:ZALVERIX3>", x)
         Assert.Contains("<ZALVERIXForm:NameOfEmployer>Lakshmi Software Ltd</ZALVERIXForm:NameOfEmployer>", x)
         Assert.Contains("<ZALVERIXForm:TotalIncome>809000</ZALVERIXForm:TotalIncome>", x)
+        Assert.Contains("<ZALVERIXForm:AnyOthIncNotInclInOthers>5000</ZALVERIXForm:AnyOthIncNotInclInOthers>", x)
         Assert.Contains("<ZALVERIXForm:TotAfterAddToPLDeprOthSpecInc>23000</ZALVERIXForm:TotAfterAddToPLDeprOthSpecInc>", x) ' additions 20000 without the ICDS adjustment of -3000, which is a deduction
         Assert.Matches("<ZALVERIXForm:Digest>[A-Za-z0-9+/=]{20,}</ZALVERIXForm:Digest>", x)
     End Sub
