@@ -10,6 +10,7 @@ Partial Public Class clsMain
         rsmain.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Machinery & Plant'", con, 3, 3)
         ' With no plant and machinery rows, the dataset is left untouched.
         If rsmain.RecordCount = 0 Then
+            rsmain.Close()
             Exit Sub
         Else
 
