@@ -33,6 +33,8 @@ Partial Public Class clsMain
         ' Leaving here, before any row is added, leaves every schedule table untouched when the
         ' company has no plant and machinery.
         If RsRet.RecordCount = 0 Then
+            RsRet.Close()
+            RsRet = Nothing
             Exit Sub
         End If
 
