@@ -31,7 +31,11 @@ Partial Public Class clsMain
         ' Nothing is added to the dataset when the client has no asset rows outside machinery and
         ' plant. Past this point the schedule header row is always created, even if no rate
         ' matches later.
-        If rs.RecordCount = 0 Then Exit Sub
+        If rs.RecordCount = 0 Then
+            rs.Close()
+            rs = Nothing
+            Exit Sub
+        End If
         Dim dttemp As DataTable
         Dim drtemp As DataRow
         dttemp = New DataTable
