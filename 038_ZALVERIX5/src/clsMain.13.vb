@@ -26,7 +26,7 @@ Partial Public Class clsMain
         ' client has any such assets.
         rsSched.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc<>'Machinery & Plant'", con, 3, 3)
         ' With no assets, no rows at all are added, not even the ScheduleDOA parent.
-        If rsSched.RecordCount = 0 Then Exit Sub
+        If rsSched.RecordCount = 0 Then rsSched.Close() : Exit Sub
 
         dtSched = New DataTable
         dtSched = das.Tables("ScheduleDOA")
