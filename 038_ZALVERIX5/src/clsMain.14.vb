@@ -28,7 +28,7 @@ Partial Public Class clsMain
         rs.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         ' With no fixed-asset record for the client, the method returns before adding any row, not
         ' even the ScheduleDEP one.
-        If rs.RecordCount = 0 Then Exit Sub
+        If rs.RecordCount = 0 Then rs.Close() : Exit Sub
         Dim drScheduleDEP As DataRow
         Dim item As New DataTable
 
@@ -134,7 +134,7 @@ Partial Public Class clsMain
         rsi.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         rs.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
-        If rs.RecordCount = 0 Then Exit Sub
+        If rs.RecordCount = 0 Then rs.Close() : Exit Sub
         Dim drScheduleDEP As DataRow
         Dim item As New DataTable
 
