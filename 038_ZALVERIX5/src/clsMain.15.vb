@@ -19,6 +19,7 @@ Partial Public Class clsMain
         ' Single quotes in Glcode are doubled so the code can sit inside the SQL string literal.
         RsAssets.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If RsAssets.RecordCount = 0 Then
+            RsAssets.Close()
             Exit Sub
         End If
 
@@ -161,6 +162,7 @@ Partial Public Class clsMain
         RsBui.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         RsAssets.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If RsAssets.RecordCount = 0 Then
+            RsAssets.Close()
             Exit Sub
         End If
 
