@@ -28,6 +28,8 @@ Partial Public Class clsMain
 
         ' When the client has no ESR entries, nothing is added, not even the schedule header rows.
         If rs.RecordCount = 0 Then
+            rs.Close()
+            rs = Nothing
             Exit Sub
         Else
 
