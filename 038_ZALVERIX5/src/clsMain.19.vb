@@ -159,7 +159,7 @@ Partial Public Class clsMain
                                 rowScheduleOSDetails.Item("UnExplndExpndtrUs69C") = Val(rsOthSource.Fields("Fig_1").Value & "")
                             ElseIf CDA = "Amount borrowed or repaid on hundi u/s 69D" Then
                                 rowScheduleOSDetails.Item("AmtBrwdRepaidOnHundiUs69D") = Val(rsOthSource.Fields("Fig_1").Value & "")
-                            ElseIf rsOthSource.Fields("name").Value = "5BBDA" Then
+                            ElseIf rsOthSource.Fields("name").Value & "" = "5BBDA" Then
                                 GLOthIncSp = GLOthIncSp & "#" & rsOthSource.Fields("name").Value & "^" & "" & Val(rsOthSource.Fields("Fig_1").Value & "")
                                 BBDAInc = Val(rsOthSource.Fields("Fig_1").Value & "")
                             Else
