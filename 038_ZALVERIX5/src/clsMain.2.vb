@@ -185,7 +185,7 @@ Partial Public Class clsMain
             tblA.Rows.Add(rowA)
 
 
-            If Len(db11.Fields("tel_std").Value & "") > 0 Or Len(db11.Fields("tel_std").Value & "") > 0 Then
+            If Len(db11.Fields("tel_std").Value & "") > 0 Or Len(db11.Fields("tel_no").Value & "") > 0 Then
                 rowP = tblP.NewRow
                 rowP("STDcode") = db11.Fields("tel_std").Value & ""
                 ' An empty telephone number becomes 0.
