@@ -73,6 +73,7 @@ Partial Public Class clsMain
         ' Apostrophes in the client code are doubled so the quoted literal stays whole. A
         ' client-side cursor is needed for RecordCount to give the real number of rows.
         rsCFLossDetail.Open("select * from ret_cfloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        Try
         ' Only the first matching record is read. With no match, no schedule rows are written at
         ' all.
         If rsCFLossDetail.RecordCount > 0 Then
@@ -123,7 +124,7 @@ Partial Public Class clsMain
                 dtCFLossDetail.Rows.Add(drData)
             End If
 
-            If Val(rsCFLossDetail.Fields("fig_7_7").Value) Or Val(rsCFLossDetail.Fields("fig_3_7").Value) <> 0 Or Val(rsCFLossDetail.Fields("fig_b_7").Value) <> 0 Or Val(rsCFLossDetail.Fields("fig_4_7").Value) <> 0 Or Val(rsCFLossDetail.Fields("fig_t_7").Value) <> 0 Or Val(rsCFLossDetail.Fields("fig_c_7").Value) <> 0 Or Val(rsCFLossDetail.Fields("fig_9_7").Value) <> 0 Then
+            If Val(rsCFLossDetail.Fields("fig_7_7").Value) <> 0 Or Val(rsCFLossDetail.Fields("fig_3_7").Value) <> 0 Or Val(rsCFLossDetail.Fields("fig_b_7").Value) <> 0 Or Val(rsCFLossDetail.Fields("fig_4_7").Value) <> 0 Or Val(rsCFLossDetail.Fields("fig_t_7").Value) <> 0 Or Val(rsCFLossDetail.Fields("fig_c_7").Value) <> 0 Or Val(rsCFLossDetail.Fields("fig_9_7").Value) <> 0 Then
                 dtLossCFFromPrev7thYearFromAY = New DataTable
                 dtLossCFFromPrev7thYearFromAY = das.Tables("LossCFFromPrev7thYearFromAY")
                 drLossCFFromPrev7thYearFromAY = dtLossCFFromPrev7thYearFromAY.NewRow
@@ -429,9 +430,11 @@ Partial Public Class clsMain
             drData("TotalLossCFSummary_Id") = Val("46") 'FK1
             dtLossSummaryDetail.Rows.Add(drData)
         End If
+        Finally
         ' The recordset is closed whether or not a record was found.
         rsCFLossDetail.Close()
         rsCFLossDetail = Nothing
+        End Try
 
     End Sub
 
