@@ -36,6 +36,7 @@ Partial Public Class clsMain
         rs1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Single quotes are doubled so that the code stays inside the SQL string literal.
         rs1.Open("select * from ret_cfloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        Try
 
         If rs1.RecordCount > 0 Then
             ' Only the first record is read. Any further records for the same code are ignored.
@@ -81,7 +82,7 @@ Partial Public Class clsMain
                 RowCfl("LossCFFromPrev7thYearFromAY_Id") = Val("34")
                 TableCfl.Rows.Add(RowCfl)
             End If
-            If Val(rs1.Fields("fig_7_7").Value) Or Val(rs1.Fields("fig_3_7").Value) <> 0 Or Val(rs1.Fields("fig_b_7").Value) <> 0 Or Val(rs1.Fields("fig_4_7").Value) <> 0 Or Val(rs1.Fields("fig_t_7").Value) <> 0 Or Val(rs1.Fields("fig_c_7").Value) <> 0 Or Val(rs1.Fields("fig_9_7").Value) <> 0 Then
+            If Val(rs1.Fields("fig_7_7").Value) <> 0 Or Val(rs1.Fields("fig_3_7").Value) <> 0 Or Val(rs1.Fields("fig_b_7").Value) <> 0 Or Val(rs1.Fields("fig_4_7").Value) <> 0 Or Val(rs1.Fields("fig_t_7").Value) <> 0 Or Val(rs1.Fields("fig_c_7").Value) <> 0 Or Val(rs1.Fields("fig_9_7").Value) <> 0 Then
                 Dim TableLossCFFromPrev6thYearFromAY As New DataTable
                 Dim RowLossCFFromPrev6thYearFromAY As DataRow
                 TableLossCFFromPrev6thYearFromAY = das.Tables("LossCFFromPrev6thYearFromAY")
@@ -434,9 +435,11 @@ Partial Public Class clsMain
 
             TableLossDetail.Rows.Add(RowLossDetail)
         End If
+        Finally
         ' The recordset is closed whether or not a record was found.
         rs1.Close()
         rs1 = Nothing
+        End Try
     End Sub
 
 
