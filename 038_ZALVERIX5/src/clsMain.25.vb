@@ -95,6 +95,7 @@ Partial Public Class clsMain
 
                 rowDedUs10 = cmdDedUs10.NewRow
                 rowDedUs10("TotalDedUs10Sub") = Val(total10A)
+                rsChild.MoveFirst()
                 rowDedUs10("DedFromUndertaking") = Val(rsChild.Fields("fig_1").Value & "")
                 ' The detail row points back to its zone row through the same id, here 937, that
                 ' was just written to DeductEHTP.
@@ -120,6 +121,7 @@ Partial Public Class clsMain
 
                 rowDedUs10 = cmdDedUs10.NewRow
                 rowDedUs10("TotalDedUs10Sub") = Val(total10A)
+                rsChild.MoveFirst()
                 rowDedUs10("DedFromUndertaking") = Val(rsChild.Fields("fig_1").Value & "")
                 rowDedUs10("DeductFTZ_Id") = Val("938")
                 cmdDedUs10.Rows.Add(rowDedUs10)
@@ -143,6 +145,7 @@ Partial Public Class clsMain
 
                 rowDedUs10 = cmdDedUs10.NewRow
                 rowDedUs10("TotalDedUs10Sub") = Val(total10A)
+                rsChild.MoveFirst()
                 rowDedUs10("DedFromUndertaking") = Val(rsChild.Fields("fig_1").Value & "")
                 rowDedUs10("DeductEPZ_Id") = Val("939")
                 cmdDedUs10.Rows.Add(rowDedUs10)
@@ -166,6 +169,7 @@ Partial Public Class clsMain
 
                 rowDedUs10 = cmdDedUs10.NewRow
                 rowDedUs10("TotalDedUs10Sub") = Val(total10A)
+                rsChild.MoveFirst()
                 rowDedUs10("DedFromUndertaking") = Val(rsChild.Fields("fig_1").Value & "")
                 rowDedUs10("DeductSEZ_Id") = Val("940")
                 cmdDedUs10.Rows.Add(rowDedUs10)
@@ -219,6 +223,7 @@ Partial Public Class clsMain
 
             rowDedUs10 = cmdDedUs10.NewRow
             rowDedUs10("TotalDedUs10Sub") = Val(total10AA)
+            rsData.MoveFirst()
             rowDedUs10("DedFromUndertaking") = Val(rsData.Fields("fig_1").Value & "")
             rowDedUs10("DeductSEZ_Id") = Val("940")
             cmdDedUs10.Rows.Add(rowDedUs10)
@@ -268,6 +273,7 @@ Partial Public Class clsMain
             Loop
             rowDedUs10 = cmdDedUs10.NewRow
             rowDedUs10("TotalDedUs10Sub") = Val(total10B)
+            rsData.MoveFirst()
             rowDedUs10("DedFromUndertaking") = Val(rsData.Fields("fig_1").Value & "")
             rowDedUs10("DeductEOU_Id") = Val("943")
             cmdDedUs10.Rows.Add(rowDedUs10)
@@ -319,6 +325,7 @@ Partial Public Class clsMain
             Loop
             rowDedUs10 = cmdDedUs10.NewRow
             rowDedUs10("TotalDedUs10Sub") = Val(total10BA)
+            rsData.MoveFirst()
             rowDedUs10("DedFromUndertaking") = Val(rsData.Fields("fig_1").Value & "")
             rowDedUs10("DeductHandWoodArt_Id") = Val("945")
             cmdDedUs10.Rows.Add(rowDedUs10)
