@@ -150,6 +150,7 @@ Partial Public Class clsMain
                 ' Starts False for this category and becomes True once any nonzero 80GB donee row
                 ' is written.
                 FLG_NO_50 = False
+                If DoneeDetailCtr > DoneeWithPanCtr Then DoneeWithPanCtr = DoneeDetailCtr
                 Do While Not RsDep_Sch80.EOF
                     If Val(RsDep_Sch80.Fields("fig_1").Value & "") <> 0 Then
                         FLG_NO_50 = True
