@@ -414,6 +414,8 @@ Partial Public Class clsMain
         rs_A = Nothing
         rs_Res.Close()
         rs_Res = Nothing
+        rs_Aop.Close()
+        rs_Aop = Nothing
 
     End Sub
 
