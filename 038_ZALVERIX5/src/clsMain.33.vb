@@ -145,6 +145,7 @@ Partial Public Class clsMain
 
         Dim dtScheduleFBT As DataTable
         Dim dtrowScheduleFBT As DataRow
+        Dim blnFBTHeader As Boolean = False
         Dim Val1 As Double
         Dim Val2 As Double
 
@@ -170,16 +171,18 @@ Partial Public Class clsMain
         If rsFBT.RecordCount > 0 Then
             rsFBT.MoveFirst()
 
-            If Val(rsFBT.Fields("bank_amt").Value & "") <> 0 Then
-                dtrowScheduleFBT = dtScheduleFBT.NewRow
-                dtrowScheduleFBT("ScheduleFBT_Id") = Val("838")
-                dtrowScheduleFBT("ZALVERIX5_Id") = Val("1")
-                dtScheduleFBT.Rows.Add(dtrowScheduleFBT)
-
+            If Not rsFBT.EOF Then
                 Do While Not rsFBT.EOF
 
 
                     If Val(rsFBT.Fields("bank_amt").Value & "") <> 0 Then
+                        If Not blnFBTHeader Then
+                            dtrowScheduleFBT = dtScheduleFBT.NewRow
+                            dtrowScheduleFBT("ScheduleFBT_Id") = Val("838")
+                            dtrowScheduleFBT("ZALVERIX5_Id") = Val("1")
+                            dtScheduleFBT.Rows.Add(dtrowScheduleFBT)
+                            blnFBTHeader = True
+                        End If
                         dtrowEOODCD = TaxPayment.NewRow
                         dtrowEOODCD = TaxPayment.NewRow
                         dtrowEOODCD("BSRCode") = rsFBT.Fields("BSR_bank").Value & ""
