@@ -18,7 +18,10 @@ Partial Public Class clsMain
         ' dataset gets no schedule rows of any kind. Single quotes in Glcode are doubled to keep
         ' the SQL string literal intact.
         ADO.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type = 'FA1' or d_type = 'FA2' or d_type = 'FA3' or d_type = 'FA4' or d_type = 'FA5' or d_type = 'FA6' or d_type = 'FA7' or d_type = 'FA8')", con, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
-        If ADO.RecordCount = 0 Then Exit Sub
+        If ADO.RecordCount = 0 Then
+            ADO.Close()
+            Exit Sub
+        End If
         Dim DRW As DataRow
         ' Exactly one parent row is created, with id 1. Every detail row below links to it by
         ' setting ScheduleFA_Id to 1, so the two values must stay equal.
