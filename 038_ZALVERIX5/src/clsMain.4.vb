@@ -32,7 +32,10 @@ Partial Public Class clsMain
         Tr52D.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='QD_T' or d_type='QD_M' or d_type='QD_F') and (grp is not null)", con, 3, 3)
         ' With no QD_T, QD_M or QD_F row that has a grp, this returns before any table is touched,
         ' so PARTA_QD gets no row and GLManu is left unchanged.
-        If Tr52D.RecordCount = 0 Then Exit Sub
+        If Tr52D.RecordCount = 0 Then
+            Tr52D.Close()
+            Exit Sub
+        End If
         Tr52D.MoveFirst()
         drPartAQD = daPartAQD.NewRow
 
