@@ -115,9 +115,9 @@ Partial Public Class clsMain
             End If
             rs2.Close()
             ' Business profit must equal non-speculative plus speculative plus specified-business
-            ' profit, for example 5000 + 1000 + 2000 = 8000. The comparison is exact, and on any
-            ' mismatch End stops the whole application without closing the open recordsets.
-            If Val(rs1.Fields("fig_pgbp").Value & "") <> Val(rs1.Fields("fig_3i").Value & "") + Val(rs1.Fields("fig_3ii").Value & "") + scpbl Then
+            ' profit, for example 5000 + 1000 + 2000 = 8000. The comparison is made in Decimal, and
+            ' on any mismatch End stops the whole application without closing the open recordsets.
+            If CDec(Val(rs1.Fields("fig_pgbp").Value & "")) <> CDec(Val(rs1.Fields("fig_3i").Value & "")) + CDec(Val(rs1.Fields("fig_3ii").Value & "")) + CDec(scpbl) Then
                 MsgBox("There is some problem in eReturn Generation..." & vbNewLine & "Please restart your software and generate again...", MsgBoxStyle.Information)
                 End
             End If
