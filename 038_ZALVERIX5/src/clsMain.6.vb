@@ -212,7 +212,7 @@ Partial Public Class clsMain
             objZalverix1Table14.Rows.Add(objZalverix1TableRow8)
         End If
         ' This block still reads rs, so it must stay before rs.Close.
-        If Val(Mid(GlYear, 1, 4)) >= 2014 Then
+        If Val(Mid(GlYear, 1, 4)) >= 2014 AndAlso rs.RecordCount > 0 Then
             objZalverix1TableRow9 = objZalverix1Table9.NewRow
             objZalverix1TableRow9("RefundDue") = rs.Fields("fig_refund").Value & ""
             ' Bank account number and deposit details are written only for 2014.
@@ -282,6 +282,8 @@ Partial Public Class clsMain
 
         End If
         rs = Nothing
+        rso2.Close()
+        rso2 = Nothing
     End Sub
 
 End Class
