@@ -21,6 +21,8 @@ Partial Public Class clsMain
         rsRet_PGBP.Open("select * from ret_PGBP where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         ' With no ret_PGBP rows, nothing is added to any table.
         If rsRet_PGBP.RecordCount = 0 Then
+            rsRet_PGBP.Close()
+            rsRS35.Close()
             Exit Sub
         End If
         Dim rsEfile As New ADODB.Recordset
@@ -143,7 +145,7 @@ Partial Public Class clsMain
 
                 ' The other-expenses figure is FIG_23 less salary and interest. For example, 50000
                 ' - 20000 - 5000 = 25000.
-                dr2.Item("OthersExpDisallowPL") = Val("" & rsRet_PGBP.Fields("FIG_23").Value & "") - Val(dr2.Item("SalaryExpDisallowPL")) - Val(dr2.Item("InterestExpDisallowPL") & "")
+                dr2.Item("OthersExpDisallowPL") = Val("" & rsRet_PGBP.Fields("FIG_23").Value & "") - Val(dr2.Item("SalaryExpDisallowPL") & "") - Val(dr2.Item("InterestExpDisallowPL") & "")
 
             End If
             dr2.Item("AnyOthIncNotInclInExpDisallowPL") = Val("" & rsRet_PGBP.Fields("FIG_23").Value & "")
@@ -191,7 +193,7 @@ Partial Public Class clsMain
 
                 If Val(Mid(GlYear, 1, 4)) = 2018 Then
 
-                    dr2.Item("TotAfterAddToPLDeprOthSpecInc") = Val(dr2.Item("TotAfterAddToPLDeprOthSpecInc") & "") - Val("" & rsRet_PGBP.Fields("FIG_24").Value & "")
+                    dr2.Item("TotAfterAddToPLDeprOthSpecInc") = Val(dr2.Item("TotAfterAddToPLDeprOthSpecInc") & "") - Val("" & rsRet_PGBP.Fields("FIG_icds").Value & "")
                 End If
 
                 ' The deduction total rises by the same amount. For example, FIG_31 10000 with
