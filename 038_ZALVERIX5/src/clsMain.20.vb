@@ -106,6 +106,7 @@ Public Partial Class clsMain
         ' e.g. AB'C becomes AB''C. The arguments 3, 3 open a static cursor with optimistic
         ' locking. With client-side cursors this gives a usable RecordCount.
         Rs1.Open("select * from ret_curloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        Try
         ' If the assessee has no stored loss record, only the ScheduleCYLA header row is
         ' added, with no heads and no totals.
         If Rs1.RecordCount > 0 Then
@@ -299,7 +300,7 @@ Public Partial Class clsMain
                 If Not RsCYLA.EOF Then
                 r1.Item("IncOfCurYrUnderThatHead") = Val(RsCYLA.Fields("num1").Value & "")
                 r1.Item("HPlossCurYrSetoff") = Val(RsCYLA.Fields("num2").Value & "")
-                r1.Item("BusLossSetoff") = Val(RsCYLA.Fields("num3").Value)
+                r1.Item("BusLossSetoff") = Val(RsCYLA.Fields("num3").Value & "")
                 r1.Item("OthSrcLossNoRaceHorseSetoff") = Val(RsCYLA.Fields("num4").Value & "")
                 r1.Item("IncOfCurYrAfterSetOff") = Val(RsCYLA.Fields("num5").Value & "")
                 Else
@@ -338,7 +339,7 @@ Public Partial Class clsMain
                 If Not RsCYLA.EOF Then
                 r1.Item("IncOfCurYrUnderThatHead") = Val(RsCYLA.Fields("num1").Value & "")
                 r1.Item("HPlossCurYrSetoff") = Val(RsCYLA.Fields("num2").Value & "")
-                r1.Item("BusLossSetoff") = Val(RsCYLA.Fields("num3").Value)
+                r1.Item("BusLossSetoff") = Val(RsCYLA.Fields("num3").Value & "")
                 r1.Item("OthSrcLossNoRaceHorseSetoff") = Val(RsCYLA.Fields("num4").Value & "")
                 r1.Item("IncOfCurYrAfterSetOff") = Val(RsCYLA.Fields("num5").Value & "")
                 Else
@@ -360,7 +361,7 @@ Public Partial Class clsMain
                 If Not RsCYLA.EOF Then
                 r1.Item("IncOfCurYrUnderThatHead") = Val(RsCYLA.Fields("num1").Value & "")
                 r1.Item("HPlossCurYrSetoff") = Val(RsCYLA.Fields("num2").Value & "")
-                r1.Item("BusLossSetoff") = Val(RsCYLA.Fields("num3").Value)
+                r1.Item("BusLossSetoff") = Val(RsCYLA.Fields("num3").Value & "")
                 r1.Item("OthSrcLossNoRaceHorseSetoff") = Val(RsCYLA.Fields("num4").Value & "")
                 r1.Item("IncOfCurYrAfterSetOff") = Val(RsCYLA.Fields("num5").Value & "")
                 Else
@@ -380,7 +381,7 @@ Public Partial Class clsMain
                 If Not RsCYLA.EOF Then
                 r1.Item("IncOfCurYrUnderThatHead") = Val(RsCYLA.Fields("num1").Value & "")
                 r1.Item("HPlossCurYrSetoff") = Val(RsCYLA.Fields("num2").Value & "")
-                r1.Item("BusLossSetoff") = Val(RsCYLA.Fields("num3").Value)
+                r1.Item("BusLossSetoff") = Val(RsCYLA.Fields("num3").Value & "")
                 r1.Item("OthSrcLossNoRaceHorseSetoff") = Val(RsCYLA.Fields("num4").Value & "")
                 r1.Item("IncOfCurYrAfterSetOff") = Val(RsCYLA.Fields("num5").Value & "")
                 Else
@@ -417,9 +418,12 @@ Public Partial Class clsMain
             dt2334.Rows.Add(r32)
 
         End If
+        Finally
+        If RsCYLA.State = ObjectStateEnum.adStateOpen Then RsCYLA.Close()
         ' Rs1 is closed whether or not a record was found.
         Rs1.Close()
         Rs1 = Nothing
+        End Try
     End Sub
 
 End Class
