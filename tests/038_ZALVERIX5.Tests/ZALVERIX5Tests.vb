@@ -100,6 +100,12 @@ Public Class ZALVERIX5Tests
     End Sub
 
     <Fact>
+    Public Sub GeneratesTheAy2019ReturnWithABusinessScheduleAndNoSalaryInterestSplit()
+        Dim t = Generated("Z5D2019-20", "AAFZD5004D")
+        Assert.Contains("<ZALVERIXForm:OthersExpDisallowPL>5000</ZALVERIXForm:OthersExpDisallowPL>", t)
+    End Sub
+
+    <Fact>
     Public Sub WritesTheAy2021JsonReturnWithDigest()
         Dim xmlDir = NewFolder()
         Assert.Equal(0, Run("Z5C2021-22", xmlDir))

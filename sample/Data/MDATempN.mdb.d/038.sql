@@ -92,3 +92,25 @@ INSERT INTO ret_taxauditnew (code, d_type, slno, pslno, xmlhead, fig, headbreak,
  ('Z5A2019-20', 'PL_5', 8, 8, 'TotBusinessProfession', '0', '0', '0'),
  ('Z5B2016-17', 'BS_5', 1, 1, 'TotFundSrc', '0', '0', '0'), ('Z5B2016-17', 'BS_5', 2, 2, 'TotFundApply', '0', '0', '0'),
  ('Z5B2016-17', 'BS_5', 3, 3, 'NoBooksOfAccBS', '1', '0', '0');
+-- Z5D2019-20 and Z5E2019-20: copies of Z5A2019-20 with business income. Z5D has a P&L disallowance row in
+-- ret_pgbp and no PGBP_FI row (no salary/interest split); Z5E's profits carry paise (150000.10 + 25000.20 =
+-- 175000.30).
+CREATE TEMP TABLE z5 AS SELECT * FROM ret_1 WHERE code = 'Z5A2019-20';
+UPDATE z5 SET code = 'Z5D2019-20', pan = 'AAFZD5004D', ass_name = 'Daisy Traders';
+INSERT INTO ret_1 SELECT * FROM z5;
+UPDATE z5 SET code = 'Z5E2019-20', pan = 'AAFZE5005E', ass_name = 'Elm Traders';
+INSERT INTO ret_1 SELECT * FROM z5; DROP TABLE z5;
+CREATE TEMP TABLE z5 AS SELECT * FROM zalverix_1 WHERE code = 'Z5A2019-20';
+UPDATE z5 SET code = 'Z5D2019-20';
+INSERT INTO zalverix_1 SELECT * FROM z5;
+UPDATE z5 SET code = 'Z5E2019-20', fig_pgbp = '175000.30', fig_3i = '150000.10', fig_3ii = '25000.20';
+INSERT INTO zalverix_1 SELECT * FROM z5; DROP TABLE z5;
+CREATE TEMP TABLE z5 AS SELECT * FROM ret_cgain WHERE code = 'Z5A2019-20';
+UPDATE z5 SET code = 'Z5D2019-20'; INSERT INTO ret_cgain SELECT * FROM z5;
+UPDATE z5 SET code = 'Z5E2019-20'; INSERT INTO ret_cgain SELECT * FROM z5; DROP TABLE z5;
+CREATE TEMP TABLE z5 AS SELECT * FROM ret_taxauditnew WHERE code = 'Z5A2019-20';
+UPDATE z5 SET code = 'Z5D2019-20'; INSERT INTO ret_taxauditnew SELECT * FROM z5;
+UPDATE z5 SET code = 'Z5E2019-20'; INSERT INTO ret_taxauditnew SELECT * FROM z5; DROP TABLE z5;
+INSERT INTO efile (code, type, pass) VALUES ('Z5D2019-20', 'USER', 'z5d-pass'), ('Z5E2019-20', 'USER', 'z5e-pass');
+INSERT INTO ret_misc (code) VALUES ('Z5D2019-20'), ('Z5E2019-20');
+INSERT INTO ret_pgbp (code, fig_23, fig_24) VALUES ('Z5D2019-20', '5000', '5000');
