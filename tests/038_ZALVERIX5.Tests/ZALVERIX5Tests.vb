@@ -106,6 +106,12 @@ Public Class ZALVERIX5Tests
     End Sub
 
     <Fact>
+    Public Sub GeneratesTheAy2019ReturnWithBusinessProfitsInPaise()
+        Dim t = Generated("Z5E2019-20", "AAFZE5005E")
+        Assert.Contains("<ZALVERIXForm:TotProfBusGain>175000.3</ZALVERIXForm:TotProfBusGain>", t)
+    End Sub
+
+    <Fact>
     Public Sub WritesTheAy2021JsonReturnWithDigest()
         Dim xmlDir = NewFolder()
         Assert.Equal(0, Run("Z5C2021-22", xmlDir))
