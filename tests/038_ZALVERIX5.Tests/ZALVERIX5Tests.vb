@@ -112,6 +112,13 @@ Public Class ZALVERIX5Tests
     End Sub
 
     <Fact>
+    Public Sub GeneratesTheAy2019ReturnWithAHousePropertyLossSetOffAgainstShortTermGains()
+        Dim t = Generated("Z5F2019-20", "AAFZF5006F")
+        Assert.Contains("<ZALVERIXForm:HPlossCurYrSetoff>10000</ZALVERIXForm:HPlossCurYrSetoff>", t)
+        Assert.Contains("<ZALVERIXForm:IncOfCurYrAfterSetOff>40000</ZALVERIXForm:IncOfCurYrAfterSetOff>", t)
+    End Sub
+
+    <Fact>
     Public Sub WritesTheAy2021JsonReturnWithDigest()
         Dim xmlDir = NewFolder()
         Assert.Equal(0, Run("Z5C2021-22", xmlDir))

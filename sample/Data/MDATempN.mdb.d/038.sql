@@ -92,25 +92,41 @@ INSERT INTO ret_taxauditnew (code, d_type, slno, pslno, xmlhead, fig, headbreak,
  ('Z5A2019-20', 'PL_5', 8, 8, 'TotBusinessProfession', '0', '0', '0'),
  ('Z5B2016-17', 'BS_5', 1, 1, 'TotFundSrc', '0', '0', '0'), ('Z5B2016-17', 'BS_5', 2, 2, 'TotFundApply', '0', '0', '0'),
  ('Z5B2016-17', 'BS_5', 3, 3, 'NoBooksOfAccBS', '1', '0', '0');
--- Z5D2019-20 and Z5E2019-20: copies of Z5A2019-20 with business income. Z5D has a P&L disallowance row in
--- ret_pgbp and no PGBP_FI row (no salary/interest split); Z5E's profits carry paise (150000.10 + 25000.20 =
--- 175000.30).
+-- Z5D2019-20, Z5E2019-20 and Z5F2019-20: copies of Z5A2019-20. Z5D has a P&L disallowance row in ret_pgbp and
+-- no PGBP_FI row (no salary/interest split); Z5E's profits carry paise (150000.10 + 25000.20 = 175000.30); Z5F
+-- sets a house-property loss off against 15% short-term gains, its CYLA_1 row leaving the business-loss num3 empty.
 CREATE TEMP TABLE z5 AS SELECT * FROM ret_1 WHERE code = 'Z5A2019-20';
 UPDATE z5 SET code = 'Z5D2019-20', pan = 'AAFZD5004D', ass_name = 'Daisy Traders';
 INSERT INTO ret_1 SELECT * FROM z5;
 UPDATE z5 SET code = 'Z5E2019-20', pan = 'AAFZE5005E', ass_name = 'Elm Traders';
+INSERT INTO ret_1 SELECT * FROM z5;
+UPDATE z5 SET code = 'Z5F2019-20', pan = 'AAFZF5006F', ass_name = 'Fern Traders';
 INSERT INTO ret_1 SELECT * FROM z5; DROP TABLE z5;
 CREATE TEMP TABLE z5 AS SELECT * FROM zalverix_1 WHERE code = 'Z5A2019-20';
 UPDATE z5 SET code = 'Z5D2019-20';
+INSERT INTO zalverix_1 SELECT * FROM z5;
+UPDATE z5 SET code = 'Z5F2019-20';
 INSERT INTO zalverix_1 SELECT * FROM z5;
 UPDATE z5 SET code = 'Z5E2019-20', fig_pgbp = '175000.30', fig_3i = '150000.10', fig_3ii = '25000.20';
 INSERT INTO zalverix_1 SELECT * FROM z5; DROP TABLE z5;
 CREATE TEMP TABLE z5 AS SELECT * FROM ret_cgain WHERE code = 'Z5A2019-20';
 UPDATE z5 SET code = 'Z5D2019-20'; INSERT INTO ret_cgain SELECT * FROM z5;
-UPDATE z5 SET code = 'Z5E2019-20'; INSERT INTO ret_cgain SELECT * FROM z5; DROP TABLE z5;
+UPDATE z5 SET code = 'Z5E2019-20'; INSERT INTO ret_cgain SELECT * FROM z5;
+UPDATE z5 SET code = 'Z5F2019-20'; INSERT INTO ret_cgain SELECT * FROM z5; DROP TABLE z5;
 CREATE TEMP TABLE z5 AS SELECT * FROM ret_taxauditnew WHERE code = 'Z5A2019-20';
 UPDATE z5 SET code = 'Z5D2019-20'; INSERT INTO ret_taxauditnew SELECT * FROM z5;
-UPDATE z5 SET code = 'Z5E2019-20'; INSERT INTO ret_taxauditnew SELECT * FROM z5; DROP TABLE z5;
-INSERT INTO efile (code, type, pass) VALUES ('Z5D2019-20', 'USER', 'z5d-pass'), ('Z5E2019-20', 'USER', 'z5e-pass');
-INSERT INTO ret_misc (code) VALUES ('Z5D2019-20'), ('Z5E2019-20');
+UPDATE z5 SET code = 'Z5E2019-20'; INSERT INTO ret_taxauditnew SELECT * FROM z5;
+UPDATE z5 SET code = 'Z5F2019-20'; INSERT INTO ret_taxauditnew SELECT * FROM z5; DROP TABLE z5;
+INSERT INTO efile (code, type, pass) VALUES ('Z5D2019-20', 'USER', 'z5d-pass'), ('Z5E2019-20', 'USER', 'z5e-pass'), ('Z5F2019-20', 'USER', 'z5f-pass');
+INSERT INTO ret_misc (code) VALUES ('Z5D2019-20'), ('Z5E2019-20'), ('Z5F2019-20');
 INSERT INTO ret_pgbp (code, fig_23, fig_24) VALUES ('Z5D2019-20', '5000', '5000');
+INSERT INTO ret_curloss (code) VALUES ('Z5F2019-20');
+UPDATE ret_curloss SET fig_1_1 = '0', fig_1_3 = '0', fig_1_4 = '0', fig_1_5 = '0', fig_2_1 = '0', fig_2_2 = '0',
+fig_2_4 = '0', fig_2_5 = '0', fig_3_1 = '0', fig_3_2 = '0', fig_3_4 = '0', fig_3_5 = '0', fig_4_1 = '0',
+fig_4_2 = '0', fig_4_4 = '0', fig_4_5 = '0', fig_5_1 = '0', fig_5_2 = '0', fig_5_3 = '0', fig_5_5 = '0',
+fig_8700 = '0', fig_8705 = '0', fig_8710 = '0', fig_loss_2 = '0', fig_loss_3 = '0', fig_loss_4 = '0',
+fig_sal_1 = '0', fig_sal_2 = '0', fig_sal_4 = '0', fig_sal_5 = '0', fig_totalloss_2 = '0',
+fig_totalloss_3 = '0', fig_totalloss_4 = '0', fig_2_3 = '0', fig_3_3 = '0', fig_4_3 = '0', fig_sp35_1 = '0',
+fig_sp35_2 = '0', fig_sp35_3 = '0', fig_sp35_4 = '0', fig_sp35_5 = '0', fig_sp_1 = '0', fig_sp_2 = '0',
+fig_sp_3 = '0', fig_sp_4 = '0', fig_sp_5 = '0' WHERE code = 'Z5F2019-20';
+INSERT INTO efile (code, type, num1, num2, num4, num5, num6) VALUES ('Z5F2019-20', 'CYLA_1', '50000', '10000', '0', '40000', 'A');
