@@ -59,6 +59,7 @@ Partial Public Class frmZALVERIX5
         ' parts that come before it. Calling it twice appends the schedule twice.
         FS = New FileStream(ClientPath & "_Dup", FileMode.Append)
         SW = New StreamWriter(FS)
+        Try
         sectionCode = ""
 
         ' The year is the first four characters of GlYear. If they are not digits, Val gives 0, so
@@ -294,8 +295,9 @@ Partial Public Class frmZALVERIX5
                 rs1.Close()
                 rs1.Open("select * from efile where txt2<>'54B' and code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
-                rs1.MoveFirst()
                 SW.WriteLine("<UnutilizedStcgFlag>Y</UnutilizedStcgFlag>")
+                If rs1.RecordCount > 0 Then
+                rs1.MoveFirst()
                 SW.WriteLine("<UnutilizedCg>")
                 While Not rs1.EOF
                     SW.WriteLine("<UnutilizedCgPrvYrDtls>")
@@ -310,6 +312,7 @@ Partial Public Class frmZALVERIX5
                     rs1.MoveNext()
                 End While
                 SW.WriteLine("</UnutilizedCg>")
+                End If
 
                 rs1.Close()
 
@@ -715,7 +718,7 @@ Partial Public Class frmZALVERIX5
 
             rs1.Open("select * from efile where code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
-            ' Unlike the short-term block, the flag here is written before the detail, and the
+            ' As in the short-term block, the flag here is written before the detail, and the
             ' non-'54B' list is guarded by its own RecordCount check.
             If rs1.RecordCount > 0 Then
                 rs1.Close()
@@ -936,15 +939,15 @@ Partial Public Class frmZALVERIX5
             SW.WriteLine("<StclSetoffAppRate>" & rs.Fields("num3").Value & "</StclSetoffAppRate>")
             StLossSallYear = StLossSallYear + Val(rs.Fields("num3").Value & "")
             SW.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
-            SW.WriteLine("<CurrYrCapGain>" & IIf(StLn10 > 0, StLn10, 0) - Val(rs.Fields("num3").Value) & "</CurrYrCapGain>")
+            SW.WriteLine("<CurrYrCapGain>" & IIf(StLn10 > 0, StLn10, 0) - Val(rs.Fields("num3").Value & "") & "</CurrYrCapGain>")
             ' CFIG1, CFIG3, CFIG4 and CFIG5 are assigned only when their brought-forward row
             ' exists. Otherwise they keep whatever value they held before this call. CFIG2 is
             ' always assigned.
-            CFIG1 = IIf(StLn10 > 0, StLn10, 0) - Val(rs.Fields("num3").Value)
+            CFIG1 = IIf(StLn10 > 0, StLn10, 0) - Val(rs.Fields("num3").Value & "")
         Else
             SW.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             SW.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
-            SW.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            SW.WriteLine("<CurrYrCapGain>" & IIf(StLn10 > 0, StLn10, 0) & "</CurrYrCapGain>")
         End If
 
         rs.Close()
@@ -990,7 +993,7 @@ Partial Public Class frmZALVERIX5
             SW.WriteLine("<StclSetoff15Per>" & 0 & "</StclSetoff15Per>")
             SW.WriteLine("<StclSetoff30Per>" & 0 & "</StclSetoff30Per>")
             SW.WriteLine("<StclSetoffDTAARate>" & 0 & "</StclSetoffDTAARate>")
-            SW.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            SW.WriteLine("<CurrYrCapGain>" & IIf(StLoss > 0, StLoss, 0) & "</CurrYrCapGain>")
         End If
         rs.Close()
 
@@ -1044,7 +1047,7 @@ Partial Public Class frmZALVERIX5
             SW.WriteLine("<StclSetoffDTAARate>" & 0 & "</StclSetoffDTAARate>")
             SW.WriteLine("<LtclSetOff20Per>0</LtclSetOff20Per>")
             SW.WriteLine("<LtclSetOffDTAARate>" & 0 & "</LtclSetOffDTAARate>")
-            SW.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            SW.WriteLine("<CurrYrCapGain>" & IIf(ln10 > 0, ln10, 0) + ln10Sec112 & "</CurrYrCapGain>")
         End If
         rs.Close()
 
@@ -1086,8 +1089,8 @@ Partial Public Class frmZALVERIX5
             SW.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
             SW.WriteLine("<LtclSetOff10Per>0</LtclSetOff10Per>")
             SW.WriteLine("<LtclSetOffDTAARate>0</LtclSetOffDTAARate>")
-            ' With no BCap2014_5 row, the full positive ln20 is still written as CurrYrCapGain,
-            ' whereas the other buckets write 0 in this case.
+            ' With no BCap2014_5 row, the full positive ln20 is written as CurrYrCapGain, as in
+            ' the other buckets.
             SW.WriteLine("<CurrYrCapGain>" & IIf(ln20 > 0, ln20, 0) & "</CurrYrCapGain>")
 
         End If
@@ -1257,7 +1260,9 @@ Partial Public Class frmZALVERIX5
 
 
         ' Closing the StreamWriter flushes it and closes the underlying FileStream as well.
+        Finally
         SW.Close()
+        End Try
 
     End Sub
 
