@@ -407,6 +407,8 @@ Partial Public Class frmZALVERIX5
         ' surcharge is always 0 and is not added.
         sw.WriteLine("   <TotalTax>" & mattax + mateduce & "</TotalTax>")
         sw.WriteLine(" </TaxPayableOnDeemedTI>")
+        rs.Close()
+        rsnew.Close()
         strread.Close()
         sw.Close()
     End Sub
@@ -462,6 +464,7 @@ Partial Public Class frmZALVERIX5
             sw.WriteLine("    <TaxPayableUnderSec115JC>" & 0 & "</TaxPayableUnderSec115JC>")
         End If
         sw.WriteLine("  </ZALVERIXScheduleAMT>")
+        rs.Close()
         strread.Close()
         sw.Close()
     End Sub
@@ -521,6 +524,7 @@ Partial Public Class frmZALVERIX5
             sw.WriteLine("    <TaxPayableUnderSec115JC>" & 0 & "</TaxPayableUnderSec115JC>")
         End If
         sw.WriteLine("  </ScheduleAMT>")
+        rs.Close()
         strread.Close()
         sw.Close()
     End Sub
