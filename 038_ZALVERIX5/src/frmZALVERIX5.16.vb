@@ -26,6 +26,7 @@ Partial Public Class frmZALVERIX5
         Dim ua As String
         Dim sw As New StreamWriter(fs1)
         sr = New StreamReader(fs)
+        Try
         rs = New ADODB.Recordset
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Single quotes in the client code are doubled so the value stays inside the SQL string
@@ -83,12 +84,12 @@ Partial Public Class frmZALVERIX5
                     ' written for each row.
                     TotSetOffEys = 0
                     TotBalBF = TotBalBF + Val(rs1.Fields("num2").Value & "")
-                    TotAmtCreditUtilisedCY = TotAmtCreditUtilisedCY + Val(rs1.Fields("txt2").Value & "")
+                    TotAmtCreditUtilisedCY = TotAmtCreditUtilisedCY + Val(rs1.Fields("num3").Value & "")
                     TotBalAMTCreditCF = TotBalAMTCreditCF + Val(rs1.Fields("txt3").Value & "")
                     rs1.MoveNext()
                 End While
             End If
-            If Val(Mid(GlYear, 1, 4)) >= 2014 Then
+            If Val(Mid(GlYear, 1, 4)) >= 2014 AndAlso rs1.RecordCount > 0 Then
                 ' The current-year figures come from the last row in num1 order, not from the row
                 ' matching GlYear, so the ascending sort in the query decides which row this is.
                 rs1.MoveLast()
@@ -110,10 +111,14 @@ Partial Public Class frmZALVERIX5
             sw.WriteLine("    <AmtLiabilityAvailable>" & Val(rs.Fields("Fig_matc_8").Value & "") + Val(rs.Fields("Fig_matc_9").Value & "") & "</AmtLiabilityAvailable>")
             sw.WriteLine("  </ZALVERIXScheduleAMTC>")
         End If
+        Finally
+        If rs1 IsNot Nothing AndAlso rs1.State = ADODB.ObjectStateEnum.adStateOpen Then rs1.Close()
+        If rs IsNot Nothing AndAlso rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
         sr.Close()
         ' Closing the writer flushes any buffered lines to the "_Dup" file and releases it for the
         ' next routine.
         sw.Close()
+        End Try
 
     End Sub
     ''' <summary>
@@ -180,12 +185,12 @@ Partial Public Class frmZALVERIX5
                     TotAMTGross = TotAMTGross + Val(rs1.Fields("num2").Value & "")
                     TotSetOffEys = 0
                     TotBalBF = TotBalBF + Val(rs1.Fields("num2").Value & "")
-                    TotAmtCreditUtilisedCY = TotAmtCreditUtilisedCY + Val(rs1.Fields("txt2").Value & "")
+                    TotAmtCreditUtilisedCY = TotAmtCreditUtilisedCY + Val(rs1.Fields("num3").Value & "")
                     TotBalAMTCreditCF = TotBalAMTCreditCF + Val(rs1.Fields("txt3").Value & "")
                     rs1.MoveNext()
                 End While
             End If
-            If Val(Mid(GlYear, 1, 4)) >= 2014 Then
+            If Val(Mid(GlYear, 1, 4)) >= 2014 AndAlso rs1.RecordCount > 0 Then
                 rs1.MoveLast()
                 sw.WriteLine("<CurrAssYr>" & GlYear & "</CurrAssYr>")
                 sw.WriteLine("<CurrYrAmtCreditFwd>" & rs1.Fields("num2").Value & "" & "</CurrYrAmtCreditFwd>")
@@ -205,6 +210,8 @@ Partial Public Class frmZALVERIX5
         End If
         sr.Close()
         sw.Close()
+        rs1.Close()
+        rs.Close()
 
     End Sub
     ''' <summary>
