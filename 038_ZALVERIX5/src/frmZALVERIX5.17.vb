@@ -106,7 +106,7 @@ Partial Public Class frmZALVERIX5
                 ' and written after Str5.
                 If Not (InStr(tmps, "<CoOwners>", CompareMethod.Text) = 0) Then
                     Do While InStr(tmps, "</CoOwners>", CompareMethod.Text) = 0
-                        If Trim(tmps) = "<CoOwners>" And flg52 = True Then
+                        If Trim(tmps) = "<CoOwners>" Then
                             writer.WriteLine(tmps)
                         End If
                         tmps = reader.ReadLine()
@@ -176,7 +176,7 @@ Partial Public Class frmZALVERIX5
                 ' Each entry must contain "^", because Ary1(1) is read without a check.
                 Ary1 = Split(Ary(i), "^")
                 tmp.WriteLine("<OthersIncDtls>")
-                tmp.WriteLine("<OthNatOfInc>" & Ary1(0) & "</OthNatOfInc>")
+                tmp.WriteLine("<OthNatOfInc>" & System.Security.SecurityElement.Escape(Ary1(0)) & "</OthNatOfInc>")
                 tmp.WriteLine("<OthAmount>" & Ary1(1) & "</OthAmount>")
                 tmp.WriteLine("</OthersIncDtls>")
             End If
