@@ -239,7 +239,7 @@ Partial Public Class frmZALVERIX5
                                 If Trim(rsBSXML.Fields("descr3").Value & "") = "" Or Trim(rsBSXML.Fields("descr3").Value & "") = "__" Then
                                     F2.WriteLine(Indent & "<OperatingRevenueName>Others</OperatingRevenueName>")
                                 Else
-                                    F2.WriteLine(Indent & "<OperatingRevenueName>" & Trim(rsBSXML.Fields("descr3").Value & "") & "</OperatingRevenueName>")
+                                    F2.WriteLine(Indent & "<OperatingRevenueName>" & System.Security.SecurityElement.Escape(Trim(rsBSXML.Fields("descr3").Value & "")) & "</OperatingRevenueName>")
                                 End If
 
                                 F2.WriteLine(Indent & EndLine)
@@ -293,7 +293,7 @@ Partial Public Class frmZALVERIX5
                                 If Trim(rsBSXML.Fields("descr3").Value & "") = "" Or Trim(rsBSXML.Fields("descr3").Value & "") = "__" Then
                                     F2.WriteLine(Indent & "<NatureOfIncome>Others</NatureOfIncome>")
                                 Else
-                                    F2.WriteLine(Indent & "<NatureOfIncome>" & Trim(rsBSXML.Fields("descr3").Value & "") & "</NatureOfIncome>")
+                                    F2.WriteLine(Indent & "<NatureOfIncome>" & System.Security.SecurityElement.Escape(Trim(rsBSXML.Fields("descr3").Value & "")) & "</NatureOfIncome>")
                                 End If
                                 F2.WriteLine(Indent & Replace(EndLine, "Amount1", "Amount"))
                                 F2.WriteLine(Indent & "</OtherIncDtls>")
@@ -308,7 +308,7 @@ Partial Public Class frmZALVERIX5
                                 If Trim(rsBSXML.Fields("descr2").Value & "") = "" Or Trim(rsBSXML.Fields("descr2").Value & "") = "__" Then
                                     F2.WriteLine(Indent & "<ExpenseNature>Other Expenses</ExpenseNature>")
                                 Else
-                                    F2.WriteLine(Indent & "<ExpenseNature>" & Trim(rsBSXML.Fields("descr2").Value & "") & "</ExpenseNature>")
+                                    F2.WriteLine(Indent & "<ExpenseNature>" & System.Security.SecurityElement.Escape(Trim(rsBSXML.Fields("descr2").Value & "")) & "</ExpenseNature>")
                                 End If
                                 F2.WriteLine(Indent & Replace(EndLine, "Amount2", "Amount"))
                                 F2.WriteLine(Indent & "</OtherExpensesDtls>")
