@@ -41,6 +41,7 @@ Partial Public Class frmZALVERIX5
 		' BSRec and Rs are the same recordset, so Rs.Fields always reads BSRec's current row, even
 		' after the extra MoveNext calls inside the loop.
 		BSRec = Rs
+		Try
         ' Val takes the leading year from GlYear, so a value beginning "2016" gives 2016. Before
         ' 2013, the BS and PL queries leave out rows with pslno from 173 and 273 up.
         If Val(Mid(GlYear, 1, 4)) < 2013 Then
@@ -176,6 +177,8 @@ Partial Public Class frmZALVERIX5
 					If InStr(1, L1Str, "<MethodOfAcct>", CompareMethod.Text) And TempType = "OI" Then
 						Dim RS1 As Recordset
 						RS1 = New Recordset
+						RS1.CursorLocation = CursorLocationEnum.adUseClient
+						Try
 						' The first two OI_5 rows by slno give the accounting method and the
 						' change flag. "Cash System" gives CASH and anything else or null gives
 						' MERC; "Yes" gives Y and anything else or null gives N. With no rows,
@@ -208,6 +211,9 @@ Partial Public Class frmZALVERIX5
 						End If
 						RS1.Close()
 						RS1 = Nothing
+						Finally
+							If RS1 IsNot Nothing AndAlso RS1.State = ObjectStateEnum.adStateOpen Then RS1.Close()
+						End Try
 						' This advance plus the one at the loop end skips the row after
 						' MethodOfAcct, since ChangeInAcctMethFlg was already written above. The
 						' checks below in this pass read the skipped row's fields, while L1Str and
@@ -461,7 +467,10 @@ Partial Public Class frmZALVERIX5
 		
 		BSRec.Close()
 		BSRec = Nothing
-		' Closing the writer also flushes it and closes the underlying FileStream.
-		Dupstr.Close()
+		Finally
+			If BSRec IsNot Nothing AndAlso BSRec.State = ObjectStateEnum.adStateOpen Then BSRec.Close()
+			' Closing the writer also flushes it and closes the underlying FileStream.
+			Dupstr.Close()
+		End Try
 	End Sub
 End Class
