@@ -23,6 +23,7 @@ Partial Public Class frmZALVERIX5
         Dim str As String
         Dim str1 As String
         Dim CreditOnReceipt As Double = 0
+        Try
         ' The sections appear in this order: 44AD natures, 44AD receipts, 44ADA natures, 44ADA
         ' receipts, 44AE natures, then vehicles and their totals.
         While sr.Peek > -1
@@ -36,7 +37,7 @@ Partial Public Class frmZALVERIX5
                         str1 = "<NatOfBus44AD>"
                         sw.WriteLine(str1)
 
-                        str1 = "<NameOfBusiness>" & rs.Fields("descr").Value & "</NameOfBusiness>"
+                        str1 = "<NameOfBusiness>" & System.Security.SecurityElement.Escape(rs.Fields("descr").Value & "") & "</NameOfBusiness>"
                         sw.WriteLine(str1)
 
                         str1 = "<CodeAD>" & rs.Fields("fig_1").Value & "</CodeAD>"
@@ -97,7 +98,7 @@ Partial Public Class frmZALVERIX5
                         str1 = "<NatOfBus44ADA>"
                         sw.WriteLine(str1)
 
-                        str1 = "<NameOfBusiness>" & rs.Fields("descr").Value & "</NameOfBusiness>"
+                        str1 = "<NameOfBusiness>" & System.Security.SecurityElement.Escape(rs.Fields("descr").Value & "") & "</NameOfBusiness>"
                         sw.WriteLine(str1)
 
                         str1 = "<CodeADA>" & rs.Fields("fig_1").Value & "</CodeADA>"
@@ -135,7 +136,7 @@ Partial Public Class frmZALVERIX5
                         str1 = "<NatOfBus44AE>"
                         sw.WriteLine(str1)
 
-                        str1 = "<NameOfBusiness>" & rs.Fields("descr").Value & "</NameOfBusiness>"
+                        str1 = "<NameOfBusiness>" & System.Security.SecurityElement.Escape(rs.Fields("descr").Value & "") & "</NameOfBusiness>"
                         sw.WriteLine(str1)
 
                         str1 = "<CodeAE>" & rs.Fields("fig_1").Value & "</CodeAE>"
@@ -157,7 +158,7 @@ Partial Public Class frmZALVERIX5
                         str1 = "<GoodsDtlsUs44AE>"
                         sw.WriteLine(str1)
 
-                        str1 = "<RegNumberGoodsCarriage>" & rs.Fields("txt1").Value & "</RegNumberGoodsCarriage>"
+                        str1 = "<RegNumberGoodsCarriage>" & System.Security.SecurityElement.Escape(rs.Fields("txt1").Value & "") & "</RegNumberGoodsCarriage>"
                         sw.WriteLine(str1)
 
                         str1 = "<OwnedLeasedHiredFlag>" & UCase(rs.Fields("txt2").Value & "") & "</OwnedLeasedHiredFlag>"
@@ -169,13 +170,13 @@ Partial Public Class frmZALVERIX5
                         str1 = "<HoldingPeriod>" & UCase(rs.Fields("txt4").Value & "") & "</HoldingPeriod>"
                         sw.WriteLine(str1)
 
-                        ' txt4 and txt5 are added as numbers, so each must hold a numeric value.
-                        TotMonths += UCase(rs.Fields("txt4").Value & "")
+                        ' txt4 and txt5 are added as numbers. Val reads a blank value as 0.
+                        TotMonths += Val(rs.Fields("txt4").Value & "")
 
                         str1 = "<PresumptiveIncome>" & UCase(rs.Fields("txt5").Value & "") & "</PresumptiveIncome>"
                         sw.WriteLine(str1)
 
-                        GoodsCarrige += UCase(rs.Fields("txt5").Value & "")
+                        GoodsCarrige += Val(rs.Fields("txt5").Value & "")
 
                         str1 = "</GoodsDtlsUs44AE>"
                         sw.WriteLine(str1)
@@ -197,6 +198,12 @@ Partial Public Class frmZALVERIX5
                 sw.WriteLine(str)
             End If
         End While
+        Catch
+            sr.Close()
+            sw.Close()
+            System.IO.File.Delete(ClientPath & "_Dup")
+            Throw
+        End Try
         sr.Close()
         sw.Close()
         Dim objfiles As New System.IO.FileInfo(ClientPath & "_Dup")
@@ -315,7 +322,7 @@ Partial Public Class frmZALVERIX5
         ' The specified-income figure is written with no set-off against it.
         sw.WriteLine("<IncOfCurYrUnderThatHead>" & CurYrSpecLoss & "</IncOfCurYrUnderThatHead>")
         sw.WriteLine("<BusLossSetoff>" & 0 & "</BusLossSetoff>")
-        sw.WriteLine("<IncOfCurYrAfterSetOff>" & 0 & "</IncOfCurYrAfterSetOff>")
+        sw.WriteLine("<IncOfCurYrAfterSetOff>" & CurYrSpecLoss & "</IncOfCurYrAfterSetOff>")
         sw.WriteLine("</SpecifiedInc>")
 
         ' From 2019 a zero ProfGainUs115B block is included.
