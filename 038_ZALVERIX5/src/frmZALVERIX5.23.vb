@@ -35,6 +35,7 @@ Partial Public Class frmZALVERIX5
         ' file is created if it does not exist.
         fs00 = New FileStream(ClientPath & "_Dup", FileMode.Append)
         oWrite = New IO.StreamWriter(fs00)
+        Try
         STR_1 = ""
 
         ' lonTransfer and shrTransfer hold the summed AmtUnutilized (num3) of the long-term and
@@ -223,9 +224,9 @@ Partial Public Class frmZALVERIX5
             If rs_newF.RecordCount > 0 Then
                 rs_newF.Close()
                 rs_newF.Open("select * from efile where txt2<>'54B' and code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
-                rs_newF.MoveFirst()
-
                 oWrite.WriteLine("<UnutilizedStcgFlag>Y</UnutilizedStcgFlag>")
+                If rs_newF.RecordCount > 0 Then
+                rs_newF.MoveFirst()
                 oWrite.WriteLine("<UnutilizedCg>")
                 Do While rs_newF.EOF = False
                     oWrite.WriteLine("<UnutilizedCgPrvYrDtls>")
@@ -241,6 +242,7 @@ Partial Public Class frmZALVERIX5
                     rs_newF.MoveNext()
                 Loop
                 oWrite.WriteLine("</UnutilizedCg>")
+                End If
                 rs_newF.Close()
                 rs_newF.Open("select * from efile where txt2='54B' and code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
                 ' Only the first 54B row is written, even if more exist.
@@ -448,8 +450,9 @@ Partial Public Class frmZALVERIX5
             If rs_newF.RecordCount > 0 Then
                 rs_newF.Close()
                 rs_newF.Open("select * from efile where txt2<>'54B' and code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, 3, 3)
-                rs_newF.MoveFirst()
                 oWrite.WriteLine("<UnutilizedLtcgFlag>Y</UnutilizedLtcgFlag>")
+                If rs_newF.RecordCount > 0 Then
+                rs_newF.MoveFirst()
                 oWrite.WriteLine("<UnutilizedCg>")
                 Do While rs_newF.EOF = False
                     oWrite.WriteLine("<UnutilizedCgPrvYrDtls>")
@@ -462,6 +465,7 @@ Partial Public Class frmZALVERIX5
                     rs_newF.MoveNext()
                 Loop
                 oWrite.WriteLine("</UnutilizedCg>")
+                End If
                 rs_newF.Close()
                 rs_newF.Open("select * from efile where txt2='54B' and code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, 3, 3)
                 If rs_newF.RecordCount > 0 Then
@@ -761,7 +765,9 @@ Partial Public Class frmZALVERIX5
         oWrite.WriteLine("</ScheduleCG>")
         ' Closing the writer flushes it and also closes fs00. Nothing reaches the file reliably
         ' until this point.
-        oWrite.Close()
+        Finally
+            oWrite.Close()
+        End Try
     End Sub
 
 
