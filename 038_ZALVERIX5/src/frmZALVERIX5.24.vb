@@ -27,6 +27,7 @@ Partial Public Class frmZALVERIX5
                 RsEx.MoveNext()
             Loop
 		End If
+        RsEx.Close()
         RsEx = Nothing
 	End Sub
 	
@@ -43,6 +44,7 @@ Partial Public Class frmZALVERIX5
 		Dim Temp As String
 		Dim rsretloss As ADODB.Recordset
 
+        Try
         Temp = ""
         rsretloss = New ADODB.Recordset
         rsretloss.CursorLocation = 3
@@ -53,25 +55,27 @@ Partial Public Class frmZALVERIX5
         ' Subtraction binds tighter than &, so the difference is what gets written: Fig_sp_1 of
         ' 50000 and Fig_sp_3 of 12000 give 38000. Only the first ret_curloss row is read, and one
         ' must exist for this client.
-        SW.WriteLine("<IncOfCurYrUnderThatHead>" & Val(rsretloss.Fields("Fig_sp_1").Value) - Val(rsretloss.Fields("Fig_sp_3").Value) & "</IncOfCurYrUnderThatHead>")
-        SW.WriteLine("<HPlossCurYrSetoff>" & Val(rsretloss.Fields("Fig_sp_2").Value) & "</HPlossCurYrSetoff>")
-        SW.WriteLine("<OthSrcLossNoRaceHorseSetoff>" & Val(rsretloss.Fields("Fig_sp_4").Value) & "</OthSrcLossNoRaceHorseSetoff>")
-        SW.WriteLine("<IncOfCurYrAfterSetOff>" & Val(rsretloss.Fields("Fig_sp_5").Value) & "</IncOfCurYrAfterSetOff>")
+        SW.WriteLine("<IncOfCurYrUnderThatHead>" & Val(rsretloss.Fields("Fig_sp_1").Value & "") - Val(rsretloss.Fields("Fig_sp_3").Value & "") & "</IncOfCurYrUnderThatHead>")
+        SW.WriteLine("<HPlossCurYrSetoff>" & Val(rsretloss.Fields("Fig_sp_2").Value & "") & "</HPlossCurYrSetoff>")
+        SW.WriteLine("<OthSrcLossNoRaceHorseSetoff>" & Val(rsretloss.Fields("Fig_sp_4").Value & "") & "</OthSrcLossNoRaceHorseSetoff>")
+        SW.WriteLine("<IncOfCurYrAfterSetOff>" & Val(rsretloss.Fields("Fig_sp_5").Value & "") & "</IncOfCurYrAfterSetOff>")
         SW.WriteLine("</IncCYLA>")
         SW.WriteLine("</SpeculativeInc>")
         SW.WriteLine("<SpecifiedInc>")
         SW.WriteLine("<IncCYLA>")
-        SW.WriteLine("<IncOfCurYrUnderThatHead>" & Val(rsretloss.Fields("Fig_sp35_1").Value) - Val(rsretloss.Fields("Fig_sp35_3").Value) & "</IncOfCurYrUnderThatHead>")
-        SW.WriteLine("<HPlossCurYrSetoff>" & Val(rsretloss.Fields("Fig_sp35_2").Value) & "</HPlossCurYrSetoff>")
-        SW.WriteLine("<OthSrcLossNoRaceHorseSetoff>" & Val(rsretloss.Fields("Fig_sp35_4").Value) & "</OthSrcLossNoRaceHorseSetoff>")
-        SW.WriteLine("<IncOfCurYrAfterSetOff>" & Val(rsretloss.Fields("Fig_sp35_5").Value) & "</IncOfCurYrAfterSetOff>")
+        SW.WriteLine("<IncOfCurYrUnderThatHead>" & Val(rsretloss.Fields("Fig_sp35_1").Value & "") - Val(rsretloss.Fields("Fig_sp35_3").Value & "") & "</IncOfCurYrUnderThatHead>")
+        SW.WriteLine("<HPlossCurYrSetoff>" & Val(rsretloss.Fields("Fig_sp35_2").Value & "") & "</HPlossCurYrSetoff>")
+        SW.WriteLine("<OthSrcLossNoRaceHorseSetoff>" & Val(rsretloss.Fields("Fig_sp35_4").Value & "") & "</OthSrcLossNoRaceHorseSetoff>")
+        SW.WriteLine("<IncOfCurYrAfterSetOff>" & Val(rsretloss.Fields("Fig_sp35_5").Value & "") & "</IncOfCurYrAfterSetOff>")
         SW.WriteLine("</IncCYLA>")
 
         rsretloss.Close()
+        Finally
         ' Closing the writer flushes its buffer to the _Dup file; without it the appended lines
         ' can be lost.
         SW.Close()
 		fs.Close()
+        End Try
 	End Sub
 	
 	Public Sub Schedule80IA_2014()
