@@ -77,8 +77,8 @@ Partial Public Class frmZALVERIX5
                 If Not Trim(PropertyStr) = "" Then swApp.WriteLine(PropertyStr)
 
                 ' Every entry must contain </AddressDetail>, <Rentdetails> and </Rentdetails>,
-                ' because the copy loops end only on those tags.
-                While InStr(LineStr, "</AddressDetail>", CompareMethod.Text) = 0
+                ' because the copy loops end only on those tags or at the end of the file.
+                While LineStr IsNot Nothing AndAlso InStr(LineStr, "</AddressDetail>", CompareMethod.Text) = 0
                     ' The loop body writes only the lines it reads next, so the opener that was
                     ' already read has to be written here.
                     If Trim(LineStr) = "<AddressDetail>" And ISLetout = True Then
@@ -97,7 +97,7 @@ Partial Public Class frmZALVERIX5
                     swApp.WriteLine(TenantStr)
                     TenantStr = ""
                 End If
-                While InStr(LineStr, "<Rentdetails>", CompareMethod.Text) = 0
+                While LineStr IsNot Nothing AndAlso InStr(LineStr, "<Rentdetails>", CompareMethod.Text) = 0
                     ' An empty co-owner element is dropped from the output.
                     If Not Trim(LineStr) = "<PAN_CoOwner />" Then swApp.WriteLine(LineStr)
                     LineStr = objReader.ReadLine
@@ -112,7 +112,7 @@ Partial Public Class frmZALVERIX5
                 If Not Trim(TenantStr) = "" Then swApp.WriteLine(TenantStr)
                 If Not Trim(RentStr) = "" Then swApp.WriteLine(RentStr)
                 If Not Trim(AddressStr) = "" Then swApp.WriteLine(AddressStr)
-                While InStr(LineStr, "</Rentdetails>", CompareMethod.Text) = 0
+                While LineStr IsNot Nothing AndAlso InStr(LineStr, "</Rentdetails>", CompareMethod.Text) = 0
                     swApp.WriteLine(LineStr)
                     LineStr = objReader.ReadLine
                 End While
@@ -187,7 +187,7 @@ Partial Public Class frmZALVERIX5
                 End If
                 If Not Trim(PropertyStr) = "" Then swApp.WriteLine(PropertyStr)
 
-                While InStr(LineStr, "</AddressDetailWithZipCode>", CompareMethod.Text) = 0
+                While LineStr IsNot Nothing AndAlso InStr(LineStr, "</AddressDetailWithZipCode>", CompareMethod.Text) = 0
                     If Trim(LineStr) = "<AddressDetailWithZipCode>" And ISLetout = True Then
                         swApp.WriteLine(LineStr)
                     End If
@@ -202,7 +202,7 @@ Partial Public Class frmZALVERIX5
                     swApp.WriteLine(TenantStr)
                     TenantStr = ""
                 End If
-                While InStr(LineStr, "<Rentdetails>", CompareMethod.Text) = 0
+                While LineStr IsNot Nothing AndAlso InStr(LineStr, "<Rentdetails>", CompareMethod.Text) = 0
                     If Not Trim(LineStr) = "<PAN_CoOwner />" Then swApp.WriteLine(LineStr)
                     LineStr = objReader.ReadLine
                     If Trim(LineStr) = "<TenantDetails>" And Trim(TenantStr) = "<ifLetOut>Y</ifLetOut>" Then
@@ -214,7 +214,7 @@ Partial Public Class frmZALVERIX5
                 If Not Trim(TenantStr) = "" Then swApp.WriteLine(TenantStr)
                 If Not Trim(RentStr) = "" Then swApp.WriteLine(RentStr)
                 If Not Trim(AddressStr) = "" Then swApp.WriteLine(AddressStr)
-                While InStr(LineStr, "</Rentdetails>", CompareMethod.Text) = 0
+                While LineStr IsNot Nothing AndAlso InStr(LineStr, "</Rentdetails>", CompareMethod.Text) = 0
                     swApp.WriteLine(LineStr)
                     LineStr = objReader.ReadLine
                 End While
