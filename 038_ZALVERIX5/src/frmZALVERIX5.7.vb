@@ -317,7 +317,7 @@ Partial Public Class frmZALVERIX5
 				While Not cnt11.EOF
 					' Rows with a blank registration number are skipped, but the loop still
 					' advances.
-					If cnt11.Fields("txt1").Value <> "" Then
+					If cnt11.Fields("txt1").Value & "" <> "" Then
 						sFile.WriteLine("<TurnoverGrsRcptForGSTIN>")
 						sFile.WriteLine("<GSTINNo>" & cnt11.Fields("txt1").Value & "" & "</GSTINNo>")
 						sFile.WriteLine("<AmtTurnGrossRcptGSTIN>" & cnt11.Fields("txt2").Value & "" & "</AmtTurnGrossRcptGSTIN>")
