@@ -95,7 +95,7 @@ Partial Public Class frmZALVERIX5
                 Do While rs.EOF = False
                     writeDupData.WriteLine("<QuantitDet>")
                     ' Item names are cut to their first 25 characters.
-                    writeDupData.WriteLine("<ItemName>" & Mid(Trim(rs("descr") & ""), 1, 25) & "</ItemName>")
+                    writeDupData.WriteLine("<ItemName>" & System.Security.SecurityElement.Escape(Mid(Trim(rs("descr") & ""), 1, 25)) & "</ItemName>")
                     writeDupData.WriteLine("<UnitOfMeasure>" & Val(rs("grp") & "") & "</UnitOfMeasure>")
                     writeDupData.WriteLine("<OpeningStock>" & Val(rs("fig_1") & "") & "</OpeningStock>")
                     writeDupData.WriteLine("<PurchaseQty>" & Val(rs("fig_2") & "") & "</PurchaseQty>")
