@@ -590,7 +590,7 @@ Partial Public Class frmZALVERIX5
             mdMain.CFIG1 = IIf(STCG_15_Old > 0, STCG_15_Old, 0) - Val(rs.Fields("num3").Value)
         Else
             oWrite.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
-            oWrite.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            oWrite.WriteLine("<CurrYrCapGain>" & IIf(STCG_15_Old > 0, STCG_15_Old, 0) & "</CurrYrCapGain>")
         End If
         rs.Close()
         oWrite.WriteLine("</InStcg15Per>")
@@ -619,7 +619,7 @@ Partial Public Class frmZALVERIX5
         Else
             oWrite.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
             oWrite.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
-            oWrite.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            oWrite.WriteLine("<CurrYrCapGain>" & IIf(STCG_Sp_Old > 0, STCG_Sp_Old, 0) & "</CurrYrCapGain>")
         End If
         rs.Close()
         oWrite.WriteLine("</InStcgAppRate>")
@@ -646,7 +646,7 @@ Partial Public Class frmZALVERIX5
             oWrite.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
             oWrite.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             oWrite.WriteLine("<LtclSetOff20Per>0</LtclSetOff20Per>")
-            oWrite.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            oWrite.WriteLine("<CurrYrCapGain>" & IIf(LTCG_10_Old > 0, LTCG_10_Old, 0) & "</CurrYrCapGain>")
         End If
         rs.Close()
         oWrite.WriteLine("</InLtcg10Per>")
