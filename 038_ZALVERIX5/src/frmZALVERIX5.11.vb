@@ -987,8 +987,8 @@ Partial Public Class frmZALVERIX5
             StLossLy = StLossLy + Val(rs.Fields("num1").Value & "")
             SW.WriteLine("<StclSetoff30Per>" & 0 & "</StclSetoff30Per>")
             SW.WriteLine("<StclSetoffDTAARate>" & 0 & "</StclSetoffDTAARate>")
-            SW.WriteLine("<CurrYrCapGain>" & IIf(StLoss > 0, StLoss, 0) - Val(rs.Fields("num1").Value) & "</CurrYrCapGain>")
-            CFIG3 = IIf(StLoss > 0, StLoss, 0) - Val(rs.Fields("num1").Value)
+            SW.WriteLine("<CurrYrCapGain>" & IIf(StLoss > 0, StLoss, 0) - Val(rs.Fields("num1").Value & "") & "</CurrYrCapGain>")
+            CFIG3 = IIf(StLoss > 0, StLoss, 0) - Val(rs.Fields("num1").Value & "")
         Else
             SW.WriteLine("<StclSetoff15Per>" & 0 & "</StclSetoff15Per>")
             SW.WriteLine("<StclSetoff30Per>" & 0 & "</StclSetoff30Per>")

@@ -586,8 +586,8 @@ Partial Public Class frmZALVERIX5
             ' Each set-off is counted against the loss column it comes from, not the block it
             ' appears in.
             STCG_APP = STCG_APP + Val(rs.Fields("num3").Value & "")
-            oWrite.WriteLine("<CurrYrCapGain>" & IIf(STCG_15_Old > 0, STCG_15_Old, 0) - Val(rs.Fields("num3").Value) & "</CurrYrCapGain>")
-            mdMain.CFIG1 = IIf(STCG_15_Old > 0, STCG_15_Old, 0) - Val(rs.Fields("num3").Value)
+            oWrite.WriteLine("<CurrYrCapGain>" & IIf(STCG_15_Old > 0, STCG_15_Old, 0) - Val(rs.Fields("num3").Value & "") & "</CurrYrCapGain>")
+            mdMain.CFIG1 = IIf(STCG_15_Old > 0, STCG_15_Old, 0) - Val(rs.Fields("num3").Value & "")
         Else
             oWrite.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             oWrite.WriteLine("<CurrYrCapGain>" & IIf(STCG_15_Old > 0, STCG_15_Old, 0) & "</CurrYrCapGain>")
@@ -614,8 +614,8 @@ Partial Public Class frmZALVERIX5
             oWrite.WriteLine("<StclSetoff15Per>" & rs.Fields("num1").Value & "</StclSetoff15Per>")
             STCG_150 = STCG_150 + Val(rs.Fields("num1").Value & "")
             oWrite.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
-            oWrite.WriteLine("<CurrYrCapGain>" & IIf(STCG_Sp_Old > 0, STCG_Sp_Old, 0) - Val(rs.Fields("num1").Value) & "</CurrYrCapGain>")
-            mdMain.CFIG3 = IIf(STCG_Sp_Old > 0, STCG_Sp_Old, 0) - Val(rs.Fields("num1").Value)
+            oWrite.WriteLine("<CurrYrCapGain>" & IIf(STCG_Sp_Old > 0, STCG_Sp_Old, 0) - Val(rs.Fields("num1").Value & "") & "</CurrYrCapGain>")
+            mdMain.CFIG3 = IIf(STCG_Sp_Old > 0, STCG_Sp_Old, 0) - Val(rs.Fields("num1").Value & "")
         Else
             oWrite.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
             oWrite.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
