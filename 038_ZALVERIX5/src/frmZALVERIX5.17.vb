@@ -81,7 +81,7 @@ Partial Public Class frmZALVERIX5
                     writer.WriteLine(Str1)
                 End If
 
-                Do While InStr(tmps, "</AddressDetailWithZipCode>", CompareMethod.Text) = 0
+                Do While tmps IsNot Nothing AndAlso InStr(tmps, "</AddressDetailWithZipCode>", CompareMethod.Text) = 0
                     If Trim(tmps) = "<AddressDetailWithZipCode>" And flg52 = True Then
                         writer.WriteLine(tmps)
                     End If
@@ -105,7 +105,7 @@ Partial Public Class frmZALVERIX5
                 ' A co-owners block is copied whole; otherwise the line read here is held as Str6
                 ' and written after Str5.
                 If Not (InStr(tmps, "<CoOwners>", CompareMethod.Text) = 0) Then
-                    Do While InStr(tmps, "</CoOwners>", CompareMethod.Text) = 0
+                    Do While tmps IsNot Nothing AndAlso InStr(tmps, "</CoOwners>", CompareMethod.Text) = 0
                         If Trim(tmps) = "<CoOwners>" Then
                             writer.WriteLine(tmps)
                         End If
@@ -125,7 +125,7 @@ Partial Public Class frmZALVERIX5
                 End If
 
                 tmps = reader.ReadLine()
-                Do While InStr(tmps, "</Rentdetails>", CompareMethod.Text) = 0
+                Do While tmps IsNot Nothing AndAlso InStr(tmps, "</Rentdetails>", CompareMethod.Text) = 0
                     writer.WriteLine(tmps)
 
                     tmps = reader.ReadLine()
