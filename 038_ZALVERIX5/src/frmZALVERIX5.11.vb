@@ -116,16 +116,14 @@ Partial Public Class frmZALVERIX5
                 SW.WriteLine("<TrnsfImmblPrprty>")
                 While Not rs1.EOF
                     SW.WriteLine("<TrnsfImmblPrprtyDtls>")
-                    ' Text fields are written as stored, so they must not contain characters that
-                    ' XML reserves.
-                    SW.WriteLine("<NameOfBuyer>" & rs1.Fields("txt1").Value & "</NameOfBuyer>")
+                    SW.WriteLine("<NameOfBuyer>" & System.Security.SecurityElement.Escape(rs1.Fields("txt1").Value & "") & "</NameOfBuyer>")
                     ' The buyer's PAN element is left out when the field is blank.
                     If Not Trim(rs1.Fields("txt2").Value & "") = "" Then
                         SW.WriteLine("<PANofBuyer>" & rs1.Fields("txt2").Value & "</PANofBuyer>")
                     End If
                     SW.WriteLine("<PercentageShare>" & rs1.Fields("txt3").Value & "</PercentageShare>")
                     SW.WriteLine("<Amount>" & rs1.Fields("num1").Value & "</Amount>")
-                    SW.WriteLine("<AddressOfProperty>" & rs1.Fields("txtmem").Value & "</AddressOfProperty>")
+                    SW.WriteLine("<AddressOfProperty>" & System.Security.SecurityElement.Escape(rs1.Fields("txtmem").Value & "") & "</AddressOfProperty>")
                     SW.WriteLine("<PinCode>" & rs1.Fields("txt4").Value & "</PinCode>")
                     SW.WriteLine("</TrnsfImmblPrprtyDtls>")
 
@@ -414,13 +412,13 @@ Partial Public Class frmZALVERIX5
                 SW.WriteLine("<TrnsfImmblPrprty>")
                 While Not rs1.EOF
                     SW.WriteLine("<TrnsfImmblPrprtyDtls>")
-                    SW.WriteLine("<NameOfBuyer>" & rs1.Fields("txt1").Value & "</NameOfBuyer>")
+                    SW.WriteLine("<NameOfBuyer>" & System.Security.SecurityElement.Escape(rs1.Fields("txt1").Value & "") & "</NameOfBuyer>")
                     If Not Trim(rs1.Fields("txt2").Value & "") = "" Then
                         SW.WriteLine("<PANofBuyer>" & rs1.Fields("txt2").Value & "</PANofBuyer>")
                     End If
                     SW.WriteLine("<PercentageShare>" & rs1.Fields("txt3").Value & "</PercentageShare>")
                     SW.WriteLine("<Amount>" & rs1.Fields("num1").Value & "</Amount>")
-                    SW.WriteLine("<AddressOfProperty>" & rs1.Fields("txtmem").Value & "</AddressOfProperty>")
+                    SW.WriteLine("<AddressOfProperty>" & System.Security.SecurityElement.Escape(rs1.Fields("txtmem").Value & "") & "</AddressOfProperty>")
                     SW.WriteLine("<PinCode>" & rs1.Fields("txt4").Value & "</PinCode>")
                     SW.WriteLine("</TrnsfImmblPrprtyDtls>")
 
