@@ -235,7 +235,7 @@ Partial Public Class frmZALVERIX5
                                 If Val(Mid(Trim(L1Str), ST + 1, ST1 - ST - 1)) <> 0 Then
                                     Dupstr.WriteLine(Tmp & "<OtherOperatingRevenueDtls>")
                                     If Trim((Rs.Fields("descr3").Value & "")) <> "" And Trim((Rs.Fields("descr3").Value & "")) <> "__" Then
-                                        Dupstr.WriteLine(Tmp & "<OperatingRevenueName>" & Trim((Rs.Fields("descr3").Value & "")) & "</OperatingRevenueName>")
+                                        Dupstr.WriteLine(Tmp & "<OperatingRevenueName>" & System.Security.SecurityElement.Escape(Trim((Rs.Fields("descr3").Value & ""))) & "</OperatingRevenueName>")
                                     Else
                                         Dupstr.WriteLine(Tmp & "<OperatingRevenueName>Others</OperatingRevenueName>")
                                     End If
@@ -251,7 +251,7 @@ Partial Public Class frmZALVERIX5
                                 If Val(Mid(Trim(L1Str), ST + 1, ST1 - ST - 1)) <> 0 Then
                                     Dupstr.WriteLine(Tmp & "<OtherIncDtls>")
                                     If Trim((Rs.Fields("descr3").Value & "")) <> "" And Trim((Rs.Fields("descr3").Value & "")) <> "__" Then
-                                        Dupstr.WriteLine(Tmp & "<NatureOfIncome>" & Trim((Rs.Fields("descr3").Value & "")) & "</NatureOfIncome>")
+                                        Dupstr.WriteLine(Tmp & "<NatureOfIncome>" & System.Security.SecurityElement.Escape(Trim((Rs.Fields("descr3").Value & ""))) & "</NatureOfIncome>")
                                     Else
                                         Dupstr.WriteLine(Tmp & "<NatureOfIncome>Others</NatureOfIncome>")
                                     End If
@@ -268,7 +268,7 @@ Partial Public Class frmZALVERIX5
                                 If Val(Mid(Trim(L1Str), ST + 1, ST1 - ST - 1)) <> 0 Then
                                     Dupstr.WriteLine(Tmp & "<OtherExpensesDtls>")
                                     If Trim((Rs.Fields("descr2").Value & "")) <> "" And Trim((Rs.Fields("descr2").Value & "")) <> "__" Then
-                                        Dupstr.WriteLine(Tmp & "<ExpenseNature>" & Trim((Rs.Fields("descr2").Value & "")) & "</ExpenseNature>")
+                                        Dupstr.WriteLine(Tmp & "<ExpenseNature>" & System.Security.SecurityElement.Escape(Trim((Rs.Fields("descr2").Value & ""))) & "</ExpenseNature>")
                                     Else
                                         Dupstr.WriteLine(Tmp & "<ExpenseNature>Other Expenses</ExpenseNature>")
                                     End If
