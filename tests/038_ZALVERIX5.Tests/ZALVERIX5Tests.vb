@@ -137,4 +137,24 @@ Public Class ZALVERIX5Tests
             Assert.Equal(Convert.ToBase64String(SHA256.Create().ComputeHash(before)), dg)
         End Using
     End Sub
+
+    ' Text of the block of the given element (first one) in the return.
+    Private Shared Function Block(t As String, name As String) As String
+        Return Text.RegularExpressions.Regex.Match(t, "<ZALVERIXForm:" & name & ">.*?</ZALVERIXForm:" & name & ">", Text.RegularExpressions.RegexOptions.Singleline).Value
+    End Function
+
+    <Fact>
+    Public Sub GeneratesTheAy2019ReturnWithMatButNoMatCreditAndPartlyFilledRows()
+        Dim t = Generated("Z5HC2019-20", "AAFZH5011H")
+        ' MAT computed and no MAT credit rows: the credit schedule has zero totals.
+        Assert.Contains("<ZALVERIXForm:TotAmtCreditUtilisedCY>0</ZALVERIXForm:TotAmtCreditUtilisedCY>", Block(t, "ScheduleAMTC"))
+        ' A 15% short-term gain with no brought-forward loss set off against it stays the year's gain.
+        Assert.Contains("<ZALVERIXForm:CurrYrCapGain>50000</ZALVERIXForm:CurrYrCapGain>", Block(t, "InStcg15Per"))
+        ' Specified-business income with no loss set off against it stays the income after set-off.
+        Assert.Contains("<ZALVERIXForm:IncOfCurYrAfterSetOff>40000</ZALVERIXForm:IncOfCurYrAfterSetOff>", Block(Block(t, "BusSetoffCurrYr"), "SpecifiedInc"))
+        ' The GST turnover row without GSTIN is left out, the other one is listed.
+        Assert.Contains("<ZALVERIXForm:GSTINNo>32AAFZH5011H1Z5</ZALVERIXForm:GSTINNo>", Block(t, "ScheduleGST"))
+        ' A goods vehicle whose holding period was left empty still counts its income.
+        Assert.Contains("<ZALVERIXForm:TotalPrsumptvIncUs44E>90000</ZALVERIXForm:TotalPrsumptvIncUs44E>", t)
+    End Sub
 End Class
