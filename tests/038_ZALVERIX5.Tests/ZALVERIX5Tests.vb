@@ -157,4 +157,11 @@ Public Class ZALVERIX5Tests
         ' A goods vehicle whose holding period was left empty still counts its income.
         Assert.Contains("<ZALVERIXForm:TotalPrsumptvIncUs44E>90000</ZALVERIXForm:TotalPrsumptvIncUs44E>", t)
     End Sub
+
+    <Fact>
+    Public Sub GeneratesTheAy2019ReturnWithMatCreditRows()
+        Dim t = Generated("Z5HD2019-20", "AAFZH5012H")
+        ' The credit utilised in the year is the sum of the rows' AmtCreditUtilized (10000 + 5000 + 0).
+        Assert.Contains("<ZALVERIXForm:TotAmtCreditUtilisedCY>15000</ZALVERIXForm:TotAmtCreditUtilisedCY>", Block(t, "ScheduleAMTC"))
+    End Sub
 End Class

@@ -132,23 +132,34 @@ fig_sp_3 = '0', fig_sp_4 = '0', fig_sp_5 = '0' WHERE code = 'Z5F2019-20';
 INSERT INTO efile (code, type, num1, num2, num4, num5, num6) VALUES ('Z5F2019-20', 'CYLA_1', '50000', '10000', '0', '40000', 'A');
 -- Firm Z5HC2019-20 (XML, AY 2019-20), laid out as Z5A2019-20, with a MAT computation (ret_mat) and no
 -- MAT credit rows, a 15% short-term gain on equity shares (NCAP1/NCAP2) and
+-- Firms Z5HC2019-20 and Z5HD2019-20 (XML, AY 2019-20), laid out as Z5A2019-20, with a MAT computation
+-- (ret_mat). Z5HC2019-20 has no MAT credit rows, a 15% short-term gain on equity shares (NCAP1/NCAP2) and
 -- no brought-forward set-off row, specified-business income (SP35), a GST turnover row without GSTIN beside
--- one with it, and a goods vehicle (44AE) whose holding period was left empty.
+-- one with it, and a goods vehicle (44AE) whose holding period was left empty. Z5HD2019-20 has MAT credit
+-- rows (MATC) of two earlier years and the current one.
 INSERT INTO ret_1 (code, assyr, pan, dob, status, q_rep, ass_name, add1, add5, add6, pincode, mobile, email, ward, r_sec, ori_rev, q_resident, ver_place, ver_date, ver_name, ver_capa) VALUES
- ('Z5HC2019-20', '2019-20', 'AAFZH5011H', '01/04/2003', '2', '2', 'Harbour Associates', '5 Quay Road', 'Kochi', 'KERALA', '682001', '9847000011', 'harbour@example.com', 'Ward 4', '11', '1', '1', 'Kochi', '30/09/2019', 'Anil Das', 'PARTNER');
-INSERT INTO efile (code, type, pass) VALUES ('Z5HC2019-20', 'USER', 'z5hc-pass');
+ ('Z5HC2019-20', '2019-20', 'AAFZH5011H', '01/04/2003', '2', '2', 'Harbour Associates', '5 Quay Road', 'Kochi', 'KERALA', '682001', '9847000011', 'harbour@example.com', 'Ward 4', '11', '1', '1', 'Kochi', '30/09/2019', 'Anil Das', 'PARTNER'),
+ ('Z5HD2019-20', '2019-20', 'AAFZH5012H', '01/04/2004', '2', '2', 'Hilltop Associates', '7 Ridge Road', 'Dehradun', 'UTTARAKHAND', '248001', '9837000012', 'hilltop@example.com', 'Ward 5', '11', '1', '1', 'Dehradun', '30/09/2019', 'Meera Joshi', 'PARTNER');
+INSERT INTO efile (code, type, pass) VALUES ('Z5HC2019-20', 'USER', 'z5hc-pass'), ('Z5HD2019-20', 'USER', 'z5hd-pass');
 INSERT INTO zalverix_1 (code, fig_pgbp, fig_hp, fig_other, fig_gti, fig_ti, fig_ded, fig_tax3, fig_cess, fig_totaltax, fig_bal_tax, fig_totaltax_intt, fig_taxpayable, fig_adv, fig_tds, fig_taxpaid, fig_refund, bank_acc_no, bank_micr, bank_acc_type) VALUES
- ('Z5HC2019-20', '0', '0', '400000', '400000', '400000', '0', '120000', '4800', '124800', '124800', '124800', '0', '100000', '24800', '124800', '0', '501001234568', 'HDFC0000124', '1');
-INSERT INTO ret_cgain (code) VALUES ('Z5HC2019-20');
+ ('Z5HC2019-20', '0', '0', '400000', '400000', '400000', '0', '120000', '4800', '124800', '124800', '124800', '0', '100000', '24800', '124800', '0', '501001234568', 'HDFC0000124', '1'),
+ ('Z5HD2019-20', '0', '0', '400000', '400000', '400000', '0', '120000', '4800', '124800', '124800', '124800', '0', '100000', '24800', '124800', '0', '501001234569', 'HDFC0000125', '1');
+INSERT INTO ret_cgain (code) VALUES ('Z5HC2019-20'), ('Z5HD2019-20');
 UPDATE ret_cgain SET fig_l1 = '0', fig_l1_1 = '0', fig_l1_2 = '0', fig_l1_3 = '0', fig_l1_4 = '0', fig_l1_5 = '0', fig_l1_c = '0', fig_l2 = '0', fig_l3 = '0', fig_l4 = '0', fig_s1 = '0', fig_s1_1 = '0', fig_s1_2 = '0', fig_s1_3 = '0', fig_s1_4 = '0', fig_s1_5 = '0', fig_s1_c = '0', fig_s2 = '0', fig_s3 = '0', fig_s4 = '0' WHERE code LIKE 'Z5H%';
-INSERT INTO ret_misc (code) VALUES ('Z5HC2019-20');
+INSERT INTO ret_misc (code) VALUES ('Z5HC2019-20'), ('Z5HD2019-20');
 INSERT INTO ret_taxauditnew (code, d_type, slno, pslno, xmlhead, fig, headbreak, figure)
- SELECT 'Z5HC2019-20', d_type, slno, pslno, xmlhead, fig, headbreak, figure FROM ret_taxauditnew WHERE code = 'Z5A2019-20';
+ SELECT 'Z5HC2019-20', d_type, slno, pslno, xmlhead, fig, headbreak, figure FROM ret_taxauditnew WHERE code = 'Z5A2019-20'
+ UNION ALL SELECT 'Z5HD2019-20', d_type, slno, pslno, xmlhead, fig, headbreak, figure FROM ret_taxauditnew WHERE code = 'Z5A2019-20';
 INSERT INTO ret_mat (code, fig_3, fig_4a, fig_4b, fig_4i, fig_6, fig_7, fig_matc_4, fig_matc_5, fig_matc_7, fig_matc_8, fig_matc_9) VALUES
- ('Z5HC2019-20', '500000', '0', '0', '0', '500000', '92500', '120000', '92500', '0', '0', '0');
+ ('Z5HC2019-20', '500000', '0', '0', '0', '500000', '92500', '120000', '92500', '0', '0', '0'),
+ ('Z5HD2019-20', '500000', '0', '0', '0', '500000', '92500', '120000', '92500', '0', '0', '0');
 INSERT INTO efile (code, type, txt1, txt2, txt3, num1) VALUES
  ('Z5HC2019-20', 'NCAP1', '150000', '100000', '0', '0'),
  ('Z5HC2019-20', 'NCAP2', '100000', '50000', '0', '50000');
 INSERT INTO efile (code, type, txt1, txt2) VALUES ('Z5HC2019-20', 'GSTR', '32AAFZH5011H1Z5', '350000'), ('Z5HC2019-20', 'GSTR', NULL, NULL);
 INSERT INTO efile (code, type, txt1, txt2, txt3, txt4, txt5) VALUES ('Z5HC2019-20', 'VEHTN', 'KL07AB1234', 'OWN', '12', NULL, '90000');
 INSERT INTO efile (code, type, txt2, txt3, num3) VALUES ('Z5HC2019-20', 'SP35', '0', '0', '40000');
+INSERT INTO efile (code, type, txt1, num1, num2, num3, txt2, txt3) VALUES
+ ('Z5HD2019-20', 'MATC', '2017-18', '1', '30000', '10000', '', '20000'),
+ ('Z5HD2019-20', 'MATC', '2018-19', '2', '15000', '5000', '', '10000'),
+ ('Z5HD2019-20', 'MATC', '2019-20', '3', '0', '0', '', '0');
