@@ -11,7 +11,11 @@ Partial Public Class frmZALVERIX5
 
         ' With no firm rows, nothing is written, so the ScheduleIF key is left out of the output
         ' entirely.
-        If rs_dep.RecordCount = 0 Then Exit Sub
+        If rs_dep.RecordCount = 0 Then
+            rs_dep.Close()
+            rs_dep = Nothing
+            Exit Sub
+        End If
         Dim profitShareAmt As Double, totalFirmCap As Double, TotalFirms As Double
         profitShareAmt = 0
         totalFirmCap = 0
@@ -33,9 +37,9 @@ Partial Public Class frmZALVERIX5
             If rs_dep!name_f & "" <> "" Then
                 TotalFirms = TotalFirms + 1
                 WriteJSON("{")
-                WriteJSON("""FirmName"":""" & rs_dep!name_f & "" & """" & ",")
-                WriteJSON("""FirmPAN"":""" & rs_dep!pan & "" & """" & ",")
-                WriteJSON("""IsLiableToAudit"":""" & rs_dep!audit & "" & """" & ",")
+                WriteJSON("""FirmName"":""" & JsonText(rs_dep!name_f & "") & """" & ",")
+                WriteJSON("""FirmPAN"":""" & JsonText(rs_dep!pan & "") & """" & ",")
+                WriteJSON("""IsLiableToAudit"":""" & JsonText(rs_dep!audit & "") & """" & ",")
                 WriteJSON("""Sec92EFirmFlag"":""" & "N" & """,")
                 WriteJSON("""ProfitSharePercent"":" & Val(rs_dep!per_share & "") & ",")
                 WriteJSON("""ProfitShareAmt"":" & Val(rs_dep!amt_pro & "") & ",")
@@ -144,5 +148,9 @@ Partial Public Class frmZALVERIX5
         rs_dep.Close()
         rs_dep = Nothing
     End Sub
+
+    Private Function JsonText(ByVal s As String) As String
+        Return s.Replace("\", "\\").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace(vbTab, "\t")
+    End Function
 
 End Class
