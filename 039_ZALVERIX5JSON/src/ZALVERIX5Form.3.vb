@@ -37,7 +37,7 @@ Partial Public Class frmZALVERIX5
             While Not rsCmd.EOF
                 WriteJSON("{")
                 ' Trimmed and cut to its first 25 characters.
-                WriteJSON("""ItemName"":""" & Mid$(Trim(rsCmd.Fields("descr").Value & ""), 1, 25) & """,")
+                WriteJSON("""ItemName"":""" & Me.JsonText(Mid$(Trim(rsCmd.Fields("descr").Value & ""), 1, 25)) & """,")
                 ' Val keeps only the leading number of grp, written as a quoted string. "3 kg"
                 ' gives "3", and a non-numeric value gives "0".
                 WriteJSON("""UnitOfMeasure"":""" & Val(rsCmd.Fields("grp").Value & "") & """,")
