@@ -129,8 +129,8 @@ Partial Public Class frmZALVERIX5
                 _jsonWriter.WriteLine("""CapgainonAssets"":" & Val(rs.Fields("txt2").Value & "") - Val(rs.Fields("txt1").Value & "") + Val(rs.Fields("txt3").Value & "") & "")
                 ' FinSTCG15 feeds the InStcg15Per and loss set-off blocks below. It may go
                 ' negative, and a negative total is reported as a current-year loss.
-                FinSTCG15 = FinSTCG15 + Val(rs.Fields("txt2").Value & "") - Val(rs.Fields("txt1").Value & "") - Val(rs.Fields("txt3").Value & "")
-                Tot112 = Tot112 + Val(rs.Fields("txt2").Value & "") - Val(rs.Fields("txt1").Value & "") - Val(rs.Fields("txt3").Value & "")
+                FinSTCG15 = FinSTCG15 + Val(rs.Fields("txt2").Value & "") - Val(rs.Fields("txt1").Value & "") + Val(rs.Fields("txt3").Value & "")
+                Tot112 = Tot112 + Val(rs.Fields("txt2").Value & "") - Val(rs.Fields("txt1").Value & "") + Val(rs.Fields("txt3").Value & "")
 
                 WriteJSON("},")
             Else
@@ -498,7 +498,7 @@ Partial Public Class frmZALVERIX5
                 Do While Not rs.EOF
                     ' Only a TXT15 of exactly "BE" counts as before; any other value is added to
                     ' the AE totals.
-                    If rs.Fields("TXT15").Value = "BE" Then
+                    If rs.Fields("TXT15").Value & "" = "BE" Then
                         EqTx2BE = EqTx2BE + Val(rs.Fields("txt14").Value & "")
                         DeduALL1 = DeduALL1 + Val(rs.Fields("txt16").Value & "")
                     Else
@@ -879,7 +879,7 @@ Partial Public Class frmZALVERIX5
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
             ' CurrYrCapGain is the positive income less set-offs and is not floored. FinSTCG15
             ' 50000 with num3 10000 and num7 5000 gives 35000.
-            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(FinSTCG15 > 0, FinSTCG15, 0) - Val(rsCg.Fields("num3").Value) - Val(rsCg.Fields("num7").Value & ""))
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(FinSTCG15 > 0, FinSTCG15, 0) - Val(rsCg.Fields("num3").Value & "") - Val(rsCg.Fields("num7").Value & ""))
             ' The STCGSET and LTCGSET totals must be complete before the TotLossSetOff and
             ' LossRemainSetOff blocks are written.
             STCGSET20 = STCGSET20 + Val(rsCg.Fields("num7").Value & "")
@@ -905,7 +905,7 @@ Partial Public Class frmZALVERIX5
             _jsonWriter.WriteLine("""StclSetoff30Per"":0,")
             _jsonWriter.WriteLine("""StclSetoffAppRate"":" & Val(rsCg.Fields("num3").Value & "") & ",")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
-            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(FinSTCG20 > 0, FinSTCG20, 0) - Val(rsCg.Fields("num1").Value) - Val(rsCg.Fields("num3").Value))
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(FinSTCG20 > 0, FinSTCG20, 0) - Val(rsCg.Fields("num1").Value & "") - Val(rsCg.Fields("num3").Value & ""))
             STCGSET15 = STCGSET15 + Val(rsCg.Fields("num1").Value & "")
             STCGSETAPP = STCGSETAPP + Val(rsCg.Fields("num3").Value & "")
         Else
@@ -988,7 +988,7 @@ Partial Public Class frmZALVERIX5
             _jsonWriter.WriteLine("""StclSetoffAppRate"":" & Val(rsCg.Fields("num3").Value & "") & ",")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
             _jsonWriter.WriteLine("""LtclSetOff12_5Per"":" & Val(rsCg.Fields("num8").Value & "") + Val(rsCg.Fields("num9").Value & "") & ",")
-            _jsonWriter.WriteLine("""LtclSetOff20Per"":" & rsCg.Fields("num5").Value & ",")
+            _jsonWriter.WriteLine("""LtclSetOff20Per"":" & Val(rsCg.Fields("num5").Value & "") & ",")
             _jsonWriter.WriteLine("""LtclSetOffDTAARate"":0,")
             _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(FinLTCG10 > 0, FinLTCG10, 0) - Val(rsCg.Fields("num1").Value & "") - Val(rsCg.Fields("num2").Value & "") - Val(rsCg.Fields("num3").Value & "") - Val(rsCg.Fields("num5").Value & "") - Val(rsCg.Fields("num7").Value & "") - Val(rsCg.Fields("num8").Value & "") - Val(rsCg.Fields("num9").Value & ""))
             STCGSET15 = STCGSET15 + Val(rsCg.Fields("num1").Value & "")
@@ -1061,7 +1061,7 @@ Partial Public Class frmZALVERIX5
             _jsonWriter.WriteLine("""StclSetoff30Per"":" & Val(rsCg.Fields("num2").Value & "") & ",")
             _jsonWriter.WriteLine("""StclSetoffAppRate"":" & Val(rsCg.Fields("num3").Value & "") & ",")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
-            _jsonWriter.WriteLine("""LtclSetOff10Per"":" & rsCg.Fields("num4").Value & ",")
+            _jsonWriter.WriteLine("""LtclSetOff10Per"":" & Val(rsCg.Fields("num4").Value & "") & ",")
             _jsonWriter.WriteLine("""LtclSetOff12_5Per"":" & Val(rsCg.Fields("num8").Value & "") + Val(rsCg.Fields("num9").Value & "") & ",")
             _jsonWriter.WriteLine("""LtclSetOffDTAARate"":0,")
             _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(FinLTCG20 > 0, FinLTCG20, 0) - Val(rsCg.Fields("num1").Value & "") - Val(rsCg.Fields("num2").Value & "") - Val(rsCg.Fields("num3").Value & "") - Val(rsCg.Fields("num4").Value & "") - Val(rsCg.Fields("num7").Value & "") - Val(rsCg.Fields("num8").Value & "") - Val(rsCg.Fields("num9").Value & ""))
