@@ -52,12 +52,12 @@ Partial Public Class frmZALVERIX5
                     Do While Not rstemp.EOF
                         WriteJSON("{")
 
-                        _jsonWriter.WriteLine("""NameOfBuyer"":""" & rstemp!txt1 & """" & ",")
-                        If rstemp!txt2 <> "" Then _jsonWriter.WriteLine("""PANofBuyer"":""" & rstemp!txt2 & """" & ",")
+                        _jsonWriter.WriteLine("""NameOfBuyer"":""" & JsonText(rstemp!txt1 & "") & """" & ",")
+                        If rstemp!txt2 & "" <> "" Then _jsonWriter.WriteLine("""PANofBuyer"":""" & JsonText(rstemp!txt2 & "") & """" & ",")
                         _jsonWriter.WriteLine("""PercentageShare"":" & Val(rstemp!txt3 & "") & ",")
                         _jsonWriter.WriteLine("""Amount"":" & Val(rstemp!num1 & "") & ",")
 
-                        _jsonWriter.WriteLine("""AddressOfProperty"":""" & rstemp!txtmem & """" & ",")
+                        _jsonWriter.WriteLine("""AddressOfProperty"":""" & JsonText(rstemp!txtmem & "") & """" & ",")
                         If Val(rstemp!new3 & "") > 0 Then _jsonWriter.WriteLine("""StateCode"":""" & rstemp!new3 & """" & ",")
                         If Val(rstemp!new4 & "") > 0 Then _jsonWriter.WriteLine("""CountryCode"":""" & rstemp!new4 & """" & ",")
                         ' PinCode is the last property, so it has no comma. StateCode and
@@ -91,12 +91,12 @@ Partial Public Class frmZALVERIX5
                         Do While Not rstemp.EOF
                             WriteJSON("{")
 
-                            _jsonWriter.WriteLine("""slno"":" & rstemp!txt1 & ",")
-                            _jsonWriter.WriteLine("""ImproveCost"":" & rstemp!txt2 & ",")
+                            _jsonWriter.WriteLine("""slno"":" & Val(rstemp!txt1 & "") & ",")
+                            _jsonWriter.WriteLine("""ImproveCost"":" & Val(rstemp!txt2 & "") & ",")
                             _jsonWriter.WriteLine("""ImproveDate"":""" & rstemp!txt3 & "" & """" & ",")
-                            _jsonWriter.WriteLine("""CostOfImpIndex"":" & rstemp!txt4 & "")
-                            ' The totals add the Val of each text, while the detail lines write
-                            ' the raw text.
+                            _jsonWriter.WriteLine("""CostOfImpIndex"":" & Val(rstemp!txt4 & ""))
+                            ' The totals add the Val of each text, as the detail lines also
+                            ' write it.
                             TotImp += Val(rstemp!txt2 & "")
                             TotIndImp += Val(rstemp!txt4 & "")
                             rstemp.MoveNext()
@@ -132,6 +132,7 @@ Partial Public Class frmZALVERIX5
                 If TempType = "S" Then
                     _jsonWriter.WriteLine("""DeductionUs54B"":" & Val(rsimm!num9 & "") & ",")
                     _jsonWriter.WriteLine("""STCGonImmvblPrprty"":" & Val(rsimm!num10 & "") & ",")
+                    _jsonWriter.WriteLine("""CapgainonAssets"":" & Val(rsimm!num10 & "") & "")
                 Else
                 End If
                 If TempType = "L" Then
@@ -151,7 +152,7 @@ Partial Public Class frmZALVERIX5
                     ' Only TXT6 = "AF" counts as after the cut-off. Any other value, including
                     ' blank, goes to the before total. For example, num10 of 100 (AF) and 50
                     ' (blank) give AF 100, BE 50 and t1 150.
-                    If rsimm!TXT6 = "AF" Then
+                    If rsimm!TXT6 & "" = "AF" Then
                         LTCG_AF += Val(rsimm!num10 & "")
                     Else
                         LTCG_BE += Val(rsimm!num10 & "")
