@@ -314,8 +314,8 @@ Partial Public Class frmZALVERIX5
                 _jsonWriter.WriteLine("""SectionClmd"":""" & rsJ.Fields("txt2").Value & "" & """" & ",")
                 ' Only the first four characters of txt3 are sent as the year.
                 _jsonWriter.WriteLine("""YrInWhichAssetAcq"":""" & Mid(rsJ.Fields("txt3").Value & "", 1, 4) & """" & ",")
-                _jsonWriter.WriteLine("""AmtUtilized"":" & rsJ.Fields("num2").Value & "" & ",")
-                _jsonWriter.WriteLine("""AmtUnutilized"":" & rsJ.Fields("num3").Value & "")
+                _jsonWriter.WriteLine("""AmtUtilized"":" & Val(rsJ.Fields("num2").Value & "") & ",")
+                _jsonWriter.WriteLine("""AmtUnutilized"":" & Val(rsJ.Fields("num3").Value & ""))
                 WriteJSON("}") : rsJ.MoveNext()
                 TempComm = ","
             End While
@@ -465,7 +465,7 @@ Partial Public Class frmZALVERIX5
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
             ' CFIG1 is the positive 15 percent income less the set-off, and it is not floored at
             ' 0. Without a BCap2014_1 row, CFIG1 keeps whatever value it already had.
-            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(TempIncChrgUSTcg > 0, TempIncChrgUSTcg, 0) - Val(rsG.Fields("num3").Value)) : CFIG1 = IIf(TempIncChrgUSTcg > 0, TempIncChrgUSTcg, 0) - Val(rsG.Fields("num3").Value)
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(TempIncChrgUSTcg > 0, TempIncChrgUSTcg, 0) - Val(rsG.Fields("num3").Value & "")) : CFIG1 = IIf(TempIncChrgUSTcg > 0, TempIncChrgUSTcg, 0) - Val(rsG.Fields("num3").Value & "")
         Else
             _jsonWriter.WriteLine("""StclSetoffAppRate"":0,")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
