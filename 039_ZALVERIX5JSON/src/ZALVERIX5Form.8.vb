@@ -44,11 +44,11 @@ Partial Public Class frmZALVERIX5
                 If Rs1.RecordCount > 0 Then
                     Do While Not Rs1.EOF
                         WriteJSON("{")
-                        _jsonWriter.WriteLine("""NameOfBuyer"":""" & Rs1.Fields("txt1").Value & """" & ",")
-                        If Rs1.Fields("txt2").Value <> "" Then _jsonWriter.WriteLine("""PANofBuyer"":""" & Rs1.Fields("txt2").Value & """" & ",")
+                        _jsonWriter.WriteLine("""NameOfBuyer"":""" & JsonText(Rs1.Fields("txt1").Value & "") & """" & ",")
+                        If Rs1.Fields("txt2").Value & "" <> "" Then _jsonWriter.WriteLine("""PANofBuyer"":""" & JsonText(Rs1.Fields("txt2").Value & "") & """" & ",")
                         _jsonWriter.WriteLine("""PercentageShare"":" & Val(Rs1.Fields("txt3").Value & "") & ",")
                         _jsonWriter.WriteLine("""Amount"":" & Val(Rs1.Fields("num1").Value & "") & ",")
-                        _jsonWriter.WriteLine("""AddressOfProperty"":""" & Rs1.Fields("txtmem").Value & """" & ",")
+                        _jsonWriter.WriteLine("""AddressOfProperty"":""" & JsonText(Rs1.Fields("txtmem").Value & "") & """" & ",")
                         If Val(Rs1.Fields("new3").Value & "") > 0 Then _jsonWriter.WriteLine("""StateCode"":""" & Rs1.Fields("new3").Value & """" & ",")
                         If Val(Rs1.Fields("new4").Value & "") > 0 Then _jsonWriter.WriteLine("""CountryCode"":""" & Rs1.Fields("new4").Value & """" & ",")
                         ' PinCode is the last field, so it has no trailing comma. The closing
@@ -76,8 +76,8 @@ Partial Public Class frmZALVERIX5
                         WriteJSON("[")
                         Do While Not Rs1.EOF
                             WriteJSON("{")
-                            _jsonWriter.WriteLine("""slno"":" & Rs1.Fields("txt1").Value & ",")
-                            _jsonWriter.WriteLine("""ImproveCost"":" & Rs1.Fields("txt2").Value & ",")
+                            _jsonWriter.WriteLine("""slno"":" & Val(Rs1.Fields("txt1").Value & "") & ",")
+                            _jsonWriter.WriteLine("""ImproveCost"":" & Val(Rs1.Fields("txt2").Value & "") & ",")
                             ' GlYear's first four characters choose the date format. From 2022 the
                             ' stored text is written as is; earlier years go through MdaDate.
                             If Val(Mid(GlYear, 1, 4)) >= 2022 Then
@@ -85,7 +85,7 @@ Partial Public Class frmZALVERIX5
                             Else
                                 _jsonWriter.WriteLine("""ImproveDate"":""" & MdaDate(Rs1.Fields("txt3").Value & "") & """" & ",")
                             End If
-                            _jsonWriter.WriteLine("""CostOfImpIndex"":" & Rs1.Fields("txt4").Value & "")
+                            _jsonWriter.WriteLine("""CostOfImpIndex"":" & Val(Rs1.Fields("txt4").Value & ""))
                             Rs1.MoveNext()
                             If Rs1.EOF Then
                                 WriteJSON("}")
