@@ -165,7 +165,7 @@ Partial Public Class frmZALVERIX5
                                 WriteJSON("[")
                                 Do While rs_pl1.EOF = False
                                     WriteJSON("{")
-                                    WriteJSON("""Name"":""" & rs_pl1.Fields("txt1").Value.ToString & """,")
+                                    WriteJSON("""Name"":""" & JsonText(rs_pl1.Fields("txt1").Value.ToString) & """,")
                                     ' Address parts from txt2 to txt6 are optional and are omitted
                                     ' when blank. Name, StateCode and CountryCode are always
                                     ' written.
@@ -356,6 +356,7 @@ Partial Public Class frmZALVERIX5
 
         End If
 
+        rs_pl.Close()
         rs_pl = Nothing
 
     End Sub
