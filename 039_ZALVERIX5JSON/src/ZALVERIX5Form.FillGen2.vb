@@ -157,7 +157,7 @@ Partial Public Class frmZALVERIX5
 
         ' "Y" only when 44AB applies and an auditor name is on record. The same test decides
         ' whether AuditInfo is written.
-        If rsAudDeta.Fields("Q_44AB_A").Value & "" = 1 And rsAudDeta.Fields("A_NAME").Value & "" <> "" Then
+        If Val(rsAudDeta.Fields("Q_44AB_A").Value & "") = 1 And rsAudDeta.Fields("A_NAME").Value & "" <> "" Then
             tAudFlg = "Y"
         End If
 
@@ -201,7 +201,7 @@ Partial Public Class frmZALVERIX5
                 WriteJSON("""AudFrmName"":""" & rsAudDeta.Fields("A_FIRM").Value & "" & """" & ",")
             End If
 
-            If rsAudDeta.Fields("nat_oth").Value <> "" Then
+            If (rsAudDeta.Fields("nat_oth").Value & "") <> "" Then
                 ' A 7-character registration number gets one leading zero to reach 8, so "1234567"
                 ' becomes "01234567". Other lengths pass unchanged.
                 WriteJSON("""AudFrmRegNo"":""" & IIf(Len(rsAudDeta.Fields("nat_oth").Value & "") = 7, "0", "") & rsAudDeta.Fields("nat_oth").Value & """" & ",")
@@ -224,7 +224,7 @@ Partial Public Class frmZALVERIX5
             rsAudDeta.MoveFirst()
             WriteJSON("""AuditDetails92E"":")
             WriteJSON("{")
-            If Val(Mid(GlYear, 1, 4)) >= 2024 Then
+            If Val(Mid(GlYear, 1, 4)) >= 2024 And (rsAudDeta.Fields("txt2").Value & "") <> "" Then
                 WriteJSON("""AckNum92E"":" & rsAudDeta.Fields("txt2").Value & "" & ",")
             End If
             ' txt1 holds the date in dd?mm?yyyy form with any separator at positions 3 and 6. It
@@ -334,7 +334,7 @@ Partial Public Class frmZALVERIX5
             ' value is "N".
             WriteJSON("""PrevYrMemPartChange"":""" & IIf(Val(rsPartnerMemberInfo.Fields("fig_2").Value & "") = 1, "Y", "N") & """" & ",")
         Else
-            WriteJSON("""PrevYrMemPartChange"":""N"",")
+            WriteJSON("""PrevYrMemPartChange"":""N""")
         End If
         ' True while the current partner's object is open and its closing brace is still
         ' unwritten.
@@ -347,10 +347,10 @@ Partial Public Class frmZALVERIX5
                 If Trim(rsPartnerMemberInfo.Fields("name").Value & "") <> "" Then
                     ttPart = True
                     WriteJSON("{")
-                    WriteJSON("""PartnerOrMemberName"":""" & Trim(rsPartnerMemberInfo.Fields("name").Value & "") & """" & ",")
+                    WriteJSON("""PartnerOrMemberName"":""" & JsonText(Trim(rsPartnerMemberInfo.Fields("name").Value & "")) & """" & ",")
                     WriteJSON("""AddressDetailWithZipCode"":")
                     WriteJSON("{")
-                    WriteJSON("""AddrDetail"":""" & rsPartnerMemberInfo.Fields("add").Value & "" & """" & ",")
+                    WriteJSON("""AddrDetail"":""" & JsonText(rsPartnerMemberInfo.Fields("add").Value & "") & """" & ",")
                     WriteJSON("""CityOrTownOrDistrict"":""" & rsPartnerMemberInfo.Fields("city").Value & "" & """" & ",")
                     WriteJSON("""StateCode"":""" & clsMain.GetStateCode(rsPartnerMemberInfo.Fields("state").Value & "") & """" & ",")
                     ' Val turns a blank or non-numeric pin into 0.
@@ -412,7 +412,7 @@ Partial Public Class frmZALVERIX5
                     End If
                     rsFigCount.Close()
 
-                    If rsPartnerMemberInfo.Fields("Fig_11").Value = "" Then
+                    If (rsPartnerMemberInfo.Fields("Fig_11").Value & "") = "" Then
                         WriteJSON("""Status"":""INDIVIDUAL"",")
                     Else
                         ' Fig_11 and Fig_12 are joined, with spaces and hyphens turned into
