@@ -65,6 +65,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("},")    ' close PARTA_OI
 
         End If
+        schOIRs.Close()
         schOIRs = Nothing
     End Sub
     Private Sub FillBSJSON()
@@ -106,6 +107,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("},")
 
         End If
+        schOIRs.Close()
         schOIRs = Nothing
     End Sub
 
@@ -141,7 +143,7 @@ Partial Public Class frmZALVERIX5
                 WriteJSON("[")
                 Do While AgriRs.EOF = False
                     WriteJSON("{")
-                    WriteJSON("""NameOfDistrict"":""" & AgriRs.Fields("txt1").Value & "" & """" & ",")
+                    WriteJSON("""NameOfDistrict"":""" & JsonText(AgriRs.Fields("txt1").Value & "") & """" & ",")
                     WriteJSON("""PinCode"":" & Val(AgriRs.Fields("txt2").Value & "") & ",")
                     WriteJSON("""MeasurementOfLand"":" & Val(AgriRs.Fields("txt3").Value & "") & ",")
 
@@ -185,9 +187,9 @@ Partial Public Class frmZALVERIX5
                     Do While AgriRs.EOF = False
                         WriteJSON("{")
                         WriteJSON("""AmountOfIncome"":" & Val(AgriRs.Fields("num1").Value & "") & ",")
-                        WriteJSON("""CountryName"":""" & AgriRs.Fields("txt2").Value & "" & """" & ",")
+                        WriteJSON("""CountryName"":""" & JsonText(AgriRs.Fields("txt2").Value & "") & """" & ",")
                         WriteJSON("""CountryCode"":""" & AgriRs.Fields("txt6").Value & "" & """" & ",")
-                        WriteJSON("""ArticleOfDTAA"":""" & AgriRs.Fields("txt3").Value & "" & """" & ",")
+                        WriteJSON("""ArticleOfDTAA"":""" & JsonText(AgriRs.Fields("txt3").Value & "") & """" & ",")
                         WriteJSON("""HeadOfIncome"":""" & AgriRs.Fields("txt4").Value & "" & """" & ",")
                         WriteJSON("""TRCFlag"":""" & AgriRs.Fields("txt5").Value & "" & """")
                         ' This sum is added to TotalExemptInc in both branches below.
