@@ -242,6 +242,7 @@ CONTI1:
                     ' The first four characters of GlYear are read as the year. If they are
                     ' not numeric, Val gives 0 and every year gate fails. 21ciii, like 5ADii
                     ' and 5ADiiiP below, is always a zero row; no slot is checked for it.
+CONTI2:
                     If Val(Mid(GlYear, 1, 4)) >= 2014 Then
                         WriteJSON(Comma & "{")
                         WriteJSON("""SecCode"":""21ciii"",")
@@ -251,7 +252,6 @@ CONTI1:
                         WriteJSON("}")
                         Comma = ","
                     End If
-CONTI2:
                     i = 4.5
                     If Val(Mid(GlYear, 1, 4)) >= 2019 Then
                         If .Fields("sec_1").Value & "" = "112A" And Val(.Fields("rate_1").Value & "") = 10 Then
@@ -296,8 +296,8 @@ CONTI3:
 
 CONTI16:
                     i = 5
-                    ' From 2024 the stored SIBBJ text fields are copied into the JSON as they
-                    ' stand: txt2 as the code, and txt3 to txt5 as bare numbers. Its income
+                    ' From 2024 the stored SIBBJ text fields are copied into the JSON: txt2 as
+                    ' the code as it stands, and txt3 to txt5 as numbers read by Val. Its income
                     ' and tax are added to the totals. With no SIBBJ row, a zero 5BBJ row is
                     ' written.
                     If Val(Mid(GlYear, 1, 4)) >= 2024 Then
@@ -306,9 +306,9 @@ CONTI16:
                         If Rs1.RecordCount > 0 Then
                             WriteJSON(Comma & "{")
                             WriteJSON("""SecCode"":""" & Rs1.Fields("txt2").Value & "" & """" & ",")
-                            WriteJSON("""SplRatePercent"":" & Rs1.Fields("txt3").Value & "" & ",")
-                            WriteJSON("""SplRateInc"":" & Rs1.Fields("txt4").Value & "" & ",")
-                            WriteJSON("""SplRateIncTax"":" & Rs1.Fields("txt5").Value & "" & "")
+                            WriteJSON("""SplRatePercent"":" & Val(Rs1.Fields("txt3").Value & "") & ",")
+                            WriteJSON("""SplRateInc"":" & Val(Rs1.Fields("txt4").Value & "") & ",")
+                            WriteJSON("""SplRateIncTax"":" & Val(Rs1.Fields("txt5").Value & "") & "")
                             ColValue1 = ColValue1 + Val(Rs1.Fields("txt4").Value & "")
                             ColDollar1 = ColDollar1 + Val(Rs1.Fields("txt5").Value & "")
                             WriteJSON("}")
