@@ -184,6 +184,7 @@ Pt8EStage2:
 				WriteJSON("}")
 				lcomma = ","
 				' 21ciii has no stored-slot check; from 2014 it is always written with zeros.
+Pt8EStage3: 
 				If Val(Mid(mdMain.GlYear, 1, 4)) >= 2014 Then
 					WriteJSON(lcomma & "{")
 					WriteJSON("""SecCode"":""21ciii"",")
@@ -193,7 +194,6 @@ Pt8EStage2:
 					WriteJSON("}")
 					lcomma = ","
 				End If
-Pt8EStage3: 
 				' 4.5 sits between stages 4 and 5 so the other case values stay as they are.
 				' CmbPart8ehead is a Double, so Select Case matches 4.5 exactly.
 				CmbPart8ehead = 4.5
