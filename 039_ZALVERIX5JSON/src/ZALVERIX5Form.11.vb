@@ -91,7 +91,7 @@ Partial Public Class frmZALVERIX5
             Do While rs_dep.EOF = False
                 WriteJSON("{")
                 If Val(rs_dep!last_amt & "") <> 0 Then
-                    WriteJSON("""CountryName"":""" & rs_dep!name_bank & "" & """" & ",")
+                    WriteJSON("""CountryName"":""" & JsonText(rs_dep!name_bank & "") & """" & ",")
                     ' GlYear's first four characters give the year, e.g. "2023-24" gives 2023;
                     ' from 2022 the key name changes.
                     If Val(Mid(GlYear, 1, 4)) < 2022 Then

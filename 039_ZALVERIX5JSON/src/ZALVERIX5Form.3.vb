@@ -82,7 +82,7 @@ Partial Public Class frmZALVERIX5
                 rsCmd.MoveFirst()
                 While Not rsCmd.EOF
                     WriteJSON("{")
-                    WriteJSON("""ItemName"":""" & Mid$(Trim(rsCmd.Fields("descr").Value & ""), 1, 25) & """,")
+                    WriteJSON("""ItemName"":""" & Me.JsonText(Mid$(Trim(rsCmd.Fields("descr").Value & ""), 1, 25)) & """,")
                     WriteJSON("""UnitOfMeasure"":""" & Val(rsCmd.Fields("grp").Value & "") & """,")
                     WriteJSON("""OpeningStock"":" & Val(rsCmd.Fields("fig_1").Value & "") & ",")
                     WriteJSON("""PurchaseQty"":" & Val(rsCmd.Fields("fig_2").Value & "") & ",")
@@ -112,7 +112,7 @@ Partial Public Class frmZALVERIX5
                 rsCmd.MoveFirst()
                 While Not rsCmd.EOF
                     WriteJSON("{")
-                    WriteJSON("""ItemName"":""" & Mid$(Trim(rsCmd.Fields("descr").Value & ""), 1, 25) & """,")
+                    WriteJSON("""ItemName"":""" & Me.JsonText(Mid$(Trim(rsCmd.Fields("descr").Value & ""), 1, 25)) & """,")
                     WriteJSON("""UnitOfMeasure"":""" & Val(rsCmd.Fields("grp").Value & "") & """,")
                     WriteJSON("""OpeningStock"":" & Val(rsCmd.Fields("fig_1").Value & "") & ",")
                     WriteJSON("""PurchaseQty"":" & Val(rsCmd.Fields("fig_2").Value & "") & ",")

@@ -105,7 +105,7 @@ Partial Public Class frmZALVERIX5
                                 ' "__" marks a detail row with no description, and it is written
                                 ' as "Others".
                                 If rs_pl1.Fields("descr3").Value.ToString & "" <> "__" Then
-                                    WriteJSON("""OperatingRevenueName"":""" & rs_pl1.Fields("descr3").Value.ToString & """,")
+                                    WriteJSON("""OperatingRevenueName"":""" & JsonText(rs_pl1.Fields("descr3").Value.ToString) & """,")
                                 Else
                                     WriteJSON("""OperatingRevenueName"":""Others"",")
                                 End If
@@ -137,7 +137,7 @@ Partial Public Class frmZALVERIX5
                                 WriteJSON("{")
 
                                 If rs_pl1.Fields("descr3").Value.ToString & "" <> "__" Then
-                                    WriteJSON("""NatureOfIncome"":""" & rs_pl1.Fields("descr3").Value.ToString & """,")
+                                    WriteJSON("""NatureOfIncome"":""" & JsonText(rs_pl1.Fields("descr3").Value.ToString) & """,")
                                 Else
                                     WriteJSON("""NatureOfIncome"":""Others"",")
                                 End If
@@ -170,19 +170,19 @@ Partial Public Class frmZALVERIX5
                                     ' when blank. Name, StateCode and CountryCode are always
                                     ' written.
                                     If rs_pl1.Fields("txt2").Value.ToString & "" <> "" Then
-                                        WriteJSON("""FlatDoorBlockNumber"":""" & rs_pl1.Fields("txt2").Value.ToString & """,")
+                                        WriteJSON("""FlatDoorBlockNumber"":""" & JsonText(rs_pl1.Fields("txt2").Value.ToString) & """,")
                                     End If
                                     If rs_pl1.Fields("txt3").Value.ToString & "" <> "" Then
-                                        WriteJSON("""PremisesBuildingName"":""" & rs_pl1.Fields("txt3").Value.ToString & """,")
+                                        WriteJSON("""PremisesBuildingName"":""" & JsonText(rs_pl1.Fields("txt3").Value.ToString) & """,")
                                     End If
                                     If rs_pl1.Fields("txt4").Value.ToString & "" <> "" Then
-                                        WriteJSON("""RoadStreetPostOffice"":""" & rs_pl1.Fields("txt4").Value.ToString & """,")
+                                        WriteJSON("""RoadStreetPostOffice"":""" & JsonText(rs_pl1.Fields("txt4").Value.ToString) & """,")
                                     End If
                                     If rs_pl1.Fields("txt5").Value.ToString & "" <> "" Then
-                                        WriteJSON("""AreaLocality"":""" & rs_pl1.Fields("txt5").Value.ToString & """,")
+                                        WriteJSON("""AreaLocality"":""" & JsonText(rs_pl1.Fields("txt5").Value.ToString) & """,")
                                     End If
                                     If rs_pl1.Fields("txt6").Value.ToString & "" <> "" Then
-                                        WriteJSON("""TownCityDistrict"":""" & rs_pl1.Fields("txt6").Value.ToString & """,")
+                                        WriteJSON("""TownCityDistrict"":""" & JsonText(rs_pl1.Fields("txt6").Value.ToString) & """,")
                                     End If
                                     WriteJSON("""StateCode"":""" & rs_pl1.Fields("txt7").Value.ToString & """,")
                                     WriteJSON("""CountryCode"":""" & rs_pl1.Fields("txt8").Value.ToString & """,")
@@ -275,7 +275,7 @@ Partial Public Class frmZALVERIX5
                                         rs_bop.MoveFirst()
                                         Do While rs_bop.EOF = False
                                             WriteJSON("{")
-                                            WriteJSON("""NatureOfDirectExpense"":""" & rs_bop.Fields("txt2").Value & "" & """,")
+                                            WriteJSON("""NatureOfDirectExpense"":""" & JsonText(rs_bop.Fields("txt2").Value & "") & """,")
                                             WriteJSON("""Amount"":" & (Val(rs_bop.Fields("txt3").Value & "")) & "")
                                             rs_bop.MoveNext()
                                             If rs_bop.EOF = True Then
@@ -324,7 +324,7 @@ Partial Public Class frmZALVERIX5
                                 ot.MoveFirst()
                                 Do While ot.EOF = False
                                     WriteJSON("{")
-                                    WriteJSON("""ExpenseNature"":""" & ot.Fields("txt2").Value & "" & """,")
+                                    WriteJSON("""ExpenseNature"":""" & JsonText(ot.Fields("txt2").Value & "") & """,")
                                     WriteJSON("""Amount"":" & (Val(ot.Fields("txt3").Value & "")) & "")
                                     ot.MoveNext()
                                     If ot.EOF = True Then

@@ -194,11 +194,11 @@ Partial Public Class frmZALVERIX5
                 rsFigCount.Close()
             End If
 
-            WriteJSON("""AuditorName"":""" & rsAudDeta.Fields("A_NAME").Value & "" & """" & ",")
+            WriteJSON("""AuditorName"":""" & JsonText(rsAudDeta.Fields("A_NAME").Value & "") & """" & ",")
             WriteJSON("""AuditorMemNo"":""" & rsAudDeta.Fields("A_MEMNO").Value & "" & """" & ",")
 
             If (rsAudDeta.Fields("A_FIRM").Value & "") <> "" Then
-                WriteJSON("""AudFrmName"":""" & rsAudDeta.Fields("A_FIRM").Value & "" & """" & ",")
+                WriteJSON("""AudFrmName"":""" & JsonText(rsAudDeta.Fields("A_FIRM").Value & "") & """" & ",")
             End If
 
             If (rsAudDeta.Fields("nat_oth").Value & "") <> "" Then
@@ -313,7 +313,7 @@ Partial Public Class frmZALVERIX5
                     Case Is = "OTHERS"
                         WriteJSON("""AuditReportAct"":""19"",")
                         WriteJSON("""AuditReportSection"":""" & rsAudDeta.Fields("txt4").Value & """" & ",")
-                        WriteJSON("""AuditReportActOthers"":""" & rsAudDeta.Fields("txt3").Value & """" & ",")
+                        WriteJSON("""AuditReportActOthers"":""" & JsonText(rsAudDeta.Fields("txt3").Value & "") & """" & ",")
                         WriteJSON("""OtherITActFlag"":""Y"",")
                 End Select
                 WriteJSON("""AuditReportDate"":""" & Mid(rsAudDeta.Fields("txt2").Value, 7, 4) & "-" & Mid(rsAudDeta.Fields("txt2").Value, 4, 2) & "-" & Mid(rsAudDeta.Fields("txt2").Value, 1, 2) & """" & "")
@@ -351,7 +351,7 @@ Partial Public Class frmZALVERIX5
                     WriteJSON("""AddressDetailWithZipCode"":")
                     WriteJSON("{")
                     WriteJSON("""AddrDetail"":""" & JsonText(rsPartnerMemberInfo.Fields("add").Value & "") & """" & ",")
-                    WriteJSON("""CityOrTownOrDistrict"":""" & rsPartnerMemberInfo.Fields("city").Value & "" & """" & ",")
+                    WriteJSON("""CityOrTownOrDistrict"":""" & JsonText(rsPartnerMemberInfo.Fields("city").Value & "") & """" & ",")
                     WriteJSON("""StateCode"":""" & clsMain.GetStateCode(rsPartnerMemberInfo.Fields("state").Value & "") & """" & ",")
                     ' Val turns a blank or non-numeric pin into 0.
                     WriteJSON("""PinCode"":" & Val(rsPartnerMemberInfo.Fields("pin").Value & "") & ",")
@@ -463,7 +463,7 @@ Partial Public Class frmZALVERIX5
 
                 WriteJSON("{")
                 WriteJSON("""Code"":""" & rsMainBusiness.Fields("FIG_1").Value & "" & """" & ",")
-                WriteJSON("""TradeName1"":""" & rsMainBusiness.Fields("DESCR").Value & "" & """" & "")
+                WriteJSON("""TradeName1"":""" & JsonText(rsMainBusiness.Fields("DESCR").Value & "") & """" & "")
 
                 rsMainBusiness.MoveNext()
                 If rsMainBusiness.EOF = False Then

@@ -45,11 +45,11 @@ Partial Public Class frmZALVERIX5
             GLSTATUS = Val(RSa.Fields("status").Value & "")
             WriteJSON("""PartA_GEN1"":{")
             WriteJSON("""OrgFirmInfo"":{")
-            WriteJSON("""AssesseeName"":{""SurNameOrOrgName"":""" & RSa.Fields("ass_name").Value & """},")
+            WriteJSON("""AssesseeName"":{""SurNameOrOrgName"":""" & JsonText(RSa.Fields("ass_name").Value & "") & """},")
             WriteJSON("""PAN"":""" & RSa.Fields("pan").Value & """,")
             WriteJSON("""Address"":{")
-            WriteJSON("""ResidenceNo"":""" & Replace(RSa.Fields("add1").Value & "", "\", "/") & """,")
-            WriteJSON("""CityOrTownOrDistrict"":""" & RSa.Fields("add5").Value & """,")
+            WriteJSON("""ResidenceNo"":""" & JsonText(Replace(RSa.Fields("add1").Value & "", "\", "/")) & """,")
+            WriteJSON("""CityOrTownOrDistrict"":""" & JsonText(RSa.Fields("add5").Value & "") & """,")
             WriteJSON("""StateCode"":""" & Obj.GetStateCode(RSa.Fields("add6").Value & "") & """,")
             WriteJSON("""CountryCode"":""91"",")
             WriteJSON("""PinCode"":" & Val(RSa.Fields("pincode").Value & "") & ",")
@@ -109,8 +109,8 @@ Partial Public Class frmZALVERIX5
 
         WriteJSON("""Verification"":{")
         If RSa.RecordCount > 0 Then
-            WriteJSON("""Declaration"":{""AssesseeVerName"":""" & RSa.Fields("ver_name").Value & """},")
-            WriteJSON("""Place"":""" & RSa.Fields("ver_place").Value & """,")
+            WriteJSON("""Declaration"":{""AssesseeVerName"":""" & JsonText(RSa.Fields("ver_name").Value & "") & """},")
+            WriteJSON("""Place"":""" & JsonText(RSa.Fields("ver_place").Value & "") & """,")
             WriteJSON("""Date"":""" & MdaDate(RSa.Fields("ver_date").Value & "") & """")
         End If
         WriteJSON("}")
@@ -138,7 +138,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("[")
             Do While Not RsJSON.EOF
                 WriteJSON("{")
-                WriteJSON("""NameOfBusiness"":""" & RsJSON.Fields("descr").Value & """" & ",")
+                WriteJSON("""NameOfBusiness"":""" & JsonText(RsJSON.Fields("descr").Value & "") & """" & ",")
                 WriteJSON("""CodeAD"":""" & RsJSON.Fields("fig_1").Value & """")
                 RsJSON.MoveNext()
                 ' The separator is chosen after MoveNext, so the last object gets no trailing
@@ -191,7 +191,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("[")
             Do While Not RsJSON.EOF
                 WriteJSON("{")
-                WriteJSON("""NameOfBusiness"":""" & RsJSON.Fields("descr").Value & """" & ",")
+                WriteJSON("""NameOfBusiness"":""" & JsonText(RsJSON.Fields("descr").Value & "") & """" & ",")
                 WriteJSON("""CodeADA"":""" & RsJSON.Fields("fig_1").Value & """")
                 RsJSON.MoveNext()
                 If (RsJSON.EOF) Then WriteJSON("}") Else WriteJSON("},")
@@ -235,7 +235,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("[")
             Do While Not RsJSON.EOF
                 WriteJSON("{")
-                WriteJSON("""NameOfBusiness"":""" & RsJSON.Fields("descr").Value & """" & ",")
+                WriteJSON("""NameOfBusiness"":""" & JsonText(RsJSON.Fields("descr").Value & "") & """" & ",")
                 WriteJSON("""CodeAE"":""" & RsJSON.Fields("fig_1").Value & """")
                 RsJSON.MoveNext()
                 If (RsJSON.EOF) Then WriteJSON("}") Else WriteJSON("},")
