@@ -631,11 +631,10 @@ Partial Public Class frmZALVERIX5
                 ' characters.
                 If Mid(rs.Fields("txt3").Value & "", 1, 4) <> "" Then _jsonWriter.WriteLine("""YrInWhichAssetAcq"":""" & Mid(rs.Fields("txt3").Value & "", 1, 4) & """" & ",")
 
-                ' num2 and num3 are written as stored, not passed through Val.
-                _jsonWriter.WriteLine("""AmtUtilized"":" & rs.Fields("num2").Value & "" & ",")
+                _jsonWriter.WriteLine("""AmtUtilized"":" & Val(rs.Fields("num2").Value & "") & ",")
                 ' DateofWithdrawalBE is written only for 2025 or later.
                 If Val(Mid(GlYear, 1, 4)) >= 2025 Then _jsonWriter.WriteLine("""DateofWithdrawalBE"":""" & rs.Fields("txt4").Value & "" & """" & ",")
-                _jsonWriter.WriteLine("""AmtUnutilized"":" & rs.Fields("num3").Value & "" & "")
+                _jsonWriter.WriteLine("""AmtUnutilized"":" & Val(rs.Fields("num3").Value & ""))
                 WriteJSON("}")
                 rs.MoveNext()
                 ShoAQueryStr = ","

@@ -460,8 +460,7 @@ Partial Public Class frmZALVERIX5
         _jsonWriter.WriteLine("""StclSetoff30Per"":0,")
         rsG.Open("select * from efile where code = '" + Replace(Trim(Glcode), "'", "''") + "' and type = 'BCap2014_1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsG.RecordCount > 0 Then
-            ' The JSON takes num3 as stored, while the accumulator takes its Val.
-            _jsonWriter.WriteLine("""StclSetoffAppRate"":" & rsG.Fields("num3").Value & ",") : StAppNonSCGNewRes = StAppNonSCGNewRes + Val(rsG.Fields("num3").Value & "")
+            _jsonWriter.WriteLine("""StclSetoffAppRate"":" & Val(rsG.Fields("num3").Value & "") & ",") : StAppNonSCGNewRes = StAppNonSCGNewRes + Val(rsG.Fields("num3").Value & "")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
             ' CFIG1 is the positive 15 percent income less the set-off, and it is not floored at
             ' 0. Without a BCap2014_1 row, CFIG1 keeps whatever value it already had.
@@ -485,12 +484,12 @@ Partial Public Class frmZALVERIX5
         _jsonWriter.WriteLine("""CurrYearIncome"":" & IIf(TempIncChrgbleNatCG > 0, TempIncChrgbleNatCG, 0) & ",")
         rsG.Open("select * from efile where code = '" + Replace(Trim(Glcode), "'", "''") + "' and type = 'BCap2014_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsG.RecordCount > 0 Then
-            _jsonWriter.WriteLine("""StclSetoff15Per"":" & rsG.Fields("num1").Value & ",") : StSCGApp15 = StSCGApp15 + Val(rsG.Fields("num1").Value & "")
+            _jsonWriter.WriteLine("""StclSetoff15Per"":" & Val(rsG.Fields("num1").Value & "") & ",") : StSCGApp15 = StSCGApp15 + Val(rsG.Fields("num1").Value & "")
             _jsonWriter.WriteLine("""StclSetoff30Per"":0,")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
             ' CFIG3 follows the same rule as CFIG1 and is likewise left unchanged when no
             ' BCap2014_3 row exists.
-            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(TempIncChrgbleNatCG > 0, TempIncChrgbleNatCG, 0) - Val(rsG.Fields("num1").Value)) : CFIG3 = IIf(TempIncChrgbleNatCG > 0, TempIncChrgbleNatCG, 0) - Val(rsG.Fields("num1").Value)
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(TempIncChrgbleNatCG > 0, TempIncChrgbleNatCG, 0) - Val(rsG.Fields("num1").Value & "")) : CFIG3 = IIf(TempIncChrgbleNatCG > 0, TempIncChrgbleNatCG, 0) - Val(rsG.Fields("num1").Value & "")
         Else
             _jsonWriter.WriteLine("""StclSetoff15Per"":0,")
             _jsonWriter.WriteLine("""StclSetoff30Per"":0,")
@@ -512,11 +511,11 @@ Partial Public Class frmZALVERIX5
         _jsonWriter.WriteLine("""CurrYearIncome"":" & IIf(TempIncChrgbleLtcg111A > 0, TempIncChrgbleLtcg111A, 0) + TempIncExmpt112 & ",")
         rsG.Open("select * from efile where code = '" + Replace(Trim(Glcode), "'", "''") + "' and type = 'BCap2014_4'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsG.RecordCount > 0 Then
-            _jsonWriter.WriteLine("""StclSetoff15Per"":" & rsG.Fields("num1").Value & ",")
-            _jsonWriter.WriteLine("""StclSetoff30Per"":" & rsG.Fields("num2").Value & ",")
-            _jsonWriter.WriteLine("""StclSetoffAppRate"":" & rsG.Fields("num3").Value & ",")
+            _jsonWriter.WriteLine("""StclSetoff15Per"":" & Val(rsG.Fields("num1").Value & "") & ",")
+            _jsonWriter.WriteLine("""StclSetoff30Per"":" & Val(rsG.Fields("num2").Value & "") & ",")
+            _jsonWriter.WriteLine("""StclSetoffAppRate"":" & Val(rsG.Fields("num3").Value & "") & ",")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
-            _jsonWriter.WriteLine("""LtclSetOff20Per"":" & rsG.Fields("num5").Value & ",")
+            _jsonWriter.WriteLine("""LtclSetOff20Per"":" & Val(rsG.Fields("num5").Value & "") & ",")
             _jsonWriter.WriteLine("""LtclSetOffDTAARate"":0,")
             StSCGApp15 = StSCGApp15 + Val(rsG.Fields("num1").Value & "")
             StSCGApp30 = StSCGApp30 + Val(rsG.Fields("num2").Value & "")
@@ -539,11 +538,11 @@ Partial Public Class frmZALVERIX5
         _jsonWriter.WriteLine("""CurrYearIncome"":" & IIf(TempIncChrgbleLtcg > 0, TempIncChrgbleLtcg, 0) & ",")
         rsG.Open("select * from efile where code = '" + Replace(Trim(Glcode), "'", "''") + "' and type = 'BCap2014_5'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsG.RecordCount > 0 Then
-            _jsonWriter.WriteLine("""StclSetoff15Per"":" & rsG.Fields("num1").Value & ",")
-            _jsonWriter.WriteLine("""StclSetoff30Per"":" & rsG.Fields("num2").Value & ",")
-            _jsonWriter.WriteLine("""StclSetoffAppRate"":" & rsG.Fields("num3").Value & ",")
+            _jsonWriter.WriteLine("""StclSetoff15Per"":" & Val(rsG.Fields("num1").Value & "") & ",")
+            _jsonWriter.WriteLine("""StclSetoff30Per"":" & Val(rsG.Fields("num2").Value & "") & ",")
+            _jsonWriter.WriteLine("""StclSetoffAppRate"":" & Val(rsG.Fields("num3").Value & "") & ",")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
-            _jsonWriter.WriteLine("""LtclSetOff10Per"":" & rsG.Fields("num4").Value & ",")
+            _jsonWriter.WriteLine("""LtclSetOff10Per"":" & Val(rsG.Fields("num4").Value & "") & ",")
             _jsonWriter.WriteLine("""LtclSetOffDTAARate"":0,")
             _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(TempIncChrgbleLtcg > 0, TempIncChrgbleLtcg, 0) - Val(rsG.Fields("num1").Value & "") - Val(rsG.Fields("num2").Value & "") - Val(rsG.Fields("num3").Value & "") - Val(rsG.Fields("num4").Value & ""))
             ' CFIG5 is the positive 20 percent income less all four set-offs taken from

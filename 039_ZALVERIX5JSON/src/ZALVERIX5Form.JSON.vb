@@ -281,10 +281,10 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""TurnverFrmSpecActivity"":0,")
             WriteJSON("""NetIncomeFrmSpecActivity"":0,")
         Else
-            WriteJSON("""TurnverFrmSpecActivity"":" & RsJSON.Fields("txt1").Value & "" & ",")
-            WriteJSON("""GrossProfit"":" & RsJSON.Fields("txt2").Value & "" & ",")
-            WriteJSON("""Expenditure"":" & RsJSON.Fields("txt3").Value & "" & ",")
-            WriteJSON("""NetIncomeFrmSpecActivity"":" & RsJSON.Fields("txt4").Value & "" & ",")
+            WriteJSON("""TurnverFrmSpecActivity"":" & Val(RsJSON.Fields("txt1").Value & "") & ",")
+            WriteJSON("""GrossProfit"":" & Val(RsJSON.Fields("txt2").Value & "") & ",")
+            WriteJSON("""Expenditure"":" & Val(RsJSON.Fields("txt3").Value & "") & ",")
+            WriteJSON("""NetIncomeFrmSpecActivity"":" & Val(RsJSON.Fields("txt4").Value & "") & ",")
         End If
         RsJSON.Close()
         RsJSON = Nothing
