@@ -259,7 +259,7 @@ Partial Public Class frmZALVERIX5
                 WriteJSON("""AuditFlag"":""Y"",")
                 Select Case (rsAudDeta.Fields("Type").Value)
                     Case "D_MAT"
-                        If Val(Mid(GlYear, 1, 4)) >= 2024 Then
+                        If Val(Mid(GlYear, 1, 4)) >= 2024 And (rsAudDeta.Fields("txt2").Value & "") <> "" Then
                             WriteJSON("""AckNumOth"":" & rsAudDeta.Fields("txt2").Value & "" & ",")
                         End If
                         ' For D_MAT the date is in txt1 and the acknowledgement in txt2. For D_M6,
