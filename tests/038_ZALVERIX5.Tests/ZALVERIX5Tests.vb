@@ -164,4 +164,43 @@ Public Class ZALVERIX5Tests
         ' The credit utilised in the year is the sum of the rows' AmtCreditUtilized (10000 + 5000 + 0).
         Assert.Contains("<ZALVERIXForm:TotAmtCreditUtilisedCY>15000</ZALVERIXForm:TotAmtCreditUtilisedCY>", Block(t, "ScheduleAMTC"))
     End Sub
+
+    ' Runs a JSON client (AY 2021-22 on) and returns the ZALVERIX5 object of the written return, which
+    ' must be valid JSON.
+    Private Shared Function GeneratedJson(code As String, pan As String) As XElement
+        Dim xmlDir = NewFolder()
+        Assert.Equal(0, Run(code, xmlDir))
+        Dim json = Path.Combine(xmlDir, code.Substring(code.Length - 7), pan & "_ZALVERIX5.json")
+        ' Checked with a strict parser first: the reader below lets a comma before "}" pass.
+        Using p = Process.Start(New ProcessStartInfo("python3", "-m json.tool """ & json & """") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+            p.StandardOutput.ReadToEnd()
+            Dim err = p.StandardError.ReadToEnd()
+            p.WaitForExit()
+            Assert.True(p.ExitCode = 0, err)
+        End Using
+        Using r = Runtime.Serialization.Json.JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(json), Xml.XmlDictionaryReaderQuotas.Max)
+            Return XElement.Load(r).Element("ZALVERIX").Element("ZALVERIX5")
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub WritesTheJsonReturnOfAFirmWithoutPartnerRows()
+        Dim z = GeneratedJson("Z5D2021-22", "AAFZD5004D")
+        Assert.Equal("N", z.Element("PartA_GEN2").Element("PrevYrMemPartChange").Value)
+        Assert.Null(z.Element("PartA_GEN2").Element("PartnerOrMemberInfo"))
+    End Sub
+
+    <Fact>
+    Public Sub Writes80PWithoutAnAmountsRowAsZeroAmounts()
+        Dim p = GeneratedJson("Z5D2021-22", "AAFZD5004D").Element("Schedule80P")
+        Assert.Equal("50000", p.Element("Sec80P2ai").Value)
+        Assert.Equal("0", p.Element("Sec80P2aiAmt").Value)
+    End Sub
+
+    <Fact>
+    Public Sub WritesAPartnerWithQuotesInTheNameAndNoStatus()
+        Dim partner = GeneratedJson("Z5E2021-22", "AAFZE5005E").Element("PartA_GEN2").Element("PartnerOrMemberInfo").Elements().Single()
+        Assert.Equal("Ravi ""Raju"" Rao", partner.Element("PartnerOrMemberName").Value)
+        Assert.Equal("INDIVIDUAL", partner.Element("Status").Value)
+    End Sub
 End Class

@@ -163,3 +163,19 @@ INSERT INTO efile (code, type, txt1, num1, num2, num3, txt2, txt3) VALUES
  ('Z5HD2019-20', 'MATC', '2017-18', '1', '30000', '10000', '', '20000'),
  ('Z5HD2019-20', 'MATC', '2018-19', '2', '15000', '5000', '', '10000'),
  ('Z5HD2019-20', 'MATC', '2019-20', '3', '0', '0', '', '0');
+
+-- Z5D2021-22 (JSON): a firm with no partner rows whose 80P deduction has no SCH80P_2J amounts row.
+-- Z5E2021-22 (JSON): a partner whose name holds double quotes and whose status (fig_11) was never entered.
+INSERT INTO ret_1 (code, assyr, pan, dob, status, q_rep, ass_name, add1, add5, add6, pincode, mobile, email, ward, r_sec, ori_rev, q_resident, ver_place, ver_date, ver_name, ver_capa) VALUES
+ ('Z5D2021-22', '2021-22', 'AAFZD5004D', '01/05/2012', '2', '2', 'Deodar Growers', '5 Mill Road', 'Anand', 'GUJARAT', '388001', '9825000004', 'deodar@example.com', 'Ward 4', '11', '1', '1', 'Anand', '30/09/2021', 'Nita Shah', 'PARTNER'),
+ ('Z5E2021-22', '2021-22', 'AAFZE5005E', '01/06/2013', '2', '2', 'Elm Traders', '7 Fort Lane', 'Mysuru', 'KARNATAKA', '570001', '9845000005', 'elm@example.com', 'Ward 5', '11', '1', '1', 'Mysuru', '30/09/2021', 'Ravi Rao', 'PARTNER');
+INSERT INTO zalverix_1 (code, fig_pgbp, fig_hp, fig_other, fig_gti, fig_ti, fig_ded, fig_tax3, fig_cess, fig_totaltax, fig_bal_tax, fig_totaltax_intt, fig_taxpayable, fig_adv, fig_tds, fig_taxpaid, fig_refund, bank_acc_no, bank_micr, bank_acc_type) VALUES
+ ('Z5D2021-22', '0', '0', '100000', '100000', '100000', '0', '30000', '1200', '31200', '31200', '31200', '31200', '0', '0', '0', '0', '801002223334', 'HDFC0000321', '1'),
+ ('Z5E2021-22', '0', '0', '100000', '100000', '100000', '0', '30000', '1200', '31200', '31200', '31200', '31200', '0', '0', '0', '0', '901003334445', 'SBIN0000654', '1');
+INSERT INTO ret_cgain (code) VALUES ('Z5D2021-22'), ('Z5E2021-22');
+UPDATE ret_cgain SET fig_l1 = '0', fig_l1_1 = '0', fig_l1_2 = '0', fig_l1_3 = '0', fig_l1_4 = '0', fig_l1_5 = '0', fig_l1_c = '0', fig_l2 = '0', fig_l3 = '0', fig_l4 = '0', fig_s1 = '0', fig_s1_1 = '0', fig_s1_2 = '0', fig_s1_3 = '0', fig_s1_4 = '0', fig_s1_5 = '0', fig_s1_c = '0', fig_s2 = '0', fig_s3 = '0', fig_s4 = '0' WHERE code IN ('Z5D2021-22', 'Z5E2021-22');
+INSERT INTO ret_misc (code) VALUES ('Z5D2021-22'), ('Z5E2021-22');
+INSERT INTO efile (code, type, num1, num8) VALUES ('Z5D2021-22', 'Cap2014_3', '0', '0'), ('Z5E2021-22', 'Cap2014_3', '0', '0');
+INSERT INTO efile (code, type, txt1, txt14) VALUES ('Z5D2021-22', 'SCH80P_1J', '50000', '50000');
+INSERT INTO ret_dep1 (code, d_type, slno, name, "add", city, state, pin, descr, fig_1) VALUES
+ ('Z5E2021-22', 'PART', 1, 'Ravi "Raju" Rao', '7 Fort Lane', 'Mysuru', 'KARNATAKA', '570001', 'AAAPR3333R', '100');
