@@ -203,4 +203,19 @@ Public Class ZALVERIX5Tests
         Assert.Equal("Ravi ""Raju"" Rao", partner.Element("PartnerOrMemberName").Value)
         Assert.Equal("INDIVIDUAL", partner.Element("Status").Value)
     End Sub
+
+    <Fact>
+    Public Sub WritesAnUnutilizedGainRowWithoutTheUnutilizedAmount()
+        Dim row = GeneratedJson("Z5D2021-22", "AAFZD5004D").Element("ScheduleCG").Element("LongTermCapGain").Element("UnutilizedCg").Element("UnutilizedCgPrvYrDtls").Elements().Single()
+        Assert.Equal("20000", row.Element("AmtUtilized").Value)
+        Assert.Equal("0", row.Element("AmtUnutilized").Value)
+    End Sub
+
+    <Fact>
+    Public Sub TotalsTheAy2025ShortTermGainWithTheSection94LossAddedBack()
+        Dim z = GeneratedJson("Z5F2025-26", "AAFZF5006F")
+        Dim stt = z.Element("ScheduleCG").Element("ShortTermCapGain").Element("EquityMFonSTT").Elements().Single()
+        Assert.Equal("55000", stt.Element("EquityMFonSTTDtls_BE").Element("CapgainonAssets").Value)
+        Assert.Equal("55000", stt.Element("TotalCapGainonassets").Value)
+    End Sub
 End Class

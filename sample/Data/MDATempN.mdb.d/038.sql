@@ -179,3 +179,21 @@ INSERT INTO efile (code, type, num1, num8) VALUES ('Z5D2021-22', 'Cap2014_3', '0
 INSERT INTO efile (code, type, txt1, txt14) VALUES ('Z5D2021-22', 'SCH80P_1J', '50000', '50000');
 INSERT INTO ret_dep1 (code, d_type, slno, name, "add", city, state, pin, descr, fig_1) VALUES
  ('Z5E2021-22', 'PART', 1, 'Ravi "Raju" Rao', '7 Fort Lane', 'Mysuru', 'KARNATAKA', '570001', 'AAAPR3333R', '100');
+INSERT INTO efile (code, type, num1, txt1, txt2, txt3, num2) VALUES ('Z5D2021-22', 'L_2015_DEEM', '1', '2019-20', '54B', '2018', '20000');
+-- Z5F2025-26 (JSON, AY 2025-26): an STT-paid short-term gain before 23 July 2024 with a loss under section 94(7)
+-- added back (consideration 150000, cost 100000, loss 5000); the DateCG rows and a zero ret_curloss row that
+-- the writers of that year read.
+INSERT INTO ret_1 (code, assyr, pan, dob, status, q_rep, ass_name, add1, add5, add6, pincode, mobile, email, ward, r_sec, ori_rev, q_resident, ver_place, ver_date, ver_name, ver_capa) VALUES
+ ('Z5F2025-26', '2025-26', 'AAFZF5006F', '01/07/2014', '2', '2', 'Fir Holdings', '3 Bank Road', 'Pune', 'MAHARASHTRA', '411001', '9822000006', 'fir@example.com', 'Ward 6', '11', '1', '1', 'Pune', '30/09/2025', 'Uma Joshi', 'PARTNER');
+INSERT INTO zalverix_1 (code, fig_pgbp, fig_hp, fig_other, fig_gti, fig_ti, fig_ded, fig_tax3, fig_cess, fig_totaltax, fig_bal_tax, fig_totaltax_intt, fig_taxpayable, fig_adv, fig_tds, fig_taxpaid, fig_refund, bank_acc_no, bank_micr, bank_acc_type) VALUES
+ ('Z5F2025-26', '0', '0', '100000', '100000', '100000', '0', '30000', '1200', '31200', '31200', '31200', '31200', '0', '0', '0', '0', '801002223335', 'HDFC0000322', '1');
+INSERT INTO ret_cgain (code) VALUES ('Z5F2025-26');
+UPDATE ret_cgain SET fig_l1 = '0', fig_l1_1 = '0', fig_l1_2 = '0', fig_l1_3 = '0', fig_l1_4 = '0', fig_l1_5 = '0', fig_l1_c = '0', fig_l2 = '0', fig_l3 = '0', fig_l4 = '0', fig_s1 = '0', fig_s1_1 = '0', fig_s1_2 = '0', fig_s1_3 = '0', fig_s1_4 = '0', fig_s1_5 = '0', fig_s1_c = '0', fig_s2 = '0', fig_s3 = '0', fig_s4 = '0' WHERE code = 'Z5F2025-26';
+INSERT INTO ret_curloss (code) VALUES ('Z5F2025-26');
+UPDATE ret_curloss SET fig_1_1 = '0', fig_1_3 = '0', fig_1_4 = '0', fig_1_5 = '0', fig_2_1 = '0', fig_2_2 = '0', fig_2_4 = '0', fig_2_5 = '0', fig_3_1 = '0', fig_3_2 = '0', fig_3_4 = '0', fig_3_5 = '0', fig_4_1 = '0', fig_4_2 = '0', fig_4_4 = '0', fig_4_5 = '0', fig_5_1 = '0', fig_5_2 = '0', fig_5_3 = '0', fig_5_5 = '0', fig_8700 = '0', fig_8705 = '0', fig_8710 = '0', fig_loss_2 = '0', fig_loss_3 = '0', fig_loss_4 = '0', fig_sal_1 = '0', fig_sal_2 = '0', fig_sal_4 = '0', fig_sal_5 = '0', fig_totalloss_2 = '0', fig_totalloss_3 = '0', fig_totalloss_4 = '0', fig_2_3 = '0', fig_3_3 = '0', fig_4_3 = '0', fig_sp35_1 = '0', fig_sp35_2 = '0', fig_sp35_3 = '0', fig_sp35_4 = '0', fig_sp35_5 = '0', fig_sp_1 = '0', fig_sp_2 = '0', fig_sp_3 = '0', fig_sp_4 = '0', fig_sp_5 = '0' WHERE code = 'Z5F2025-26';
+INSERT INTO ret_misc (code) VALUES ('Z5F2025-26');
+INSERT INTO efile (code, type, num1, num8) VALUES ('Z5F2025-26', 'Cap2014_3', '0', '0');
+INSERT INTO efile (code, type) VALUES ('Z5F2025-26', 'NCAP1'), ('Z5F2025-26', 'DateCGS1'), ('Z5F2025-26', 'DateCGS2'), ('Z5F2025-26', 'DateCGL1'), ('Z5F2025-26', 'DateCGL2'), ('Z5F2025-26', 'DateCGL3');
+INSERT INTO efile (code, type, txt1, txt2, txt3) VALUES ('Z5F2025-26', 'STCG25_B_1', '100000', '150000', '5000');
+INSERT INTO ret_dep1 (code, d_type, slno, name, "add", city, state, pin, descr, fig_1, fig_11) VALUES
+ ('Z5F2025-26', 'PART', 1, 'Uma Joshi', '3 Bank Road', 'Pune', 'MAHARASHTRA', '411001', 'AAAPJ4444J', '100', '');
