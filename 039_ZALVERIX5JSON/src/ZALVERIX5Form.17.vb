@@ -120,7 +120,7 @@ Partial Public Class frmZALVERIX5
                         ' strComma81 is empty before the first element and "," after it, so the
                         ' array has no leading or trailing comma.
                         WriteJSON(strComma81 & "{")
-                        WriteJSON("""OthNatOfInc"":""" & str2346(0) & """,")
+                        WriteJSON("""OthNatOfInc"":""" & JsonText(str2346(0)) & """,")
                         WriteJSON("""OthAmount"":" & str2346(1) & "")
                         WriteJSON("}")
                         strComma81 = ","
