@@ -251,9 +251,8 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rsCFL.Fields("fig_7_tot").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rsCFL.Fields("fig_t_tot").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rsCFL.Fields("fig_c_tot").Value) & ",")
-            ' The race horse total is always written as 0 in every summary block. fig_9 is not
-            ' used for the totals.
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            ' The race horse total in each summary block comes from the matching fig_9 column.
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rsCFL.Fields("fig_9_tot").Value) & "")
 
             WriteJSON("}")
 
@@ -273,7 +272,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rsCFL.Fields("fig_7_set").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rsCFL.Fields("fig_t_SET").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rsCFL.Fields("fig_c_SET").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rsCFL.Fields("fig_9_SET").Value) & "")
 
             WriteJSON("}")
 
@@ -293,7 +292,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rsCFL.Fields("fig_7_8").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rsCFL.Fields("fig_t_8").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rsCFL.Fields("fig_c_8").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rsCFL.Fields("fig_9_8").Value) & "")
 
             WriteJSON("}")
 
@@ -312,7 +311,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rsCFL.Fields("fig_7_8").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rsCFL.Fields("fig_t_8").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rsCFL.Fields("fig_c_8").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rsCFL.Fields("fig_9_8").Value) & "")
 
             WriteJSON("}")
 
@@ -332,7 +331,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rsCFL.Fields("fig_7_cf").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rsCFL.Fields("fig_t_cf").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rsCFL.Fields("fig_c_cf").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rsCFL.Fields("fig_9_cf").Value) & "")
 
             WriteJSON("}")
 
