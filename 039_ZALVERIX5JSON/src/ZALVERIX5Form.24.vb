@@ -26,7 +26,7 @@ Partial Public Class frmZALVERIX5
         ' so the flag is written. A non-numeric start gives 0, which leaves out this flag and the
         ' 2025-only buckets.
         If Val(Mid(GlYear, 1, 4)) >= 2024 Then
-            WriteJSON("""BFLAEditFlag"":""Y"",")
+            WriteJSON("""BFLAEditFlag"":""Y""")
         End If
         ' Doubling single quotes keeps the client code inside the SQL string literal. The options
         ' 3, 3 open a static cursor with optimistic locking.
@@ -35,7 +35,7 @@ Partial Public Class frmZALVERIX5
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
 
-            WriteJSON("""HP"":")
+            WriteJSON(If(Val(Mid(GlYear, 1, 4)) >= 2024, ",", "") & """HP"":")
             WriteJSON("{")
             WriteJSON("""IncBFLA"":")
             WriteJSON("{")
