@@ -19,6 +19,7 @@ Partial Public Class frmZALVERIX5
         ' With no fixed-asset rows other than Machinery & Plant, nothing is written and the
         ' ScheduleDOA key is left out of the file entirely.
         If rs.RecordCount = 0 Then
+            rs.Close()
             Exit Sub
         End If
 
