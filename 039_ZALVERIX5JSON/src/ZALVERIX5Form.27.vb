@@ -23,6 +23,7 @@ Partial Public Class frmZALVERIX5
         ' With no such assets the method returns before writing anything, so the ScheduleDPM key
         ' is left out entirely.
         If rsComp.RecordCount = 0 Then
+            rsComp.Close()
             Exit Sub
         End If
         rsComp.Close()
