@@ -40,10 +40,10 @@ Partial Public Class frmZALVERIX5
             End If
 
             ' Blocks the UI thread until the tool exits.
-            Do While CheckSumProc.HasExited = False         'Halts Execution of the program until the process completes....
+            Do While CheckSumProc IsNot Nothing AndAlso CheckSumProc.HasExited = False         'Halts Execution of the program until the process completes....
             Loop
 
-            If CheckSumProc.HasExited = True Then
+            If CheckSumProc IsNot Nothing AndAlso CheckSumProc.HasExited = True Then
                 Dim objInf As New clsIniFile
                 objInf.INIFileName = Application.StartupPath + "\TempZALVERIX.ini"
                 ' The tool stores the digest under the return path with spaces removed as the key.
