@@ -16,6 +16,7 @@ Partial Public Class frmZALVERIX5
 
         Dim strHand As String = ""
         Dim RT As New ADODB.Recordset
+        Try
 
         RT.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
@@ -35,9 +36,10 @@ Partial Public Class frmZALVERIX5
             Loop
         End If
 
-        RT.Close()
-
-        str1.Close()
+        Finally
+            If RT.State = ADODB.ObjectStateEnum.adStateOpen Then RT.Close()
+            str1.Close()
+        End Try
 
     End Sub
 
@@ -49,6 +51,7 @@ Partial Public Class frmZALVERIX5
         FS2 = New FileStream(ClientPath & "_Dup", FileMode.Append)
         Dim str1 As StreamWriter
         str1 = New StreamWriter(FS2)
+        Try
         Dim strHand As String = ""
         Dim I As Int32
         For I = 0 To UBound(arrOtherDtls)
@@ -63,7 +66,9 @@ Partial Public Class frmZALVERIX5
                 str1.WriteLine("</OthersGrossDtls>")
             End If
         Next I
-        str1.Close()
+        Finally
+            str1.Close()
+        End Try
 
     End Sub
 End Class
