@@ -47,9 +47,9 @@ Partial Public Class frmZALVERIX5
                     sw.WriteLine("<ScheduleFSIDtls>")
                 End If
 
-                sw.WriteLine("<CountryName>" & (rs_FSI.Fields("name_bank").Value & "") & "</CountryName>")
-                sw.WriteLine("<CountryCode>" & (rs_FSI.Fields("add_bank1").Value & "") & "</CountryCode>")
-                sw.WriteLine("<TaxIdentificationNo>" & (rs_FSI.Fields("add_bank2").Value & "") & "</TaxIdentificationNo>")
+                sw.WriteLine("<CountryName>" & System.Security.SecurityElement.Escape(rs_FSI.Fields("name_bank").Value & "") & "</CountryName>")
+                sw.WriteLine("<CountryCode>" & System.Security.SecurityElement.Escape(rs_FSI.Fields("add_bank1").Value & "") & "</CountryCode>")
+                sw.WriteLine("<TaxIdentificationNo>" & System.Security.SecurityElement.Escape(rs_FSI.Fields("add_bank2").Value & "") & "</TaxIdentificationNo>")
 
                 sw.WriteLine("<IncFromHP>")
                 ' Each income head is filled only when its amount is above zero. Otherwise it gets
