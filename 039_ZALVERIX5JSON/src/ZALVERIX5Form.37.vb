@@ -518,6 +518,7 @@ Partial Public Class frmZALVERIX5
                 sw.WriteLine("      " & edStr1)
             End If
         End If
+        rs.Close()
         re.Close()
         sw.Close()
     End Sub
@@ -544,7 +545,7 @@ Partial Public Class frmZALVERIX5
                 Do While Not rs.EOF
                     ' Percent signs are stripped from grp, and single quotes in grp and Glcode are
                     ' doubled, so both stay valid inside the SQL string literals.
-                    con.Execute("UPDate ret_dep1 set grp='" & Replace(Replace(Trim(rs.Fields("grp").Value & ""), "%", ""), "'", "''") & "' where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10B'")
+                    con.Execute("UPDate ret_dep1 set grp='" & Replace(Replace(Trim(rs.Fields("grp").Value & ""), "%", ""), "'", "''") & "' where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10B' and grp='" & Replace(rs.Fields("grp").Value & "", "'", "''") & "'")
                     rs.MoveNext()
                 Loop
             End If
@@ -582,6 +583,7 @@ Partial Public Class frmZALVERIX5
                 sw.WriteLine("    " & edStr2)
             End If
         End If
+        rs.Close()
         re.Close()
         sw.Close()
 
@@ -740,7 +742,6 @@ Partial Public Class frmZALVERIX5
                 StartStr = "<TaxPayment>"
                 If InStr(newLine, EndStr, CompareMethod.Text) = 0 Then
                 Else
-                    sw.WriteLine(newLine)
                     Exit Do
                 End If
             End If
@@ -808,7 +809,6 @@ Partial Public Class frmZALVERIX5
                 StartStr = "<TaxPayment>"
                 If InStr(newLine, EndStr, CompareMethod.Text) = 0 Then
                 Else
-                    sw.WriteLine(newLine)
                     Exit Do
                 End If
             End If
