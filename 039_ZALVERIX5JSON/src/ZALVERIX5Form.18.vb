@@ -17,14 +17,14 @@ Partial Public Class frmZALVERIX5
         WriteJSON("{")
         ' The first four characters of GlYear decide the year, so "2024-25" gives 2024. The edit
         ' flag is written only from 2024 on.
-        If Val(Mid(GlYear, 1, 4)) >= 2024 Then WriteJSON("""CYLAEditFlag"":""" & "Y" & """,")
+        If Val(Mid(GlYear, 1, 4)) >= 2024 Then WriteJSON("""CYLAEditFlag"":""" & "Y" & """")
         ' Single quotes in Glcode are doubled so the code stays inside the SQL string.
         rsData.Open("select * from ret_curloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
         ' With no ret_curloss row, every section is skipped and only the braces and any edit flag
         ' are written.
         If rsData.RecordCount > 0 Then
             rsData.MoveFirst()
-            WriteJSON("""HP"":")
+            WriteJSON(If(Val(Mid(GlYear, 1, 4)) >= 2024, ",", "") & """HP"":")
             WriteJSON("{")
             WriteJSON("""IncCYLA"":")
             WriteJSON("{")
