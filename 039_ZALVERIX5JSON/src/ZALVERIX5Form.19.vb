@@ -204,9 +204,8 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(RstCFL.Fields("fig_7_tot").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(RstCFL.Fields("fig_t_tot").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(RstCFL.Fields("fig_c_tot").Value) & ",")
-            ' OthSrcLossRaceHorseCF is always 0 in all four summaries, even when year blocks carry
-            ' a fig_9 amount.
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            ' The race horse total in each summary block comes from the matching fig_9 column.
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(RstCFL.Fields("fig_9_tot").Value) & "")
 
             WriteJSON("}")
 
@@ -226,7 +225,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(RstCFL.Fields("fig_7_set").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(RstCFL.Fields("fig_t_SET").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(RstCFL.Fields("fig_c_SET").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(RstCFL.Fields("fig_9_SET").Value) & "")
 
             WriteJSON("}")
 
@@ -245,7 +244,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(RstCFL.Fields("fig_7_8").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(RstCFL.Fields("fig_t_8").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(RstCFL.Fields("fig_c_8").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(RstCFL.Fields("fig_9_8").Value) & "")
 
             WriteJSON("}")
 
@@ -264,7 +263,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(RstCFL.Fields("fig_7_cf").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(RstCFL.Fields("fig_t_cf").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(RstCFL.Fields("fig_c_cf").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(RstCFL.Fields("fig_9_cf").Value) & "")
 
             WriteJSON("}")
 

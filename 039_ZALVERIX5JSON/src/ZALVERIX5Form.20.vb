@@ -220,9 +220,8 @@ Partial Public Class frmZALVERIX5
             Call WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs.Fields("fig_t_tot").Value) & ",")
 
             Call WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs.Fields("fig_c_tot").Value) & ",")
-            ' OthSrcLossRaceHorseCF is always zero in every summary object, whatever the fig_9
-            ' columns hold.
-            Call WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            ' The race horse total in each summary block comes from the matching fig_9 column.
+            Call WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs.Fields("fig_9_tot").Value) & "")
             Call WriteJSON("}")
             Call WriteJSON("},")
 
@@ -244,7 +243,7 @@ Partial Public Class frmZALVERIX5
             Call WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs.Fields("fig_t_SET").Value) & ",")
 
             Call WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs.Fields("fig_c_SET").Value) & ",")
-            Call WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            Call WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs.Fields("fig_9_SET").Value) & "")
             Call WriteJSON("}")
             Call WriteJSON("},")
 
@@ -262,7 +261,7 @@ Partial Public Class frmZALVERIX5
             Call WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs.Fields("fig_t_8").Value) & ",")
 
             Call WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs.Fields("fig_c_8").Value) & ",")
-            Call WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            Call WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs.Fields("fig_9_8").Value) & "")
             Call WriteJSON("}")
             Call WriteJSON("},")
 
@@ -278,7 +277,7 @@ Partial Public Class frmZALVERIX5
             Call WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs.Fields("fig_t_8").Value) & ",")
 
             Call WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs.Fields("fig_c_8").Value) & ",")
-            Call WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            Call WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs.Fields("fig_9_8").Value) & "")
             Call WriteJSON("}")
             Call WriteJSON("},")
 
@@ -296,7 +295,7 @@ Partial Public Class frmZALVERIX5
             Call WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs.Fields("fig_t_cf").Value) & ",")
 
             Call WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs.Fields("fig_c_cf").Value) & ",")
-            Call WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            Call WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs.Fields("fig_9_cf").Value) & "")
             Call WriteJSON("}")
             Call WriteJSON("}")
 

@@ -232,9 +232,8 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs1("fig_7_tot").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs1("fig_t_tot").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs1("fig_c_tot").Value) & ",")
-            ' In every summary block, OthSrcLossRaceHorseCF is always written as 0, even when
-            ' per-year fig_9 values are non-zero.
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            ' The race horse total in each summary block comes from the matching fig_9 column.
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs1("fig_9_tot").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
             WriteJSON("""AdjTotBFLossInBFLA"":")
@@ -248,7 +247,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs1("fig_7_set").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs1("fig_t_SET").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs1("fig_c_SET").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs1("fig_9_SET").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
             ' CurrentAYloss and CurrentYearLossCF both read the _8 columns, so their values are
@@ -263,7 +262,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs1("fig_7_8").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs1("fig_t_8").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs1("fig_c_8").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs1("fig_9_8").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
             WriteJSON("""CurrentYearLossCF"":")
@@ -276,7 +275,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs1("fig_7_8").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs1("fig_t_8").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs1("fig_c_8").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs1("fig_9_8").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
             ' The _cf columns hold the totals carried forward.
@@ -290,7 +289,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs1("fig_7_cf").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs1("fig_t_cf").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs1("fig_c_cf").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs1("fig_9_cf").Value) & "")
             WriteJSON("}")
             ' This is the last member of ScheduleCFL, so it closes without a comma.
             WriteJSON("}")

@@ -290,9 +290,8 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rsCFL.Fields("fig_7_tot").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rsCFL.Fields("fig_t_tot").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rsCFL.Fields("fig_c_tot").Value) & ",")
-            ' In every summary, OthSrcLossRaceHorseCF is always 0, although the per-year blocks
-            ' from suffix 4 on write fig_9_*.
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            ' The race horse total in each summary block comes from the matching fig_9 column.
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rsCFL.Fields("fig_9_tot").Value) & "")
             WriteJSON("}")
 
             WriteJSON("},")
@@ -310,7 +309,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rsCFL.Fields("fig_7_set").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rsCFL.Fields("fig_t_SET").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rsCFL.Fields("fig_c_SET").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rsCFL.Fields("fig_9_SET").Value) & "")
             WriteJSON("}")
 
             WriteJSON("},")
@@ -328,7 +327,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rsCFL.Fields("fig_7_8").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rsCFL.Fields("fig_t_8").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rsCFL.Fields("fig_c_8").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rsCFL.Fields("fig_9_8").Value) & "")
             WriteJSON("}")
 
             WriteJSON("},")
@@ -344,7 +343,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rsCFL.Fields("fig_7_8").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rsCFL.Fields("fig_t_8").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rsCFL.Fields("fig_c_8").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rsCFL.Fields("fig_9_8").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
 
@@ -361,7 +360,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rsCFL.Fields("fig_7_cf").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rsCFL.Fields("fig_t_cf").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rsCFL.Fields("fig_c_cf").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rsCFL.Fields("fig_9_cf").Value) & "")
             WriteJSON("}")
             ' This closes TotalLossCFSummary, the last member of ScheduleCFL, so it has no comma.
             WriteJSON("}")
