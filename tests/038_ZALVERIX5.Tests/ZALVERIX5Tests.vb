@@ -218,4 +218,13 @@ Public Class ZALVERIX5Tests
         Assert.Equal("55000", stt.Element("EquityMFonSTTDtls_BE").Element("CapgainonAssets").Value)
         Assert.Equal("55000", stt.Element("TotalCapGainonassets").Value)
     End Sub
+
+    ' Z5E2024-25 has no current-year and no brought-forward loss: ScheduleCYLA and ScheduleBFLA
+    ' hold only their edit flags.
+    <Fact>
+    Public Sub WritesTheAy2024LossSchedulesWithoutLosses()
+        Dim z = GeneratedJson("Z5E2024-25", "AAFZE5005E")
+        Assert.Equal({"CYLAEditFlag"}, z.Element("ScheduleCYLA").Elements().Select(Function(e) e.Name.LocalName))
+        Assert.Equal({"BFLAEditFlag"}, z.Element("ScheduleBFLA").Elements().Select(Function(e) e.Name.LocalName))
+    End Sub
 End Class

@@ -197,3 +197,22 @@ INSERT INTO efile (code, type) VALUES ('Z5F2025-26', 'NCAP1'), ('Z5F2025-26', 'D
 INSERT INTO efile (code, type, txt1, txt2, txt3) VALUES ('Z5F2025-26', 'STCG25_B_1', '100000', '150000', '5000');
 INSERT INTO ret_dep1 (code, d_type, slno, name, "add", city, state, pin, descr, fig_1, fig_11) VALUES
  ('Z5F2025-26', 'PART', 1, 'Uma Joshi', '3 Bank Road', 'Pune', 'MAHARASHTRA', '411001', 'AAAPJ4444J', '100', '');
+-- Z5E2024-25 (JSON, AY 2024-25): Z5C2021-22's firm and figures, with no current-year and no brought-forward loss.
+CREATE TEMP TABLE z5e AS SELECT * FROM ret_1 WHERE code = 'Z5C2021-22';
+UPDATE z5e SET code = 'Z5E2024-25', assyr = '2024-25', pan = 'AAFZE5005E', ass_name = 'Elm Partners', ver_date = '30/09/2024';
+INSERT INTO ret_1 SELECT * FROM z5e;
+DROP TABLE z5e;
+CREATE TEMP TABLE z5e AS SELECT * FROM zalverix_1 WHERE code = 'Z5C2021-22';
+UPDATE z5e SET code = 'Z5E2024-25';
+INSERT INTO zalverix_1 SELECT * FROM z5e;
+DROP TABLE z5e;
+CREATE TEMP TABLE z5e AS SELECT * FROM ret_cgain WHERE code = 'Z5C2021-22';
+UPDATE z5e SET code = 'Z5E2024-25';
+INSERT INTO ret_cgain SELECT * FROM z5e;
+DROP TABLE z5e;
+CREATE TEMP TABLE z5e AS SELECT * FROM ret_dep1 WHERE code = 'Z5C2021-22' AND d_type = 'PART';
+UPDATE z5e SET code = 'Z5E2024-25';
+INSERT INTO ret_dep1 SELECT * FROM z5e;
+DROP TABLE z5e;
+INSERT INTO efile (code, type, num1, num8) VALUES ('Z5E2024-25', 'Cap2014_3', '0', '0');
+INSERT INTO ret_misc (code) VALUES ('Z5E2024-25');
