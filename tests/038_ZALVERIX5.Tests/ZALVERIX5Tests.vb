@@ -227,4 +227,15 @@ Public Class ZALVERIX5Tests
         Assert.Equal({"CYLAEditFlag"}, z.Element("ScheduleCYLA").Elements().Select(Function(e) e.Name.LocalName))
         Assert.Equal({"BFLAEditFlag"}, z.Element("ScheduleBFLA").Elements().Select(Function(e) e.Name.LocalName))
     End Sub
+
+    ' Z5C2021-22 carries forward a race horse loss of 15000 from AY 2019-20: the ScheduleCFL totals
+    ' hold it as the year block does.
+    <Fact>
+    Public Sub CarriesTheRaceHorseLossIntoTheCflTotals()
+        Dim cfl = GeneratedJson("Z5C2021-22", "AAFZC5003C").Element("ScheduleCFL")
+        For Each s In {"LossCFFromPrev2ndYearFromAY", "TotalOfBFLossesEarlierYrs", "TotalLossCFSummary"}
+            Assert.Equal("15000", cfl.Element(s).Elements().Single().Element("OthSrcLossRaceHorseCF").Value)
+        Next
+        Assert.Equal("0", cfl.Element("AdjTotBFLossInBFLA").Element("LossSummaryDetail").Element("OthSrcLossRaceHorseCF").Value)
+    End Sub
 End Class
