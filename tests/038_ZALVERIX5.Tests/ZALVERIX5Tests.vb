@@ -238,4 +238,13 @@ Public Class ZALVERIX5Tests
         Next
         Assert.Equal("0", cfl.Element("AdjTotBFLossInBFLA").Element("LossSummaryDetail").Element("OthSrcLossRaceHorseCF").Value)
     End Sub
+
+    ' The nature of Z5C2021-22's other income names the agents in quotes.
+    <Fact>
+    Public Sub WritesAnOtherIncomeNatureWithQuotes()
+        Dim os = GeneratedJson("Z5C2021-22", "AAFZC5003C").Element("ScheduleOS").Element("IncOthThanOwnRaceHorse")
+        Dim d = os.Element("OthersInc").Element("OthersIncDtls").Elements().Single()
+        Assert.Equal("Commission from ""Sea View"" agents", d.Element("OthNatOfInc").Value)
+        Assert.Equal("200000", d.Element("OthAmount").Value)
+    End Sub
 End Class
