@@ -247,4 +247,11 @@ Public Class ZALVERIX5Tests
         Assert.Equal("Commission from ""Sea View"" agents", d.Element("OthNatOfInc").Value)
         Assert.Equal("200000", d.Element("OthAmount").Value)
     End Sub
+
+    ' Z5A2019-20 earned income in Trinidad & Tobago: ScheduleFSI names the country.
+    <Fact>
+    Public Sub NamesTheForeignIncomeCountryInTheAy2019Return()
+        Dim t = Generated("Z5A2019-20", "AAFZA5001A")
+        Assert.Contains("<ZALVERIXForm:ScheduleFSIDtls>" & vbLf & "<ZALVERIXForm:CountryName>Trinidad &amp; Tobago</ZALVERIXForm:CountryName>", t)
+    End Sub
 End Class

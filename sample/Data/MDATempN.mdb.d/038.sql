@@ -222,3 +222,6 @@ UPDATE ret_cfloss SET fig_2_0 = ifnull(fig_2_0, '0'), fig_2_1 = ifnull(fig_2_1, 
 -- Z5C2021-22: its income from other sources, a commission whose nature names the agents in quotes (ScheduleOS).
 INSERT INTO ret_other (code, fig_464, fig_470, fig_499, fig_new) VALUES ('Z5C2021-22', '200000', '200000', '200000', '200000');
 INSERT INTO ret_dep1 (code, d_type, slno, name, city, fig_1) VALUES ('Z5C2021-22', 'OTHS1', 1, 'Commission from "Sea View" agents', '', '200000');
+-- Z5A2019-20: income from other sources earned in Trinidad & Tobago, with tax paid there (ScheduleFSI, ScheduleTR1).
+INSERT INTO ret_taxes (code, d_type, srno, name_bank, add_bank1, add_bank2, circle, amt_recd, rate_intt, last_amt) VALUES
+ ('Z5A2019-20', 'REB90', 4, 'Trinidad & Tobago', '1868', 'TT45123', '40000', '40000', '4000', '4000');
