@@ -718,10 +718,10 @@ Partial Public Class ZALVERIX5Form
 
                 ' Closing the StreamReader after the loop also closes _sourceStream, and
                 ' ClientPath has to be closed before CopyTo below can overwrite it. The copy is
-                ' opened in Append mode, so lines go after whatever a "_Dup" file already holds;
+                ' opened in Create mode, so any "_Dup" file already there is emptied first;
                 ' the copy is deleted once it has been copied back.
                 _sourceStream = New FileStream(ClientPath, FileMode.Open)
-                fs1 = New FileStream(ClientPath & "_Dup", FileMode.Append)
+                fs1 = New FileStream(ClientPath & "_Dup", FileMode.Create)
                 sw = New StreamWriter(fs1)
                 Dim sr As StreamReader = New StreamReader(_sourceStream)
                 While sr.Peek > -1
