@@ -62,6 +62,7 @@ Partial Public Class ZALVERIX5Form
         Dim fss_Dup As New FileStream((ClientPath & "_Dup"), FileMode.Append)
         Dim sss_Dup As New StreamWriter(fss_Dup)
         Dim lrectype As String = ""
+        Try
 
         If Val(Mid(GlYear, 1, 4)) >= 2015 Then
             ' A sum query always returns exactly one row, so the RecordCount test always passes.
@@ -115,13 +116,13 @@ Partial Public Class ZALVERIX5Form
                 sss_Dup.WriteLine("<TrnsfImmblPrprty>")
                 Do While Not rs_.EOF
                     sss_Dup.WriteLine("<TrnsfImmblPrprtyDtls>")
-                    sss_Dup.WriteLine("<NameOfBuyer>" & rs_.Fields("txt1").Value & "</NameOfBuyer>")
+                    sss_Dup.WriteLine("<NameOfBuyer>" & System.Security.SecurityElement.Escape(rs_.Fields("txt1").Value & "") & "</NameOfBuyer>")
                     If Trim(rs_.Fields("txt2").Value & "") <> "" Then
                         sss_Dup.WriteLine("<PANofBuyer>" & rs_.Fields("txt2").Value & "</PANofBuyer>")
                     End If
                     sss_Dup.WriteLine("<PercentageShare>" & rs_.Fields("txt3").Value & "</PercentageShare>")
                     sss_Dup.WriteLine("<Amount>" & rs_.Fields("num1").Value & "</Amount>")
-                    sss_Dup.WriteLine("<AddressOfProperty>" & rs_.Fields("txtmem").Value & "</AddressOfProperty>")
+                    sss_Dup.WriteLine("<AddressOfProperty>" & System.Security.SecurityElement.Escape(rs_.Fields("txtmem").Value & "") & "</AddressOfProperty>")
                     sss_Dup.WriteLine("<PinCode>" & rs_.Fields("txt4").Value & "</PinCode>")
                     sss_Dup.WriteLine("</TrnsfImmblPrprtyDtls>")
                     rs_.MoveNext()
@@ -290,8 +291,9 @@ Partial Public Class ZALVERIX5Form
             If rs_.RecordCount > 0 Then
                 rs_.Close()
                 rs_.Open("select * from efile where txt2<>'54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
-                rs_.MoveFirst()
                 sss_Dup.WriteLine("<UnutilizedStcgFlag>Y</UnutilizedStcgFlag>")
+                If rs_.RecordCount > 0 Then
+                rs_.MoveFirst()
                 sss_Dup.WriteLine("<UnutilizedCg>")
                 Do Until rs_.EOF
                     sss_Dup.WriteLine("<UnutilizedCgPrvYrDtls>")
@@ -305,6 +307,7 @@ Partial Public Class ZALVERIX5Form
                     rs_.MoveNext()
                 Loop
                 sss_Dup.WriteLine("</UnutilizedCg>")
+                End If
                 rs_.Close()
                 ' Only the first 54B row is written. Any further 54B rows for the client are left
                 ' out of UnutilizedCgConst.
@@ -413,13 +416,13 @@ Partial Public Class ZALVERIX5Form
                 sss_Dup.WriteLine("<TrnsfImmblPrprty>")
                 Do While Not rs_.EOF
                     sss_Dup.WriteLine("<TrnsfImmblPrprtyDtls>")
-                    sss_Dup.WriteLine("<NameOfBuyer>" & rs_.Fields("txt1").Value & "</NameOfBuyer>")
+                    sss_Dup.WriteLine("<NameOfBuyer>" & System.Security.SecurityElement.Escape(rs_.Fields("txt1").Value & "") & "</NameOfBuyer>")
                     If Trim(rs_.Fields("txt2").Value & "") <> "" Then
                         sss_Dup.WriteLine("<PANofBuyer>" & rs_.Fields("txt2").Value & "</PANofBuyer>")
                     End If
                     sss_Dup.WriteLine("<PercentageShare>" & rs_.Fields("txt3").Value & "</PercentageShare>")
                     sss_Dup.WriteLine("<Amount>" & rs_.Fields("num1").Value & "</Amount>")
-                    sss_Dup.WriteLine("<AddressOfProperty>" & rs_.Fields("txtmem").Value & "</AddressOfProperty>")
+                    sss_Dup.WriteLine("<AddressOfProperty>" & System.Security.SecurityElement.Escape(rs_.Fields("txtmem").Value & "") & "</AddressOfProperty>")
                     sss_Dup.WriteLine("<PinCode>" & rs_.Fields("txt4").Value & "</PinCode>")
                     sss_Dup.WriteLine("</TrnsfImmblPrprtyDtls>")
                     rs_.MoveNext()
@@ -1127,9 +1130,11 @@ Partial Public Class ZALVERIX5Form
             Loop
         End If
         rs_CAPGAIN.Close()
+        Finally
         ' Closing the writer flushes its buffer and closes the underlying file stream. The
         ' appended schedule reaches the file only at this point.
         sss_Dup.Close()
+        End Try
 
     End Sub
 
