@@ -264,6 +264,7 @@ nextVal:
                                 f1.WriteLine(TempStr)
                             End If
                         Loop
+                        TempStr = rdr.ReadLine()
                     End If
                 End If
 
@@ -272,7 +273,7 @@ nextVal:
                 If Not TempStr5 = "" Then f1.WriteLine(TempStr5)
                 If Not TempStr6 = "" Then f1.WriteLine(TempStr6)
 
-                TempStr = rdr.ReadLine()
+                If Val(Mid(GlYear, 1, 4)) < 2018 Then TempStr = rdr.ReadLine()
                 If InStr(TempStr, EndStr, vbTextCompare) Then
                     f1.WriteLine(TempStr)
                 End If
@@ -483,11 +484,13 @@ nextVal:
                     TempStr2 = TempStr
                 End If
 
-                ' From 2012 one more line is read and held in SpaceNonResidentVal, then
-                ' written last after the address block.
+                ' From 2012, unless the address block follows PAN directly, one more line is
+                ' read and held in SpaceNonResidentVal, then written last after the address block.
                 If Val(Mid(GlYear, 1, 4)) >= 2012 Then
-                    TempStr = rdr.ReadLine()
-                    SpaceNonResidentVal = TempStr
+                    If FoundAddress = False Then
+                        TempStr = rdr.ReadLine()
+                        SpaceNonResidentVal = TempStr
+                    End If
 
                     Do Until InStr(TempStr, "</AddressDetail>", vbTextCompare)
                         ' The opening AddressDetail tag is written only when it was the line
