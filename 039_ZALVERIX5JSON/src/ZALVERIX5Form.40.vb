@@ -59,6 +59,8 @@ Partial Public Class ZALVERIX5Form
         stwrite.WriteLine("   <TotalTax>" & tot1 + tot & "</TotalTax>")
 
         stwrite.WriteLine(" </TaxPayableOnDeemedTI>")
+        RSMIN.Close()
+        edurec.Close()
 
         ' Closing the reader releases ClientPath so the next section method can open it again.
         ' Closing the writer flushes the buffered text into the _Dup file.
@@ -113,6 +115,7 @@ Partial Public Class ZALVERIX5Form
             stwrite.WriteLine("    <TaxPayableUnderSec115JC>" & 0 & "</TaxPayableUnderSec115JC>")
         End If
         stwrite.WriteLine("  </ZALVERIXScheduleAMT>")
+        RS11.Close()
         stRead.Close()
         stwrite.Close()
 
@@ -175,6 +178,7 @@ Partial Public Class ZALVERIX5Form
             stwrite.WriteLine("    <TaxPayableUnderSec115JC>" & 0 & "</TaxPayableUnderSec115JC>")
         End If
         stwrite.WriteLine("  </ScheduleAMT>")
+        RS11.Close()
         stRead.Close()
         stwrite.Close()
     End Sub
@@ -187,6 +191,7 @@ Partial Public Class ZALVERIX5Form
         Dim stwrite As StreamWriter = New StreamWriter(fs_Dup)
 
         Dim stRead As StreamReader = New StreamReader(_sourceStream)
+        Try
         Dim str As String
         Dim RS10, rs11 As New ADODB.Recordset
         RS10.CursorLocation = 3
@@ -244,13 +249,13 @@ Partial Public Class ZALVERIX5Form
                     ' Set-off is always reported as 0, matching the per-row AmtCreditSetOfEy.
                     tot2 = 0
                     tot3 = tot3 + Val(rs11.Fields("num2").Value & "")
-                    tot4 = tot4 + Val(rs11.Fields("txt2").Value & "")
+                    tot4 = tot4 + Val(rs11.Fields("num3").Value & "")
                     tot5 = tot5 + Val(rs11.Fields("txt3").Value & "")
                     rs11.MoveNext()
                 End While
             End If
 
-            If Val(Mid(GlYear, 1, 4)) >= 2014 Then
+            If Val(Mid(GlYear, 1, 4)) >= 2014 And rs11.RecordCount > 0 Then
                 ' The current-year figures come from the last row. Under the query's "order by
                 ' num1 ASC", that is the row with the highest num1, so changing the sort changes
                 ' which row is reported here.
@@ -277,7 +282,11 @@ Partial Public Class ZALVERIX5Form
             stwrite.WriteLine("    <AmtLiabilityAvailable>" & Val(RS10.Fields("Fig_matc_8").Value & "") + Val(RS10.Fields("Fig_matc_9").Value & "") & "</AmtLiabilityAvailable>")
             stwrite.WriteLine("  </ZALVERIXScheduleAMTC>")
         End If
-        stRead.Close()
-        stwrite.Close()
+        RS10.Close()
+        rs11.Close()
+        Finally
+            stRead.Close()
+            stwrite.Close()
+        End Try
     End Sub
 End Class
