@@ -68,6 +68,8 @@ Partial Public Class ZALVERIX5Form
         r.Close()
         ' Closing the writer flushes its buffer, and lines not flushed are lost.
         s.Close()
+        Rs.Close()
+        Rs = Nothing
     End Sub
     ''' <summary>
     ''' Unlike the AMT schedule, nothing at all is written when the client has no ret_mat row.
@@ -111,7 +113,7 @@ Partial Public Class ZALVERIX5Form
                     ' Set-off from earlier years is always reported as 0.
                     TotSetOffEys = 0
                     TotBalBF = TotBalBF + Val(Rs1.Fields("num2").Value & "")
-                    TotAmtCreditUtilised = TotAmtCreditUtilised + Val(Rs1.Fields("txt2").Value & "")
+                    TotAmtCreditUtilised = TotAmtCreditUtilised + Val(Rs1.Fields("num3").Value & "")
                     TotBalAMTCreditCF = TotBalAMTCreditCF + Val(Rs1.Fields("txt3").Value & "")
                     ' From 2014, the row whose year text equals GlYear exactly is left out of the
                     ' year-wise details, and its figures go to the CurrYr tags below. That row
@@ -140,7 +142,7 @@ Partial Public Class ZALVERIX5Form
                     Rs1.MoveNext()
                 Loop
             End If
-            If (Val(Mid(GlYear, 1, 4))) >= 2014 Then
+            If (Val(Mid(GlYear, 1, 4))) >= 2014 And Rs1.RecordCount > 0 Then
                 ' The CurrYr tags take the row with the highest num1, not the row matched by year
                 ' text, so the current year's row needs the highest num1. MoveLast needs at least
                 ' one MATC row.
@@ -166,6 +168,10 @@ Partial Public Class ZALVERIX5Form
         End If
         r.Close()
         s.Close()
+        Rs1.Close()
+        Rs1 = Nothing
+        Rs.Close()
+        Rs = Nothing
     End Sub
     ''' <summary>
     ''' Only the first SP35 row is read. From 2019 the adjustment tags end in 44DB, and earlier in
