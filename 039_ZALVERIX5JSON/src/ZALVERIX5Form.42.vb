@@ -23,6 +23,7 @@ Partial Public Class ZALVERIX5Form
         ' caller's call order therefore sets the order of the sections.
         Dim fs As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
         Dim sw As New System.IO.StreamWriter(fs)
+        Try
 
         Dim strXMLLine1 As String = "", strXMLLine2 As String = "", strXMLLine3 As String = "", strXMLLine4 As String = "", Spacess As String = ""
         Dim vDisInOI As Boolean = False, PTempDisInOI As Boolean = False, PDedUS36 As Boolean = False, PDedUS43BA As Boolean = False
@@ -170,7 +171,7 @@ Partial Public Class ZALVERIX5Form
                                         sw.WriteLine("           <MethodOfAcct>MERC</MethodOfAcct>")
                                     End If
                                     rs3.MoveNext()
-                                    If Not IsDBNull(rs3!Figure) Then
+                                    If Not rs3.EOF AndAlso Not IsDBNull(rs3!Figure) Then
                                         If rs3!Figure = "Yes" Then
                                             sw.WriteLine("           <ChangeInAcctMethFlg>Y</ChangeInAcctMethFlg>")
                                         Else
@@ -201,7 +202,7 @@ Partial Public Class ZALVERIX5Form
                                         ' A blank descr3, or the placeholder "__", falls back to
                                         ' the name "Others".
                                         If Trim(rs!descr3 & "") <> "" And Trim(rs!descr3 & "") <> "__" Then
-                                            sw.WriteLine(Spacess & "<OperatingRevenueName>" & Trim(rs!descr3 & "") & "</OperatingRevenueName>")
+                                            sw.WriteLine(Spacess & "<OperatingRevenueName>" & System.Security.SecurityElement.Escape(Trim(rs!descr3 & "")) & "</OperatingRevenueName>")
                                         Else
                                             sw.WriteLine(Spacess & "<OperatingRevenueName>Others</OperatingRevenueName>")
                                         End If
@@ -450,6 +451,8 @@ Partial Public Class ZALVERIX5Form
         End With
         ' Closing the writer also closes the file stream. Anything buffered is written to the file
         ' only at this point.
+        Finally
         sw.Close()
+        End Try
     End Sub
 End Class
