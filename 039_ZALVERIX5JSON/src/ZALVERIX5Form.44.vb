@@ -27,6 +27,7 @@ Partial Public Class ZALVERIX5Form
         Dim TempRec As New Recordset
         ' A client-side cursor makes RecordCount available before the loop.
         TempRec.CursorLocation = CursorLocationEnum.adUseClient
+        Try
         With TempRec
             ' The first four characters of GlYear pick the layout. A non-numeric year gives 0 and
             ' takes the pre-2013 branch, where BS and PL rows are limited by pslno.
@@ -159,6 +160,7 @@ Partial Public Class ZALVERIX5Form
                         ' The first two OI_5 rows by slno are read separately. The first gives
                         ' MethodOfAcct and the second gives ChangeInAcctMethFlg.
                         TempRec1.Open(TaxAuditCommand("select * from ret_taxauditnew where code = ? and d_type = 'OI_5' and slno < 3 order by slno"), , 3, 3)
+                        Try
                         With TempRec1
                             If .RecordCount > 0 Then
                                 .MoveFirst()
@@ -189,6 +191,9 @@ Partial Public Class ZALVERIX5Form
                             End If
                             .Close()
                         End With
+                        Finally
+                            If TempRec1.State = ObjectStateEnum.adStateOpen Then TempRec1.Close()
+                        End Try
                         TempRec1 = Nothing
                         ' Together with the loop's own MoveNext, this skips the row after
                         ' MethodOfAcct, so that row is never written.
@@ -206,7 +211,7 @@ Partial Public Class ZALVERIX5Form
                             If Val(Mid(Trim(TempStr), TempCnt + 1, TagCnt - TempCnt - 1)) <> 0 Then
                                 StrmWriterV.WriteLine(parind & "<OtherOperatingRevenueDtls>")
                                 If Trim(TempRec("descr3").Value & "") <> "" And Trim(TempRec("descr3").Value & "") <> "__" Then
-                                    StrmWriterV.WriteLine(parind & "<OperatingRevenueName>" + Trim(TempRec("descr3").Value & "") & "</OperatingRevenueName>")
+                                    StrmWriterV.WriteLine(parind & "<OperatingRevenueName>" + System.Security.SecurityElement.Escape(Trim(TempRec("descr3").Value & "")) & "</OperatingRevenueName>")
                                 Else
                                     StrmWriterV.WriteLine(parind & "<OperatingRevenueName>Others</OperatingRevenueName>")
                                 End If
@@ -221,7 +226,7 @@ Partial Public Class ZALVERIX5Form
                             If Val(Mid(Trim(TempStr), TempCnt + 1, TagCnt - TempCnt - 1)) <> 0 Then
                                 StrmWriterV.WriteLine(parind & "<OtherIncDtls>")
                                 If Trim(TempRec("descr3").Value & "") <> "" And Trim(TempRec("descr3").Value & "") <> "__" Then
-                                    StrmWriterV.WriteLine(parind & "<NatureOfIncome>" + Trim(TempRec("descr3").Value & "") & "</NatureOfIncome>")
+                                    StrmWriterV.WriteLine(parind & "<NatureOfIncome>" + System.Security.SecurityElement.Escape(Trim(TempRec("descr3").Value & "")) & "</NatureOfIncome>")
                                 Else
                                     StrmWriterV.WriteLine(parind & "<NatureOfIncome>Others</NatureOfIncome>")
                                 End If
@@ -238,7 +243,7 @@ Partial Public Class ZALVERIX5Form
                                 StrmWriterV.WriteLine(parind & "<OtherExpensesDtls>")
 
                                 If Trim(TempRec("descr2").Value & "") <> "" And Trim(TempRec("descr2").Value & "") <> "__" Then
-                                    StrmWriterV.WriteLine(parind & "<ExpenseNature>" + Trim(TempRec("descr2").Value & "") & "</ExpenseNature>")
+                                    StrmWriterV.WriteLine(parind & "<ExpenseNature>" + System.Security.SecurityElement.Escape(Trim(TempRec("descr2").Value & "")) & "</ExpenseNature>")
                                 Else
                                     StrmWriterV.WriteLine(parind & "<ExpenseNature>Other Expenses</ExpenseNature>")
                                 End If
@@ -257,7 +262,7 @@ Partial Public Class ZALVERIX5Form
                                 If Trim(TempRec("descr2").Value & "") <> "" And Trim(TempRec("descr2").Value & "") <> "__" Then
                                     ' descr2 supplies the PAN for bad-debt items. An empty value
                                     ' or "__" gives PANNOTAVBL.
-                                    StrmWriterV.WriteLine(parind & "<PAN>" + Trim(TempRec("descr2").Value & "") & "</PAN>")
+                                    StrmWriterV.WriteLine(parind & "<PAN>" + System.Security.SecurityElement.Escape(Trim(TempRec("descr2").Value & "")) & "</PAN>")
                                 Else
                                     StrmWriterV.WriteLine(parind & "<PAN>PANNOTAVBL</PAN>")
                                 End If
@@ -426,8 +431,11 @@ Partial Public Class ZALVERIX5Form
             End If
             .Close()
         End With
-        ' Closing the writer flushes it and closes the file stream.
-        StrmWriterV.Close()
+        Finally
+            If TempRec.State = ObjectStateEnum.adStateOpen Then TempRec.Close()
+            ' Closing the writer flushes it and closes the file stream.
+            StrmWriterV.Close()
+        End Try
     End Sub
 
     ''' <summary>
