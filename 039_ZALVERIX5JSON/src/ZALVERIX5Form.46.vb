@@ -21,6 +21,7 @@ Partial Public Class ZALVERIX5Form
         ' order of the section writers fixes the element order.
         Dim Fs1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
         Dim sw1 As New System.IO.StreamWriter(Fs1)
+        Try
 
         Dim STDeemCap As String = ""
 
@@ -219,7 +220,7 @@ Partial Public Class ZALVERIX5Form
             If rs1.RecordCount > 0 Then
                 rs1.Close()
                 rs1.Open("select * from efile where txt2<>'54B' and code = '" & CodeSql & "' and type = 'S_2015_DEEM' order by num1", mdMain.con, 3, 3)
-                rs1.MoveFirst()
+                If rs1.RecordCount > 0 Then rs1.MoveFirst()
                 sw1.WriteLine("<UnutilizedStcgFlag>Y</UnutilizedStcgFlag>")
                 sw1.WriteLine("<UnutilizedCg>")
                 Do While Not rs1.EOF
@@ -449,7 +450,7 @@ Partial Public Class ZALVERIX5Form
             If rs1.RecordCount > 0 Then
                 rs1.Close()
                 rs1.Open("select * from efile where txt2<>'54B' and code = '" & CodeSql & "' and type = 'L_2015_DEEM' order by num1", mdMain.con, 3, 3)
-                rs1.MoveFirst()
+                If rs1.RecordCount > 0 Then rs1.MoveFirst()
                 sw1.WriteLine("<UnutilizedLtcgFlag>Y</UnutilizedLtcgFlag>")
                 sw1.WriteLine("<UnutilizedCg>")
                 Do While Not rs1.EOF
@@ -590,13 +591,13 @@ Partial Public Class ZALVERIX5Form
             sw1.WriteLine("<StclSetoffAppRate>" & rs.Fields("num3").Value & "</StclSetoffAppRate>")
             CPlusStcgAppRate = CPlusStcgAppRate + Val(rs.Fields("num3").Value & "")
             ' Example: STcg15 50000 less num3 20000 from BCap2014_1 gives 30000. CFIG1 receives
-            ' the same net figure. Without a row, CurrYrCapGain is written as 0 and CFIG1 is not
-            ' assigned here.
+            ' the same net figure. Without a row, the whole positive STcg15 is written as
+            ' CurrYrCapGain and CFIG1 is not assigned here.
             sw1.WriteLine("<CurrYrCapGain>" & IIf(STcg15 > 0, STcg15, 0) - Val(rs.Fields("num3").Value) & "</CurrYrCapGain>")
             CFIG1 = (IIf(STcg15 > 0, STcg15, 0) - Val(rs.Fields("num3").Value))
         Else
             sw1.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
-            sw1.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            sw1.WriteLine("<CurrYrCapGain>" & IIf(STcg15 > 0, STcg15, 0) & "</CurrYrCapGain>")
         End If
         rs.Close()
 
@@ -631,7 +632,7 @@ Partial Public Class ZALVERIX5Form
             sw1.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
             sw1.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
 
-            sw1.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            sw1.WriteLine("<CurrYrCapGain>" & IIf(STcgapprateT > 0, STcgapprateT, 0) & "</CurrYrCapGain>")
         End If
         rs.Close()
         sw1.WriteLine("</InStcgAppRate>")
@@ -663,7 +664,7 @@ Partial Public Class ZALVERIX5Form
             sw1.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
             sw1.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             sw1.WriteLine("<LtclSetOff20Per>0</LtclSetOff20Per>")
-            sw1.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            sw1.WriteLine("<CurrYrCapGain>" & IIf(LTcg10 > 0, LTcg10, 0) & "</CurrYrCapGain>")
         End If
         rs.Close()
         sw1.WriteLine("</InLtcg10Per>")
@@ -790,8 +791,11 @@ Partial Public Class ZALVERIX5Form
         sw1.WriteLine("</LongTermUnder20Per>")
         sw1.WriteLine("</AccruOrRecOfCG>")
         sw1.WriteLine("</ScheduleCG>")
+        rs.Close()
+        Finally
         ' Closing the writer flushes its buffer and closes the underlying file stream. Without it,
         ' the tail of the schedule may never reach the file.
         sw1.Close()
+        End Try
     End Sub
 End Class
