@@ -22,6 +22,7 @@ Partial Public Class ZALVERIX5Form
                 rs.MoveNext()
             Loop
         End If
+        rs.Close()
         rs = Nothing
     End Sub
     Private Sub FillCYLA_2014()
@@ -33,10 +34,11 @@ Partial Public Class ZALVERIX5Form
         '----------------------------------------------------------------------------------------------------------sch.CYLA------------------------------------------------------------------------------------
         Dim rs_curloss As New ADODB.Recordset
         rs_curloss.CursorLocation = 3
-        ' Only the first matching row is read, and fields are read with no RecordCount check, so a
-        ' client with no ret_curloss row makes ADO raise an error at the first field access below.
+        ' Only the first matching row is read. A client with no ret_curloss row gets no IncCYLA
+        ' blocks, though the SpeculativeInc and SpecifiedInc tags below are still written.
         rs_curloss.Open("select * from ret_curloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
 
+        If Not rs_curloss.EOF Then
         sw16.WriteLine("<IncCYLA>")
         ' Subtraction binds tighter than &, so the difference is computed before concatenation;
         ' for example, Fig_sp_1 = 50000 and Fig_sp_3 = 12000 writes 38000.
@@ -45,16 +47,19 @@ Partial Public Class ZALVERIX5Form
         sw16.WriteLine("<OthSrcLossNoRaceHorseSetoff>" & Val(rs_curloss.Fields("Fig_sp_4").Value) & "</OthSrcLossNoRaceHorseSetoff>")
         sw16.WriteLine("<IncOfCurYrAfterSetOff>" & Val(rs_curloss.Fields("Fig_sp_5").Value) & "</IncOfCurYrAfterSetOff>")
         sw16.WriteLine("</IncCYLA>")
+        End If
         ' This closes a SpeculativeInc element that the caller must already have opened, and opens
         ' SpecifiedInc without closing it, so whatever writes next must supply the closing tag.
         sw16.WriteLine("</SpeculativeInc>")
         sw16.WriteLine("<SpecifiedInc>")
+        If Not rs_curloss.EOF Then
         sw16.WriteLine("<IncCYLA>")
         sw16.WriteLine("<IncOfCurYrUnderThatHead>" & Val(rs_curloss.Fields("Fig_sp35_1").Value) - Val(rs_curloss.Fields("Fig_sp35_3").Value) & "</IncOfCurYrUnderThatHead>")
         sw16.WriteLine("<HPlossCurYrSetoff>" & Val(rs_curloss.Fields("Fig_sp35_2").Value) & "</HPlossCurYrSetoff>")
         sw16.WriteLine("<OthSrcLossNoRaceHorseSetoff>" & Val(rs_curloss.Fields("Fig_sp35_4").Value) & "</OthSrcLossNoRaceHorseSetoff>")
         sw16.WriteLine("<IncOfCurYrAfterSetOff>" & Val(rs_curloss.Fields("Fig_sp35_5").Value) & "</IncOfCurYrAfterSetOff>")
         sw16.WriteLine("</IncCYLA>")
+        End If
         rs_curloss.Close()
         ' Closing the writer flushes its buffered lines to the _Dup file; without this, the
         ' appended text can be lost.
