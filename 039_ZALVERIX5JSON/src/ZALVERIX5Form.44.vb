@@ -176,7 +176,7 @@ Partial Public Class ZALVERIX5Form
                                     StrmWriterV.WriteLine("           <MethodOfAcct>MERC</MethodOfAcct>")
                                 End If
                                 .MoveNext()
-                                If Not IsDBNull(TempRec1.Fields("Figure").Value) Then
+                                If Not .EOF AndAlso Not IsDBNull(TempRec1.Fields("Figure").Value) Then
                                     If TempRec1.Fields("Figure").Value = "Yes" Then
                                         StrmWriterV.WriteLine("           <ChangeInAcctMethFlg>Y</ChangeInAcctMethFlg>")
                                     Else
