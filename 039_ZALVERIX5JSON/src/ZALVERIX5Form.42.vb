@@ -258,7 +258,7 @@ Partial Public Class ZALVERIX5Form
                                     If Val(Mid(Trim(strHead1), OIStartPoint + 1, OIEndPoint - OIStartPoint - 1)) <> 0 Then
                                         sw.WriteLine(Spacess & "<OtherIncDtls>")
                                         If Trim(rs!descr3 & "") <> "" And Trim(rs!descr3 & "") <> "__" Then
-                                            sw.WriteLine(Spacess & "<NatureOfIncome>" & Trim(rs!descr3 & "") & "</NatureOfIncome>")
+                                            sw.WriteLine(Spacess & "<NatureOfIncome>" & System.Security.SecurityElement.Escape(Trim(rs!descr3 & "")) & "</NatureOfIncome>")
                                         Else
                                             sw.WriteLine(Spacess & "<NatureOfIncome>Others</NatureOfIncome>")
                                         End If
@@ -273,7 +273,7 @@ Partial Public Class ZALVERIX5Form
                                     If Val(Mid(Trim(strHead1), OIStartPoint + 1, OIEndPoint - OIStartPoint - 1)) <> 0 Then
                                         sw.WriteLine(Spacess & "<OtherExpensesDtls>")
                                         If Trim(rs!descr2 & "") <> "" And Trim(rs!descr2 & "") <> "__" Then
-                                            sw.WriteLine(Spacess & "<ExpenseNature>" & Trim(rs!descr2 & "") & "</ExpenseNature>")
+                                            sw.WriteLine(Spacess & "<ExpenseNature>" & System.Security.SecurityElement.Escape(Trim(rs!descr2 & "")) & "</ExpenseNature>")
                                         Else
                                             sw.WriteLine(Spacess & "<ExpenseNature>Other Expenses</ExpenseNature>")
                                         End If
@@ -288,7 +288,7 @@ Partial Public Class ZALVERIX5Form
                                     If Val(Mid(Trim(strHead1), OIStartPoint + 1, OIEndPoint - OIStartPoint - 1)) <> 0 Then
                                         sw.WriteLine(Spacess & "<BadDebtAmtDtls>")
                                         If Trim(rs!descr2 & "") <> "" And Trim(rs!descr2 & "") <> "__" Then
-                                            sw.WriteLine(Spacess & "<PAN>" & Trim(rs!descr2 & "") & "</PAN>")
+                                            sw.WriteLine(Spacess & "<PAN>" & System.Security.SecurityElement.Escape(Trim(rs!descr2 & "")) & "</PAN>")
                                         Else
                                             sw.WriteLine(Spacess & "<PAN>PANNOTAVBL</PAN>")
                                         End If
