@@ -98,9 +98,9 @@ Partial Public Class ZALVERIX5Form
             sw.WriteLine(" <ZALVERIXScheduleFSI>")
             Do Until Rs.EOF = True
                 sw.WriteLine("   <ScheduleFSI>")
-                sw.WriteLine("     <CountryName>" & Rs.Fields("name_bank").Value & "" & "</CountryName>")
-                sw.WriteLine("     <CountryCode>" & Rs.Fields("add_bank1").Value & "" & "</CountryCode>")
-                sw.WriteLine("     <TaxIdentificationNo>" & Rs.Fields("add_bank2").Value & "" & "</TaxIdentificationNo>")
+                sw.WriteLine("     <CountryName>" & System.Security.SecurityElement.Escape(Rs.Fields("name_bank").Value & "") & "</CountryName>")
+                sw.WriteLine("     <CountryCode>" & System.Security.SecurityElement.Escape(Rs.Fields("add_bank1").Value & "") & "</CountryCode>")
+                sw.WriteLine("     <TaxIdentificationNo>" & System.Security.SecurityElement.Escape(Rs.Fields("add_bank2").Value & "") & "</TaxIdentificationNo>")
                 ' Appending "" turns a Null field into "", and Val("") is 0, so missing amounts
                 ' print as 0.
                 sw.WriteLine("     <IncFromHPPartBTIA>" & Val(Rs.Fields("nat_payment").Value & "") & "</IncFromHPPartBTIA>")
@@ -147,9 +147,9 @@ Partial Public Class ZALVERIX5Form
             sw.WriteLine(" <ScheduleTR1>")
             Do Until Rs.EOF = True
                 sw.WriteLine("   <ScheduleTR>")
-                sw.WriteLine("     <CountryName>" & Rs.Fields("name_bank").Value & "" & "</CountryName>")
-                sw.WriteLine("     <CountryCode>" & Rs.Fields("add_bank1").Value & "" & "</CountryCode>")
-                sw.WriteLine("     <TaxIdentificationNo>" & Rs.Fields("add_bank2").Value & "" & "</TaxIdentificationNo>")
+                sw.WriteLine("     <CountryName>" & System.Security.SecurityElement.Escape(Rs.Fields("name_bank").Value & "") & "</CountryName>")
+                sw.WriteLine("     <CountryCode>" & System.Security.SecurityElement.Escape(Rs.Fields("add_bank1").Value & "") & "</CountryCode>")
+                sw.WriteLine("     <TaxIdentificationNo>" & System.Security.SecurityElement.Escape(Rs.Fields("add_bank2").Value & "") & "</TaxIdentificationNo>")
                 sw.WriteLine("     <RelavantArticleDTAA>a</RelavantArticleDTAA>")
                 sw.WriteLine("     <TotTaxIncScheduleFSI>" & Val(Rs.Fields("rate_intt").Value & "") & "</TotTaxIncScheduleFSI>")
                 sw.WriteLine("     <ReleifClaimedUS9090A>" & Val(Rs.Fields("last_amt").Value & "") & "</ReleifClaimedUS9090A>")
