@@ -871,8 +871,8 @@ Partial Public Class ZALVERIX5Form
             sss_Dup.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
             ' BCap2014_1 num3 is the applicable-rate loss set off against the 15% gain. Example:
             ' stcg_15 50000 with num3 12000 gives 38000. CFIG1 holds the same value for later use.
-            sss_Dup.WriteLine("<CurrYrCapGain>" & IIf(stcg_15 > 0, stcg_15, 0) - Val(rs_CAPGAIN.Fields("num3").Value) & "</CurrYrCapGain>")
-            CFIG1 = IIf(stcg_15 > 0, stcg_15, 0) - Val(rs_CAPGAIN.Fields("num3").Value)
+            sss_Dup.WriteLine("<CurrYrCapGain>" & IIf(stcg_15 > 0, stcg_15, 0) - Val(rs_CAPGAIN.Fields("num3").Value & "") & "</CurrYrCapGain>")
+            CFIG1 = IIf(stcg_15 > 0, stcg_15, 0) - Val(rs_CAPGAIN.Fields("num3").Value & "")
         Else
             sss_Dup.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             sss_Dup.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
@@ -902,8 +902,8 @@ Partial Public Class ZALVERIX5Form
             stclsetoff15 = stclsetoff15 + Val(rs_CAPGAIN.Fields("num1").Value & "")
             sss_Dup.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
             sss_Dup.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
-            sss_Dup.WriteLine("<CurrYrCapGain>" & IIf(lta_req_3 > 0, lta_req_3, 0) - Val(rs_CAPGAIN.Fields("num1").Value) & "</CurrYrCapGain>")
-            CFIG3 = IIf(lta_req_3 > 0, lta_req_3, 0) - Val(rs_CAPGAIN.Fields("num1").Value)
+            sss_Dup.WriteLine("<CurrYrCapGain>" & IIf(lta_req_3 > 0, lta_req_3, 0) - Val(rs_CAPGAIN.Fields("num1").Value & "") & "</CurrYrCapGain>")
+            CFIG3 = IIf(lta_req_3 > 0, lta_req_3, 0) - Val(rs_CAPGAIN.Fields("num1").Value & "")
         Else
             sss_Dup.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
             sss_Dup.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")

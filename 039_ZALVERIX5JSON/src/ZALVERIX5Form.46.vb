@@ -593,8 +593,8 @@ Partial Public Class ZALVERIX5Form
             ' Example: STcg15 50000 less num3 20000 from BCap2014_1 gives 30000. CFIG1 receives
             ' the same net figure. Without a row, the whole positive STcg15 is written as
             ' CurrYrCapGain and CFIG1 is not assigned here.
-            sw1.WriteLine("<CurrYrCapGain>" & IIf(STcg15 > 0, STcg15, 0) - Val(rs.Fields("num3").Value) & "</CurrYrCapGain>")
-            CFIG1 = (IIf(STcg15 > 0, STcg15, 0) - Val(rs.Fields("num3").Value))
+            sw1.WriteLine("<CurrYrCapGain>" & IIf(STcg15 > 0, STcg15, 0) - Val(rs.Fields("num3").Value & "") & "</CurrYrCapGain>")
+            CFIG1 = (IIf(STcg15 > 0, STcg15, 0) - Val(rs.Fields("num3").Value & ""))
         Else
             sw1.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             sw1.WriteLine("<CurrYrCapGain>" & IIf(STcg15 > 0, STcg15, 0) & "</CurrYrCapGain>")
@@ -626,8 +626,8 @@ Partial Public Class ZALVERIX5Form
             CPlus15 = CPlus15 + Val(rs.Fields("num1").Value & "")
             sw1.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
 
-            sw1.WriteLine("<CurrYrCapGain>" & IIf(STcgapprateT > 0, STcgapprateT, 0) - Val(rs.Fields("num1").Value) & "</CurrYrCapGain>")
-            CFIG3 = IIf(STcgapprateT > 0, STcgapprateT, 0) - Val(rs.Fields("num1").Value)
+            sw1.WriteLine("<CurrYrCapGain>" & IIf(STcgapprateT > 0, STcgapprateT, 0) - Val(rs.Fields("num1").Value & "") & "</CurrYrCapGain>")
+            CFIG3 = IIf(STcgapprateT > 0, STcgapprateT, 0) - Val(rs.Fields("num1").Value & "")
         Else
             sw1.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
             sw1.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")

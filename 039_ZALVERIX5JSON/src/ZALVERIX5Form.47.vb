@@ -42,10 +42,10 @@ Partial Public Class ZALVERIX5Form
         sw16.WriteLine("<IncCYLA>")
         ' Subtraction binds tighter than &, so the difference is computed before concatenation;
         ' for example, Fig_sp_1 = 50000 and Fig_sp_3 = 12000 writes 38000.
-        sw16.WriteLine("<IncOfCurYrUnderThatHead>" & Val(rs_curloss.Fields("Fig_sp_1").Value) - Val(rs_curloss.Fields("Fig_sp_3").Value) & "</IncOfCurYrUnderThatHead>")
-        sw16.WriteLine("<HPlossCurYrSetoff>" & Val(rs_curloss.Fields("Fig_sp_2").Value) & "</HPlossCurYrSetoff>")
-        sw16.WriteLine("<OthSrcLossNoRaceHorseSetoff>" & Val(rs_curloss.Fields("Fig_sp_4").Value) & "</OthSrcLossNoRaceHorseSetoff>")
-        sw16.WriteLine("<IncOfCurYrAfterSetOff>" & Val(rs_curloss.Fields("Fig_sp_5").Value) & "</IncOfCurYrAfterSetOff>")
+        sw16.WriteLine("<IncOfCurYrUnderThatHead>" & Val(rs_curloss.Fields("Fig_sp_1").Value & "") - Val(rs_curloss.Fields("Fig_sp_3").Value & "") & "</IncOfCurYrUnderThatHead>")
+        sw16.WriteLine("<HPlossCurYrSetoff>" & Val(rs_curloss.Fields("Fig_sp_2").Value & "") & "</HPlossCurYrSetoff>")
+        sw16.WriteLine("<OthSrcLossNoRaceHorseSetoff>" & Val(rs_curloss.Fields("Fig_sp_4").Value & "") & "</OthSrcLossNoRaceHorseSetoff>")
+        sw16.WriteLine("<IncOfCurYrAfterSetOff>" & Val(rs_curloss.Fields("Fig_sp_5").Value & "") & "</IncOfCurYrAfterSetOff>")
         sw16.WriteLine("</IncCYLA>")
         End If
         ' This closes a SpeculativeInc element that the caller must already have opened, and opens
@@ -54,10 +54,10 @@ Partial Public Class ZALVERIX5Form
         sw16.WriteLine("<SpecifiedInc>")
         If Not rs_curloss.EOF Then
         sw16.WriteLine("<IncCYLA>")
-        sw16.WriteLine("<IncOfCurYrUnderThatHead>" & Val(rs_curloss.Fields("Fig_sp35_1").Value) - Val(rs_curloss.Fields("Fig_sp35_3").Value) & "</IncOfCurYrUnderThatHead>")
-        sw16.WriteLine("<HPlossCurYrSetoff>" & Val(rs_curloss.Fields("Fig_sp35_2").Value) & "</HPlossCurYrSetoff>")
-        sw16.WriteLine("<OthSrcLossNoRaceHorseSetoff>" & Val(rs_curloss.Fields("Fig_sp35_4").Value) & "</OthSrcLossNoRaceHorseSetoff>")
-        sw16.WriteLine("<IncOfCurYrAfterSetOff>" & Val(rs_curloss.Fields("Fig_sp35_5").Value) & "</IncOfCurYrAfterSetOff>")
+        sw16.WriteLine("<IncOfCurYrUnderThatHead>" & Val(rs_curloss.Fields("Fig_sp35_1").Value & "") - Val(rs_curloss.Fields("Fig_sp35_3").Value & "") & "</IncOfCurYrUnderThatHead>")
+        sw16.WriteLine("<HPlossCurYrSetoff>" & Val(rs_curloss.Fields("Fig_sp35_2").Value & "") & "</HPlossCurYrSetoff>")
+        sw16.WriteLine("<OthSrcLossNoRaceHorseSetoff>" & Val(rs_curloss.Fields("Fig_sp35_4").Value & "") & "</OthSrcLossNoRaceHorseSetoff>")
+        sw16.WriteLine("<IncOfCurYrAfterSetOff>" & Val(rs_curloss.Fields("Fig_sp35_5").Value & "") & "</IncOfCurYrAfterSetOff>")
         sw16.WriteLine("</IncCYLA>")
         End If
         rs_curloss.Close()
