@@ -876,7 +876,7 @@ Partial Public Class ZALVERIX5Form
         Else
             sss_Dup.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             sss_Dup.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
-            sss_Dup.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            sss_Dup.WriteLine("<CurrYrCapGain>" & IIf(stcg_15 > 0, stcg_15, 0) & "</CurrYrCapGain>")
         End If
         rs_CAPGAIN.Close()
 
@@ -908,7 +908,7 @@ Partial Public Class ZALVERIX5Form
             sss_Dup.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
             sss_Dup.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
             sss_Dup.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
-            sss_Dup.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            sss_Dup.WriteLine("<CurrYrCapGain>" & IIf(lta_req_3 > 0, lta_req_3, 0) & "</CurrYrCapGain>")
         End If
         rs_CAPGAIN.Close()
 
@@ -956,7 +956,7 @@ Partial Public Class ZALVERIX5Form
             sss_Dup.WriteLine("<LtclSetOff20Per>0</LtclSetOff20Per>")
             sss_Dup.WriteLine("<LtclSetOffDTAARate>" & 0 & "</LtclSetOffDTAARate>")
 
-            sss_Dup.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            sss_Dup.WriteLine("<CurrYrCapGain>" & IIf(ltcg_10 > 0, ltcg_10, 0) + lta_req_1 & "</CurrYrCapGain>")
         End If
         rs_CAPGAIN.Close()
 
