@@ -204,7 +204,7 @@ Partial Public Class frmZALVERIX6
             End If
 
             'Notice Number Section 92CD
-            If (Val(Mid(GlYear, 1, 4)) = 2015 And StartStr = "<ReturnFileSec>") And InStr(Strin, "</ReturnFileSec>", vbTextCompare) Then 'Notice Number Section 92CD
+            If (Val(Mid(GlYear, 1, 4)) = 2015 And Sec1399 = False And StartStr = "<ReturnFileSec>") And InStr(Strin, "</ReturnFileSec>", vbTextCompare) Then 'Notice Number Section 92CD
                 RetFile.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If RetFile.RecordCount > 0 Then
                     fsWriter.WriteLine("      <NoticeDate>" & MdaDate(RetFile.Fields("date1").Value & "") & "</NoticeDate>")
