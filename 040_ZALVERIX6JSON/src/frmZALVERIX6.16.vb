@@ -110,8 +110,8 @@ Partial Public Class frmZALVERIX6
                 Jsw.WriteLine("""CapgainonAssets"":" & Val(rs45.Fields("txt2").Value & "") - Val(rs45.Fields("txt1").Value & "") + Val(rs45.Fields("txt3").Value & "") & "")
                 ' The before-split equity row feeds the 15% bucket (STCGTOT), and the after-split
                 ' row further down feeds the 20% bucket (STCG20). Both also add to STT_ALL.
-                STCGTOT = STCGTOT + Val(rs45.Fields("txt2").Value & "") - Val(rs45.Fields("txt1").Value & "") - Val(rs45.Fields("txt3").Value & "")
-                STT_ALL = STT_ALL + Val(rs45.Fields("txt2").Value & "") - Val(rs45.Fields("txt1").Value & "") - Val(rs45.Fields("txt3").Value & "")
+                STCGTOT = STCGTOT + Val(rs45.Fields("txt2").Value & "") - Val(rs45.Fields("txt1").Value & "") + Val(rs45.Fields("txt3").Value & "")
+                STT_ALL = STT_ALL + Val(rs45.Fields("txt2").Value & "") - Val(rs45.Fields("txt1").Value & "") + Val(rs45.Fields("txt3").Value & "")
                 WriteJSON("},")
             Else
                 Jsw.WriteLine("""EquityMFonSTTDtls_BE"":")
@@ -854,7 +854,7 @@ Partial Public Class frmZALVERIX6
             Jsw.WriteLine("""StclSetoff30Per"":0,")
             Jsw.WriteLine("""StclSetoffAppRate"":" & Val(rs.Fields("num3").Value & "") & ",")
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
-            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(STCGTOT > 0, STCGTOT, 0) - Val(rs.Fields("num3").Value) - Val(rs.Fields("num7").Value & ""))
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(STCGTOT > 0, STCGTOT, 0) - Val(rs.Fields("num3").Value & "") - Val(rs.Fields("num7").Value & ""))
             PTLOSS20 = PTLOSS20 + Val(rs.Fields("num7").Value & "")
             PTLOSSEF = PTLOSSEF + Val(rs.Fields("num3").Value & "")
         Else
@@ -876,7 +876,7 @@ Partial Public Class frmZALVERIX6
             Jsw.WriteLine("""StclSetoff30Per"":0,")
             Jsw.WriteLine("""StclSetoffAppRate"":" & Val(rs.Fields("num3").Value & "") & ",")
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
-            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(STCG20 > 0, STCG20, 0) - Val(rs.Fields("num1").Value) - Val(rs.Fields("num3").Value))
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(STCG20 > 0, STCG20, 0) - Val(rs.Fields("num1").Value & "") - Val(rs.Fields("num3").Value & ""))
             PTLOSS15 = PTLOSS15 + Val(rs.Fields("num1").Value & "")
             PTLOSSEF = PTLOSSEF + Val(rs.Fields("num3").Value & "")
         Else
@@ -964,7 +964,7 @@ Partial Public Class frmZALVERIX6
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
             ' The 12.5% set-off is the sum of two stored columns, num8 and num9.
             Jsw.WriteLine("""LtclSetOff12_5Per"":" & Val(rs.Fields("num8").Value & "") + Val(rs.Fields("num9").Value & "") & ",")
-            Jsw.WriteLine("""LtclSetOff20Per"":" & rs.Fields("num5").Value & ",")
+            Jsw.WriteLine("""LtclSetOff20Per"":" & Val(rs.Fields("num5").Value & "") & ",")
             Jsw.WriteLine("""LtclSetOffDTAARate"":0,")
             ' This subtracts every set-off written in this object. num4 is neither written nor
             ' subtracted in this row.
@@ -1038,7 +1038,7 @@ Partial Public Class frmZALVERIX6
             Jsw.WriteLine("""StclSetoff30Per"":" & Val(rs.Fields("num2").Value & "") & ",")
             Jsw.WriteLine("""StclSetoffAppRate"":" & Val(rs.Fields("num3").Value & "") & ",")
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
-            Jsw.WriteLine("""LtclSetOff10Per"":" & rs.Fields("num4").Value & ",")
+            Jsw.WriteLine("""LtclSetOff10Per"":" & Val(rs.Fields("num4").Value & "") & ",")
 
             Jsw.WriteLine("""LtclSetOff12_5Per"":" & Val(rs.Fields("num8").Value & "") + Val(rs.Fields("num9").Value & "") & ",")
             Jsw.WriteLine("""LtclSetOffDTAARate"":0,")
