@@ -64,15 +64,15 @@ Partial Public Class frmZALVERIX6
 
                     Do While Not rs_cap2012_2_imp.EOF
                         WriteJSON("{")
-                        Jsw.WriteLine("""NameOfBuyer"":" & """" & rs_cap2012_2_imp.Fields("txt1").Value & """" & ",")
+                        Jsw.WriteLine("""NameOfBuyer"":" & """" & JsonText(rs_cap2012_2_imp.Fields("txt1").Value) & """" & ",")
 
-                        If rs_cap2012_2_imp.Fields("txt2").Value <> "" Then
-                            Jsw.WriteLine("""PANofBuyer"":" & """" & rs_cap2012_2_imp.Fields("txt2").Value & """" & ",")
+                        If rs_cap2012_2_imp.Fields("txt2").Value & "" <> "" Then
+                            Jsw.WriteLine("""PANofBuyer"":" & """" & JsonText(rs_cap2012_2_imp.Fields("txt2").Value) & """" & ",")
                         End If
 
                         Jsw.WriteLine("""PercentageShare"":" & Val(rs_cap2012_2_imp.Fields("txt3").Value & "") & ",")
                         Jsw.WriteLine("""Amount"":" & Val(rs_cap2012_2_imp.Fields("num1").Value & "") & ",")
-                        Jsw.WriteLine("""AddressOfProperty"":" & """" & rs_cap2012_2_imp.Fields("txtmem").Value & """" & ",")
+                        Jsw.WriteLine("""AddressOfProperty"":" & """" & JsonText(rs_cap2012_2_imp.Fields("txtmem").Value) & """" & ",")
 
 
                         If Val(rs_cap2012_2_imp.Fields("new3").Value & "") > 0 Then
@@ -124,12 +124,12 @@ Partial Public Class frmZALVERIX6
                         Do While Not rs_cap2012_2_imp.EOF
                             WriteJSON("{")
 
-                            ' These fields are written exactly as stored, while the totals below
-                            ' use Val, so a non-numeric entry adds 0 to the totals.
-                            Jsw.WriteLine("""slno"":" & rs_cap2012_2_imp.Fields("txt1").Value & ",")
-                            Jsw.WriteLine("""ImproveCost"":" & rs_cap2012_2_imp.Fields("txt2").Value & ",")
+                            ' These fields are written through Val, as are the totals below, so a
+                            ' non-numeric entry is written as 0 and adds 0 to the totals.
+                            Jsw.WriteLine("""slno"":" & Val(rs_cap2012_2_imp.Fields("txt1").Value & "") & ",")
+                            Jsw.WriteLine("""ImproveCost"":" & Val(rs_cap2012_2_imp.Fields("txt2").Value & "") & ",")
                             Jsw.WriteLine("""ImproveDate"":" & """" & rs_cap2012_2_imp.Fields("txt3").Value & "" & """" & ",")
-                            Jsw.WriteLine("""CostOfImpIndex"":" & rs_cap2012_2_imp.Fields("txt4").Value & "")
+                            Jsw.WriteLine("""CostOfImpIndex"":" & Val(rs_cap2012_2_imp.Fields("txt4").Value & ""))
                             TotCD = TotCD + Val(rs_cap2012_2_imp.Fields("txt2").Value & "")
                             TotIndex = TotIndex + Val(rs_cap2012_2_imp.Fields("txt4").Value & "")
 
@@ -208,7 +208,7 @@ Partial Public Class frmZALVERIX6
                 ' A TXT6 of "AF" is counted in the AE total and any other value in the BE total.
                 ' For example, num10 values of 100 (BE) and 200 (AF) give TP2=100, TP3=200 and
                 ' TP1=300.
-                If rs_cap2012_2.Fields("TXT6").Value = "AF" Then
+                If rs_cap2012_2.Fields("TXT6").Value & "" = "AF" Then
                     TP3 = TP3 + Val(rs_cap2012_2.Fields("num10").Value & "")
                 Else
                     TP2 = TP2 + Val(rs_cap2012_2.Fields("num10").Value & "")
@@ -247,6 +247,16 @@ Partial Public Class frmZALVERIX6
         End If
         rs_cap2012_2.Close()
         Return sttmp1
+    End Function
+
+    Private Function JsonText(ByVal v As Object) As String
+        Dim s As String = v & ""
+        s = Replace(s, "\", "\\")
+        s = Replace(s, """", "\""")
+        s = Replace(s, vbCr, "\r")
+        s = Replace(s, vbLf, "\n")
+        s = Replace(s, vbTab, "\t")
+        Return s
     End Function
 
 #End Region
