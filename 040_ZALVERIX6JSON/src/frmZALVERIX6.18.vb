@@ -228,6 +228,7 @@ Partial Public Class frmZALVERIX6
             rs11.Close()
         End If
         rs11.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_3'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        If rs11.RecordCount > 0 Then
         Jsw.WriteLine("""SaleofBondsDebntr"":")
         WriteJSON("{")
         Jsw.WriteLine("""DeductSec48"":")
@@ -241,6 +242,20 @@ Partial Public Class frmZALVERIX6
         Jsw.WriteLine("""BalanceCG"":" & Val(rs11.Fields("num8").Value & ""))
         tltcg = tltcg + Val(rs11.Fields("num8").Value & "")
         WriteJSON("},")
+        Else
+            Jsw.WriteLine("""SaleofBondsDebntr"":")
+            WriteJSON("{")
+            Jsw.WriteLine("""DeductSec48"":")
+            WriteJSON("{")
+            Jsw.WriteLine("""AquisitCost"":0,")
+            Jsw.WriteLine("""ImproveCost"":0,")
+            Jsw.WriteLine("""ExpOnTrans"":0,")
+            Jsw.WriteLine("""TotalDedn"":0")
+            WriteJSON("},")
+            Jsw.WriteLine("""FullConsideration"":0,")
+            Jsw.WriteLine("""BalanceCG"":0")
+            WriteJSON("},")
+        End If
         rs11.Close()
         '********** SEC 112 *****************
         rsStcg1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'OLDCAP1'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
@@ -628,7 +643,7 @@ Partial Public Class frmZALVERIX6
             ' 30% and app-rate short-term losses and the 20% long-term loss. For example, 100000 -
             ' 10000 - 0 - 5000 - 20000 gives 65000.
             Jsw.WriteLine("""CurrYrCapGain"":" & IIf(quoteDObj > 0, quoteDObj, 0) + pas1 - Val(rs11.Fields("num1").Value & "") - Val(rs11.Fields("num2").Value & "") - Val(rs11.Fields("num3").Value & "") - Val(rs11.Fields("num5").Value & "") & "")
-            CFIG4 = IIf(quoteDObj > 0, quoteDObj, 0) - Val(rs11.Fields("num1").Value & "") - Val(rs11.Fields("num2").Value & "") - Val(rs11.Fields("num3").Value & "") - Val(rs11.Fields("num5").Value & "")
+            CFIG4 = IIf(quoteDObj > 0, quoteDObj, 0) + pas1 - Val(rs11.Fields("num1").Value & "") - Val(rs11.Fields("num2").Value & "") - Val(rs11.Fields("num3").Value & "") - Val(rs11.Fields("num5").Value & "")
         Else
             Jsw.WriteLine("""StclSetoff15Per"":0,")
             Jsw.WriteLine("""StclSetoff30Per"":0,")
