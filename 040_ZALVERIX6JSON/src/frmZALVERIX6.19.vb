@@ -32,11 +32,11 @@ Partial Public Class frmZALVERIX6
                 If RS1.RecordCount > 0 Then
                     While RS1.EOF = False
                         WriteJSON("{")
-                        Jsw.WriteLine("""NameOfBuyer"":""" & RS1.Fields("txt1").Value & """" & ",")
-                        If RS1.Fields("txt2").Value <> "" Then Jsw.WriteLine("""PANofBuyer"":""" & RS1.Fields("txt2").Value & """" & ",")
+                        Jsw.WriteLine("""NameOfBuyer"":""" & JsonText(RS1.Fields("txt1").Value) & """" & ",")
+                        If RS1.Fields("txt2").Value & "" <> "" Then Jsw.WriteLine("""PANofBuyer"":""" & JsonText(RS1.Fields("txt2").Value) & """" & ",")
                         Jsw.WriteLine("""PercentageShare"":" & Val(RS1.Fields("txt3").Value & "") & ",")
                         Jsw.WriteLine("""Amount"":" & Val(RS1.Fields("num1").Value & "") & ",")
-                        Jsw.WriteLine("""AddressOfProperty"":""" & RS1.Fields("txtmem").Value & """" & ",")
+                        Jsw.WriteLine("""AddressOfProperty"":""" & JsonText(RS1.Fields("txtmem").Value) & """" & ",")
                         If Val(RS1.Fields("new3").Value & "") > 0 Then Jsw.WriteLine("""StateCode"":""" & RS1.Fields("new3").Value & """" & ",")
                         If Val(RS1.Fields("new4").Value & "") > 0 Then Jsw.WriteLine("""CountryCode"":""" & RS1.Fields("new4").Value & """" & ",")
                         ' PinCode is the last member, so it carries no comma.
