@@ -20,6 +20,7 @@ Partial Public Class frmZALVERIX6
 
         ' With no rows, no ScheduleDPM key is written at all.
         If rsSchDPM.RecordCount = 0 Then
+            rsSchDPM.Close()
             Exit Sub
         Else
             rsSchDPM.Close()
@@ -179,8 +180,8 @@ Partial Public Class frmZALVERIX6
 
                 Else
                     ' "V" values pass through Val, so non-numeric text becomes 0; "T" values are
-                    ' written quoted and unchanged.
-                    OI2Brs = IIf(rsOIDB.Fields("J_val_Text").Value.ToString = "V", Val(rsOIDB.Fields("figure").Value.ToString), rsOIDB.Fields("figure").Value.ToString)
+                    ' written quoted and escaped.
+                    OI2Brs = IIf(rsOIDB.Fields("J_val_Text").Value.ToString = "V", Val(rsOIDB.Fields("figure").Value.ToString), JsonText(rsOIDB.Fields("figure").Value))
                     ' Any other type writes only key, bracket and comma, with no value.
                     If rsOIDB.Fields("J_val_Text").Value.ToString = "V" Or rsOIDB.Fields("J_val_Text").Value.ToString = "T" Then
                         WriteJSON("""" & rsOIDB.Fields("J_Field").Value.ToString & """" & ":" & rsOIDB.Fields("J_Brac").Value.ToString & "" _
@@ -204,6 +205,7 @@ Partial Public Class frmZALVERIX6
             WriteJSON("},")
         End If
 
+        rsOIDB.Close()
         rsOIDB = Nothing
     End Sub
 
