@@ -558,14 +558,14 @@ Partial Public Class frmZALVERIX6
         rs11.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_1'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs11.RecordCount > 0 Then
 
-            Jsw.WriteLine("""StclSetoffAppRate"":" & rs11.Fields("num3").Value & "" & ",")
+            Jsw.WriteLine("""StclSetoffAppRate"":" & Val(rs11.Fields("num3").Value & "") & ",")
             tr3 = tr3 + Val(rs11.Fields("num3").Value & "")
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
             ' The gain left after set-off is the positive bucket less the app-rate loss set off
             ' against it. For example, pas3 = 50000 and num3 = 20000 give 30000. CFIG1 keeps the
             ' same value for use outside this method.
-            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(pas3 > 0, pas3, 0) - Val(rs11.Fields("num3").Value) & "")
-            CFIG1 = IIf(pas3 > 0, pas3, 0) - Val(rs11.Fields("num3").Value)
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(pas3 > 0, pas3, 0) - Val(rs11.Fields("num3").Value & "") & "")
+            CFIG1 = IIf(pas3 > 0, pas3, 0) - Val(rs11.Fields("num3").Value & "")
         Else
             Jsw.WriteLine("""StclSetoffAppRate"":0,")
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
@@ -593,14 +593,14 @@ Partial Public Class frmZALVERIX6
         rs11.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_3'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs11.RecordCount > 0 Then
 
-            Jsw.WriteLine("""StclSetoff15Per"":" & rs11.Fields("num1").Value & "" & ",")
+            Jsw.WriteLine("""StclSetoff15Per"":" & Val(rs11.Fields("num1").Value & "") & ",")
             tr1 = tr1 + Val(rs11.Fields("num1").Value & "")
             Jsw.WriteLine("""StclSetoff30Per"":0,")
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
             ' The app-rate gain after set-off is max(sstcg, 0) less the 15% loss set off against
             ' it. The 15% loss is counted in tr1.
-            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(sstcg > 0, sstcg, 0) - Val(rs11.Fields("num1").Value) & "")
-            CFIG3 = IIf(sstcg > 0, sstcg, 0) - Val(rs11.Fields("num1").Value)
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(sstcg > 0, sstcg, 0) - Val(rs11.Fields("num1").Value & "") & "")
+            CFIG3 = IIf(sstcg > 0, sstcg, 0) - Val(rs11.Fields("num1").Value & "")
         Else
             Jsw.WriteLine("""StclSetoff15Per"":0,")
             Jsw.WriteLine("""StclSetoff30Per"":0,")
@@ -628,11 +628,11 @@ Partial Public Class frmZALVERIX6
         rs11.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_4'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs11.RecordCount > 0 Then
 
-            Jsw.WriteLine("""StclSetoff15Per"":" & rs11.Fields("num1").Value & "" & ",")
-            Jsw.WriteLine("""StclSetoff30Per"":" & rs11.Fields("num2").Value & "" & ",")
-            Jsw.WriteLine("""StclSetoffAppRate"":" & rs11.Fields("num3").Value & "" & ",")
+            Jsw.WriteLine("""StclSetoff15Per"":" & Val(rs11.Fields("num1").Value & "") & ",")
+            Jsw.WriteLine("""StclSetoff30Per"":" & Val(rs11.Fields("num2").Value & "") & ",")
+            Jsw.WriteLine("""StclSetoffAppRate"":" & Val(rs11.Fields("num3").Value & "") & ",")
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
-            Jsw.WriteLine("""LtclSetOff20Per"":" & rs11.Fields("num5").Value & "" & ",")
+            Jsw.WriteLine("""LtclSetOff20Per"":" & Val(rs11.Fields("num5").Value & "") & ",")
             Jsw.WriteLine("""LtclSetOffDTAARate"":0,")
             tr1 = tr1 + Val(rs11.Fields("num1").Value & "")
             tr2 = tr2 + Val(rs11.Fields("num2").Value & "")
@@ -661,11 +661,11 @@ Partial Public Class frmZALVERIX6
         rs11.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_5'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs11.RecordCount > 0 Then
 
-            Jsw.WriteLine("""StclSetoff15Per"":" & rs11.Fields("num1").Value & "" & ",")
-            Jsw.WriteLine("""StclSetoff30Per"":" & rs11.Fields("num2").Value & "" & ",")
-            Jsw.WriteLine("""StclSetoffAppRate"":" & rs11.Fields("num3").Value & "" & ",")
+            Jsw.WriteLine("""StclSetoff15Per"":" & Val(rs11.Fields("num1").Value & "") & ",")
+            Jsw.WriteLine("""StclSetoff30Per"":" & Val(rs11.Fields("num2").Value & "") & ",")
+            Jsw.WriteLine("""StclSetoffAppRate"":" & Val(rs11.Fields("num3").Value & "") & ",")
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
-            Jsw.WriteLine("""LtclSetOff10Per"":" & rs11.Fields("num4").Value & "" & ",")
+            Jsw.WriteLine("""LtclSetOff10Per"":" & Val(rs11.Fields("num4").Value & "") & ",")
             Jsw.WriteLine("""LtclSetOffDTAARate"":0,")
             ' The 20% gain after set-off subtracts the three short-term losses and the 10%
             ' long-term loss. Their amounts are also added to tr1 to tr4.
