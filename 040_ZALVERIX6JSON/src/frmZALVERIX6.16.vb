@@ -316,9 +316,10 @@ Partial Public Class frmZALVERIX6
         WriteJSON("},")
 
 
-        ' This is read without a RecordCount check, so a Cap2014_3 row must exist. num7 joins the
+        ' With no Cap2014_3 row the block is written with zeros. num7 joins the
         ' 54F pool, and num8 goes to both the 20% bucket and LTCGTOT.
         rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_3'", con, adOpenStatic, adLockOptimistic)
+        If rs.RecordCount > 0 Then
         Jsw.WriteLine("""SaleofBondsDebntr"":")
         WriteJSON("{")
         Jsw.WriteLine("""DeductSec48"":")
@@ -336,6 +337,20 @@ Partial Public Class frmZALVERIX6
         LTCGTOT = LTCGTOT + Val(rs.Fields("num8").Value & "")
 
         WriteJSON("},")
+        Else
+            Jsw.WriteLine("""SaleofBondsDebntr"":")
+            WriteJSON("{")
+            Jsw.WriteLine("""DeductSec48"":")
+            WriteJSON("{")
+            Jsw.WriteLine("""AquisitCost"":0,")
+            Jsw.WriteLine("""ImproveCost"":0,")
+            Jsw.WriteLine("""ExpOnTrans"":0,")
+            Jsw.WriteLine("""TotalDedn"":0")
+            WriteJSON("},")
+            Jsw.WriteLine("""FullConsideration"":0,")
+            Jsw.WriteLine("""BalanceCG"":0")
+            WriteJSON("},")
+        End If
         rs.Close()
 
 
