@@ -66,8 +66,8 @@ Partial Public Class frmZALVERIX6
                         WriteJSON("[")
                         While RS1.EOF = False
                             WriteJSON("{")
-                            Jsw.WriteLine("""slno"":" & RS1.Fields("txt1").Value & ",")
-                            Jsw.WriteLine("""ImproveCost"":" & RS1.Fields("txt2").Value & ",")
+                            Jsw.WriteLine("""slno"":" & Val(RS1.Fields("txt1").Value & "") & ",")
+                            Jsw.WriteLine("""ImproveCost"":" & Val(RS1.Fields("txt2").Value & "") & ",")
                             ' From assessment year 2021 on, the stored date is written unchanged.
                             ' Earlier years pass it through MdaDate.
                             If Val(Mid(GlYear, 1, 4)) >= 2021 Then
@@ -76,7 +76,7 @@ Partial Public Class frmZALVERIX6
                                 Jsw.WriteLine("""ImproveDate"":""" & MdaDate(RS1.Fields("txt3").Value & "") & """" & ",")
                             End If
 
-                            Jsw.WriteLine("""CostOfImpIndex"":" & RS1.Fields("txt4").Value & "")
+                            Jsw.WriteLine("""CostOfImpIndex"":" & Val(RS1.Fields("txt4").Value & ""))
                             RS1.MoveNext()
                             If RS1.EOF = True Then
                                 WriteJSON("}")
