@@ -244,9 +244,9 @@ MiscOthIncm:
                     If rs.Fields("J_val_Text").Value.ToString & "" <> "" Then
                         ' A J_val_Text of "V" writes the figure as a bare number through Val, so
                         ' "1500.50" becomes 1500.5 and "" becomes 0. Any other non-empty flag
-                        ' writes the figure text unchanged. An empty flag writes no value, leaving
+                        ' writes the figure text, escaped. An empty flag writes no value, leaving
                         ' only J_Brac and J_comma.
-                        NodeVal = IIf(rs.Fields("J_val_Text").Value.ToString & "" = "V", Val(rs.Fields("figure").Value.ToString & ""), rs.Fields("figure").Value.ToString & "")
+                        NodeVal = IIf(rs.Fields("J_val_Text").Value.ToString & "" = "V", Val(rs.Fields("figure").Value.ToString & ""), JsonText(rs.Fields("figure").Value))
                     End If
 
                     ' Only "T" wraps the value in quotes. J_Brac and J_comma come from the stored

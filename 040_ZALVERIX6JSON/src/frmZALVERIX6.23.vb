@@ -82,8 +82,8 @@ Partial Public Class frmZALVERIX6
                             WriteJSON("],")
                         End If
                         ' V rows pass through Val, so non-numeric text becomes 0. T rows keep the
-                        ' stored text and are wrapped in quotes below.
-                        fig = IIf((rs1.Fields("J_val_Text").Value.ToString & "") = "V", Val(rs1.Fields("figure").Value.ToString & ""), rs1.Fields("figure").Value.ToString & "")
+                        ' stored text, escaped, and are wrapped in quotes below.
+                        fig = IIf((rs1.Fields("J_val_Text").Value.ToString & "") = "V", Val(rs1.Fields("figure").Value.ToString & ""), JsonText(rs1.Fields("figure").Value))
                         If (rs1.Fields("J_val_Text").Value.ToString & "") = "V" Or (rs1.Fields("J_val_Text").Value.ToString & "") = "T" Then
                             ' The stored J_Brac and J_comma columns carry the opening braces,
                             ' closing braces and separators, so each row's pslno order and those
@@ -116,7 +116,7 @@ Partial Public Class frmZALVERIX6
             Do While rs1.EOF = False
                 If (rs1.Fields("J_Field").Value.ToString & "") = "" Then
                 Else
-                    fig = IIf((rs1.Fields("J_val_Text").Value.ToString & "") = "V", Val(rs1.Fields("figure").Value.ToString & ""), rs1.Fields("figure").Value.ToString & "")
+                    fig = IIf((rs1.Fields("J_val_Text").Value.ToString & "") = "V", Val(rs1.Fields("figure").Value.ToString & ""), JsonText(rs1.Fields("figure").Value))
                     If (rs1.Fields("J_val_Text").Value.ToString & "") = "V" Or (rs1.Fields("J_val_Text").Value.ToString & "") = "T" Then
                         WriteJSON("""" & rs1.Fields("J_Field").Value.ToString & """" & ":" & rs1.Fields("J_Brac").Value.ToString & "" & IIf((rs1.Fields("J_val_Text").Value.ToString & "") = "T", Chr(34), "") & fig & "" & IIf((rs1.Fields("J_val_Text").Value.ToString & "") = "T", Chr(34), "") & rs1.Fields("J_comma").Value.ToString & "")
                     Else
@@ -197,7 +197,7 @@ Partial Public Class frmZALVERIX6
                         'BAds and Doubtful Debt
                         FillSubLed("PLEXP")
                     End If
-                    fig = IIf((rs1.Fields("J_val_Text").Value.ToString & "") = "V", Val(rs1.Fields("figure").Value.ToString & ""), rs1.Fields("figure").Value.ToString & "")
+                    fig = IIf((rs1.Fields("J_val_Text").Value.ToString & "") = "V", Val(rs1.Fields("figure").Value.ToString & ""), JsonText(rs1.Fields("figure").Value))
                     ' This field is always written as "Y" or "N" followed by a comma, ignoring its
                     ' stored J_Brac and J_comma. Any figure above 0 counts as Y.
                     If (rs1.Fields("J_Field").Value.ToString & "") = "AnyCompPaidToNonRes" Then
