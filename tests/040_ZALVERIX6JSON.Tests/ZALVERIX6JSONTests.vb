@@ -84,4 +84,20 @@ Public Class ZALVERIX6JSONTests
         Assert.NotNull(z.Element("TradingAccountIndAS"))
         Assert.NotNull(z.Element("PARTA_PLIndAS").Element("CreditsToPL"))
     End Sub
+    <Fact>
+    Public Sub WritesTheAy2024CapitalGainsOfAClientWithNoBondSaleAndBlankEntries()
+        Dim text = ""
+        Dim cg = Generate("Z6K2024-25", text).Element("ScheduleCG")
+        ' No Cap2014_3 row: the bond sale is written with zeros.
+        Assert.Equal("0", cg.Element("LongTermCapGain").Element("SaleofBondsDebntr").Element("FullConsideration").Value)
+        ' The buyer has no PAN and a two-line address; the improvement's cost and index are blank.
+        Dim sale = cg.Element("LongTermCapGain").Element("SaleofLandBuild").Element("SaleofLandBuildDtls").Elements().Single()
+        Dim buyer = sale.Element("TrnsfImmblPrprty").Element("TrnsfImmblPrprtyDtls").Elements().Single()
+        Assert.Equal("PLOT 12, CIVIL LINES" & vbCrLf & "NAGPUR", buyer.Element("AddressOfProperty").Value)
+        Assert.Null(buyer.Element("PANofBuyer"))
+        Assert.Equal("0", sale.Element("CostOfImprovements").Descendants("ImproveCost").Single().Value)
+        ' BCap2014_1 with num3 and BCap2014_4 with num5 left empty set off 0.
+        Assert.Equal("0", cg.Element("CurrYrLosses").Element("InStcg15Per").Element("StclSetoffAppRate").Value)
+        Assert.Equal("0", cg.Element("CurrYrLosses").Element("InLtcg10Per").Element("LtclSetOff20Per").Value)
+    End Sub
 End Class
