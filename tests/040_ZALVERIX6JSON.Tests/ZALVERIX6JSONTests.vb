@@ -100,4 +100,31 @@ Public Class ZALVERIX6JSONTests
         Assert.Equal("0", cg.Element("CurrYrLosses").Element("InStcg15Per").Element("StclSetoffAppRate").Value)
         Assert.Equal("0", cg.Element("CurrYrLosses").Element("InLtcg10Per").Element("LtclSetOff20Per").Value)
     End Sub
+
+    <Fact>
+    Public Sub WritesTheAy2025CapitalGainsWithTheSection94LossAddedBackAndBlankEntries()
+        Dim text = ""
+        Dim cg = Generate("Z6N2025-26", text).Element("ScheduleCG")
+        ' Equity sold before 23 July 2024: 500000 - 300000 + the section 94(7) loss of 10000, in the row,
+        ' the total and the 15% bucket alike.
+        Dim stt = cg.Element("ShortTermCapGain").Element("EquityMFonSTT").Elements().Single()
+        Assert.Equal("210000", stt.Element("EquityMFonSTTDtls_BE").Element("CapgainonAssets").Value)
+        Assert.Equal("210000", stt.Element("TotalCapGainonassets").Value)
+        Dim losses = cg.Element("CurrYrLosses")
+        Assert.Equal("210000", losses.Element("InStcg15Per").Element("CurrYearIncome").Value)
+        ' No Cap2014_3 row: the bond sale is written with zeros.
+        Assert.Equal("0", cg.Element("LongTermCapGain").Element("SaleofBondsDebntr").Element("FullConsideration").Value)
+        ' A land sale with no period set; its buyer has no PAN and a two-line address; the improvement's
+        ' cost and index are blank.
+        Dim sale = cg.Element("LongTermCapGain").Element("SaleofLandBuild").Element("SaleofLandBuildDtls").Elements().Single()
+        Dim buyer = sale.Element("TrnsfImmblPrprty").Element("TrnsfImmblPrprtyDtls").Elements().Single()
+        Assert.Equal("PLOT 3, ATHWA LINES" & vbCrLf & "SURAT", buyer.Element("AddressOfProperty").Value)
+        Assert.Null(buyer.Element("PANofBuyer"))
+        Assert.Equal("0", sale.Element("CostOfImprovements").Descendants("ImproveCost").Single().Value)
+        ' BCap2014_1, _20, _4 and _5 with columns left empty set off 0.
+        Assert.Equal("0", losses.Element("InStcg15Per").Element("StclSetoffAppRate").Value)
+        Assert.Equal("0", losses.Element("InStcg20Per").Element("StclSetoff15Per").Value)
+        Assert.Equal("0", losses.Element("InLtcg10Per").Element("LtclSetOff20Per").Value)
+        Assert.Equal("0", losses.Element("InLtcg20Per").Element("LtclSetOff10Per").Value)
+    End Sub
 End Class

@@ -244,3 +244,23 @@ INSERT INTO efile (code, type, num20, txt1, txt3, num1, txtmem, txt4) VALUES ('Z
 INSERT INTO efile (code, type, num20, txt1, txt2, txt3, txt4) VALUES ('Z6K2024-25', 'C_IMP_Multi', '1', '1', '', '01/04/2015', '');
 INSERT INTO efile (code, type, num1) VALUES ('Z6K2024-25', 'BCap2014_1', '0');
 INSERT INTO efile (code, type, num1, num2, num3) VALUES ('Z6K2024-25', 'BCap2014_4', '0', '0', '0');
+-- Z6N2025-26 (AAACZ6004J), AY 2025-26: no bond sale (no Cap2014_3 row); equity sold before 23 July 2024 with a section 94(7)
+-- loss of 10000; a land sale with no period (TXT6), a buyer with no PAN and a two-line address, an improvement with cost
+-- and index left blank; BCap2014_1/_20/_4/_5 set-off rows with columns left empty.
+INSERT INTO ret_1 (code, assyr, pan, ass_name, add1, add5, add6, pincode, dob, status, r_sec, q_resident, ver_name, ver_place, ver_date, n_company, q_44aa, q_44ab_a) VALUES
+ ('Z6N2025-26', '2025-26', 'AAACZ6004J', 'ZETA FOUR HOLDINGS PVT LTD', '5 RIVER ROAD', 'SURAT', 'GUJARAT', '395001', '01/04/2011', '2', '11', '1', 'HEMA SHAH', 'SURAT', '30/10/2025', '4', '0', '0');
+INSERT INTO ret_cgain (code,fig_2biv,fig_2d,fig_2e,fig_2f,fig_3255,fig_3260,fig_3385,fig_3390,fig_3400,fig_3d,fig_3e,fig_607,fig_609,fig_610,fig_611,fig_616,fig_643,fig_657,fig_659,fig_660,fig_661,fig_666,fig_947,fig_biv,fig_l1,fig_l1_1,fig_l1_2,fig_l1_3,fig_l1_4,fig_l1_5,fig_l1_c,fig_l2,fig_l3,fig_l4,fig_s1,fig_s1_1,fig_s1_2,fig_s1_3,fig_s1_4,fig_s1_5,fig_s1_c,fig_s2,fig_s3,fig_s4) VALUES ('Z6N2025-26','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0');
+INSERT INTO efile (code, type) VALUES ('Z6N2025-26', 'NCAP1');
+INSERT INTO efile (code, type, txt1, txt2, txt3) VALUES ('Z6N2025-26', 'STCG25_B_1', '300000', '500000', '10000');
+INSERT INTO efile (code, type, txt1, num20, num1, txt5, txt4, num4, num11, num7, num8, num10) VALUES ('Z6N2025-26', 'Cap2014_2_Multi', 'L', '1', '900000', '10/05/2024', '01/04/2010', '300000', '500000', '500000', '400000', '400000');
+INSERT INTO efile (code, type, num20, txt1, txt3, num1, txtmem, txt4) VALUES ('Z6N2025-26', 'CAP_H_B_Multi', '1', 'KIRAN PATEL', '100', '900000', 'PLOT 3, ATHWA LINES' || char(13) || char(10) || 'SURAT', '395007');
+INSERT INTO efile (code, type, num20, txt1, txt2, txt3, txt4) VALUES ('Z6N2025-26', 'C_IMP_Multi', '1', '1', '', '01/04/2015', '');
+INSERT INTO efile (code, type, num7) VALUES ('Z6N2025-26', 'BCap2014_1', '0');
+INSERT INTO efile (code, type, num7) VALUES ('Z6N2025-26', 'BCap2014_20', '0');
+INSERT INTO efile (code, type, num1, num2, num3, num7, num8, num9) VALUES ('Z6N2025-26', 'BCap2014_4', '0', '0', '0', '0', '0', '0');
+INSERT INTO efile (code, type, num1, num2, num3, num7, num8, num9) VALUES ('Z6N2025-26', 'BCap2014_5', '0', '0', '0', '0', '0', '0');
+INSERT INTO efile (code, type) VALUES ('Z6N2025-26', 'DateCGS1');
+INSERT INTO efile (code, type) VALUES ('Z6N2025-26', 'DateCGS2');
+INSERT INTO efile (code, type) VALUES ('Z6N2025-26', 'DateCGL1');
+INSERT INTO efile (code, type) VALUES ('Z6N2025-26', 'DateCGL2');
+INSERT INTO efile (code, type) VALUES ('Z6N2025-26', 'DateCGL3');
