@@ -877,7 +877,7 @@ Partial Public Class frmZALVERIX6
             VT15 = VT15 + Val(RC1.Fields("num3").Value & "")
             VT17 = VT17 + Val(RC1.Fields("num5").Value & "")
             writer.WriteLine("<CurrYrCapGain>" & IIf(lLT10 > 0, lLT10, 0) + DP_1 - Val(RC1.Fields("num1").Value & "") - Val(RC1.Fields("num2").Value & "") - Val(RC1.Fields("num3").Value & "") - Val(RC1.Fields("num5").Value & "") & "</CurrYrCapGain>")
-            CFIG4 = IIf(lLT10 > 0, lLT10, 0) - Val(RC1.Fields("num1").Value & "") - Val(RC1.Fields("num2").Value & "") - Val(RC1.Fields("num3").Value & "") - Val(RC1.Fields("num5").Value & "")
+            CFIG4 = IIf(lLT10 > 0, lLT10, 0) + DP_1 - Val(RC1.Fields("num1").Value & "") - Val(RC1.Fields("num2").Value & "") - Val(RC1.Fields("num3").Value & "") - Val(RC1.Fields("num5").Value & "")
 
         Else
             writer.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
