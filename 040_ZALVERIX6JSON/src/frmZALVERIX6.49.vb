@@ -803,12 +803,12 @@ Partial Public Class frmZALVERIX6
             writer.WriteLine("<StclSetoffAppRate>" & RC1.Fields("num3").Value & "</StclSetoffAppRate>")
             VT15 = VT15 + Val(RC1.Fields("num3").Value & "")
             writer.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
-            writer.WriteLine("<CurrYrCapGain>" & IIf(lST15 > 0, lST15, 0) - Val(RC1.Fields("num3").Value) & "</CurrYrCapGain>")
+            writer.WriteLine("<CurrYrCapGain>" & IIf(lST15 > 0, lST15, 0) - Val(RC1.Fields("num3").Value & "") & "</CurrYrCapGain>")
 
             ' CFIG1 is assigned only when the BCap row exists; otherwise it keeps whatever value
             ' it had before this method ran. CFIG3, CFIG4 and CFIG5 behave the same way, and only
             ' CFIG2 is always set.
-            CFIG1 = IIf(lST15 > 0, lST15, 0) - Val(RC1.Fields("num3").Value)
+            CFIG1 = IIf(lST15 > 0, lST15, 0) - Val(RC1.Fields("num3").Value & "")
         Else
             writer.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             writer.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
@@ -840,8 +840,8 @@ Partial Public Class frmZALVERIX6
             VT13 = VT13 + Val(RC1.Fields("num1").Value & "")
             writer.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
             writer.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
-            writer.WriteLine("<CurrYrCapGain>" & IIf(lSTGRP > 0, lSTGRP, 0) - Val(RC1.Fields("num1").Value) & "</CurrYrCapGain>")
-            CFIG3 = IIf(lSTGRP > 0, lSTGRP, 0) - Val(RC1.Fields("num1").Value)
+            writer.WriteLine("<CurrYrCapGain>" & IIf(lSTGRP > 0, lSTGRP, 0) - Val(RC1.Fields("num1").Value & "") & "</CurrYrCapGain>")
+            CFIG3 = IIf(lSTGRP > 0, lSTGRP, 0) - Val(RC1.Fields("num1").Value & "")
         Else
             writer.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
             writer.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
