@@ -86,6 +86,8 @@ Public Class ZALVERIX5Tests
     Public Sub GeneratesTheAy2019Return()
         Dim t = Generated("Z5A2019-20", "AAFZA5001A")
         Assert.Contains("<ZALVERIXForm:TotalIncome>400000</ZALVERIXForm:TotalIncome>", t)
+        ' The nature of business is listed under NatOfBus.
+        Assert.Contains("<ZALVERIXForm:NatureOfBusiness>" & vbLf & "          <ZALVERIXForm:Code>0102</ZALVERIXForm:Code>" & vbLf & "          <ZALVERIXForm:TradeName1>Asha &amp; Sons</ZALVERIXForm:TradeName1>", t)
         ' An 80G category without a donee keeps its totals and closing tag.
         Assert.Contains("<ZALVERIXForm:TotDon100Percent>0</ZALVERIXForm:TotDon100Percent>" & vbLf & "      </ZALVERIXForm:Don100Percent>", t)
     End Sub

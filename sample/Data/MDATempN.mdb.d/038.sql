@@ -70,6 +70,8 @@ INSERT INTO ret_dep1 (code, d_type, name, "add", city, state, pin, descr, fig_1,
 -- An 80G category whose amount was entered as 0.00: it passes fig_1 <> '0', so Schedule80G gets the category
 -- with its totals and no donee.
 INSERT INTO ret_dep1 (code, d_type, fig_1, fig_3) VALUES ('Z5A2019-20', '80GA', '0.00', '0');
+-- Z5A2019-20's nature of business (PartA_GEN2 NatOfBus).
+INSERT INTO ret_dep1 (code, d_type, slno, fig_1, descr) VALUES ('Z5A2019-20', 'NAT', 1, '0102', 'Asha & Sons');
 
 
 
