@@ -217,9 +217,8 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs!fig_7_tot) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs!fig_t_tot) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs!fig_c_tot) & ",")
-            ' In every summary block this key is always 0. It ignores the fig_9 values of the
-            ' individual years.
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            ' The race horse total in each summary block comes from the matching fig_9 column.
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs!fig_9_tot) & "")
             WriteJSON("}")
             WriteJSON("},")
 
@@ -235,7 +234,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs!fig_7_set) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs!fig_t_SET) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs!fig_c_SET) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs!fig_9_SET) & "")
             WriteJSON("}")
             WriteJSON("},")
 
@@ -250,7 +249,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs!fig_7_8) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs!fig_t_8) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs!fig_c_8) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs!fig_9_8) & "")
             WriteJSON("}")
             WriteJSON("},")
 
@@ -265,7 +264,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs!fig_7_cf) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs!fig_t_cf) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs!fig_c_cf) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs!fig_9_cf) & "")
             WriteJSON("}")
             ' No comma after the last summary, so TotalLossCFSummary must remain the final key
             ' inside ScheduleCFL.

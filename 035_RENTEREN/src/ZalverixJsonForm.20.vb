@@ -198,9 +198,8 @@ Partial Public Class ZalverixJsonForm
             WriteJSON(Chr(34) + "LossFrmSpecifiedBusCF" + Chr(34) + ":" & Val(rs.Fields("fig_7_tot").Value) & ",")
             WriteJSON(Chr(34) + "TotalSTCGPTILossCF" + Chr(34) + ":" & Val(rs.Fields("fig_t_tot").Value) & ",")
             WriteJSON(Chr(34) + "TotalLTCGPTILossCF" + Chr(34) + ":" & Val(rs.Fields("fig_c_tot").Value) & ",")
-            ' Val("0") is 0, so this field is always zero here, even when year blocks carry fig_9
-            ' amounts.
-            WriteJSON(Chr(34) + "OthSrcLossRaceHorseCF" + Chr(34) + ":" & Val("0") & "")
+            ' The race horse total in each summary block comes from the matching fig_9 column.
+            WriteJSON(Chr(34) + "OthSrcLossRaceHorseCF" + Chr(34) + ":" & Val(rs.Fields("fig_9_tot").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
             WriteJSON(Chr(34) + "AdjTotBFLossInBFLA" + Chr(34) + ":")
@@ -215,7 +214,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON(Chr(34) + "LossFrmSpecifiedBusCF" + Chr(34) + ":" & Val(rs.Fields("fig_7_set").Value) & ",")
             WriteJSON(Chr(34) + "TotalSTCGPTILossCF" + Chr(34) + ":" & Val(rs.Fields("fig_t_SET").Value) & ",")
             WriteJSON(Chr(34) + "TotalLTCGPTILossCF" + Chr(34) + ":" & Val(rs.Fields("fig_c_SET").Value) & ",")
-            WriteJSON(Chr(34) + "OthSrcLossRaceHorseCF" + Chr(34) + ":" & Val("0") & "")
+            WriteJSON(Chr(34) + "OthSrcLossRaceHorseCF" + Chr(34) + ":" & Val(rs.Fields("fig_9_SET").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
             WriteJSON(Chr(34) + "CurrentAYloss" + Chr(34) + ":")
@@ -230,7 +229,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON(Chr(34) + "LossFrmSpecifiedBusCF" + Chr(34) + ":" & Val(rs.Fields("fig_7_8").Value) & ",")
             WriteJSON(Chr(34) + "TotalSTCGPTILossCF" + Chr(34) + ":" & Val(rs.Fields("fig_t_8").Value) & ",")
             WriteJSON(Chr(34) + "TotalLTCGPTILossCF" + Chr(34) + ":" & Val(rs.Fields("fig_c_8").Value) & ",")
-            WriteJSON(Chr(34) + "OthSrcLossRaceHorseCF" + Chr(34) + ":" & Val("0") & "")
+            WriteJSON(Chr(34) + "OthSrcLossRaceHorseCF" + Chr(34) + ":" & Val(rs.Fields("fig_9_8").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
             WriteJSON(Chr(34) + "TotalLossCFSummary" + Chr(34) + ":")
@@ -244,7 +243,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON(Chr(34) + "LossFrmSpecifiedBusCF" + Chr(34) + ":" & Val(rs.Fields("fig_7_cf").Value) & ",")
             WriteJSON(Chr(34) + "TotalSTCGPTILossCF" + Chr(34) + ":" & Val(rs.Fields("fig_t_cf").Value) & ",")
             WriteJSON(Chr(34) + "TotalLTCGPTILossCF" + Chr(34) + ":" & Val(rs.Fields("fig_c_cf").Value) & ",")
-            WriteJSON(Chr(34) + "OthSrcLossRaceHorseCF" + Chr(34) + ":" & Val("0") & "")
+            WriteJSON(Chr(34) + "OthSrcLossRaceHorseCF" + Chr(34) + ":" & Val(rs.Fields("fig_9_cf").Value) & "")
             WriteJSON("}")
             ' This closes TotalLossCFSummary with no comma, because it is the last member of
             ' ScheduleCFL.

@@ -203,9 +203,8 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs.Fields("fig_7_tot").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs.Fields("fig_t_tot").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs.Fields("fig_c_tot").Value) & ",")
-            ' In every summary block, OthSrcLossRaceHorseCF is always written as 0, even though
-            ' the year blocks write fig_9 values.
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            ' The race horse total in each summary block comes from the matching fig_9 column.
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs.Fields("fig_9_tot").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
             WriteJSON("""AdjTotBFLossInBFLA"":")
@@ -220,7 +219,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs.Fields("fig_7_set").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs.Fields("fig_t_SET").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs.Fields("fig_c_SET").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs.Fields("fig_9_SET").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
             WriteJSON("""CurrentAYloss"":")
@@ -235,7 +234,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs.Fields("fig_7_8").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs.Fields("fig_t_8").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs.Fields("fig_c_8").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs.Fields("fig_9_8").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
             WriteJSON("""TotalLossCFSummary"":")
@@ -250,7 +249,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs.Fields("fig_7_cf").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs.Fields("fig_t_cf").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs.Fields("fig_c_cf").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs.Fields("fig_9_cf").Value) & "")
             WriteJSON("}")
             ' This brace closes the last member of ScheduleCFL, so it has no comma.
             WriteJSON("}")

@@ -191,9 +191,8 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs_CFL.Fields("fig_7_tot").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs_CFL.Fields("fig_t_tot").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs_CFL.Fields("fig_c_tot").Value) & ",")
-            ' The summary blocks always write OthSrcLossRaceHorseCF as 0, whatever the year blocks
-            ' hold for fig_9.
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            ' The race horse total in each summary block comes from the matching fig_9 column.
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs_CFL.Fields("fig_9_tot").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
 
@@ -208,7 +207,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs_CFL.Fields("fig_7_set").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs_CFL.Fields("fig_t_SET").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs_CFL.Fields("fig_c_SET").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs_CFL.Fields("fig_9_SET").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
 
@@ -222,7 +221,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs_CFL.Fields("fig_7_8").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs_CFL.Fields("fig_t_8").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs_CFL.Fields("fig_c_8").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs_CFL.Fields("fig_9_8").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
 
@@ -236,7 +235,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(rs_CFL.Fields("fig_7_cf").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(rs_CFL.Fields("fig_t_cf").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(rs_CFL.Fields("fig_c_cf").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(rs_CFL.Fields("fig_9_cf").Value) & "")
             WriteJSON("}")
             ' This is the last summary block, so it closes without a comma before the ScheduleCFL
             ' object ends.

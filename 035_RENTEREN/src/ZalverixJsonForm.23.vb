@@ -210,8 +210,8 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(RsTaxDetail.Fields("fig_7_tot").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(RsTaxDetail.Fields("fig_t_tot").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(RsTaxDetail.Fields("fig_c_tot").Value) & ",")
-            ' Every summary writes this as 0 and does not read it from the row.
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            ' The race horse total in each summary block comes from the matching fig_9 column.
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(RsTaxDetail.Fields("fig_9_tot").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
 
@@ -226,7 +226,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(RsTaxDetail.Fields("fig_7_set").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(RsTaxDetail.Fields("fig_t_SET").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(RsTaxDetail.Fields("fig_c_SET").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(RsTaxDetail.Fields("fig_9_SET").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
 
@@ -241,7 +241,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(RsTaxDetail.Fields("fig_7_8").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(RsTaxDetail.Fields("fig_t_8").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(RsTaxDetail.Fields("fig_c_8").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(RsTaxDetail.Fields("fig_9_8").Value) & "")
             WriteJSON("}")
             WriteJSON("},")
 
@@ -256,7 +256,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""LossFrmSpecifiedBusCF"":" & Val(RsTaxDetail.Fields("fig_7_cf").Value) & ",")
             WriteJSON("""TotalSTCGPTILossCF"":" & Val(RsTaxDetail.Fields("fig_t_cf").Value) & ",")
             WriteJSON("""TotalLTCGPTILossCF"":" & Val(RsTaxDetail.Fields("fig_c_cf").Value) & ",")
-            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val("0") & "")
+            WriteJSON("""OthSrcLossRaceHorseCF"":" & Val(RsTaxDetail.Fields("fig_9_cf").Value) & "")
             WriteJSON("}")
             ' No comma here, because TotalLossCFSummary is the last member of ScheduleCFL.
             WriteJSON("}")
