@@ -51,7 +51,7 @@ Partial Public Class ZalverixJsonForm
                 If Rs1.RecordCount > 0 Then
                     While Not Rs1.EOF
                         WriteJSON("{")
-                        _jsonWriter.WriteLine("""NameOfBuyer"":""" & Rs1.Fields("txt1").Value & """" & ",")
+                        _jsonWriter.WriteLine("""NameOfBuyer"":""" & JsonText(Rs1.Fields("txt1").Value) & """" & ",")
                         If Rs1.Fields("txt2").Value & "" <> "" Then
                             _jsonWriter.WriteLine("""PANofBuyer"":""" & Rs1.Fields("txt2").Value & """" & ",")
                         End If

@@ -100,13 +100,13 @@ Partial Public Class ZalverixJsonForm
                 Fin.WriteLine("<TrnsfImmblPrprty>")
                 While Not rtit.EOF
                     Fin.WriteLine("<TrnsfImmblPrprtyDtls>")
-                    Fin.WriteLine("<NameOfBuyer>" & rtit("txt1").Value & "</NameOfBuyer>")
+                    Fin.WriteLine("<NameOfBuyer>" & System.Security.SecurityElement.Escape(rtit("txt1").Value & "") & "</NameOfBuyer>")
                     If rtit("txt2").Value & "" <> "" Then
                         Fin.WriteLine("<PANofBuyer>" & rtit("txt2").Value & "</PANofBuyer>")
                     End If
                     Fin.WriteLine("<PercentageShare>" & rtit("txt3").Value & "</PercentageShare>")
                     Fin.WriteLine("<Amount>" & rtit("num1").Value & "</Amount>")
-                    Fin.WriteLine("<AddressOfProperty>" & rtit("txtmem").Value & "</AddressOfProperty>")
+                    Fin.WriteLine("<AddressOfProperty>" & System.Security.SecurityElement.Escape(rtit("txtmem").Value & "") & "</AddressOfProperty>")
                     Fin.WriteLine("<PinCode>" & rtit("txt4").Value & "</PinCode>")
                     Fin.WriteLine("</TrnsfImmblPrprtyDtls>")
                     rtit.MoveNext()
@@ -389,13 +389,13 @@ Partial Public Class ZalverixJsonForm
                 While Not rtit.EOF
 
                     Fin.WriteLine("<TrnsfImmblPrprtyDtls>")
-                    Fin.WriteLine("<NameOfBuyer>" & rtit("txt1").Value & "</NameOfBuyer>")
+                    Fin.WriteLine("<NameOfBuyer>" & System.Security.SecurityElement.Escape(rtit("txt1").Value & "") & "</NameOfBuyer>")
                     If rtit("txt2").Value & "" <> "" Then
                         Fin.WriteLine("<PANofBuyer>" & rtit("txt2").Value & "</PANofBuyer>")
                     End If
                     Fin.WriteLine("<PercentageShare>" & rtit("txt3").Value & "</PercentageShare>")
                     Fin.WriteLine("<Amount>" & rtit("num1").Value & "</Amount>")
-                    Fin.WriteLine("<AddressOfProperty>" & rtit("txtmem").Value & "</AddressOfProperty>")
+                    Fin.WriteLine("<AddressOfProperty>" & System.Security.SecurityElement.Escape(rtit("txtmem").Value & "") & "</AddressOfProperty>")
                     Fin.WriteLine("<PinCode>" & rtit("txt4").Value & "</PinCode>")
                     Fin.WriteLine("</TrnsfImmblPrprtyDtls>")
                     rtit.MoveNext()
