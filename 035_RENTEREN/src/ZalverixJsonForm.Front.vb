@@ -134,7 +134,7 @@ Partial Public Class ZalverixJsonForm
         SetOff = IIf(LossSet >= CurYrIncomeSpec, CurYrIncomeSpec, LossSet)
         WriteJSON(q & "BusSetoffCurrYr" & q & ":{" & q & "LossSetOffOnBusLoss" & q & ":" & LossSet & ",")
         WriteJSON(q & "SpeculativeInc" & q & ":{" & q & "IncOfCurYrUnderThatHead" & q & ":" & CurYrIncomeSpec & "," & q & "BusLossSetoff" & q & ":" & SetOff & "," & q & "IncOfCurYrAfterSetOff" & q & ":" & CurYrIncomeSpec - SetOff & "},")
-        WriteJSON(q & "SpecifiedInc" & q & ":{" & q & "IncOfCurYrUnderThatHead" & q & ":" & CurYrSpecLoss & "," & q & "BusLossSetoff" & q & ":0," & q & "IncOfCurYrAfterSetOff" & q & ":0},")
+        WriteJSON(q & "SpecifiedInc" & q & ":{" & q & "IncOfCurYrUnderThatHead" & q & ":" & CurYrSpecLoss & "," & q & "BusLossSetoff" & q & ":0," & q & "IncOfCurYrAfterSetOff" & q & ":" & CurYrSpecLoss & "},")
         WriteJSON(q & "TotLossSetOffOnBus" & q & ":" & SetOff & "," & q & "LossRemainSetOffOnBus" & q & ":" & LossSet - SetOff & "},")
     End Sub
 End Class
