@@ -1450,13 +1450,13 @@ L2:
                         str1 = "<HoldingPeriod>" & UCase(rs.Fields("txt4").Value & "") & "</HoldingPeriod>"
                         sw.WriteLine(str1)
 
-                        ' txt4 and txt5 are added as numbers, so each must hold a numeric value.
-                        TotMonths += UCase(rs.Fields("txt4").Value & "")
+                        ' txt4 and txt5 are added as numbers. Val reads a blank value as 0.
+                        TotMonths += Val(rs.Fields("txt4").Value & "")
 
                         str1 = "<PresumptiveIncome>" & UCase(rs.Fields("txt5").Value & "") & "</PresumptiveIncome>"
                         sw.WriteLine(str1)
 
-                        GoodsCarrige += UCase(rs.Fields("txt5").Value & "")
+                        GoodsCarrige += Val(rs.Fields("txt5").Value & "")
 
                         str1 = "</GoodsDtlsUs44AE>"
                         sw.WriteLine(str1)
