@@ -1317,7 +1317,7 @@ L2:
                         str1 = "<NatOfBus44AD>"
                         sw.WriteLine(str1)
 
-                        str1 = "<NameOfBusiness>" & rs.Fields("descr").Value & "</NameOfBusiness>"
+                        str1 = "<NameOfBusiness>" & System.Security.SecurityElement.Escape(rs.Fields("descr").Value & "") & "</NameOfBusiness>"
                         sw.WriteLine(str1)
 
                         str1 = "<CodeAD>" & rs.Fields("fig_1").Value & "</CodeAD>"
@@ -1378,7 +1378,7 @@ L2:
                         str1 = "<NatOfBus44ADA>"
                         sw.WriteLine(str1)
 
-                        str1 = "<NameOfBusiness>" & rs.Fields("descr").Value & "</NameOfBusiness>"
+                        str1 = "<NameOfBusiness>" & System.Security.SecurityElement.Escape(rs.Fields("descr").Value & "") & "</NameOfBusiness>"
                         sw.WriteLine(str1)
 
                         str1 = "<CodeADA>" & rs.Fields("fig_1").Value & "</CodeADA>"
@@ -1416,7 +1416,7 @@ L2:
                         str1 = "<NatOfBus44AE>"
                         sw.WriteLine(str1)
 
-                        str1 = "<NameOfBusiness>" & rs.Fields("descr").Value & "</NameOfBusiness>"
+                        str1 = "<NameOfBusiness>" & System.Security.SecurityElement.Escape(rs.Fields("descr").Value & "") & "</NameOfBusiness>"
                         sw.WriteLine(str1)
 
                         str1 = "<CodeAE>" & rs.Fields("fig_1").Value & "</CodeAE>"
@@ -1438,7 +1438,7 @@ L2:
                         str1 = "<GoodsDtlsUs44AE>"
                         sw.WriteLine(str1)
 
-                        str1 = "<RegNumberGoodsCarriage>" & rs.Fields("txt1").Value & "</RegNumberGoodsCarriage>"
+                        str1 = "<RegNumberGoodsCarriage>" & System.Security.SecurityElement.Escape(rs.Fields("txt1").Value & "") & "</RegNumberGoodsCarriage>"
                         sw.WriteLine(str1)
 
                         str1 = "<OwnedLeasedHiredFlag>" & UCase(rs.Fields("txt2").Value & "") & "</OwnedLeasedHiredFlag>"
