@@ -93,7 +93,7 @@ Partial Public Class clsMain
                 RowCfl("LossCFFromPrev7thYearFromAY_Id") = Val("34")
                 TableCfl.Rows.Add(RowCfl)
             End If
-            If Val(rs1.Fields("fig_7_7").Value) Or Val(rs1.Fields("fig_3_7").Value) <> 0 Or Val(rs1.Fields("fig_b_7").Value) <> 0 Or Val(rs1.Fields("fig_4_7").Value) <> 0 Or Val(rs1.Fields("fig_t_7").Value) <> 0 Or Val(rs1.Fields("fig_c_7").Value) <> 0 Or Val(rs1.Fields("fig_9_7").Value) <> 0 Then
+            If Val(rs1.Fields("fig_7_7").Value) <> 0 Or Val(rs1.Fields("fig_3_7").Value) <> 0 Or Val(rs1.Fields("fig_b_7").Value) <> 0 Or Val(rs1.Fields("fig_4_7").Value) <> 0 Or Val(rs1.Fields("fig_t_7").Value) <> 0 Or Val(rs1.Fields("fig_c_7").Value) <> 0 Or Val(rs1.Fields("fig_9_7").Value) <> 0 Then
                 Dim TableLossCFFromPrev6thYearFromAY As New DataTable
                 Dim RowLossCFFromPrev6thYearFromAY As DataRow
                 TableLossCFFromPrev6thYearFromAY = das.Tables("LossCFFromPrev6thYearFromAY")
