@@ -276,7 +276,7 @@ Partial Public Class clsMain
             amt_to_add = 0
             amt_to_add = Val(rs.Fields("fig_3i").Value & "") + Val(rs.Fields("fig_3ii").Value & "") + ltcg112
             If amt_to_add < 0 Then amt_to_add = 0
-            If Val(rs.Fields("fig_pgbp").Value & "") <> amt_to_add Then
+            If CDec(Val(rs.Fields("fig_pgbp").Value & "")) <> CDec(amt_to_add) Then
                 MsgBox("There is some problem in eReturn Generation..." & vbCrLf & "Please restart your software and generate again...", MsgBoxStyle.Information)
                 End
             End If
