@@ -226,6 +226,7 @@ Partial Public Class clsMain
         rsL1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         rsL.Open(CreateScheduleHPCommand("select * from ret_house where code = ?", Trim(Glcode)), Type.Missing, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsL.RecordCount = 0 Then
+            rsL.Close()
             Exit Sub
         End If
         Dim Id As Double = 117

@@ -47,6 +47,7 @@ Partial Public Class clsMain
         rs_ret_dep1.Open("select * from ret_dep1 " & _
         "where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='QD_T' or d_type='QD_M' or d_type='QD_F') and (grp is not null)", con, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         If rs_ret_dep1.RecordCount = 0 Then
+            rs_ret_dep1.Close()
             Exit Sub
         Else
             rs_ret_dep1.MoveFirst()
