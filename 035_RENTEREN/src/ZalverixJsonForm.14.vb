@@ -215,8 +215,9 @@ L2:
                 WriteJSON("""SplRateIncTax"":0")
                 WriteJSON("}")
                 PrevSplRateText = ","
-                ' Reached only when no column holds 112 at 10%. A match jumps to a handler and L34
-                ' returns to L3, past this block, so 21ciii never appears beside a matched 22 row.
+                ' 21ciii has no lookup: from 2014 it is always a zero row, written after the 22
+                ' default or, as L34 returns a match of 112 at 10% to L3, after the matched row.
+L3:
                 If Val(Mid(GlYear, 1, 4)) >= 2014 Then
                     WriteJSON(PrevSplRateText & "{")
                     WriteJSON("""SecCode"":""21ciii"",")
@@ -226,7 +227,6 @@ L2:
                     WriteJSON("}")
                     PrevSplRateText = ","
                 End If
-L3:
                 SinR = 4.5
                 If Val(Mid(GlYear, 1, 4)) >= 2019 Then
                     If rs.Fields("sec_1").Value & "" = "112A" And Val(rs.Fields("rate_1").Value & "") = 10 Then GoTo L14

@@ -160,8 +160,9 @@ Partial Public Class ZalverixJsonForm
                 WriteJSON("""SplRateIncTax"":0")
                 WriteJSON("}")
                 CommaStr = ","
-                ' 21ciii has no lookup and is written only along with the 22 default; a 112
-                ' column at 10% jumps past both.
+                ' 21ciii has no lookup: from 2014 it is always a zero row, written after the 22
+                ' default or, as the handler of a 112 column at 10% resumes here, after that row.
+4:
                 If Val(Mid(GlYear, 1, 4)) >= 2014 Then
                     WriteJSON(CommaStr & "{")
                     WriteJSON("""SecCode"":""21ciii"",")
@@ -171,7 +172,6 @@ Partial Public Class ZalverixJsonForm
                     WriteJSON("}")
                     CommaStr = ","
                 End If
-4:
                 SecStep = 4.5
                 ' 112A columns are looked up only from 2019; before that none are written, and
                 ' SecStep 4.5 still resumes at label 5.
