@@ -266,15 +266,15 @@ L39:
                 SinR = 5
                 ' A match at L4 writes its own 115BB row and resumes here.
                 If Val(Mid(GlYear, 1, 4)) >= 2024 Then
-                    ' When an SIBBJ row exists it replaces the 5BBJ placeholder. Its code, rate
-                    ' and income go into the JSON as stored, and its tax is cut with Int, which
-                    ' rounds down (1234.9 gives 1234, -0.5 gives -1).
+                    ' When an SIBBJ row exists it replaces the 5BBJ placeholder. Its code goes into
+                    ' the JSON as stored, its rate and income as read by Val, and its tax is cut with
+                    ' Int, which rounds down (1234.9 gives 1234, -0.5 gives -1).
                     rs1.Open(SchSICmd("select * from efile where code = ? and type = 'SIBBJ'"), , 3, 3)
                     If rs1.RecordCount > 0 Then
                         WriteJSON(PrevSplRateText & "{")
                         WriteJSON("""SecCode"":""" & rs1.Fields("txt2").Value & "" & """" & ",")
-                        WriteJSON("""SplRatePercent"":" & rs1.Fields("txt3").Value & "" & ",")
-                        WriteJSON("""SplRateInc"":" & rs1.Fields("txt4").Value & "" & ",")
+                        WriteJSON("""SplRatePercent"":" & Val(rs1.Fields("txt3").Value & "") & ",")
+                        WriteJSON("""SplRateInc"":" & Val(rs1.Fields("txt4").Value & "") & ",")
                         ' No trailing comma, because this is the last member of the object.
                         WriteJSON("""SplRateIncTax"":" & Int(Val(rs1.Fields("txt5").Value & "")) & "")
 

@@ -204,16 +204,16 @@ Partial Public Class ZalverixJsonForm
 6:
                 SecStep = 5
 
-                ' From 2024 the SIBBJ row is written with its stored code, rate, income and
-                ' tax text unchanged, and its income and tax are added to the totals. Without
+                ' From 2024 the SIBBJ row is written with its stored code, and its rate, income
+                ' and tax read by Val; its income and tax are added to the totals. Without
                 ' a row the 5BBJ zero entry is written instead.
                 If Val(Mid(GlYear, 1, 4)) >= 2024 Then
                     rstSchSISBBJ.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SIBBJ'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If rstSchSISBBJ.RecordCount > 0 Then
                         WriteJSON(CommaStr & "{")
                         WriteJSON("""SecCode"":""" & rstSchSISBBJ.Fields("txt2").Value & "" & """,")
-                        WriteJSON("""SplRatePercent"":" & rstSchSISBBJ.Fields("txt3").Value & "" & ",")
-                        WriteJSON("""SplRateInc"":" & rstSchSISBBJ.Fields("txt4").Value & "" & ",")
+                        WriteJSON("""SplRatePercent"":" & Val(rstSchSISBBJ.Fields("txt3").Value & "") & ",")
+                        WriteJSON("""SplRateInc"":" & Val(rstSchSISBBJ.Fields("txt4").Value & "") & ",")
                         WriteJSON("""SplRateIncTax"":" & Val(rstSchSISBBJ.Fields("txt5").Value & "") & "")
                         TotTaxInc = TotTaxInc + Val(rstSchSISBBJ.Fields("txt4").Value & "")
                         TotTax = TotTax + Val(rstSchSISBBJ.Fields("txt5").Value & "")
