@@ -67,6 +67,7 @@ Public Class RENTERENTests
 
     ' R35C's P&L has no GrossReceipt(Prf) row: the no-books passes must still copy the return to its last line.
     ' R35C has no PGBP_FI row: all of the other income not in the P&L counts as others.
+    ' R35C sells land to "Rao & Sons", has a goods vehicle without its holding period and business profits in paise.
     <Fact>
     Public Sub GeneratesTheAy2019Itr3XmlReturn()
         Dim x = Generate("R35C2019-20", ".xml")
@@ -75,6 +76,9 @@ Public Class RENTERENTests
         Assert.Contains("<ZALVERIXForm:TotalIncome>809000</ZALVERIXForm:TotalIncome>", x)
         Assert.Contains("<ZALVERIXForm:AnyOthIncNotInclInOthers>5000</ZALVERIXForm:AnyOthIncNotInclInOthers>", x)
         Assert.Contains("<ZALVERIXForm:TotAfterAddToPLDeprOthSpecInc>23000</ZALVERIXForm:TotAfterAddToPLDeprOthSpecInc>", x) ' additions 20000 without the ICDS adjustment of -3000, which is a deduction
+        Assert.Contains("<ZALVERIXForm:NameOfBuyer>Rao &amp; Sons</ZALVERIXForm:NameOfBuyer>", x) ' escaped, so the return parses
+        Assert.Contains("<ZALVERIXForm:TotalNumOfMonths>0</ZALVERIXForm:TotalNumOfMonths>", x) ' the blank holding period counts as 0
+        Assert.Contains("<ZALVERIXForm:TotProfBusGain>300000.3</ZALVERIXForm:TotProfBusGain>", x) ' 150000.10 + 150000.20 is taken as equal to 300000.30
         Assert.Matches("<ZALVERIXForm:Digest>[A-Za-z0-9+/=]{20,}</ZALVERIXForm:Digest>", x)
     End Sub
 
@@ -93,5 +97,11 @@ Public Class RENTERENTests
         Assert.Equal("Asha Rentala", itr3.Element("ScheduleSPI").Descendants("SpecifiedPersonName").FirstOrDefault()?.Value)
         Assert.Equal("Kiran ""Chinnu"" Rentala", itr3.Element("ScheduleSPI").Descendants("SpecifiedPersonName").Last().Value) ' quotes in a specified person's name
         Assert.Equal("Rent of ""Sai"" hall", itr3.Element("ScheduleOS").Descendants("OthNatOfInc").First().Value) ' and in an other-income description
+        Dim cfl = itr3.Element("ScheduleCFL") ' a race horse loss of 15000 from AY 2021-22: the totals carry it as its year block does
+        For Each s In {"TotalOfBFLossesEarlierYrs", "TotalLossCFSummary"}
+            Assert.Equal("15000", cfl.Element(s).Element("LossSummaryDetail").Element("OthSrcLossRaceHorseCF").Value)
+        Next
+        Assert.Equal("40000", itr3.Element("ZALVERIX3ScheduleBP").Descendants("SpecifiedInc").Single().Element("IncOfCurYrAfterSetOff").Value) ' nothing set off: the specified income stays whole
+        Assert.Contains("21ciii", itr3.Element("ScheduleSI").Descendants("SecCode").Select(Function(e) e.Value)) ' the zero row also beside a section 112 gain at 10%
     End Sub
 End Class
