@@ -196,7 +196,7 @@ Partial Public Class frmZALVERIX5
 								Dupstr.WriteLine(("           ") & "<MethodOfAcct>MERC</MethodOfAcct>")
 							End If
 							RS1.MoveNext()
-							If Not IsDBNull(RS1.Fields("Figure").Value) Then
+							If Not RS1.EOF AndAlso Not IsDBNull(RS1.Fields("Figure").Value) Then
 								If RS1.Fields("Figure").Value = "Yes" Then
 									Dupstr.WriteLine(("           ") & "<ChangeInAcctMethFlg>Y</ChangeInAcctMethFlg>")
 								Else
