@@ -468,7 +468,7 @@ Partial Public Class frmZALVERIX5
         Else
             _jsonWriter.WriteLine("""StclSetoffAppRate"":0,")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
-            _jsonWriter.WriteLine("""CurrYrCapGain"":0")
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(TempIncChrgUSTcg > 0, TempIncChrgUSTcg, 0))
         End If
         rsG.Close() : WriteJSON("},")
 
@@ -494,7 +494,7 @@ Partial Public Class frmZALVERIX5
             _jsonWriter.WriteLine("""StclSetoff15Per"":0,")
             _jsonWriter.WriteLine("""StclSetoff30Per"":0,")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
-            _jsonWriter.WriteLine("""CurrYrCapGain"":0")
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(TempIncChrgbleNatCG > 0, TempIncChrgbleNatCG, 0))
         End If
         rsG.Close() : WriteJSON("},")
         _jsonWriter.WriteLine("""InStcgDTAARate"":") : WriteJSON("{")
@@ -531,7 +531,7 @@ Partial Public Class frmZALVERIX5
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
             _jsonWriter.WriteLine("""LtclSetOff20Per"":0,")
             _jsonWriter.WriteLine("""LtclSetOffDTAARate"":0,")
-            _jsonWriter.WriteLine("""CurrYrCapGain"":0")
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & (IIf(TempIncChrgbleLtcg111A > 0, TempIncChrgbleLtcg111A, 0) + TempIncExmpt112))
         End If
         rsG.Close() : WriteJSON("},")
         _jsonWriter.WriteLine("""InLtcg20Per"":") : WriteJSON("{")
@@ -559,7 +559,7 @@ Partial Public Class frmZALVERIX5
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
             _jsonWriter.WriteLine("""LtclSetOff10Per"":0,")
             _jsonWriter.WriteLine("""LtclSetOffDTAARate"":0,")
-            _jsonWriter.WriteLine("""CurrYrCapGain"":0")
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(TempIncChrgbleLtcg > 0, TempIncChrgbleLtcg, 0))
         End If
         rsG.Close() : WriteJSON("},")
         _jsonWriter.WriteLine("""InLtcgDTAARate"":") : WriteJSON("{")
