@@ -388,7 +388,10 @@ Partial Public Class clsMain
         ' Single quotes in the code are doubled so the value stays inside the SQL literal.
         rstGen.Open("select * from ret_house where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         ' With no saved records, the dataset is left untouched.
-        If rstGen.RecordCount = 0 Then Exit Sub
+        If rstGen.RecordCount = 0 Then
+            rstGen.Close()
+            Exit Sub
+        End If
         Dim serialNo As Double
 
         ' Property ids start at 17 so that HPSNO = serialNo - 16 numbers the properties 1, 2, 3.
