@@ -1262,6 +1262,12 @@ Public Class clsMain
     Sub ScheduleTDS2_Details(ByRef das As DataSet)
         Dim L1 As Double = 58
         Dim L2 As Double = 59
+        ' Before 2011 the salary employer rows share these ids, so they continue above those.
+        If Val(Mid(GlYear, 1, 4)) < 2011 Then
+            For Each DetlRw As DataRow In das.Tables("EmployerOrDeductorOrCollectDetl").Rows
+                L2 = Math.Max(L2, Val(DetlRw("EmployerOrDeductorOrCollectDetl_Id") & "") + 1)
+            Next
+        End If
         Dim tb As New DataTable
         tb = das.Tables("TDSonOthThanSals")
         Dim NRow As DataRow
@@ -1321,9 +1327,9 @@ Public Class clsMain
                         TDSOTHSAL_2015 = TDSOTHSAL_2015 + Val(rsTemp1.Fields("last_amt").Value & "")
 
 
-                        ' These ids start at 58 and 59, the same as in ScheduleTCS. TDS and TCS
-                        ' rows in the shared employer table are told apart by TDSonOthThanSal_Id
-                        ' versus TCS_Id.
+                        ' These ids start at 58 and 59 (before 2011 the employer id above the salary ones),
+                        ' as in ScheduleTCS. TDS and TCS rows in the shared employer table are told apart
+                        ' by TDSonOthThanSal_Id versus TCS_Id.
                         NRowTDSONOTH("TDSonOthThanSal_Id") = Val(L1)
                         NRowTDSONOTH("TDSonOthThanSals_Id") = Val("57")
                         TBTDSONOTH.Rows.Add(NRowTDSONOTH)
