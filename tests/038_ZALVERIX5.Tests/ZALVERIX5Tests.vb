@@ -221,6 +221,15 @@ Public Class ZALVERIX5Tests
         Assert.Equal("55000", stt.Element("TotalCapGainonassets").Value)
     End Sub
 
+    ' Z5E2021-22 has a short-term gain at the applicable rate and a long-term gain at 20%, and no
+    ' brought-forward loss set off against them: the year's gain stays the gain.
+    <Fact>
+    Public Sub WritesTheYearsCapitalGainsWithNoBroughtForwardSetOff()
+        Dim losses = GeneratedJson("Z5E2021-22", "AAFZE5005E").Element("ScheduleCG").Element("CurrYrLosses")
+        Assert.Equal("30000", losses.Element("InStcgAppRate").Element("CurrYrCapGain").Value)
+        Assert.Equal("45000", losses.Element("InLtcg20Per").Element("CurrYrCapGain").Value)
+    End Sub
+
     ' Z5E2024-25 has no current-year and no brought-forward loss: ScheduleCYLA and ScheduleBFLA
     ' hold only their edit flags.
     <Fact>

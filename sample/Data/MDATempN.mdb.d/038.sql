@@ -227,3 +227,6 @@ INSERT INTO ret_dep1 (code, d_type, slno, name, city, fig_1) VALUES ('Z5C2021-22
 -- Z5A2019-20: income from other sources earned in Trinidad & Tobago, with tax paid there (ScheduleFSI, ScheduleTR1).
 INSERT INTO ret_taxes (code, d_type, srno, name_bank, add_bank1, add_bank2, circle, amt_recd, rate_intt, last_amt) VALUES
  ('Z5A2019-20', 'REB90', 4, 'Trinidad & Tobago', '1868', 'TT45123', '40000', '40000', '4000', '4000');
+-- Z5E2021-22: a short-term gain taxed at the applicable rate (30000) and a long-term gain at 20% (45000), with no
+-- brought-forward loss set off against either (ScheduleCG).
+UPDATE ret_cgain SET fig_607 = '100000', fig_616 = '30000', fig_2f = '30000', fig_3260 = '30000', fig_657 = '200000', fig_666 = '45000', fig_2e = '45000', fig_3390 = '45000' WHERE code = 'Z5E2021-22';
