@@ -351,7 +351,7 @@ Partial Public Class clsMain
             ' e.g. 8000 + 1500 + 500 requires fig_pgbp 10000. On any mismatch the message is shown
             ' and End stops the whole application at once, with PartB_TI and earlier child rows
             ' already added and the deduction and addition rows never built.
-            If ((Val(rs6debo.Fields("fig_pgbp").Value & "")) <> (Val(rs6debo.Fields("fig_3i").Value & "") + Val(rs6debo.Fields("fig_3ii").Value & "") + lossfrwd)) Then
+            If ((CDec(Val(rs6debo.Fields("fig_pgbp").Value & ""))) <> (CDec(Val(rs6debo.Fields("fig_3i").Value & "")) + CDec(Val(rs6debo.Fields("fig_3ii").Value & "")) + CDec(lossfrwd))) Then
                 MsgBox("There is some problem in eReturn Generation..." & vbCrLf & "Please restart your software and generate again...", MsgBoxStyle.Information)
                 End
             End If
