@@ -106,7 +106,7 @@ Partial Public Class clsMain
                     rsICDI.Close()
                     ' The remainder is FIG_23 less salary and interest. For example, 1000 - 300 -
                     ' 200 = 500.
-                    drBusinessIncOthThanSpec("OthersExpDisallowPL") = Val(rscat.Fields("FIG_23").Value & "") - Val(drBusinessIncOthThanSpec("SalaryExpDisallowPL")) - Val(drBusinessIncOthThanSpec("InterestExpDisallowPL") & "")
+                    drBusinessIncOthThanSpec("OthersExpDisallowPL") = Val(rscat.Fields("FIG_23").Value & "") - Val(drBusinessIncOthThanSpec("SalaryExpDisallowPL") & "") - Val(drBusinessIncOthThanSpec("InterestExpDisallowPL") & "")
                 End If
                 ' This keeps the full FIG_23, not the remainder above.
                 drBusinessIncOthThanSpec("AnyOthIncNotInclInExpDisallowPL") = Val(rscat.Fields("FIG_23").Value & "")
