@@ -20,6 +20,7 @@ Partial Public Class clsMain
         ' literal.
         rs_tax.Open("select * from ret_taxes where code = '" & Replace(Trim(MdMain.Glcode), "'", "''") & "' and (d_type = 'FA1' or d_type = 'FA2' or d_type = 'FA3' or d_type = 'FA4' or d_type = 'FA5' or d_type = 'FA6' or d_type = 'FA7')", MdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_tax.RecordCount = 0 Then
+            rs_tax.Close()
             Exit Sub
         End If
         Dim drScheduleFA As DataRow

@@ -29,6 +29,8 @@ Partial Public Class clsMain
         rsefile.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SP35'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         rscat.Open("select * from ret_PGBP where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rscat.RecordCount = 0 Then
+            rscat.Close()
+            rsefile.Close()
             Exit Sub
         End If
 
