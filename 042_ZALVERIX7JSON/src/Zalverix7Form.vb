@@ -121,7 +121,7 @@ Partial Public Class Zalverix7Form
         ' plain digits.
         WriteJSON("""PinCode"":" & RSa.Fields("pincode").Value & ",")
 
-        If Len(RSa.Fields("tel_std").Value & "") > 0 Or Len(RSa.Fields("tel_std").Value & "") > 0 Then
+        If Len(RSa.Fields("tel_std").Value & "") > 0 Or Len(RSa.Fields("tel_no").Value & "") > 0 Then
             WriteJSON("""Phone"":")
             WriteJSON("{")
             WriteJSON("""STDcode"":" & Val(RSa.Fields("tel_std").Value & "") & ",")
