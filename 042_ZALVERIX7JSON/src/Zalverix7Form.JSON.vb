@@ -20,6 +20,10 @@ Partial Public Class Zalverix7Form
         _jsonWriter.WriteLine(FSt)
     End Sub
 
+    Private Function JsonText(ByVal s As String) As String
+        Return s.Replace("\", "\\").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace(vbTab, "\t")
+    End Function
+
     ''' <summary>
     ''' The efile rows of one type, in val(num1) order (empty recordset when none).
     ''' </summary>
@@ -66,7 +70,7 @@ Partial Public Class Zalverix7Form
         If rs.RecordCount > 0 Then
             WriteJSON("""PartA_GEN2"":{")
             If Val(rs.Fields("q_44ab_a").Value & "") = 1 Or Val(rs.Fields("q_44ab_c").Value & "") = 1 Then
-                WriteJSON("""AuditDetails"":{""AuditorName"":""" & rs.Fields("a_name").Value & """,""AuditorMemNo"":""" & rs.Fields("a_memno").Value & """,""AudFrmName"":""" & rs.Fields("a_firm").Value & """,""AudFrmPAN"":""" & rs.Fields("a_pan").Value & """,""AuditDate"":""" & MdaDate(rs.Fields("q_44ab_a_date").Value & "") & """},")
+                WriteJSON("""AuditDetails"":{""AuditorName"":""" & JsonText(rs.Fields("a_name").Value & "") & """,""AuditorMemNo"":""" & rs.Fields("a_memno").Value & """,""AudFrmName"":""" & JsonText(rs.Fields("a_firm").Value & "") & """,""AudFrmPAN"":""" & rs.Fields("a_pan").Value & """,""AuditDate"":""" & MdaDate(rs.Fields("q_44ab_a_date").Value & "") & """},")
             End If
             WriteJSON("""LiableSec44ABflg"":""" & IIf(Val(rs.Fields("q_44ab_a").Value & "") = 1, "Y", "N") & """,""LiableAnyOthThnINTActflg"":""N""")
             WriteJSON("},")

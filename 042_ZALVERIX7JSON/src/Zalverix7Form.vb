@@ -69,7 +69,7 @@ Partial Public Class Zalverix7Form
             WriteJSON("""AssesseeName"":")
             WriteJSON("{")
             ' No comma follows, because this is the only member of AssesseeName.
-            WriteJSON("""SurNameOrOrgName"":""" & RSa.Fields("ass_name").Value & Chr(34) & "")
+            WriteJSON("""SurNameOrOrgName"":""" & JsonText(RSa.Fields("ass_name").Value & "") & Chr(34) & "")
             GLName = RSa.Fields("ass_name").Value & ""
         End If
         WriteJSON("},")
