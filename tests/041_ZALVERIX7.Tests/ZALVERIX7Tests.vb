@@ -4,7 +4,7 @@ Imports System.Threading
 Imports System.Xml.Linq
 Imports Xunit
 
-' ZALVERIX7.exe (ITR-7 generator) on the sample MDATempN.mdb (clients Z7T2018-19, Z7T2019-20, Z7T2021-22):
+' ZALVERIX7.exe (ITR-7 generator) on the sample MDATempN.mdb (clients Z7T2018-19, Z7T2019-20, Z7T2021-22 and the copies Z7P2019-20, Z7Q2021-22):
 ' the form is worked with xdotool as a user would (Browse, Save As, Generate, the upload dialog Form2).
 Public Class ZALVERIX7Tests
     Private Shared Function Xdo(ParamArray a() As String) As String
@@ -103,6 +103,33 @@ Public Class ZALVERIX7Tests
             Assert.Equal("AAATZ7003C", z.Element("PartA_GEN1").Element("OrgFirmInfo").Element("PAN").Value)
             Assert.Equal("139-4A", z.Element("PartA_GEN1").Element("FilingStatus").Element("ReturnFileSec").Element("ReturnFurnishedSec").Value)
             Assert.Equal("50000", z.Element("PartB_TI").Element("VoluntaryContributions").Element("TotIncFromVC").Value)
+        End Using
+    End Sub
+
+    ' Z7P2019-20: business profits in paise (150000.10 + 25000.20 = 175000.30) and a ret_pgbp row without a
+    ' PGBP_FI row (no salary/interest split).
+    <Fact>
+    Public Sub GeneratesTheAy2019XmlReturnWithBusinessProfitsInPaiseAndNoPgbpFiRow()
+        Dim xml = Path.Combine(NewFolder(), "r.xml")
+        Assert.Equal(0, Generate("Z7P2019-20", xml))
+        Dim cm As XNamespace = "http://incometaxindiaefiling.gov.in/Corpmaster"
+        Assert.Equal("150000.1", XDocument.Load(xml).Descendants(cm + "ProfGainNoSpecBus").Single().Value)
+    End Sub
+
+    ' Z7Q2021-22: quotes in the trust's and the auditor's names, a backslash in the audit firm's name, and a
+    ' phone number without STD code.
+    <Fact>
+    Public Sub WritesTheAy2021JsonReturnWithQuotedNamesAndAPhoneWithoutStdCode()
+        Dim xmlDir = NewFolder()
+        Assert.Equal(0, Generate("Z7Q2021-22", "", xmlDir))
+        Using r = Runtime.Serialization.Json.JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(Path.Combine(xmlDir, "2021-22", "AAATZ7005E_ZALVERIX7.json")), Xml.XmlDictionaryReaderQuotas.Max)
+            Dim z = XElement.Load(r).Element("ZALVERIX").Element("ZALVERIX7")
+            Dim org = z.Element("PartA_GEN1").Element("OrgFirmInfo")
+            Assert.Equal("Shri ""Amrit"" Jal Nyas", org.Element("AssesseeName").Element("SurNameOrOrgName").Value)
+            Assert.Equal("2555123", org.Element("Address").Element("Phone").Element("PhoneNo").Value)
+            Dim audit = z.Element("PartA_GEN2").Element("AuditDetails")
+            Assert.Equal("K ""Raj"" Shah", audit.Element("AuditorName").Value)
+            Assert.Equal("Shah \ Co", audit.Element("AudFrmName").Value)
         End Using
     End Sub
 

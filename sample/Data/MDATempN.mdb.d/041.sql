@@ -228,3 +228,27 @@ INSERT INTO ret_curloss (code) VALUES ('Z7T2018-19'), ('Z7T2019-20'), ('Z7T2021-
 UPDATE ret_curloss SET fig_1_1 = coalesce(fig_1_1, '0'), fig_1_3 = coalesce(fig_1_3, '0'), fig_1_4 = coalesce(fig_1_4, '0'), fig_1_5 = coalesce(fig_1_5, '0'), fig_2_1 = coalesce(fig_2_1, '0'), fig_2_2 = coalesce(fig_2_2, '0'), fig_2_3 = coalesce(fig_2_3, '0'), fig_2_4 = coalesce(fig_2_4, '0'), fig_2_5 = coalesce(fig_2_5, '0'), fig_3_1 = coalesce(fig_3_1, '0'), fig_3_2 = coalesce(fig_3_2, '0'), fig_3_3 = coalesce(fig_3_3, '0'), fig_3_4 = coalesce(fig_3_4, '0'), fig_3_5 = coalesce(fig_3_5, '0'), fig_4_1 = coalesce(fig_4_1, '0'), fig_4_2 = coalesce(fig_4_2, '0'), fig_4_3 = coalesce(fig_4_3, '0'), fig_4_4 = coalesce(fig_4_4, '0'), fig_4_5 = coalesce(fig_4_5, '0'), fig_5_1 = coalesce(fig_5_1, '0'), fig_5_2 = coalesce(fig_5_2, '0'), fig_5_5 = coalesce(fig_5_5, '0'), fig_8700 = coalesce(fig_8700, '0'), fig_8705 = coalesce(fig_8705, '0'), fig_8710 = coalesce(fig_8710, '0'), fig_loss_2 = coalesce(fig_loss_2, '0'), fig_loss_4 = coalesce(fig_loss_4, '0'), fig_sp35_1 = coalesce(fig_sp35_1, '0'), fig_sp35_2 = coalesce(fig_sp35_2, '0'), fig_sp35_3 = coalesce(fig_sp35_3, '0'), fig_sp35_4 = coalesce(fig_sp35_4, '0'), fig_sp35_5 = coalesce(fig_sp35_5, '0'), fig_sp_1 = coalesce(fig_sp_1, '0'), fig_sp_2 = coalesce(fig_sp_2, '0'), fig_sp_3 = coalesce(fig_sp_3, '0'), fig_sp_4 = coalesce(fig_sp_4, '0'), fig_sp_5 = coalesce(fig_sp_5, '0'), fig_totalloss_2 = coalesce(fig_totalloss_2, '0'), fig_totalloss_3 = coalesce(fig_totalloss_3, '0'), fig_totalloss_4 = coalesce(fig_totalloss_4, '0') WHERE code LIKE 'Z7T%';
 INSERT INTO efile (code, type, txt1, txt2, txt3, txt4, num1, num2, num3) VALUES ('Z7T2018-19', 'T_F_2014', '0', '0', '0', '0', '0', '0', '0'), ('Z7T2019-20', 'T_F_2014', '0', '0', '0', '0', '0', '0', '0'), ('Z7T2021-22', 'T_F_2014', '0', '0', '0', '0', '0', '0', '0');
 INSERT INTO efile (code, type, num1, num2, num3) VALUES ('Z7T2018-19', 'MATT', '0', '0', '0');
+-- Z7P2019-20 and Z7Q2021-22: copies of Z7T2019-20 and Z7T2021-22. Z7P's business profit carries paise
+-- (150000.10 + 25000.20 = 175000.30) and its ret_pgbp row has no PGBP_FI row (no salary/interest split); Z7Q has
+-- quotes in the trust's and the auditor's names, a backslash in the audit firm's and a phone number without STD code.
+CREATE TEMP TABLE z7 AS SELECT * FROM ret_1 WHERE code IN ('Z7T2019-20', 'Z7T2021-22');
+UPDATE z7 SET code = 'Z7P2019-20', pan = 'AAATZ7004D', ass_name = 'Paisa Trust' WHERE code = 'Z7T2019-20';
+UPDATE z7 SET code = 'Z7Q2021-22', pan = 'AAATZ7005E', ass_name = 'Shri "Amrit" Jal Nyas', tel_no = '2555123', q_44ab_a = '1', a_name = 'K "Raj" Shah', a_memno = '123456', a_firm = 'Shah \ Co', a_pan = 'ABCFS1234K', q_44ab_a_date = '15/09/2021' WHERE code = 'Z7T2021-22';
+INSERT INTO ret_1 SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM zalverix_1 WHERE code IN ('Z7T2019-20', 'Z7T2021-22');
+UPDATE z7 SET code = 'Z7P2019-20', fig_pgbp = '175000.30', fig_3i = '150000.10', fig_3ii = '25000.20' WHERE code = 'Z7T2019-20';
+UPDATE z7 SET code = 'Z7Q2021-22' WHERE code = 'Z7T2021-22';
+INSERT INTO zalverix_1 SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM efile WHERE code IN ('Z7T2019-20', 'Z7T2021-22');
+UPDATE z7 SET code = CASE code WHEN 'Z7T2019-20' THEN 'Z7P2019-20' ELSE 'Z7Q2021-22' END;
+INSERT INTO efile SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM ret_taxes WHERE code IN ('Z7T2019-20', 'Z7T2021-22');
+UPDATE z7 SET code = CASE code WHEN 'Z7T2019-20' THEN 'Z7P2019-20' ELSE 'Z7Q2021-22' END;
+INSERT INTO ret_taxes SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM ret_house WHERE code IN ('Z7T2019-20', 'Z7T2021-22');
+UPDATE z7 SET code = CASE code WHEN 'Z7T2019-20' THEN 'Z7P2019-20' ELSE 'Z7Q2021-22' END;
+INSERT INTO ret_house SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM ret_curloss WHERE code IN ('Z7T2019-20', 'Z7T2021-22');
+UPDATE z7 SET code = CASE code WHEN 'Z7T2019-20' THEN 'Z7P2019-20' ELSE 'Z7Q2021-22' END;
+INSERT INTO ret_curloss SELECT * FROM z7; DROP TABLE z7;
+INSERT INTO ret_pgbp (code, fig_23) VALUES ('Z7P2019-20', '5000');
