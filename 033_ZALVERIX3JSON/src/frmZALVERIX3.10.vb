@@ -44,8 +44,7 @@ Partial Public Class frmZALVERIX3
 
         ' First pass: named cities are skipped and handled later. Every other row is appended as
         ' "#name^amount". For example, rows A 100 and B 50 give "#A^100#B^50". Names must not
-        ' contain # or ^, which are the separators, and must not contain double quotes, because
-        ' the name is written into JSON as is.
+        ' contain # or ^, which are the separators.
         rs2.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = '" & "OTHS1" & "' order by slno", Connection2, 3, 3)
 
         If rs2.RecordCount > 0 Then
@@ -132,7 +131,7 @@ Partial Public Class frmZALVERIX3
                         ' OCSC is empty before the first item and "," after it, so commas go only
                         ' between array items.
                         WriteJSON(OCSC & "{")
-                        WriteJSON("""OthNatOfInc"":""" & str(0) & """,")
+                        WriteJSON("""OthNatOfInc"":""" & JsonText(str(0)) & """,")
                         WriteJSON("""OthAmount"":" & str(1) & "" & "")
                         WriteJSON("}")
                         OCSC = ","

@@ -26,7 +26,7 @@ Partial Public Class frmZALVERIX3
                 ' reading it throws.
                 TmpArr = Split(AI(i1), "^")
                 SW.WriteLine("<OthersIncDtls>")
-                SW.WriteLine("<OthNatOfInc>" & TmpArr(0) & "</OthNatOfInc>")
+                SW.WriteLine("<OthNatOfInc>" & System.Security.SecurityElement.Escape(TmpArr(0)) & "</OthNatOfInc>")
                 SW.WriteLine("<OthAmount>" & TmpArr(1) & "</OthAmount>")
                 SW.WriteLine("</OthersIncDtls>")
             End If
