@@ -198,7 +198,7 @@ Partial Public Class clsMain
                                 Case "Family Pension"
                                     drIncOthThanOwnRaceHorse("FamilyPension") = Val(rp.Fields("Fig_1").Value & "") + OthFamPenTax
                                 Case Else
-                                    If rp.Fields("name").Value = "5BBDA" Then
+                                    If rp.Fields("name").Value & "" = "5BBDA" Then
                                         ' Each entry is appended as "#name^amount", so the string
                                         ' always starts with "#". Rows Rent 500 and Fees 200 give
                                         ' "#Rent^500#Fees^200".

@@ -71,7 +71,7 @@ Partial Public Class frmZALVERIX3
                     Case "Amount borrowed or repaid on hundi u/s 69D"
                     Case "Family Pension"
                     Case Else
-                        If rs2.Fields("name").Value = "5BBDA" Then
+                        If rs2.Fields("name").Value & "" = "5BBDA" Then
                             GLOthIncSP = GLOthIncSP & "#" & rs2.Fields("name").Value & "^" & "" & Val(rs2.Fields("Fig_1").Value & "")
                             ' BBDAInc holds only the last 5BBDA row's amount.
                             BBDAInc = Val(rs2.Fields("Fig_1").Value & "")
