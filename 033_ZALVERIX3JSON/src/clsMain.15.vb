@@ -166,8 +166,7 @@ nextrow2:
                 If rs("sec_3").Value & "" = "112" And Val(rs("rate_3").Value & "") = 10 Then GoTo addrow3
                 If rs("sec_4").Value & "" = "112" And Val(rs("rate_4").Value & "") = 10 Then GoTo addrow4
 
-                ' A match at this step resumes at nextrow3, so the 21ciii row below is also added
-                ' only when no 112-at-10% slot exists.
+                ' A match at this step resumes at nextrow3, so the zero 22 row below is not added.
                 dtrSplRate = tblSplRate.NewRow
                 dtrSplRate("SecCode") = "22"
                 dtrSplRate("SplRatePercent") = "10"
@@ -176,6 +175,7 @@ nextrow2:
                 dtrSplRate("ScheduleSI_Id") = Val("49")
                 tblSplRate.Rows.Add(dtrSplRate)
 
+nextrow3:
                 If Val(Mid(Glyear, 1, 4)) >= 2014 Then
                     dtrSplRate = tblSplRate.NewRow
                     dtrSplRate("SecCode") = "21ciii"
@@ -185,7 +185,6 @@ nextrow2:
                     dtrSplRate("ScheduleSI_Id") = Val("49")
                     tblSplRate.Rows.Add(dtrSplRate)
                 End If
-nextrow3:
                 i = 4.5
                 ' Before 2019 no 112A slot is looked for, and i = 4.5 simply passes through.
                 If Val(Mid(Glyear, 1, 4)) >= 2019 Then

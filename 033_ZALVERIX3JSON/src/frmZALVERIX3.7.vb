@@ -151,6 +151,7 @@ L2:
                 WriteJSON("}")
                 cSeparator = ","
 
+L3:
                 'to add 21ciii
                 If Val(Mid(Glyear, 1, 4)) >= 2014 Then
                     WriteJSON(cSeparator & "{")
@@ -161,7 +162,6 @@ L2:
                     WriteJSON("}")
                     cSeparator = ","
                 End If
-L3:
                 ' splCode1 is a Double so 4.5 can sit between 4 and 5 and select L4 in the
                 ' dispatch.
                 splCode1 = 4.5

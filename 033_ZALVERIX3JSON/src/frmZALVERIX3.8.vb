@@ -204,7 +204,7 @@ Chk112Rate20:
                 End If
                 rs2.Close()
                 sec12 = ","
-' A slot match here resumes at Chk112A, so the default 22 and 21ciii rows below are not written.
+' A slot match here resumes at Chk112A, so the default 22 row below is not written.
 Chk112Rate10:
                 ReturnStep = 4
                 If rs1("sec_1").Value & "" = "112" And Val(rs1("rate_1").Value & "") = 10 Then GoTo WriteSec1
@@ -219,6 +219,7 @@ Chk112Rate10:
                 WriteJSON("}")
                 sec12 = ","
 
+Chk112A:
                 If Val(Mid(Glyear, 1, 4)) >= 2014 Then
                     WriteJSON(sec12 & "{")
                     WriteJSON("""SecCode"":""21ciii"",")
@@ -228,7 +229,6 @@ Chk112Rate10:
                     WriteJSON("}")
                     sec12 = ","
                 End If
-Chk112A:
                 ReturnStep = 4.5
                 If Val(Mid(Glyear, 1, 4)) >= 2019 Then
                     If rs1("sec_1").Value & "" = "112A" And Val(rs1("rate_1").Value & "") = 10 Then GoTo WriteSec1
