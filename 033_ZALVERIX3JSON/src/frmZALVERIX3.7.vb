@@ -194,12 +194,11 @@ L4b:
                     rsADVTAX.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SIBBJ'", Connection2, 3, 3)
                     If rsADVTAX.RecordCount > 0 Then
                         WriteJSON(cSeparator & "{")
-                        ' txt2 to txt5 are written exactly as stored, unquoted except txt2, so
-                        ' txt3 to txt5 must hold numeric text for the output to parse.
+                        ' txt2 is written as stored; txt3 to txt5 as numbers read by Val.
                         WriteJSON("""SecCode"":""" & rsADVTAX.Fields("txt2").Value & "" & """,")
-                        WriteJSON("""SplRatePercent"":" & rsADVTAX.Fields("txt3").Value & "" & ",")
-                        WriteJSON("""SplRateInc"":" & rsADVTAX.Fields("txt4").Value & "" & ",")
-                        WriteJSON("""SplRateIncTax"":" & rsADVTAX.Fields("txt5").Value & "" & "")
+                        WriteJSON("""SplRatePercent"":" & Val(rsADVTAX.Fields("txt3").Value & "") & ",")
+                        WriteJSON("""SplRateInc"":" & Val(rsADVTAX.Fields("txt4").Value & "") & ",")
+                        WriteJSON("""SplRateIncTax"":" & Val(rsADVTAX.Fields("txt5").Value & "") & "")
                         ' Amounts from this row feed the schedule totals, since they come from no
                         ' ret_misc slot.
                         amtOnSCG = amtOnSCG + Val(rsADVTAX.Fields("txt4").Value & "")

@@ -270,12 +270,11 @@ Chk5BBJ:
                     rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SIBBJ'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If rs2.RecordCount > 0 Then
                         WriteJSON(sec12 & "{")
-                        ' These values go into the JSON as stored, without Val. txt2 must
-                        ' already be the section code text, and txt3 and txt4 must be plain
-                        ' numbers.
+                        ' txt2 goes into the JSON as stored and must already be the section
+                        ' code text; txt3 and txt4 are read by Val.
                         WriteJSON("""SecCode""" & ":" & """" & rs2("txt2").Value & "" & """" & ",")
-                        WriteJSON("""SplRatePercent""" & ":" & rs2("txt3").Value & "" & ",")
-                        WriteJSON("""SplRateInc""" & ":" & rs2("txt4").Value & "" & ",")
+                        WriteJSON("""SplRatePercent""" & ":" & Val(rs2("txt3").Value & "") & ",")
+                        WriteJSON("""SplRateInc""" & ":" & Val(rs2("txt4").Value & "") & ",")
                         ' A tax of 0.1 or less is written and totalled as 0; for example, a
                         ' stored 0.05 becomes 0. The total below uses the same test, so the
                         ' row and the total agree.
