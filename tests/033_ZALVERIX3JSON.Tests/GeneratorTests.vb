@@ -221,4 +221,23 @@ Public Class GeneratorTests
             Sql("update ret_misc set sec_1 = '', rate_1 = '0', amtin_1 = '0', amttax_1 = '0' where code = 'Z3032024-25';")
         End Try
     End Sub
+
+    ' Z3032024-25 with a race horse loss of AY 2021-22 brought forward (40000), 15000 of it set off and
+    ' 5000 of the year's own, 30000 carried forward: the year block and each ScheduleCFL total hold theirs.
+    <Fact>
+    Public Sub TheCflTotalsCarryTheRaceHorseLoss()
+        Dim zeros = From f In {"3", "9", "b", "c", "t"} From s In {"0", "1", "2", "3", "4", "5", "6", "7", "8", "tot", "set", "cf"}
+                    Select "fig_" & f & "_" & s & " = ifnull(fig_" & f & "_" & s & ", '0')"
+        Sql("insert into ret_cfloss (code, fig_2_3, fig_9_3, fig_9_tot, fig_9_set, fig_9_8, fig_9_cf) values ('Z3032024-25', '31/07/2021', '40000', '40000', '15000', '5000', '30000');" &
+            "update ret_cfloss set " & String.Join(", ", zeros) & " where code = 'Z3032024-25';")
+        Try
+            Dim json = Run("Z3032024-25", "ZALVERIX-2")
+            Using r = JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(json), New Xml.XmlDictionaryReaderQuotas())
+                Dim cfl = XDocument.Load(r).Root.Element("ZALVERIX").Element("ZALVERIX2").Element("ScheduleCFL")
+                Assert.Equal({"40000", "40000", "15000", "5000", "30000"}, cfl.Descendants("OthSrcLossRaceHorseCF").Select(Function(e) e.Value))
+            End Using
+        Finally
+            Sql("delete from ret_cfloss where code = 'Z3032024-25';")
+        End Try
+    End Sub
 End Class
