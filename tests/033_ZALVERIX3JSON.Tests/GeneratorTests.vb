@@ -240,4 +240,22 @@ Public Class GeneratorTests
             Sql("delete from ret_cfloss where code = 'Z3032024-25';")
         End Try
     End Sub
+
+    ' Other income of a nature with quotes and an ampersand, and other income with no nature, in the
+    ' JSON return (Z3032024-25) and the XML return (Z3012019-20).
+    <Fact>
+    Public Sub OtherIncomeWithQuotesOrWithoutANatureIsWritten()
+        Dim rows = "insert into ret_dep1 (code, d_type, slno, name, city, fig_1) values ('{0}', 'OTHS1', 1, 'Commission from ""Sea View"" & Co', '', '200000'), ('{0}', 'OTHS1', 2, NULL, '', '5000');"
+        Sql(String.Format(rows, "Z3032024-25") & String.Format(rows, "Z3012019-20"))
+        Try
+            Dim json = Run("Z3032024-25", "ZALVERIX-2")
+            Using r = JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(json), New Xml.XmlDictionaryReaderQuotas())
+                Assert.Equal({"Commission from ""Sea View"" & Co", ""}, XDocument.Load(r).Descendants("OthNatOfInc").Select(Function(e) e.Value))
+            End Using
+            Dim xml = XDocument.Load(Run("Z3012019-20", "ZALVERIX-2"))
+            Assert.Equal({"Commission from ""Sea View"" & Co", ""}, xml.Descendants().Where(Function(e) e.Name.LocalName = "OthNatOfInc").Select(Function(e) e.Value))
+        Finally
+            Sql("delete from ret_dep1 where code in ('Z3032024-25', 'Z3012019-20') and d_type = 'OTHS1';")
+        End Try
+    End Sub
 End Class
