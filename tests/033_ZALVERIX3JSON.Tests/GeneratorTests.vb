@@ -258,4 +258,23 @@ Public Class GeneratorTests
             Sql("delete from ret_dep1 where code in ('Z3032024-25', 'Z3012019-20') and d_type = 'OTHS1';")
         End Try
     End Sub
+
+    ' A 112 entry at 10% (code 22) and online-game winnings (SIBBJ) whose tax is left blank.
+    <Fact>
+    Public Sub A112EntryAt10PercentAndUntaxedOnlineGameWinningsKeepTheSpecialRateRows()
+        Sql("update ret_misc set sec_1 = '112', rate_1 = '10', amtin_1 = '50000', amttax_1 = '5000' where code = 'Z3032024-25';" &
+            "insert into efile (code, type, txt2, txt3, txt4, txt5) values ('Z3032024-25', 'SIBBJ', '5BBJ', '30', '20000', '');")
+        Try
+            Dim json = Run("Z3032024-25", "ZALVERIX-2")
+            Using r = JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(json), New Xml.XmlDictionaryReaderQuotas())
+                Dim rows = XDocument.Load(r).Descendants("SecCode").Select(Function(e) e.Value & ":" & e.Parent.Element("SplRateInc").Value & ":" & e.Parent.Element("SplRateIncTax").Value).ToList()
+                Assert.Contains("22:50000:5000", rows)
+                Assert.Contains("21ciii:0:0", rows)
+                Assert.Contains("5BBJ:20000:0", rows)
+            End Using
+        Finally
+            Sql("update ret_misc set sec_1 = '', rate_1 = '0', amtin_1 = '0', amttax_1 = '0' where code = 'Z3032024-25';" &
+                "delete from efile where code = 'Z3032024-25' and type = 'SIBBJ';")
+        End Try
+    End Sub
 End Class
