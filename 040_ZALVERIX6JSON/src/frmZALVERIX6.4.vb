@@ -216,7 +216,9 @@ LOOP3:
                 WriteJSON("}")
 
                 Str = ","
-                ' 21ciii has no slot check, so from 2014 it is always a zero row.
+                ' 21ciii has no slot check, so from 2014 it is always a zero row, written after the
+                ' 22 default or, as LOOP99 resumes a match of 112 at 10% here, after the matched row.
+LOOP4:
                 If (Val(Mid(GlYear, 1, 4)) >= 2014) Then
                     WriteJSON(Str & "{")
                     WriteJSON("""SecCode"":""21ciii"",")
@@ -227,7 +229,6 @@ LOOP3:
                     Str = ","
                 End If
 
-LOOP4:
                 J = 4.5
 
                 ' Before 2019 this step is skipped entirely, with no slot check and no 2A row.

@@ -158,8 +158,9 @@ nxt2:
                 WriteJSON("""SplRateIncTax"":" & 0)
                 WriteJSON("}")
                 trmSep = ","
-                ' The 21ciii row comes after the 112-at-10 checks, so it is also left out when
-                ' a slot supplies that row.
+                ' The 21ciii row is always a zero row from 2014: written after the 22 default or,
+                ' as the handler of a 112 slot at 10% resumes here, after that slot's row.
+nxt3:
                 If Val(Mid(GlYear, 1, 4)) >= 2014 Then
                     WriteJSON(trmSep & "{")
                     WriteJSON("""SecCode"":""" & "21ciii" & """,")
@@ -169,7 +170,6 @@ nxt2:
                     WriteJSON("}")
                     trmSep = ","
                 End If
-nxt3:
                 Cnt = 4.5
                 If Val(Mid(GlYear, 1, 4)) >= 2019 Then
                     If rs.Fields("sec_1").Value & "" = "112A" And Val(rs.Fields("rate_1").Value & "") = 10 Then GoTo nxt15
