@@ -276,16 +276,16 @@ LOOP40:
                 J = 5
                 If Val(Mid(GlYear, 1, 4)) >= 2024 Then
 
-                    ' From 2024 the SIBBJ record supplies this row's code, rate, income and tax as
-                    ' stored text, and its income and tax are added to the totals. With no record,
+                    ' From 2024 the SIBBJ record supplies this row's code as stored and its rate, income
+                    ' and tax read by Val, and its income and tax are added to the totals. With no record,
                     ' a zero 5BBJ row takes its place.
                     rsSIBBJ.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SIBBJ'", con, 3, 3)
                     If rsSIBBJ.RecordCount > 0 Then
                         WriteJSON(Str & "{")
                         WriteJSON("""SecCode"":""" & rsSIBBJ("txt2").Value & "" & """" & ",")
-                        WriteJSON("""SplRatePercent"":" & rsSIBBJ("txt3").Value & "" & ",")
-                        WriteJSON("""SplRateInc"":" & rsSIBBJ("txt4").Value & "" & ",")
-                        WriteJSON("""SplRateIncTax"":" & rsSIBBJ("txt5").Value & "")
+                        WriteJSON("""SplRatePercent"":" & Val(rsSIBBJ("txt3").Value & "") & ",")
+                        WriteJSON("""SplRateInc"":" & Val(rsSIBBJ("txt4").Value & "") & ",")
+                        WriteJSON("""SplRateIncTax"":" & Val(rsSIBBJ("txt5").Value & ""))
                         TTIN = TTIN + Val(rsSIBBJ("txt4").Value & "")
                         TTAX = TTAX + Val(rsSIBBJ("txt5").Value & "")
                         WriteJSON("}")
