@@ -49,7 +49,7 @@ Partial Public Class frmZALVERIX6
                     Case Else
                         ' 5BBDA rows go to GLOthIncSp and BBDAInc and never into OthersIncDtls. If
                         ' several such rows exist, BBDAInc keeps the last one's amount.
-                        If rs1.Fields("name").Value = "5BBDA" Then
+                        If rs1.Fields("name").Value & "" = "5BBDA" Then
                             ' Each entry is "#name^^amount" with an empty middle field. For
                             ' example, name 5BBDA with Fig_1 "1200" adds "#5BBDA^^1200". Names
                             ' must not contain "#" or "^", or the split further down would misread
