@@ -21,6 +21,7 @@ Partial Public Class frmZALVERIX6
         ' Single quotes in Glcode are doubled so the value stays inside the SQL string literal.
         rs.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc<>'Machinery & Plant'", con, 3, 3)
         If rs.RecordCount = 0 Then
+            rs.Close()
             Exit Sub
         Else
             rs.Close()

@@ -37,6 +37,7 @@ Partial Public Class frmZALVERIX6
         ' With no rows, the ScheduleESR key is left out of the output entirely rather than written
         ' with zeros.
         If RS.RecordCount = 0 Then
+            RS.Close()
             Exit Sub
         End If
 
