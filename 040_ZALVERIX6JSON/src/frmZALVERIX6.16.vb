@@ -877,7 +877,7 @@ Partial Public Class frmZALVERIX6
             Jsw.WriteLine("""StclSetoff30Per"":0,")
             Jsw.WriteLine("""StclSetoffAppRate"":0,")
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
-            Jsw.WriteLine("""CurrYrCapGain"":0")
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(STCGTOT > 0, STCGTOT, 0))
         End If
         rs.Close()
         WriteJSON("},")
@@ -899,7 +899,7 @@ Partial Public Class frmZALVERIX6
             Jsw.WriteLine("""StclSetoff30Per"":0,")
             Jsw.WriteLine("""StclSetoffAppRate"":0,")
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
-            Jsw.WriteLine("""CurrYrCapGain"":0")
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(STCG20 > 0, STCG20, 0))
         End If
         rs.Close()
         WriteJSON("},")
@@ -933,7 +933,7 @@ Partial Public Class frmZALVERIX6
             Jsw.WriteLine("""StclSetoff20Per"":0,")
             Jsw.WriteLine("""StclSetoff30Per"":0,")
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
-            Jsw.WriteLine("""CurrYrCapGain"":0")
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(STCGDTA > 0, STCGDTA, 0))
         End If
         rs.Close()
         WriteJSON("},")

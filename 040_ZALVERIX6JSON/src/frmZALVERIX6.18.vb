@@ -569,7 +569,7 @@ Partial Public Class frmZALVERIX6
         Else
             Jsw.WriteLine("""StclSetoffAppRate"":0,")
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
-            Jsw.WriteLine("""CurrYrCapGain"":0")
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(pas3 > 0, pas3, 0))
         End If
         rs11.Close()
 
@@ -605,7 +605,7 @@ Partial Public Class frmZALVERIX6
             Jsw.WriteLine("""StclSetoff15Per"":0,")
             Jsw.WriteLine("""StclSetoff30Per"":0,")
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
-            Jsw.WriteLine("""CurrYrCapGain"":0")
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(sstcg > 0, sstcg, 0))
         End If
         rs11.Close()
 
@@ -651,7 +651,7 @@ Partial Public Class frmZALVERIX6
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
             Jsw.WriteLine("""LtclSetOff20Per"":0,")
             Jsw.WriteLine("""LtclSetOffDTAARate"":0,")
-            Jsw.WriteLine("""CurrYrCapGain"":0")
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(quoteDObj > 0, quoteDObj, 0) + pas1)
         End If
         rs11.Close()
         WriteJSON("},")
@@ -683,7 +683,7 @@ Partial Public Class frmZALVERIX6
             Jsw.WriteLine("""StclSetoffDTAARate"":0,")
             Jsw.WriteLine("""LtclSetOff10Per"":0,")
             Jsw.WriteLine("""LtclSetOffDTAARate"":0,")
-            Jsw.WriteLine("""CurrYrCapGain"":0")
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(tltcg > 0, tltcg, 0))
         End If
         rs11.Close()
 
