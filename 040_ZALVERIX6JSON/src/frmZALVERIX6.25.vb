@@ -116,9 +116,9 @@ Partial Public Class frmZALVERIX6
                 End If
                 RsNew.Close()
             End If
-            WriteJSON("""AuditorName"":""" & RsRet2.Fields("A_NAME").Value & "" & """" & ",")
+            WriteJSON("""AuditorName"":""" & JsonText(RsRet2.Fields("A_NAME").Value & "") & """" & ",")
             WriteJSON("""AuditorMemNo"":""" & RsRet2.Fields("A_MEMNO").Value & "" & """" & ",")
-            WriteJSON("""AudFrmName"":""" & RsRet2.Fields("A_FIRM").Value & "" & """" & ",")
+            WriteJSON("""AudFrmName"":""" & JsonText(RsRet2.Fields("A_FIRM").Value & "") & """" & ",")
             ' A 7-character firm registration number gets a leading zero, e.g. 1234567 becomes
             ' 01234567. Other lengths are written unchanged.
             If RsRet2.Fields("nat_oth").Value <> "" Then WriteJSON("""AudFrmRegNo"":""" & IIf(Len(RsRet2.Fields("nat_oth").Value & "") = 7, "0", "") & RsRet2.Fields("nat_oth").Value & """" & ",")
@@ -224,7 +224,7 @@ Partial Public Class frmZALVERIX6
                         WriteJSON("""AuditReportAct"":""" & "19" & """" & ",")
                         ' For Others, the section comes from txt4 and the act name from txt3.
                         WriteJSON("""AuditReportSection"":""" & RsRet2.Fields("txt4").Value & """" & ",")
-                        WriteJSON("""AuditReportActOthers"":""" & RsRet2.Fields("txt3").Value & """" & ",")
+                        WriteJSON("""AuditReportActOthers"":""" & JsonText(RsRet2.Fields("txt3").Value & "") & """" & ",")
                         WriteJSON("""OtherITActFlag"":""" & "Y" & """" & ",")
                 End Select
                 WriteJSON("""AuditReportDate"":""" & Mid(RsRet2.Fields("txt2").Value, 7, 4) & "-" & Mid(RsRet2.Fields("txt2").Value, 4, 2) & "-" & Mid(RsRet2.Fields("txt2").Value, 1, 2) & """" & "")
@@ -260,7 +260,7 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("{")
                 WriteJSON("""CompDetails"":")
                 WriteJSON("{")
-                WriteJSON("""CompName"":""" & RsRet2.Fields("hold_comp_name").Value & "" & """" & ",")
+                WriteJSON("""CompName"":""" & JsonText(RsRet2.Fields("hold_comp_name").Value & "") & """" & ",")
                 If Trim(RsRet2.Fields("hold_comp_pan").Value & "") <> "" Then WriteJSON("""CompPAN"":""" & RsRet2.Fields("hold_comp_pan").Value & "" & """" & ",")
                 Dim Rs80GCode As New ADODB.Recordset
                 Rs80GCode.CursorLocation = CursorLocationEnum.adUseClient
@@ -275,8 +275,8 @@ Partial Public Class frmZALVERIX6
                 Rs80GCode.Close()
                 WriteJSON("""AddressDetailWithZipCode"":")
                 WriteJSON("{")
-                WriteJSON("""AddrDetail"":""" & RsRet2.Fields("Hold_Comp_Add1").Value & "" & """" & ",")
-                WriteJSON("""CityOrTownOrDistrict"":""" & RsRet2.Fields("Hold_Comp_Add2").Value & "" & """" & ",")
+                WriteJSON("""AddrDetail"":""" & JsonText(RsRet2.Fields("Hold_Comp_Add1").Value & "") & """" & ",")
+                WriteJSON("""CityOrTownOrDistrict"":""" & JsonText(RsRet2.Fields("Hold_Comp_Add2").Value & "") & """" & ",")
                 WriteJSON("""StateCode"":""" & GetStateCode(RsRet2.Fields("Hold_Comp_Add3").Value & "") & """" & ",")
                 If PinCode <> "" Then
                     WriteJSON("""PinCode"":" & Val(PinCode & "") & ",")
@@ -306,13 +306,13 @@ Partial Public Class frmZALVERIX6
                         WriteJSON("{")
                         WriteJSON("""CompDetails"":")
                         WriteJSON("{")
-                        WriteJSON("""CompName"":""" & RsNew.Fields("name").Value & "" & """" & ",")
+                        WriteJSON("""CompName"":""" & JsonText(RsNew.Fields("name").Value & "") & """" & ",")
                         If Trim(RsNew.Fields("pan").Value & "") <> "" Then WriteJSON("""CompPAN"":""" & RsNew.Fields("PAN").Value & "" & """" & ",")
                         WriteJSON("""CompSharePercent"":" & Val(RsNew.Fields("ownership").Value & "") & ",")
                         WriteJSON("""AddressDetailWithZipCode"":")
                         WriteJSON("{")
-                        WriteJSON("""AddrDetail"":""" & RsNew.Fields("add1").Value & "" & """" & ",")
-                        WriteJSON("""CityOrTownOrDistrict"":""" & RsNew.Fields("city").Value & "" & """" & ",")
+                        WriteJSON("""AddrDetail"":""" & JsonText(RsNew.Fields("add1").Value & "") & """" & ",")
+                        WriteJSON("""CityOrTownOrDistrict"":""" & JsonText(RsNew.Fields("city").Value & "") & """" & ",")
                         WriteJSON("""StateCode"":""" & GetStateCode(Trim(RsNew.Fields("state").Value & "")) & """" & ",")
                         ' Unlike the holding company, a blank subsidiary pin is omitted rather
                         ' than replaced, and a non-blank pin is written as stored.
@@ -360,12 +360,12 @@ Partial Public Class frmZALVERIX6
                     Case "AMG4"
                         WriteJSON("""BusOrgType"":""" & "RESULTING" & """,")
                 End Select
-                WriteJSON("""CompName"":""" & RsDep1.Fields("name").Value & "" & """" & ",")
+                WriteJSON("""CompName"":""" & JsonText(RsDep1.Fields("name").Value & "") & """" & ",")
                 WriteJSON("""BusOrgPAN"":""" & RsDep1.Fields("fig_1").Value & "" & """" & ",")
                 WriteJSON("""AddressDetailWithZipCode"":")
                 WriteJSON("{")
-                WriteJSON("""AddrDetail"":""" & RsDep1.Fields("descr").Value & "" & """" & ",")
-                WriteJSON("""CityOrTownOrDistrict"":""" & RsDep1.Fields("city").Value & "" & """" & ",")
+                WriteJSON("""AddrDetail"":""" & JsonText(RsDep1.Fields("descr").Value & "") & """" & ",")
+                WriteJSON("""CityOrTownOrDistrict"":""" & JsonText(RsDep1.Fields("city").Value & "") & """" & ",")
                 ' The state is written as stored, without GetStateCode, so ret_dep1 must already
                 ' hold the code.
                 WriteJSON("""StateCode"":""" & RsDep1.Fields("state").Value & "" & """" & ",")
@@ -390,7 +390,7 @@ Partial Public Class frmZALVERIX6
             RsNew.MoveFirst()
             While Not RsNew.EOF
                 WriteJSON("{")
-                WriteJSON("""PersonName"":""" & RsNew.Fields("name").Value & "" & """" & ",")
+                WriteJSON("""PersonName"":""" & JsonText(RsNew.Fields("name").Value & "") & """" & ",")
                 ' A designation matching none of the listed titles is reported as DIR.
                 Select Case UCase(RsNew.Fields("desig").Value & "")
                     Case UCase("Managing Director")
@@ -418,8 +418,8 @@ Partial Public Class frmZALVERIX6
                 If Trim(RsNew.Fields("ownership").Value & "") <> "" Then WriteJSON("""DirectorIdNo"":""" & RsNew.Fields("ownership").Value & "" & """" & ",")
                 WriteJSON("""AddressDetailWithZipCode"":")
                 WriteJSON("{")
-                WriteJSON("""AddrDetail"":" & """" & RsNew.Fields("add1").Value & "" & """" & ",")
-                WriteJSON("""CityOrTownOrDistrict"":""" & RsNew.Fields("city").Value & "" & """" & ",")
+                WriteJSON("""AddrDetail"":" & """" & JsonText(RsNew.Fields("add1").Value & "") & """" & ",")
+                WriteJSON("""CityOrTownOrDistrict"":""" & JsonText(RsNew.Fields("city").Value & "") & """" & ",")
                 WriteJSON("""StateCode"":""" & GetStateCode(Trim(RsNew.Fields("state").Value & "")) & """" & ",")
                 ' An Indian pin takes precedence. A foreign country and zip are used only when the
                 ' pin is blank and the zip is neither blank nor "0".
@@ -448,15 +448,15 @@ Partial Public Class frmZALVERIX6
             RsNew.MoveFirst()
             While Not RsNew.EOF
                 WriteJSON("{")
-                WriteJSON("""ShareHolderInfoName"":""" & RsNew.Fields("name").Value & "" & """" & ",")
+                WriteJSON("""ShareHolderInfoName"":""" & JsonText(RsNew.Fields("name").Value & "") & """" & ",")
                 ' The percentage is written as stored, unquoted, so it must be numeric.
                 WriteJSON("""PercentageOfShare"":" & RsNew.Fields("ownership").Value & "" & ",")
 
                 If Trim(RsNew.Fields("pan").Value & "") <> "" Then WriteJSON("""ShareHolderPAN"":""" & RsNew.Fields("pan").Value & "" & """" & ",")
                 WriteJSON("""AddressDetailWithZipCode"":")
                 WriteJSON("{")
-                WriteJSON("""AddrDetail"":""" & RsNew.Fields("add1").Value & "" & """" & ",")
-                WriteJSON("""CityOrTownOrDistrict"":""" & RsNew.Fields("city").Value & "" & """" & ",")
+                WriteJSON("""AddrDetail"":""" & JsonText(RsNew.Fields("add1").Value & "") & """" & ",")
+                WriteJSON("""CityOrTownOrDistrict"":""" & JsonText(RsNew.Fields("city").Value & "") & """" & ",")
                 WriteJSON("""StateCode"":""" & GetStateCode(Trim(RsNew.Fields("state").Value & "")) & """" & ",")
                 If Trim(RsNew.Fields("pin").Value & "") <> "" Then
                     WriteJSON("""CountryCode"":""" & "91" & """,")
@@ -482,11 +482,11 @@ Partial Public Class frmZALVERIX6
             WriteJSON("[")
             While Not RsNew.EOF
                 WriteJSON("{")
-                WriteJSON("""OwnerName"":""" & RsNew.Fields("name").Value & "" & """" & ",")
+                WriteJSON("""OwnerName"":""" & JsonText(RsNew.Fields("name").Value & "") & """" & ",")
                 WriteJSON("""AddressDetailWithZipCode"":")
                 WriteJSON("{")
-                WriteJSON("""AddrDetail"":""" & RsNew.Fields("add1").Value & "" & """" & ",")
-                WriteJSON("""CityOrTownOrDistrict"":""" & RsNew.Fields("city").Value & "" & """" & ",")
+                WriteJSON("""AddrDetail"":""" & JsonText(RsNew.Fields("add1").Value & "") & """" & ",")
+                WriteJSON("""CityOrTownOrDistrict"":""" & JsonText(RsNew.Fields("city").Value & "") & """" & ",")
                 WriteJSON("""StateCode"":""" & GetStateCode(Trim(RsNew.Fields("state").Value & "")) & """" & ",")
                 If Trim(RsNew.Fields("pin").Value & "") <> "" Then
                     WriteJSON("""CountryCode"":""" & "91" & """,")
@@ -557,7 +557,7 @@ Partial Public Class frmZALVERIX6
             While Not RsDep1.EOF
                 WriteJSON("{")
                 WriteJSON("""Code"":""" & RsDep1.Fields("FIG_1").Value & "" & """" & ",")
-                WriteJSON("""TradeName1"":""" & RsDep1.Fields("DESCR").Value & "" & """")
+                WriteJSON("""TradeName1"":""" & JsonText(RsDep1.Fields("DESCR").Value & "") & """")
                 RsDep1.MoveNext()
                 If RsDep1.EOF Then
                     WriteJSON("}")

@@ -130,7 +130,7 @@ Partial Public Class frmZALVERIX6
                         Dim REc() As String
                         REc = Split(RG(J), "^")
                         WriteJSON(B & "{")
-                        WriteJSON("""OthNatOfInc"":""" & REc(0) & """,")
+                        WriteJSON("""OthNatOfInc"":""" & JsonText(REc(0)) & """,")
                         WriteJSON("""OthAmount"":" & REc(2) & "")
                         WriteJSON("}")
                         B = ","

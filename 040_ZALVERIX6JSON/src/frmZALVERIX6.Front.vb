@@ -179,11 +179,11 @@ Partial Public Class frmZALVERIX6
             GLSTATUS = Val(RSa.Fields("status").Value & "")
             WriteJSON("""PartA_GEN1"":{")
             WriteJSON("""OrgFirmInfo"":{")
-            WriteJSON("""AssesseeName"":{""SurNameOrOrgName"":""" & RSa.Fields("ass_name").Value & """},")
+            WriteJSON("""AssesseeName"":{""SurNameOrOrgName"":""" & JsonText(RSa.Fields("ass_name").Value & "") & """},")
             WriteJSON("""PAN"":""" & RSa.Fields("pan").Value & """,")
             WriteJSON("""Address"":{")
-            WriteJSON("""ResidenceNo"":""" & Replace(RSa.Fields("add1").Value & "", "\", "/") & """,")
-            WriteJSON("""CityOrTownOrDistrict"":""" & RSa.Fields("add5").Value & """,")
+            WriteJSON("""ResidenceNo"":""" & JsonText(Replace(RSa.Fields("add1").Value & "", "\", "/")) & """,")
+            WriteJSON("""CityOrTownOrDistrict"":""" & JsonText(RSa.Fields("add5").Value & "") & """,")
             WriteJSON("""StateCode"":""" & GetStateCode(RSa.Fields("add6").Value & "") & """,")
             WriteJSON("""CountryCode"":""91"",")
             WriteJSON("""PinCode"":" & Val(RSa.Fields("pincode").Value & "") & ",")
@@ -236,8 +236,8 @@ Partial Public Class frmZALVERIX6
 
         WriteJSON("""Verification"":{")
         If RSa.RecordCount > 0 Then
-            WriteJSON("""Declaration"":{""AssesseeVerName"":""" & RSa.Fields("ver_name").Value & """},")
-            WriteJSON("""Place"":""" & RSa.Fields("ver_place").Value & """,")
+            WriteJSON("""Declaration"":{""AssesseeVerName"":""" & JsonText(RSa.Fields("ver_name").Value & "") & """},")
+            WriteJSON("""Place"":""" & JsonText(RSa.Fields("ver_place").Value & "") & """,")
             WriteJSON("""Date"":""" & MdaDate(RSa.Fields("ver_date").Value & "") & """")
         End If
         WriteJSON("}")
