@@ -66,7 +66,7 @@ Partial Public Class frmZALVERIX6
                                 rs.MoveFirst()
                                 Do Until rs.EOF = True
                                     WriteJSON("{")
-                                    WriteJSON("""Nature"":""" & rs.Fields("descr4").Value.ToString & """" & ",")
+                                    WriteJSON("""Nature"":""" & JsonText(rs.Fields("descr4").Value.ToString) & """" & ",")
                                     WriteJSON("""Amount"":" & CStr(Val(rs.Fields("figure").Value.ToString & "")) & "")
                                     rs.MoveNext()
                                     ' Only the last element is closed without a trailing comma,

@@ -29,7 +29,7 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("[")
                 Do While rs.EOF = False
                     WriteJSON("{")
-                    WriteJSON("""OperatingRevenueName"":""" & rs.Fields("descr4").Value & "" & Chr(34) & "," & "")
+                    WriteJSON("""OperatingRevenueName"":""" & JsonText(rs.Fields("descr4").Value & "") & Chr(34) & "," & "")
                     ' A Null figure becomes an empty string and Val turns that into 0, so the
                     ' amount is always a number.
                     WriteJSON("""OperatingRevenueAmt"":" & Val(rs.Fields("figure").Value & "") & "")
@@ -57,7 +57,7 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("[")
                 Do While rs.EOF = False
                     WriteJSON("{")
-                    WriteJSON("""NatureOfDirectExpense"":""" & rs.Fields("descr4").Value & "" & Chr(34) & "," & "")
+                    WriteJSON("""NatureOfDirectExpense"":""" & JsonText(rs.Fields("descr4").Value & "") & Chr(34) & "," & "")
                     WriteJSON("""Amount"":" & Val(rs.Fields("figure").Value & "") & "")
                     rs.MoveNext()
                     If rs.EOF = True Then
@@ -79,7 +79,7 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("[")
                 Do While rs.EOF = False
                     WriteJSON("{")
-                    WriteJSON("""OthersDesc"":""" & rs.Fields("descr4").Value & "" & Chr(34) & "," & "")
+                    WriteJSON("""OthersDesc"":""" & JsonText(rs.Fields("descr4").Value & "") & Chr(34) & "," & "")
                     WriteJSON("""OthersAmount"":" & Val(rs.Fields("figure").Value & "") & "")
                     rs.MoveNext()
                     If rs.EOF = True Then
@@ -99,7 +99,7 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("[")
                 Do While rs.EOF = False
                     WriteJSON("{")
-                    WriteJSON("""ExpenseNature"":""" & rs.Fields("descr4").Value & "" & Chr(34) & "," & "")
+                    WriteJSON("""ExpenseNature"":""" & JsonText(rs.Fields("descr4").Value & "") & Chr(34) & "," & "")
                     WriteJSON("""Amount"":" & Val(rs.Fields("figure").Value & "") & "")
                     rs.MoveNext()
                     If rs.EOF = True Then
@@ -121,7 +121,7 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("[")
                 Do While rs.EOF = False
                     WriteJSON("{")
-                    WriteJSON("""OthersDesc"":""" & rs.Fields("descr4").Value & "" & Chr(34) & "," & "")
+                    WriteJSON("""OthersDesc"":""" & JsonText(rs.Fields("descr4").Value & "") & Chr(34) & "," & "")
                     WriteJSON("""OthersAmount"":" & Val(rs.Fields("figure").Value & "") & "")
                     rs.MoveNext()
                     If rs.EOF = True Then
@@ -141,7 +141,7 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("[")
                 Do While rs.EOF = False
                     WriteJSON("{")
-                    WriteJSON("""OthersDesc"":""" & rs.Fields("descr4").Value & "" & Chr(34) & "," & "")
+                    WriteJSON("""OthersDesc"":""" & JsonText(rs.Fields("descr4").Value & "") & Chr(34) & "," & "")
                     WriteJSON("""OthersAmount"":" & Val(rs.Fields("figure").Value & "") & "")
                     rs.MoveNext()
                     If rs.EOF = True Then
@@ -163,7 +163,7 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("[")
                 Do While rs.EOF = False
                     WriteJSON("{")
-                    WriteJSON("""OthersDesc"":""" & rs.Fields("descr4").Value & "" & Chr(34) & "," & "")
+                    WriteJSON("""OthersDesc"":""" & JsonText(rs.Fields("descr4").Value & "") & Chr(34) & "," & "")
                     WriteJSON("""OthersAmount"":" & Val(rs.Fields("figure").Value & "") & "")
                     rs.MoveNext()
                     If rs.EOF = True Then
@@ -183,7 +183,7 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("[")
                 Do While rs.EOF = False
                     WriteJSON("{")
-                    WriteJSON("""OthersDesc"":""" & rs.Fields("descr4").Value & "" & Chr(34) & "," & "")
+                    WriteJSON("""OthersDesc"":""" & JsonText(rs.Fields("descr4").Value & "") & Chr(34) & "," & "")
                     WriteJSON("""OthersAmount"":" & Val(rs.Fields("figure").Value & "") & "")
                     rs.MoveNext()
                     If rs.EOF = True Then
@@ -203,7 +203,7 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("[")
                 Do While rs.EOF = False
                     WriteJSON("{")
-                    WriteJSON("""OthersDesc"":""" & rs.Fields("descr4").Value & "" & Chr(34) & "," & "")
+                    WriteJSON("""OthersDesc"":""" & JsonText(rs.Fields("descr4").Value & "") & Chr(34) & "," & "")
                     WriteJSON("""OthersAmount"":" & Val(rs.Fields("figure").Value & "") & "")
                     rs.MoveNext()
                     If rs.EOF = True Then
@@ -223,7 +223,7 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("[")
                 Do While rs.EOF = False
                     WriteJSON("{")
-                    WriteJSON("""OthersDesc"":""" & rs.Fields("descr4").Value & "" & Chr(34) & "," & "")
+                    WriteJSON("""OthersDesc"":""" & JsonText(rs.Fields("descr4").Value & "") & Chr(34) & "," & "")
                     WriteJSON("""OthersAmount"":" & Val(rs.Fields("figure").Value & "") & "")
                     rs.MoveNext()
                     If rs.EOF = True Then
@@ -243,7 +243,7 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("[")
                 Do While rs.EOF = False
                     WriteJSON("{")
-                    WriteJSON("""OthersDesc"":""" & rs.Fields("descr4").Value & "" & Chr(34) & "," & "")
+                    WriteJSON("""OthersDesc"":""" & JsonText(rs.Fields("descr4").Value & "") & Chr(34) & "," & "")
                     WriteJSON("""OthersAmount"":" & Val(rs.Fields("figure").Value & "") & "")
                     rs.MoveNext()
                     If rs.EOF = True Then
@@ -336,7 +336,7 @@ Partial Public Class frmZALVERIX6
             WriteJSON("[")
             Do While rs.EOF = False
                 WriteJSON("{")
-                WriteJSON("""OthersDesc"":""" & rs.Fields("descr4").Value & "" & Chr(34) & "," & "")
+                WriteJSON("""OthersDesc"":""" & JsonText(rs.Fields("descr4").Value & "") & Chr(34) & "," & "")
                 WriteJSON("""OthersAmount"":" & Val(rs.Fields("figure").Value & "") & "")
                 ' Only the totals for 5102 and 5108 are used. For the other serials this sum is
                 ' worked out and then discarded.

@@ -51,7 +51,7 @@ Partial Public Class frmZALVERIX6
             WriteJSON("[")
             While rsDepn.EOF = False
                 WriteJSON("{")
-                WriteJSON("""ShareholderName"":""" & rsDepn.Fields("name").Value & "" & "" & """" & ",")
+                WriteJSON("""ShareholderName"":""" & JsonText(rsDepn.Fields("name").Value & "") & """" & ",")
                 ' Status comes from the first three letters of fig_2, ignoring case. "Non..."
                 ' gives NRI and "Not..." gives NOR. Anything else, including an empty field, gives
                 ' RES.
@@ -117,7 +117,7 @@ Partial Public Class frmZALVERIX6
             WriteJSON("[")
             While rsDepn.EOF = False
                 WriteJSON("{")
-                WriteJSON("""ApplicantName"":""" & rsDepn.Fields("name").Value & "" & "" & """" & ",")
+                WriteJSON("""ApplicantName"":""" & JsonText(rsDepn.Fields("name").Value & "") & """" & ",")
                 If UCase(Mid$(rsDepn.Fields("fig_2").Value & "", 1, 3)) = "NON" Then
                     WriteJSON("""ResidentialStatus"":""NRI"",")
                 ElseIf UCase(Mid$(rsDepn.Fields("fig_2").Value & "", 1, 3)) = "NOT" Then
@@ -169,7 +169,7 @@ Partial Public Class frmZALVERIX6
             WriteJSON("[")
             While rsDepn.EOF = False
                 WriteJSON("{")
-                WriteJSON("""ShareholderName"":""" & rsDepn.Fields("name").Value & "" & "" & """" & ",")
+                WriteJSON("""ShareholderName"":""" & JsonText(rsDepn.Fields("name").Value & "") & """" & ",")
                 If UCase(Mid$(rsDepn.Fields("fig_2").Value & "", 1, 3)) = "NON" Then
                     WriteJSON("""ResidentialStatus"":""NRI"",")
                 ElseIf UCase(Mid$(rsDepn.Fields("fig_2").Value & "", 1, 3)) = "NOT" Then

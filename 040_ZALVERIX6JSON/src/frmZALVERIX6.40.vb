@@ -59,7 +59,7 @@ Partial Public Class frmZALVERIX6
 
                 WriteJSON("{")
 
-                WriteJSON("""Address"":""" & rsad.Fields("Grp").Value & "" & Chr(34) & ",")
+                WriteJSON("""Address"":""" & JsonText(rsad.Fields("Grp").Value & "") & Chr(34) & ",")
                 ' Appending "" turns a null field into "" so Val can read it. Val keeps only
                 ' leading digits and returns 0 for blank or non-numeric text, e.g. Val("560001 ")
                 ' = 560001 and Val("ab") = 0.
@@ -102,7 +102,7 @@ Partial Public Class frmZALVERIX6
             Do While Not rsad.EOF
 
                 WriteJSON("{")
-                WriteJSON("""Address"":""" & rsad.Fields("Grp").Value & "" & Chr(34) & ",")
+                WriteJSON("""Address"":""" & JsonText(rsad.Fields("Grp").Value & "") & Chr(34) & ",")
 
                 WriteJSON("""PinCode"":" & Val(rsad.Fields("Fig_1").Value & "") & ",")
                 WriteJSON("""AcquisitionDate"":""" & MdaDate(rsad.Fields("Fig_2").Value & "") & """,")
@@ -223,7 +223,7 @@ Partial Public Class frmZALVERIX6
             Do While Not rsad.EOF
 
                 WriteJSON("{")
-                WriteJSON("""CompanyName"":""" & rsad.Fields("name").Value & "" & Chr(34) & ",")
+                WriteJSON("""CompanyName"":""" & JsonText(rsad.Fields("name").Value & "") & Chr(34) & ",")
 
                 ' PAN is left out when blank instead of being written as an empty string.
                 If (rsad.Fields("fig_1").Value & "") <> "" Then
@@ -299,7 +299,7 @@ Partial Public Class frmZALVERIX6
                 If (rsad.Fields("city").Value & "") <> "" Then
 
 
-                    WriteJSON("""SecuritiesTypeOthers"":""" & rsad.Fields("city").Value & "" & Chr(34) & ",")
+                    WriteJSON("""SecuritiesTypeOthers"":""" & JsonText(rsad.Fields("city").Value & "") & Chr(34) & ",")
 
                 End If
                 ' Only the first character of fig_2 is used as the flag. A blank field gives an
@@ -358,7 +358,7 @@ Partial Public Class frmZALVERIX6
             Do While Not rsad.EOF
 
                 WriteJSON("{")
-                WriteJSON("""EntityName"":""" & rsad.Fields("name").Value & "" & Chr(34) & ",")
+                WriteJSON("""EntityName"":""" & JsonText(rsad.Fields("name").Value & "") & Chr(34) & ",")
                 ' PAN is always written here, even when blank, unlike in the unlisted shares
                 ' section.
                 WriteJSON("""PAN"":""" & rsad.Fields("fig_1").Value & "" & Chr(34) & ",")
@@ -399,7 +399,7 @@ Partial Public Class frmZALVERIX6
             Do While Not rsad.EOF
 
                 WriteJSON("{")
-                WriteJSON("""PersonName"":""" & rsad.Fields("name").Value & "" & Chr(34) & ",")
+                WriteJSON("""PersonName"":""" & JsonText(rsad.Fields("name").Value & "") & Chr(34) & ",")
                 WriteJSON("""PAN"":""" & rsad.Fields("fig_1").Value & "" & Chr(34) & ",")
                 WriteJSON("""OpeningBalance"":" & Val(rsad.Fields("fig_2").Value & "") & ",")
                 WriteJSON("""AmountReceived"":" & Val(rsad.Fields("fig_3").Value & "") & ",")
@@ -448,7 +448,7 @@ Partial Public Class frmZALVERIX6
                 End If
 
                 If (rsad.Fields("city").Value & "") <> "" Then
-                    WriteJSON("""AssetParticularsOthers"":""" & rsad.Fields("city").Value & "" & Chr(34) & ",")
+                    WriteJSON("""AssetParticularsOthers"":""" & JsonText(rsad.Fields("city").Value & "") & Chr(34) & ",")
 
                 End If
                 WriteJSON("""RegNumVehicle"":""" & rsad.Fields("Fig_1").Value & "" & Chr(34) & ",")
@@ -557,7 +557,7 @@ Partial Public Class frmZALVERIX6
                 End If
 
                 If (rsad.Fields("city").Value & "") <> "" Then
-                    WriteJSON("""AssetParticularsOthers"":""" & rsad.Fields("city").Value & "" & Chr(34) & ",")
+                    WriteJSON("""AssetParticularsOthers"":""" & JsonText(rsad.Fields("city").Value & "") & Chr(34) & ",")
                 End If
 
                 ' Unlike the other amounts, this value is written as stored, without Val. The
@@ -601,7 +601,7 @@ Partial Public Class frmZALVERIX6
             Do While Not rsad.EOF
 
                 WriteJSON("{")
-                WriteJSON("""PersonName"":""" & rsad.Fields("name").Value & "" & Chr(34) & ",")
+                WriteJSON("""PersonName"":""" & JsonText(rsad.Fields("name").Value & "") & Chr(34) & ",")
                 WriteJSON("""PAN"":""" & rsad.Fields("fig_1").Value & "" & Chr(34) & ",")
                 WriteJSON("""OpeningBalance"":" & Val(rsad.Fields("fig_2").Value & "") & ",")
                 WriteJSON("""AmountReceived"":" & Val(rsad.Fields("fig_3").Value & "") & ",")

@@ -41,7 +41,7 @@ Partial Public Class frmZALVERIX6
                 Call WriteJSON("{")
                 'ScheduleFSIDtls []
                 'CountryName
-                Call WriteJSON("""CountryName"":""" & rsTDS!name_bank & "" & """" & ",")
+                Call WriteJSON("""CountryName"":""" & JsonText(rsTDS!name_bank & "") & """" & ",")
                 'CountryCodeExcludingIndia
                 Call WriteJSON("""CountryCodeExcludingIndia"":""" & rsTDS!add_bank1 & "" & """" & ",")
                 'TaxIdentificationNo

@@ -147,7 +147,7 @@ Partial Public Class frmZALVERIX6
 
     ''' <summary>The last member of a ScheduleAL asset entry (ret_dep1.fig_4), without a comma.</summary>
     Private Sub PURP(ByVal Purpose As String)
-        WriteJSON("""PurposeOfHolding"":""" & Purpose & """")
+        WriteJSON("""PurposeOfHolding"":""" & JsonText(Purpose) & """")
     End Sub
 
     ''' <summary>

@@ -32,7 +32,7 @@ Partial Public Class frmZALVERIX6
             While rs.EOF = False
                 WriteJSON("{")
                 ' The item name is cut to its first 25 characters after trimming.
-                WriteJSON("""ItemName"":""" & Mid(Trim(rs("descr").Value & ""), 1, 25) & """,")
+                WriteJSON("""ItemName"":""" & JsonText(Mid(Trim(rs("descr").Value & ""), 1, 25)) & """,")
                 ' The unit goes through Val and is then quoted. For example, "12 kg" becomes "12",
                 ' and text with no leading digits becomes "0".
                 WriteJSON("""UnitOfMeasure"":""" & Val(rs("grp").Value & "") & """,")
@@ -78,7 +78,7 @@ Partial Public Class frmZALVERIX6
                 rs.MoveFirst()
                 While rs.EOF = False
                     WriteJSON("{")
-                    WriteJSON("""ItemName"":""" & Mid(Trim(rs("descr").Value & ""), 1, 25) & """,")
+                    WriteJSON("""ItemName"":""" & JsonText(Mid(Trim(rs("descr").Value & ""), 1, 25)) & """,")
                     WriteJSON("""UnitOfMeasure"":""" & Val(rs("grp").Value & "") & """,")
                     WriteJSON("""OpeningStock"":" & Val(rs("fig_1").Value & "") & ",")
                     WriteJSON("""PurchaseQty"":" & Val(rs("fig_2").Value & "") & ",")
@@ -112,7 +112,7 @@ Partial Public Class frmZALVERIX6
                 rs.MoveFirst()
                 While rs.EOF = False
                     WriteJSON("{")
-                    WriteJSON("""ItemName"":""" & Mid(Trim(rs("descr").Value & ""), 1, 25) & """,")
+                    WriteJSON("""ItemName"":""" & JsonText(Mid(Trim(rs("descr").Value & ""), 1, 25)) & """,")
                     WriteJSON("""UnitOfMeasure"":""" & Val(rs("grp").Value & "") & """,")
                     WriteJSON("""OpeningStock"":" & Val(rs("fig_1").Value & "") & ",")
                     WriteJSON("""PurchaseQty"":" & Val(rs("fig_2").Value & "") & ",")
