@@ -127,4 +127,33 @@ Public Class ZALVERIX6JSONTests
         Assert.Equal("0", losses.Element("InLtcg10Per").Element("LtclSetOff20Per").Value)
         Assert.Equal("0", losses.Element("InLtcg20Per").Element("LtclSetOff10Per").Value)
     End Sub
+
+    ' The codes of the ScheduleSI list in order, as "code rate income".
+    Private Shared Function SplRows(z As XElement) As String()
+        Return z.Element("ScheduleSI").Element("SplCodeRateTax").Elements().Select(Function(r) r.Element("SecCode").Value & " " & r.Element("SplRatePercent").Value & " " & r.Element("SplRateInc").Value).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub WritesTheAy2024GainWithoutSetOffRowThe21ciiiRowBesideA112EntryAndOtherIncomeNatures()
+        Dim text = ""
+        Dim z = Generate("Z6K2024-25", text)
+        ' No BCap2014_5 row: nothing is set off, so the year's 20% gain stays whole.
+        Assert.Equal("400000", z.Element("ScheduleCG").Element("CurrYrLosses").Element("InLtcg20Per").Element("CurrYrCapGain").Value)
+        ' The 112 entry at 10% takes the place of the 22 row; the 21ciii zero row still follows it.
+        Dim rows = SplRows(z)
+        Assert.Equal("21ciii 10 0", rows(Array.IndexOf(rows, "22 10 100000") + 1))
+        ' Other income of a nature with quotes and of one with no nature.
+        Dim oth = z.Element("ScheduleOS").Descendants("OthersIncDtls").Single().Elements().ToArray()
+        Assert.Equal("Hire of ""Ganesh"" hall", oth(0).Element("OthNatOfInc").Value)
+        Assert.Equal("", oth(1).Element("OthNatOfInc").Value)
+        Assert.Equal("10000", oth(1).Element("OthAmount").Value)
+    End Sub
+
+    <Fact>
+    Public Sub WritesTheAy2025SpecialRateListWithThe21ciiiRowBesideA112EntryAndABlankSibbjRate()
+        Dim text = ""
+        Dim rows = SplRows(Generate("Z6N2025-26", text))
+        Assert.Equal("21ciii 10 0", rows(Array.IndexOf(rows, "22 10 100000") + 1))
+        Assert.Contains("5BBJ 0 20000", rows)
+    End Sub
 End Class

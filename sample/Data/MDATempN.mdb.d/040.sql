@@ -244,6 +244,12 @@ INSERT INTO efile (code, type, num20, txt1, txt3, num1, txtmem, txt4) VALUES ('Z
 INSERT INTO efile (code, type, num20, txt1, txt2, txt3, txt4) VALUES ('Z6K2024-25', 'C_IMP_Multi', '1', '1', '', '01/04/2015', '');
 INSERT INTO efile (code, type, num1) VALUES ('Z6K2024-25', 'BCap2014_1', '0');
 INSERT INTO efile (code, type, num1, num2, num3) VALUES ('Z6K2024-25', 'BCap2014_4', '0', '0', '0');
+-- Z6K2024-25 also has a section 112 entry at 10% (ret_misc), and other income of a nature with quotes and of one
+-- with no nature (OTHS1 name left empty).
+INSERT INTO ret_misc (code, sec_1, rate_1, amtin_1, amttax_1) VALUES ('Z6K2024-25', '112', '10', '100000', '10000');
+INSERT INTO ret_other (code) VALUES ('Z6K2024-25');
+INSERT INTO ret_dep1 (code, d_type, slno, name, city, fig_1) VALUES ('Z6K2024-25', 'OTHS1', 1, 'Hire of "Ganesh" hall', '', '40000'),
+ ('Z6K2024-25', 'OTHS1', 2, NULL, '', '10000');
 -- Z6N2025-26 (AAACZ6004J), AY 2025-26: no bond sale (no Cap2014_3 row); equity sold before 23 July 2024 with a section 94(7)
 -- loss of 10000; a land sale with no period (TXT6), a buyer with no PAN and a two-line address, an improvement with cost
 -- and index left blank; BCap2014_1/_20/_4/_5 set-off rows with columns left empty.
@@ -264,3 +270,6 @@ INSERT INTO efile (code, type) VALUES ('Z6N2025-26', 'DateCGS2');
 INSERT INTO efile (code, type) VALUES ('Z6N2025-26', 'DateCGL1');
 INSERT INTO efile (code, type) VALUES ('Z6N2025-26', 'DateCGL2');
 INSERT INTO efile (code, type) VALUES ('Z6N2025-26', 'DateCGL3');
+-- Z6N2025-26 also has a section 112 entry at 10% (ret_misc) and a SIBBJ entry with its rate left empty.
+INSERT INTO ret_misc (code, sec_1, rate_1, amtin_1, amttax_1) VALUES ('Z6N2025-26', '112', '10', '100000', '10000');
+INSERT INTO efile (code, type, txt2, txt3, txt4, txt5) VALUES ('Z6N2025-26', 'SIBBJ', '5BBJ', '', '20000', '6000');
