@@ -890,7 +890,7 @@ Partial Public Class frmZALVERIX5
             _jsonWriter.WriteLine("""StclSetoff30Per"":0,")
             _jsonWriter.WriteLine("""StclSetoffAppRate"":0,")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
-            _jsonWriter.WriteLine("""CurrYrCapGain"":0")
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(FinSTCG15 > 0, FinSTCG15, 0))
         End If
         rsCg.Close()
         WriteJSON("},")
@@ -912,7 +912,7 @@ Partial Public Class frmZALVERIX5
             _jsonWriter.WriteLine("""StclSetoff30Per"":0,")
             _jsonWriter.WriteLine("""StclSetoffAppRate"":0,")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
-            _jsonWriter.WriteLine("""CurrYrCapGain"":0")
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(FinSTCG20 > 0, FinSTCG20, 0))
         End If
         rsCg.Close()
         WriteJSON("},")
@@ -945,7 +945,7 @@ Partial Public Class frmZALVERIX5
             _jsonWriter.WriteLine("""StclSetoff20Per"":0,")
             _jsonWriter.WriteLine("""StclSetoff30Per"":0,")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
-            _jsonWriter.WriteLine("""CurrYrCapGain"":0")
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(FinSTCGApp > 0, FinSTCGApp, 0))
         End If
         rsCg.Close()
         WriteJSON("},")
