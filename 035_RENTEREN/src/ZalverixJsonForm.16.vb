@@ -375,10 +375,11 @@ Partial Public Class ZalverixJsonForm
         rsStc.Close()
         WriteJSON("},")
 
-        ' The Cap2014_3 row is read without a RecordCount check and must exist. Its num7 both
+        ' With no Cap2014_3 row the block is written with zeros. Its num7 both
         ' writes DeductionUs54F and adds to the Net54F pool. num8, the gain, goes to the 20% LTCG
         ' bucket.
         rsStc.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_3'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        If rsStc.RecordCount > 0 Then
         _jsonWriter.WriteLine("""SaleofBondsDebntr"":")
         WriteJSON("{")
         _jsonWriter.WriteLine("""DeductSec48"":")
@@ -396,6 +397,22 @@ Partial Public Class ZalverixJsonForm
         stcgstkot22 = stcgstkot22 + (Val(rsStc.Fields("num8").Value & ""))
         stcgsaleassetLT = stcgsaleassetLT + (Val(rsStc.Fields("num8").Value & ""))
         WriteJSON("},")
+        Else
+            _jsonWriter.WriteLine("""SaleofBondsDebntr"":")
+            WriteJSON("{")
+            _jsonWriter.WriteLine("""DeductSec48"":")
+            WriteJSON("{")
+            _jsonWriter.WriteLine("""AquisitCost"":0,")
+            _jsonWriter.WriteLine("""ImproveCost"":0,")
+            _jsonWriter.WriteLine("""ExpOnTrans"":0,")
+            _jsonWriter.WriteLine("""TotalDedn"":0")
+            WriteJSON("},")
+            _jsonWriter.WriteLine("""FullConsideration"":0,")
+            _jsonWriter.WriteLine("""BalanceCG"":0,")
+            _jsonWriter.WriteLine("""DeductionUs54F"":0,")
+            _jsonWriter.WriteLine("""CapgainonAssets"":0")
+            WriteJSON("},")
+        End If
         rsStc.Close()
 
         ' rsStc1 stays open on the OLDCAP1 row while rsStc runs the two inner queries, because its

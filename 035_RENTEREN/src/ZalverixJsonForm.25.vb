@@ -280,9 +280,10 @@ Partial Public Class ZalverixJsonForm
             RS.Close()
         End If
 
-        ' Cap2014_3 is read with no count check, so a row must exist. Its num7 is added to Net54F,
+        ' With no Cap2014_3 row the block is written with zeros. Its num7 is added to Net54F,
         ' which later caps the 54F deductions.
         RS.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        If RS.RecordCount > 0 Then
 
         _jsonWriter.WriteLine(Chr(34) & "SaleofBondsDebntr" & Chr(34) & ":")
         WriteJSON("{")
@@ -302,6 +303,22 @@ Partial Public Class ZalverixJsonForm
 
         SummCg5 = SummCg5 + Val(RS.Fields("num8").Value & "")
         WriteJSON("},")
+        Else
+            _jsonWriter.WriteLine(Chr(34) & "SaleofBondsDebntr" & Chr(34) & ":")
+            WriteJSON("{")
+            _jsonWriter.WriteLine(Chr(34) & "DeductSec48" & Chr(34) & ":")
+            WriteJSON("{")
+            _jsonWriter.WriteLine(Chr(34) & "AquisitCost" & Chr(34) & ":0,")
+            _jsonWriter.WriteLine(Chr(34) & "ImproveCost" & Chr(34) & ":0,")
+            _jsonWriter.WriteLine(Chr(34) & "ExpOnTrans" & Chr(34) & ":0,")
+            _jsonWriter.WriteLine(Chr(34) & "TotalDedn" & Chr(34) & ":0")
+            WriteJSON("},")
+            _jsonWriter.WriteLine(Chr(34) & "FullConsideration" & Chr(34) & ":0,")
+            _jsonWriter.WriteLine(Chr(34) & "BalanceCG" & Chr(34) & ":0,")
+            _jsonWriter.WriteLine(Chr(34) & "DeductionUs54F" & Chr(34) & ":0,")
+            _jsonWriter.WriteLine(Chr(34) & "CapgainonAssets" & Chr(34) & ":0")
+            WriteJSON("},")
+        End If
         RS.Close()
 
         rsdeem.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'OLDCAP1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)

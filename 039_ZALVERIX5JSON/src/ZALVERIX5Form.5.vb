@@ -340,8 +340,9 @@ Partial Public Class frmZALVERIX5
         End If
         rsCg.Close()
         WriteJSON("},")
-        ' Cap2014_3 is read without a RecordCount check, so a row must exist for the client.
+        ' With no Cap2014_3 row the block is written with zeros.
         rsCg.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_3'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        If rsCg.RecordCount > 0 Then
         _jsonWriter.WriteLine("""SaleofBondsDebntr"":")
         WriteJSON("{")
         _jsonWriter.WriteLine("""DeductSec48"":")
@@ -360,6 +361,21 @@ Partial Public Class frmZALVERIX5
         NatureLTCG = NatureLTCG + Val(rsCg.Fields("num8").Value & "")
 
         WriteJSON("},")
+        Else
+            _jsonWriter.WriteLine("""SaleofBondsDebntr"":")
+            WriteJSON("{")
+            _jsonWriter.WriteLine("""DeductSec48"":")
+            WriteJSON("{")
+            If Val(Mid(GlYear, 1, 4)) >= 2022 Then _jsonWriter.WriteLine("""Reduction48iii"":0,")
+            _jsonWriter.WriteLine("""AquisitCost"":0,")
+            _jsonWriter.WriteLine("""ImproveCost"":0,")
+            _jsonWriter.WriteLine("""ExpOnTrans"":0,")
+            _jsonWriter.WriteLine("""TotalDedn"":0")
+            WriteJSON("},")
+            _jsonWriter.WriteLine("""FullConsideration"":0,")
+            _jsonWriter.WriteLine("""BalanceCG"":0")
+            WriteJSON("},")
+        End If
         rsCg.Close()
         ' rs stays open on the OLDCAP1 row through both nested rsCg queries, because its txt3 and
         ' txt4 are read only after they close. Do not reuse or close rs inside this block. The

@@ -204,8 +204,9 @@ Partial Public Class frmZALVERIX5
             End If
             rsG.Close()
         End If
-        ' Same requirement here: the Cap2014_3 fields are read directly, so that row must exist.
+        ' With no Cap2014_3 row the block is written with zeros.
         rsG.Open("select * from efile where code = '" + Replace(Trim(Glcode), "'", "''") + "' and type = 'Cap2014_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        If rsG.RecordCount > 0 Then
         _jsonWriter.WriteLine("""SaleofBondsDebntr"":") : WriteJSON("{")
         _jsonWriter.WriteLine("""DeductSec48"":") : WriteJSON("{")
         If Val(Mid(GlYear, 1, 4)) >= 2022 Then _jsonWriter.WriteLine("""Reduction48iii"":0,")
@@ -217,6 +218,13 @@ Partial Public Class frmZALVERIX5
         _jsonWriter.WriteLine("""FullConsideration"":" & Val(rsG.Fields("num1").Value & "") & ",") : _jsonWriter.WriteLine("""BalanceCG"":" & Val(rsG.Fields("num8").Value & ""))
         ' The bond balance in num8 goes into the 20 percent LTCG total.
         TempIncChrgbleLtcg = TempIncChrgbleLtcg + Val(rsG.Fields("num8").Value & "") : WriteJSON("},")
+        Else
+            _jsonWriter.WriteLine("""SaleofBondsDebntr"":") : WriteJSON("{")
+            _jsonWriter.WriteLine("""DeductSec48"":") : WriteJSON("{")
+            If Val(Mid(GlYear, 1, 4)) >= 2022 Then _jsonWriter.WriteLine("""Reduction48iii"":0,")
+            _jsonWriter.WriteLine("""AquisitCost"":0,") : _jsonWriter.WriteLine("""ImproveCost"":0,") : _jsonWriter.WriteLine("""ExpOnTrans"":0,") : _jsonWriter.WriteLine("""TotalDedn"":0") : WriteJSON("},")
+            _jsonWriter.WriteLine("""FullConsideration"":0,") : _jsonWriter.WriteLine("""BalanceCG"":0") : WriteJSON("},")
+        End If
         rsG.Close()
         rsJ.Open("select * from efile where code = '" + Replace(Trim(Glcode), "'", "''") + "' and type = 'OLDCAP1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsJ.RecordCount > 0 Then
