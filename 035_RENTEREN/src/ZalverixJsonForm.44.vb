@@ -702,8 +702,8 @@ Partial Public Class ZalverixJsonForm
             ' & comes last, so the subtraction is done first. For example, reverseltcg = 100000
             ' and num3 = 30000 give CurrYrCapGain 70000, which is also kept in CFIG1. The gain is
             ' floored at 0 before the set-off is taken away.
-            sw.WriteLine("<CurrYrCapGain>" & IIf(reverseltcg > 0, reverseltcg, 0) - Val(rs_efile.Fields("num3").Value) & "</CurrYrCapGain>")
-            CFIG1 = (IIf(reverseltcg > 0, reverseltcg, 0) - Val(rs_efile.Fields("num3").Value))
+            sw.WriteLine("<CurrYrCapGain>" & IIf(reverseltcg > 0, reverseltcg, 0) - Val(rs_efile.Fields("num3").Value & "") & "</CurrYrCapGain>")
+            CFIG1 = (IIf(reverseltcg > 0, reverseltcg, 0) - Val(rs_efile.Fields("num3").Value & ""))
         Else
             sw.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             sw.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
@@ -730,8 +730,8 @@ Partial Public Class ZalverixJsonForm
             sw.WriteLine("<StclSetoff15Per>" & rs_efile.Fields("num1").Value & "</StclSetoff15Per>")
             exemptionofStcl15 = exemptionofStcl15 + Val(rs_efile.Fields("num1").Value & "")
             sw.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
-            sw.WriteLine("<CurrYrCapGain>" & IIf(setoffstcg > 0, setoffstcg, 0) - Val(rs_efile.Fields("num1").Value) & "</CurrYrCapGain>")
-            CFIG3 = (IIf(setoffstcg > 0, setoffstcg, 0) - Val(rs_efile.Fields("num1").Value))
+            sw.WriteLine("<CurrYrCapGain>" & IIf(setoffstcg > 0, setoffstcg, 0) - Val(rs_efile.Fields("num1").Value & "") & "</CurrYrCapGain>")
+            CFIG3 = (IIf(setoffstcg > 0, setoffstcg, 0) - Val(rs_efile.Fields("num1").Value & ""))
         Else
             sw.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
             sw.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
