@@ -141,8 +141,9 @@ Ret_3:
                 dr("ScheduleSI_Id") = Val("49")
                 SpltaxRatesTable.Rows.Add(dr)
 
-                ' This extra default row is written only from 2014 onwards, and only when no 10%
-                ' 112 slot was found.
+                ' 21ciii has no lookup: from 2014 it is always a zero row, written after the 22
+                ' default or, as SecReturn returns a 112 slot at 10% to Ret_4, after that row.
+Ret_4:
                 If Val(Mid(GlYear, 1, 4)) >= 2014 Then
                     dr = SpltaxRatesTable.NewRow
                     dr("SecCode") = "21ciii"
@@ -152,7 +153,6 @@ Ret_3:
                     dr("ScheduleSI_Id") = Val("49")
                     SpltaxRatesTable.Rows.Add(dr)
                 End If
-Ret_4:
                 iSecCase = 5
                 If (rs.Fields("sec_1").Value & "" = "115BB" And (Val(rs.Fields("rate_1").Value & "") = 30)) Then GoTo Sec_1_1
                 If (rs.Fields("sec_2").Value & "" = "115BB" And (Val(rs.Fields("rate_2").Value & "") = 30)) Then GoTo Sec_1_2

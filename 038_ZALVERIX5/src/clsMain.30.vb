@@ -173,8 +173,10 @@ SEC112_10:
                     drSplR.Item("ScheduleSI_Id") = Val("49")
                     dtSplR.Rows.Add(drSplR)
 
-                    ' "21ciii" is added only together with the default "22" row, that is, when no
-                    ' column holds section 112 at 10%.
+                    ' "21ciii" has no lookup: from 2014 it is always a zero row, added after the
+                    ' default "22" row or, as ENDCASE returns a column of section 112 at 10% here,
+                    ' after that row.
+SEC21ciii:
                     If Val(Microsoft.VisualBasic.Mid(GlYear, 1, 4)) >= 2014 Then
                         drSplR = dtSplR.NewRow
                         drSplR.Item("SecCode") = "21ciii"
@@ -453,7 +455,7 @@ ENDCASE:
                     Case 3
                         GoTo SEC112_10
                     Case 4
-                        GoTo SEC112A
+                        GoTo SEC21ciii
                     Case 4.5
                         GoTo SEC115BB
                     Case 5
