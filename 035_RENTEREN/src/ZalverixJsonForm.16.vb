@@ -1082,7 +1082,7 @@ Partial Public Class ZalverixJsonForm
             _jsonWriter.WriteLine("""StclSetoff30Per"":0,")
             _jsonWriter.WriteLine("""StclSetoffAppRate"":0,")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
-            _jsonWriter.WriteLine("""CurrYrCapGain"":0")
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(stcgacqcost > 0, stcgacqcost, 0))
 
 
         End If
@@ -1106,7 +1106,7 @@ Partial Public Class ZalverixJsonForm
             _jsonWriter.WriteLine("""StclSetoff30Per"":0,")
             _jsonWriter.WriteLine("""StclSetoffAppRate"":0,")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
-            _jsonWriter.WriteLine("""CurrYrCapGain"":0")
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(stcgacqcostp2 > 0, stcgacqcostp2, 0))
         End If
         rsStc.Close()
         WriteJSON("},")
@@ -1140,7 +1140,7 @@ Partial Public Class ZalverixJsonForm
             _jsonWriter.WriteLine("""StclSetoff20Per"":0,")
             _jsonWriter.WriteLine("""StclSetoff30Per"":0,")
             _jsonWriter.WriteLine("""StclSetoffDTAARate"":0,")
-            _jsonWriter.WriteLine("""CurrYrCapGain"":0")
+            _jsonWriter.WriteLine("""CurrYrCapGain"":" & IIf(stcgcapg > 0, stcgcapg, 0))
         End If
         rsStc.Close()
 

@@ -796,13 +796,13 @@ STD1:
             R9 = R9 + Val(RS.Fields("num3").Value & "")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffDTAARate" & Chr(34) & ":0,")
             ' The 15% gain after set-off is the positive bucket less the applicable-rate loss
-            ' taken from BCap2014_1 num3. With no row, 0 is written.
+            ' taken from BCap2014_1 num3. With no row, the positive bucket is written.
             _jsonWriter.WriteLine(Chr(34) & "CurrYrCapGain" & Chr(34) & ":" & IIf(SummCg1 > 0, SummCg1, 0) - Val(RS.Fields("num3").Value & ""))  ' change 1.3
             CFIG1 = IIf(SummCg1 > 0, SummCg1, 0) - Val(RS.Fields("num3").Value & "")  ' change 1.3
         Else
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffAppRate" & Chr(34) & ":0,")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffDTAARate" & Chr(34) & ":0,")
-            _jsonWriter.WriteLine(Chr(34) & "CurrYrCapGain" & Chr(34) & ":0")
+            _jsonWriter.WriteLine(Chr(34) & "CurrYrCapGain" & Chr(34) & ":" & IIf(SummCg1 > 0, SummCg1, 0))
         End If
         RS.Close()
         WriteJSON("},")
@@ -832,7 +832,7 @@ STD1:
             _jsonWriter.WriteLine(Chr(34) & "StclSetoff15Per" & Chr(34) & ":0,")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoff30Per" & Chr(34) & ":0,")
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffDTAARate" & Chr(34) & ":0,")
-            _jsonWriter.WriteLine(Chr(34) & "CurrYrCapGain" & Chr(34) & ":0")
+            _jsonWriter.WriteLine(Chr(34) & "CurrYrCapGain" & Chr(34) & ":" & IIf(SummCg3 > 0, SummCg3, 0))
         End If
         RS.Close()
         WriteJSON("},")
@@ -900,7 +900,7 @@ STD1:
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffDTAARate" & Chr(34) & ":0,")
             _jsonWriter.WriteLine(Chr(34) & "LtclSetOff20Per" & Chr(34) & ":0,")
             _jsonWriter.WriteLine(Chr(34) & "LtclSetOffDTAARate" & Chr(34) & ":0,")
-            _jsonWriter.WriteLine(Chr(34) & "CurrYrCapGain" & Chr(34) & ":0")
+            _jsonWriter.WriteLine(Chr(34) & "CurrYrCapGain" & Chr(34) & ":" & IIf(SummCg4 > 0, SummCg4, 0) + sumbal)
         End If
         RS.Close()
         WriteJSON("},")
@@ -935,7 +935,7 @@ STD1:
             _jsonWriter.WriteLine(Chr(34) & "StclSetoffDTAARate" & Chr(34) & ":0,")
             _jsonWriter.WriteLine(Chr(34) & "LtclSetOff10Per" & Chr(34) & ":0,")
             _jsonWriter.WriteLine(Chr(34) & "LtclSetOffDTAARate" & Chr(34) & ":0,")
-            _jsonWriter.WriteLine(Chr(34) & "CurrYrCapGain" & Chr(34) & ":0")
+            _jsonWriter.WriteLine(Chr(34) & "CurrYrCapGain" & Chr(34) & ":" & IIf(SummCg5 > 0, SummCg5, 0))
         End If
         RS.Close()
         WriteJSON("},")

@@ -706,7 +706,7 @@ Partial Public Class ZalverixJsonForm
             CFIG1 = (IIf(reverseltcg > 0, reverseltcg, 0) - Val(rs_efile.Fields("num3").Value & ""))
         Else
             sw.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
-            sw.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            sw.WriteLine("<CurrYrCapGain>" & IIf(reverseltcg > 0, reverseltcg, 0) & "</CurrYrCapGain>")
         End If
         rs_efile.Close()
 
@@ -735,7 +735,7 @@ Partial Public Class ZalverixJsonForm
         Else
             sw.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
             sw.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
-            sw.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            sw.WriteLine("<CurrYrCapGain>" & IIf(setoffstcg > 0, setoffstcg, 0) & "</CurrYrCapGain>")
         End If
         rs_efile.Close()
         sw.WriteLine("</InStcgAppRate>")
@@ -765,7 +765,7 @@ Partial Public Class ZalverixJsonForm
             sw.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
             sw.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             sw.WriteLine("<LtclSetOff20Per>0</LtclSetOff20Per>")
-            sw.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            sw.WriteLine("<CurrYrCapGain>" & IIf(setofftcg > 0, setofftcg, 0) & "</CurrYrCapGain>")
         End If
         rs_efile.Close()
 
@@ -797,7 +797,7 @@ Partial Public Class ZalverixJsonForm
             sw.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             sw.WriteLine("<LtclSetOff10Per>0</LtclSetOff10Per>")
             ' With no BCap2014_5 row, the full positive totact is written as the current-year
-            ' gain. The other buckets write 0 in this case, and CFIG5 keeps its value.
+            ' gain, as in the other buckets; CFIG5 keeps its value.
             sw.WriteLine("<CurrYrCapGain>" & IIf(totact > 0, totact, 0) & "</CurrYrCapGain>")
         End If
         rs_efile.Close()
