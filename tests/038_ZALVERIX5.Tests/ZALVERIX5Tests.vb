@@ -230,6 +230,17 @@ Public Class ZALVERIX5Tests
         Assert.Equal("45000", losses.Element("InLtcg20Per").Element("CurrYrCapGain").Value)
     End Sub
 
+    ' Z5F2025-26 sold no bonds (no Cap2014_3 row) and sets no brought-forward loss off against its
+    ' 15% short-term gain: the bond sale is written with zeros and the year's gain stays the gain.
+    <Fact>
+    Public Sub WritesTheAy2025CapitalGainsWithoutABondSaleOrASetOff()
+        Dim cg = GeneratedJson("Z5F2025-26", "AAFZF5006F").Element("ScheduleCG")
+        Dim bonds = cg.Element("LongTermCapGain").Element("SaleofBondsDebntr")
+        Assert.Equal("0", bonds.Element("FullConsideration").Value)
+        Assert.Equal("0", bonds.Element("BalanceCG").Value)
+        Assert.Equal("55000", cg.Element("CurrYrLosses").Element("InStcg15Per").Element("CurrYrCapGain").Value)
+    End Sub
+
     ' Z5E2024-25 has no current-year and no brought-forward loss: ScheduleCYLA and ScheduleBFLA
     ' hold only their edit flags.
     <Fact>
@@ -257,6 +268,15 @@ Public Class ZALVERIX5Tests
         Dim d = os.Element("OthersInc").Element("OthersIncDtls").Elements().Single()
         Assert.Equal("Commission from ""Sea View"" agents", d.Element("OthNatOfInc").Value)
         Assert.Equal("200000", d.Element("OthAmount").Value)
+    End Sub
+
+    ' Z5HD2019-20 has a long-term gain taxed at 10% under section 112: ScheduleSI lists it as 22 and
+    ' keeps the 21ciii zero row.
+    <Fact>
+    Public Sub ListsThe21ciiiRowBesideASection112GainAt10Percent()
+        Dim t = Generated("Z5HD2019-20", "AAFZH5012H")
+        Assert.Contains("<ZALVERIXForm:SecCode>22</ZALVERIXForm:SecCode>" & vbLf & "        <ZALVERIXForm:SplRatePercent>10</ZALVERIXForm:SplRatePercent>" & vbLf & "        <ZALVERIXForm:SplRateInc>50000</ZALVERIXForm:SplRateInc>", t)
+        Assert.Contains("<ZALVERIXForm:SecCode>21ciii</ZALVERIXForm:SecCode>", t)
     End Sub
 
     ' Z5A2019-20 earned income in Trinidad & Tobago: ScheduleFSI names the country.

@@ -184,7 +184,7 @@ INSERT INTO ret_dep1 (code, d_type, slno, name, "add", city, state, pin, descr, 
 INSERT INTO efile (code, type, num1, txt1, txt2, txt3, num2) VALUES ('Z5D2021-22', 'L_2015_DEEM', '1', '2019-20', '54B', '2018', '20000');
 -- Z5F2025-26 (JSON, AY 2025-26): an STT-paid short-term gain before 23 July 2024 with a loss under section 94(7)
 -- added back (consideration 150000, cost 100000, loss 5000); the DateCG rows and a zero ret_curloss row that
--- the writers of that year read.
+-- the writers of that year read; no bond sale (no Cap2014_3 row).
 INSERT INTO ret_1 (code, assyr, pan, dob, status, q_rep, ass_name, add1, add5, add6, pincode, mobile, email, ward, r_sec, ori_rev, q_resident, ver_place, ver_date, ver_name, ver_capa) VALUES
  ('Z5F2025-26', '2025-26', 'AAFZF5006F', '01/07/2014', '2', '2', 'Fir Holdings', '3 Bank Road', 'Pune', 'MAHARASHTRA', '411001', '9822000006', 'fir@example.com', 'Ward 6', '11', '1', '1', 'Pune', '30/09/2025', 'Uma Joshi', 'PARTNER');
 INSERT INTO zalverix_1 (code, fig_pgbp, fig_hp, fig_other, fig_gti, fig_ti, fig_ded, fig_tax3, fig_cess, fig_totaltax, fig_bal_tax, fig_totaltax_intt, fig_taxpayable, fig_adv, fig_tds, fig_taxpaid, fig_refund, bank_acc_no, bank_micr, bank_acc_type) VALUES
@@ -194,7 +194,6 @@ UPDATE ret_cgain SET fig_l1 = '0', fig_l1_1 = '0', fig_l1_2 = '0', fig_l1_3 = '0
 INSERT INTO ret_curloss (code) VALUES ('Z5F2025-26');
 UPDATE ret_curloss SET fig_1_1 = '0', fig_1_3 = '0', fig_1_4 = '0', fig_1_5 = '0', fig_2_1 = '0', fig_2_2 = '0', fig_2_4 = '0', fig_2_5 = '0', fig_3_1 = '0', fig_3_2 = '0', fig_3_4 = '0', fig_3_5 = '0', fig_4_1 = '0', fig_4_2 = '0', fig_4_4 = '0', fig_4_5 = '0', fig_5_1 = '0', fig_5_2 = '0', fig_5_3 = '0', fig_5_5 = '0', fig_8700 = '0', fig_8705 = '0', fig_8710 = '0', fig_loss_2 = '0', fig_loss_3 = '0', fig_loss_4 = '0', fig_sal_1 = '0', fig_sal_2 = '0', fig_sal_4 = '0', fig_sal_5 = '0', fig_totalloss_2 = '0', fig_totalloss_3 = '0', fig_totalloss_4 = '0', fig_2_3 = '0', fig_3_3 = '0', fig_4_3 = '0', fig_sp35_1 = '0', fig_sp35_2 = '0', fig_sp35_3 = '0', fig_sp35_4 = '0', fig_sp35_5 = '0', fig_sp_1 = '0', fig_sp_2 = '0', fig_sp_3 = '0', fig_sp_4 = '0', fig_sp_5 = '0' WHERE code = 'Z5F2025-26';
 INSERT INTO ret_misc (code) VALUES ('Z5F2025-26');
-INSERT INTO efile (code, type, num1, num8) VALUES ('Z5F2025-26', 'Cap2014_3', '0', '0');
 INSERT INTO efile (code, type) VALUES ('Z5F2025-26', 'NCAP1'), ('Z5F2025-26', 'DateCGS1'), ('Z5F2025-26', 'DateCGS2'), ('Z5F2025-26', 'DateCGL1'), ('Z5F2025-26', 'DateCGL2'), ('Z5F2025-26', 'DateCGL3');
 INSERT INTO efile (code, type, txt1, txt2, txt3) VALUES ('Z5F2025-26', 'STCG25_B_1', '100000', '150000', '5000');
 INSERT INTO ret_dep1 (code, d_type, slno, name, "add", city, state, pin, descr, fig_1, fig_11) VALUES
@@ -230,3 +229,5 @@ INSERT INTO ret_taxes (code, d_type, srno, name_bank, add_bank1, add_bank2, circ
 -- Z5E2021-22: a short-term gain taxed at the applicable rate (30000) and a long-term gain at 20% (45000), with no
 -- brought-forward loss set off against either (ScheduleCG).
 UPDATE ret_cgain SET fig_607 = '100000', fig_616 = '30000', fig_2f = '30000', fig_3260 = '30000', fig_657 = '200000', fig_666 = '45000', fig_2e = '45000', fig_3390 = '45000' WHERE code = 'Z5E2021-22';
+-- Z5HD2019-20: a long-term gain taxed at 10% under section 112 (ScheduleSI).
+UPDATE ret_misc SET sec_1 = '112', rate_1 = '10', amtin_1 = '50000', amttax_1 = '5000' WHERE code = 'Z5HD2019-20';
