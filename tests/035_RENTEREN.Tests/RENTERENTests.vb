@@ -104,4 +104,29 @@ Public Class RENTERENTests
         Assert.Equal("40000", itr3.Element("ZALVERIX3ScheduleBP").Descendants("SpecifiedInc").Single().Element("IncOfCurYrAfterSetOff").Value) ' nothing set off: the specified income stays whole
         Assert.Contains("21ciii", itr3.Element("ScheduleSI").Descendants("SecCode").Select(Function(e) e.Value)) ' the zero row also beside a section 112 gain at 10%
     End Sub
+
+    ' R35B2018-19's set-off row of the 15% short-term gain has its applicable-rate loss left empty.
+    <Fact>
+    Public Sub GeneratesTheXmlReturnWithAnEmptyBroughtForwardSetOff()
+        Dim x = XDocument.Parse(Generate("R35B2018-19", ".xml"))
+        Dim stcg15 = x.Descendants().Single(Function(e) e.Name.LocalName = "InStcg15Per")
+        Assert.Equal("0", stcg15.Elements().Single(Function(e) e.Name.LocalName = "CurrYrCapGain").Value)
+    End Sub
+
+    ' R35D2024-25 sold no bonds (no Cap2014_3 row) and sets no brought-forward loss off against its
+    ' gains at the applicable rate and at 20%: the bond sale is written with zeros and the year's gains stay the gains.
+    <Fact>
+    Public Sub WritesTheItr3JsonCapitalGainsWithoutABondSaleOrASetOff()
+        Dim x As XDocument
+        Using r = Runtime.Serialization.Json.JsonReaderWriterFactory.CreateJsonReader(Text.Encoding.UTF8.GetBytes(Generate("R35D2024-25", ".json")), New Xml.XmlDictionaryReaderQuotas())
+            x = XDocument.Load(r)
+        End Using
+        Dim cg = x.Root.Element("ITR").Element("ITR3").Element("ScheduleCGFor23")
+        Dim bonds = cg.Descendants("SaleofBondsDebntr").Single()
+        Assert.Equal("0", bonds.Element("FullConsideration").Value)
+        Assert.Equal("0", bonds.Element("CapgainonAssets").Value)
+        Dim losses = cg.Element("CurrYrLosses")
+        Assert.Equal("30000", losses.Element("InStcgAppRate").Element("CurrYrCapGain").Value)
+        Assert.Equal("45000", losses.Element("InLtcg20Per").Element("CurrYrCapGain").Value)
+    End Sub
 End Class
