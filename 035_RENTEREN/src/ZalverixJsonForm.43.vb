@@ -879,12 +879,12 @@ Partial Public Class ZalverixJsonForm
             util_App = util_App + Val(Rs("num3").Value & "")
             Fin.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
 
-            Fin.WriteLine("<CurrYrCapGain>" & IIf(CF_STCG15 > 0, CF_STCG15, 0) - Val(Rs("num3").Value) & "</CurrYrCapGain>")
-            CFIG1 = IIf(CF_STCG15 > 0, CF_STCG15, 0) - Val(Rs("num3").Value)
+            Fin.WriteLine("<CurrYrCapGain>" & IIf(CF_STCG15 > 0, CF_STCG15, 0) - Val(Rs("num3").Value & "") & "</CurrYrCapGain>")
+            CFIG1 = IIf(CF_STCG15 > 0, CF_STCG15, 0) - Val(Rs("num3").Value & "")
         Else
             Fin.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             Fin.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
-            Fin.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            Fin.WriteLine("<CurrYrCapGain>" & IIf(CF_STCG15 > 0, CF_STCG15, 0) & "</CurrYrCapGain>")
         End If
         Rs.Close()
         Fin.WriteLine("</InStcg15Per>")
@@ -911,13 +911,13 @@ Partial Public Class ZalverixJsonForm
             uti15 = uti15 + Val(Rs("num1").Value & "")
             Fin.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
             Fin.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
-            Fin.WriteLine("<CurrYrCapGain>" & IIf(STcgLSO30 > 0, STcgLSO30, 0) - Val(Rs("num1").Value) & "</CurrYrCapGain>")
-            CFIG3 = IIf(STcgLSO30 > 0, STcgLSO30, 0) - Val(Rs("num1").Value)
+            Fin.WriteLine("<CurrYrCapGain>" & IIf(STcgLSO30 > 0, STcgLSO30, 0) - Val(Rs("num1").Value & "") & "</CurrYrCapGain>")
+            CFIG3 = IIf(STcgLSO30 > 0, STcgLSO30, 0) - Val(Rs("num1").Value & "")
         Else
             Fin.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
             Fin.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
             Fin.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
-            Fin.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            Fin.WriteLine("<CurrYrCapGain>" & IIf(STcgLSO30 > 0, STcgLSO30, 0) & "</CurrYrCapGain>")
         End If
         Rs.Close()
         Fin.WriteLine("</InStcgAppRate>")
@@ -970,7 +970,7 @@ Partial Public Class ZalverixJsonForm
             Fin.WriteLine("<LtclSetOff20Per>0</LtclSetOff20Per>")
             Fin.WriteLine("<LtclSetOffDTAARate>" & 0 & "</LtclSetOffDTAARate>")
 
-            Fin.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            Fin.WriteLine("<CurrYrCapGain>" & IIf(ltcg112A > 0, ltcg112A, 0) + TPTI & "</CurrYrCapGain>")
 
         End If
         Rs.Close()
