@@ -77,6 +77,7 @@ Public Class RENTERENTests
         Assert.Contains("<ZALVERIXForm:AnyOthIncNotInclInOthers>5000</ZALVERIXForm:AnyOthIncNotInclInOthers>", x)
         Assert.Contains("<ZALVERIXForm:TotAfterAddToPLDeprOthSpecInc>23000</ZALVERIXForm:TotAfterAddToPLDeprOthSpecInc>", x) ' additions 20000 without the ICDS adjustment of -3000, which is a deduction
         Assert.Contains("<ZALVERIXForm:NameOfBuyer>Rao &amp; Sons</ZALVERIXForm:NameOfBuyer>", x) ' escaped, so the return parses
+        Assert.Matches("<ZALVERIXForm:InStcgAppRate>((?!</ZALVERIXForm:InStcgAppRate>)[\s\S])*<ZALVERIXForm:CurrYrCapGain>100000<", x) ' with no BCap2014_3 set-off row the year's gain stays whole
         Assert.Contains("<ZALVERIXForm:TotalNumOfMonths>0</ZALVERIXForm:TotalNumOfMonths>", x) ' the blank holding period counts as 0
         Assert.Contains("<ZALVERIXForm:TotProfBusGain>300000.3</ZALVERIXForm:TotProfBusGain>", x) ' 150000.10 + 150000.20 is taken as equal to 300000.30
         Assert.Matches("<ZALVERIXForm:Digest>[A-Za-z0-9+/=]{20,}</ZALVERIXForm:Digest>", x)
