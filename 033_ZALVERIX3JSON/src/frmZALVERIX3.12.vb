@@ -285,25 +285,25 @@ Partial Public Class frmZALVERIX3
         LTCG20 = LTCG20 + VAR_LTCG_BE
         LTCG12_5 = LTCG12_5 + VAR_LTCG_AF
 
-        ' There is no empty check on Cap2014_3, so the fields below require a row to exist. Its
+        ' Without a Cap2014_3 row RowFieldVal writes the block with zeros, as in SchCGJSON. Its
         ' num7 counts toward the 54F cap, and its whole gain (num8) goes to the 20% bucket.
         Dbstcgltcg.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_3'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         Jsw.WriteLine("""SaleofBondsDebntr"":")
         WriteJSON("{")
         Jsw.WriteLine("""DeductSec48"":")
         WriteJSON("{")
-        Jsw.WriteLine("""AquisitCost"":" & Val(Dbstcgltcg("num2").Value & "") & ",")
-        Jsw.WriteLine("""ImproveCost"":" & Val(Dbstcgltcg("num3").Value & "") & ",")
-        Jsw.WriteLine("""ExpOnTrans"":" & Val(Dbstcgltcg("num4").Value & "") & ",")
-        Jsw.WriteLine("""TotalDedn"":" & Val(Dbstcgltcg("num5").Value & ""))
+        Jsw.WriteLine("""AquisitCost"":" & RowFieldVal(Dbstcgltcg, "num2") & ",")
+        Jsw.WriteLine("""ImproveCost"":" & RowFieldVal(Dbstcgltcg, "num3") & ",")
+        Jsw.WriteLine("""ExpOnTrans"":" & RowFieldVal(Dbstcgltcg, "num4") & ",")
+        Jsw.WriteLine("""TotalDedn"":" & RowFieldVal(Dbstcgltcg, "num5"))
         WriteJSON("},")
-        Jsw.WriteLine("""FullConsideration"":" & Val(Dbstcgltcg("num1").Value & "") & ",")
-        Jsw.WriteLine("""BalanceCG"":" & Val(Dbstcgltcg("num6").Value & "") & ",")
-        Jsw.WriteLine("""DeductionUs54F"":" & Val(Dbstcgltcg("num7").Value & "") & ",")
-        Net54F = Net54F + Val(Dbstcgltcg("num7").Value & "")
-        Jsw.WriteLine("""CapgainonAssets"":" & Val(Dbstcgltcg("num8").Value & "") & "")
-        LTCG20 = LTCG20 + Val(Dbstcgltcg("num8").Value & "")
-        NetLtcgGain = NetLtcgGain + Val(Dbstcgltcg("num8").Value & "")
+        Jsw.WriteLine("""FullConsideration"":" & RowFieldVal(Dbstcgltcg, "num1") & ",")
+        Jsw.WriteLine("""BalanceCG"":" & RowFieldVal(Dbstcgltcg, "num6") & ",")
+        Jsw.WriteLine("""DeductionUs54F"":" & RowFieldVal(Dbstcgltcg, "num7") & ",")
+        Net54F = Net54F + RowFieldVal(Dbstcgltcg, "num7")
+        Jsw.WriteLine("""CapgainonAssets"":" & RowFieldVal(Dbstcgltcg, "num8") & "")
+        LTCG20 = LTCG20 + RowFieldVal(Dbstcgltcg, "num8")
+        NetLtcgGain = NetLtcgGain + RowFieldVal(Dbstcgltcg, "num8")
         WriteJSON("},")
         Dbstcgltcg.Close()
 
