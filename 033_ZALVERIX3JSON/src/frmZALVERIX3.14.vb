@@ -100,11 +100,10 @@ Partial Public Class frmZALVERIX3
                         WriteJSON("[")
                         Do While rsCapBe.EOF = False
                             WriteJSON("{")
-                            Jsw.WriteLine("""slno"":" & rsCapBe.Fields("txt1").Value & ",")
-                            Jsw.WriteLine("""ImproveCost"":" & rsCapBe.Fields("txt2").Value & ",")
+                            Jsw.WriteLine("""slno"":" & Val(rsCapBe.Fields("txt1").Value & "") & ",")
+                            Jsw.WriteLine("""ImproveCost"":" & Val(rsCapBe.Fields("txt2").Value & "") & ",")
                             Jsw.WriteLine("""ImproveDate"":""" & rsCapBe.Fields("txt3").Value & "" & """" & ",")
-                            Jsw.WriteLine("""CostOfImpIndex"":" & rsCapBe.Fields("txt4").Value & "")
-                            ' Totals use Val, while the entries above write the raw text.
+                            Jsw.WriteLine("""CostOfImpIndex"":" & Val(rsCapBe.Fields("txt4").Value & ""))
                             ' Improvements of 100000 and 50000 give a TotalImprovecost of 150000.
                             TotalCI = TotalCI + Val(rsCapBe.Fields("txt2").Value & "")
                             TotalCII = TotalCII + Val(rsCapBe.Fields("txt4").Value & "")
