@@ -625,11 +625,11 @@ Partial Public Class frmZALVERIX3
         ' one, CFIG1 keeps its earlier value.
         RecLand.Open("select * from efile where code = '" & CodeSql & "' and type = 'BCap2014_1'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RecLand.RecordCount > 0 Then
-            Jsw.WriteLine("""StclSetoffAppRate""" & ":" & RecLand.Fields("num3").Value & ",")
+            Jsw.WriteLine("""StclSetoffAppRate""" & ":" & Val(RecLand.Fields("num3").Value & "") & ",")
             CYLS15 = CYLS15 + Val(RecLand.Fields("num3").Value & "")
             Jsw.WriteLine("""StclSetoffDTAARate""" & ":0,")
-            Jsw.WriteLine("""CurrYrCapGain""" & ":" & (IIf(GSTCG15 > 0, GSTCG15, 0) - Val(RecLand.Fields("num3").Value)))
-            CFIG1 = (IIf(GSTCG15 > 0, GSTCG15, 0) - Val(RecLand.Fields("num3").Value))
+            Jsw.WriteLine("""CurrYrCapGain""" & ":" & (IIf(GSTCG15 > 0, GSTCG15, 0) - Val(RecLand.Fields("num3").Value & "")))
+            CFIG1 = (IIf(GSTCG15 > 0, GSTCG15, 0) - Val(RecLand.Fields("num3").Value & ""))
         Else
             Jsw.WriteLine("""StclSetoffAppRate""" & ":0,")
             Jsw.WriteLine("""StclSetoffDTAARate""" & ":0,")
@@ -658,12 +658,12 @@ Partial Public Class frmZALVERIX3
         ' one, CFIG3 keeps its earlier value.
         RecLand.Open("select * from efile where code = '" & CodeSql & "' and type = 'BCap2014_3'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RecLand.RecordCount > 0 Then
-            Jsw.WriteLine("""StclSetoff15Per""" & ":" & RecLand.Fields("num1").Value & ",")
+            Jsw.WriteLine("""StclSetoff15Per""" & ":" & Val(RecLand.Fields("num1").Value & "") & ",")
             CYL15L = CYL15L + Val(RecLand.Fields("num1").Value & "")
             Jsw.WriteLine("""StclSetoff30Per""" & ":0,")
             Jsw.WriteLine("""StclSetoffDTAARate""" & ":0,")
-            Jsw.WriteLine("""CurrYrCapGain""" & ":" & (IIf(GSTCG > 0, GSTCG, 0) - Val(RecLand.Fields("num1").Value)))
-            CFIG3 = (IIf(GSTCG > 0, GSTCG, 0) - Val(RecLand.Fields("num1").Value))
+            Jsw.WriteLine("""CurrYrCapGain""" & ":" & (IIf(GSTCG > 0, GSTCG, 0) - Val(RecLand.Fields("num1").Value & "")))
+            CFIG3 = (IIf(GSTCG > 0, GSTCG, 0) - Val(RecLand.Fields("num1").Value & ""))
         Else
             Jsw.WriteLine("""StclSetoff15Per""" & ":0,")
             Jsw.WriteLine("""StclSetoff30Per""" & ":0,")
@@ -723,7 +723,7 @@ Partial Public Class frmZALVERIX3
             Jsw.WriteLine("""StclSetoff30Per""" & ":" & Val(RecLand.Fields("num2").Value & "") + NUM16 & ",")
             Jsw.WriteLine("""StclSetoffAppRate""" & ":" & Val(RecLand.Fields("num3").Value & "") + NUM17 & ",")
             Jsw.WriteLine("""StclSetoffDTAARate""" & ":0,")
-            Jsw.WriteLine("""LtclSetOff20Per""" & ":" & RecLand.Fields("num5").Value & ",")
+            Jsw.WriteLine("""LtclSetOff20Per""" & ":" & Val(RecLand.Fields("num5").Value & "") & ",")
             Jsw.WriteLine("""LtclSetOffDTAARate""" & ":0,")
             CYL15L = CYL15L + Val(RecLand.Fields("num1").Value & "")
             CYL30L = CYL30L + Val(RecLand.Fields("num2").Value & "")
@@ -756,7 +756,7 @@ Partial Public Class frmZALVERIX3
             Jsw.WriteLine("""StclSetoff30Per""" & ":" & Val(RecLand.Fields("num2").Value & "") - NUM16 & ",")
             Jsw.WriteLine("""StclSetoffAppRate""" & ":" & Val(RecLand.Fields("num3").Value & "") - NUM17 & ",")
             Jsw.WriteLine("""StclSetoffDTAARate""" & ":0,")
-            Jsw.WriteLine("""LtclSetOff10Per""" & ":" & RecLand.Fields("num4").Value & ",")
+            Jsw.WriteLine("""LtclSetOff10Per""" & ":" & Val(RecLand.Fields("num4").Value & "") & ",")
             Jsw.WriteLine("""LtclSetOffDTAARate""" & ":0,")
             Jsw.WriteLine("""CurrYrCapGain""" & ":" & ((IIf(GLTCG > 0, GLTCG, 0) - (Val(RecLand.Fields("num1").Value & "") - NUM15) - (Val(RecLand.Fields("num2").Value & "") - NUM16) - (Val(RecLand.Fields("num3").Value & "") - NUM17)) - Val(RecLand.Fields("num4").Value & "")))
             CFIG5 = (IIf(GLTCG > 0, GLTCG, 0) - (Val(RecLand.Fields("num1").Value & "") - NUM15) - (Val(RecLand.Fields("num2").Value & "") - NUM16) - (Val(RecLand.Fields("num3").Value & "") - NUM17)) - Val(RecLand.Fields("num4").Value & "")

@@ -921,9 +921,9 @@ Partial Public Class frmZALVERIX3
         If Dbstcgltcg.RecordCount > 0 Then
             Jsw.WriteLine("""StclSetoff20Per"":" & Val(Dbstcgltcg("num7").Value & "") & ",")
             Jsw.WriteLine("""StclSetoff30Per"":" & 0 & ",")
-            Jsw.WriteLine("""StclSetoffAppRate"":" & Dbstcgltcg("num3").Value & ",")
+            Jsw.WriteLine("""StclSetoffAppRate"":" & Val(Dbstcgltcg("num3").Value & "") & ",")
             Jsw.WriteLine("""StclSetoffDTAARate"":" & 0 & ",")
-            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(STCG15 > 0, STCG15, 0) - Val(Dbstcgltcg("num3").Value) - Val(Dbstcgltcg("num7").Value & ""))
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(STCG15 > 0, STCG15, 0) - Val(Dbstcgltcg("num3").Value & "") - Val(Dbstcgltcg("num7").Value & ""))
             StclSetOff20Per = StclSetOff20Per + Val(Dbstcgltcg("num7").Value & "")
             StclSetOffAppRate = StclSetOffAppRate + Val(Dbstcgltcg("num3").Value & "")
         Else
@@ -944,7 +944,7 @@ Partial Public Class frmZALVERIX3
             Jsw.WriteLine("""StclSetoff30Per"":" & 0 & ",")
             Jsw.WriteLine("""StclSetoffAppRate"":" & Val(Dbstcgltcg("num3").Value & "") & ",")
             Jsw.WriteLine("""StclSetoffDTAARate"":" & 0 & ",")
-            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(STCG20 > 0, STCG20, 0) - Val(Dbstcgltcg("num1").Value) - Val(Dbstcgltcg("num3").Value))
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(STCG20 > 0, STCG20, 0) - Val(Dbstcgltcg("num1").Value & "") - Val(Dbstcgltcg("num3").Value & ""))
             StclSetOff15Per = StclSetOff15Per + Val(Dbstcgltcg("num1").Value & "")
             StclSetOffAppRate = StclSetOffAppRate + Val(Dbstcgltcg("num3").Value & "")
         Else
@@ -1036,7 +1036,7 @@ Partial Public Class frmZALVERIX3
             Jsw.WriteLine("""StclSetoffDTAARate"":" & 0 & ",")
             ' num8 and num9 are both 12.5% losses, so they are written and added together.
             Jsw.WriteLine("""LtclSetOff12_5Per"":" & Val(Dbstcgltcg("num8").Value & "") + Val(Dbstcgltcg("num9").Value & "") & ",")
-            Jsw.WriteLine("""LtclSetOff20Per"":" & Dbstcgltcg("num5").Value & ",")
+            Jsw.WriteLine("""LtclSetOff20Per"":" & Val(Dbstcgltcg("num5").Value & "") & ",")
             Jsw.WriteLine("""LtclSetOffDTAARate"":" & 0 & ",")
             Jsw.WriteLine("""CurrYrCapGain"":" & IIf(LTCG10 > 0, LTCG10, 0) - Val(Dbstcgltcg("num1").Value & "") - Val(Dbstcgltcg("num2").Value & "") - Val(Dbstcgltcg("num3").Value & "") - Val(Dbstcgltcg("num5").Value & "") - Val(Dbstcgltcg("num7").Value & "") - Val(Dbstcgltcg("num8").Value & "") - Val(Dbstcgltcg("num9").Value & ""))
             StclSetOff15Per = StclSetOff15Per + Val(Dbstcgltcg("num1").Value & "")
@@ -1103,7 +1103,7 @@ Partial Public Class frmZALVERIX3
             Jsw.WriteLine("""StclSetoff30Per"":" & Val(Dbstcgltcg("num2").Value & "") & ",")
             Jsw.WriteLine("""StclSetoffAppRate"":" & Val(Dbstcgltcg("num3").Value & "") & ",")
             Jsw.WriteLine("""StclSetoffDTAARate"":" & 0 & ",")
-            Jsw.WriteLine("""LtclSetOff10Per"":" & Dbstcgltcg("num4").Value & ",")
+            Jsw.WriteLine("""LtclSetOff10Per"":" & Val(Dbstcgltcg("num4").Value & "") & ",")
             Jsw.WriteLine("""LtclSetOff12_5Per"":" & Val(Dbstcgltcg("num8").Value & "") + Val(Dbstcgltcg("num9").Value & "") & ",")
             Jsw.WriteLine("""LtclSetOffDTAARate"":" & 0 & ",")
             Jsw.WriteLine("""CurrYrCapGain"":" & IIf(LTCG20 > 0, LTCG20, 0) - Val(Dbstcgltcg("num1").Value & "") - Val(Dbstcgltcg("num2").Value & "") - Val(Dbstcgltcg("num3").Value & "") - Val(Dbstcgltcg("num4").Value & "") - Val(Dbstcgltcg("num7").Value & "") - Val(Dbstcgltcg("num8").Value & "") - Val(Dbstcgltcg("num9").Value & ""))

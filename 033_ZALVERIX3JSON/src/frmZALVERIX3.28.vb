@@ -730,8 +730,8 @@ Partial Public Class frmZALVERIX3
             SW.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
             ' For example, a 15% gain of 50000 less a 12000 set-off leaves 38000. CFIG1 is
             ' assigned only when a row exists and otherwise keeps its earlier value.
-            SW.WriteLine("<CurrYrCapGain>" & IIf(Stt_1 > 0, Stt_1, 0) - Val(Rs1.Fields("num3").Value) & "</CurrYrCapGain>")
-            CFIG1 = IIf(Stt_1 > 0, Stt_1, 0) - Val(Rs1.Fields("num3").Value)
+            SW.WriteLine("<CurrYrCapGain>" & IIf(Stt_1 > 0, Stt_1, 0) - Val(Rs1.Fields("num3").Value & "") & "</CurrYrCapGain>")
+            CFIG1 = IIf(Stt_1 > 0, Stt_1, 0) - Val(Rs1.Fields("num3").Value & "")
         Else
             SW.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             SW.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
@@ -763,8 +763,8 @@ Partial Public Class frmZALVERIX3
             stcg15 = stcg15 + Val(Rs1.Fields("num1").Value & "")
             SW.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
             SW.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
-            SW.WriteLine("<CurrYrCapGain>" & IIf(Stt_3 > 0, Stt_3, 0) - Val(Rs1.Fields("num1").Value) & "</CurrYrCapGain>")
-            CFIG3 = IIf(Stt_3 > 0, Stt_3, 0) - Val(Rs1.Fields("num1").Value)
+            SW.WriteLine("<CurrYrCapGain>" & IIf(Stt_3 > 0, Stt_3, 0) - Val(Rs1.Fields("num1").Value & "") & "</CurrYrCapGain>")
+            CFIG3 = IIf(Stt_3 > 0, Stt_3, 0) - Val(Rs1.Fields("num1").Value & "")
         Else
             SW.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
             SW.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
