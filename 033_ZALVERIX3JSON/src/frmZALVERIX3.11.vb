@@ -633,7 +633,7 @@ Partial Public Class frmZALVERIX3
         Else
             Jsw.WriteLine("""StclSetoffAppRate""" & ":0,")
             Jsw.WriteLine("""StclSetoffDTAARate""" & ":0,")
-            Jsw.WriteLine("""CurrYrCapGain""" & ":0")
+            Jsw.WriteLine("""CurrYrCapGain""" & ":" & (IIf(GSTCG15 > 0, GSTCG15, 0)))
         End If
         RecLand.Close()
         WriteJSON("},")
@@ -668,7 +668,7 @@ Partial Public Class frmZALVERIX3
             Jsw.WriteLine("""StclSetoff15Per""" & ":0,")
             Jsw.WriteLine("""StclSetoff30Per""" & ":0,")
             Jsw.WriteLine("""StclSetoffDTAARate""" & ":0,")
-            Jsw.WriteLine("""CurrYrCapGain""" & ":0")
+            Jsw.WriteLine("""CurrYrCapGain""" & ":" & (IIf(GSTCG > 0, GSTCG, 0)))
         End If
         RecLand.Close()
 
@@ -738,7 +738,7 @@ Partial Public Class frmZALVERIX3
             Jsw.WriteLine("""StclSetoffDTAARate""" & ":0,")
             Jsw.WriteLine("""LtclSetOff20Per""" & ":0,")
             Jsw.WriteLine("""LtclSetOffDTAARate""" & ":0,")
-            Jsw.WriteLine("""CurrYrCapGain""" & ":0")
+            Jsw.WriteLine("""CurrYrCapGain""" & ":" & (IIf(GLTAG > 0, GLTAG, 0) + GLTCG112))
 
 
         End If
@@ -771,7 +771,7 @@ Partial Public Class frmZALVERIX3
             Jsw.WriteLine("""StclSetoffDTAARate""" & ":0,")
             Jsw.WriteLine("""LtclSetOff10Per""" & ":0,")
             Jsw.WriteLine("""LtclSetOffDTAARate""" & ":0,")
-            Jsw.WriteLine("""CurrYrCapGain""" & ":0")
+            Jsw.WriteLine("""CurrYrCapGain""" & ":" & (IIf(GLTCG > 0, GLTCG, 0)))
         End If
         RecLand.Close()
 

@@ -931,7 +931,7 @@ Partial Public Class frmZALVERIX3
             Jsw.WriteLine("""StclSetoff30Per"":" & 0 & ",")
             Jsw.WriteLine("""StclSetoffAppRate"":" & 0 & ",")
             Jsw.WriteLine("""StclSetoffDTAARate"":" & 0 & ",")
-            Jsw.WriteLine("""CurrYrCapGain"":" & 0 & "")
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(STCG15 > 0, STCG15, 0))
         End If
         Dbstcgltcg.Close()
         WriteJSON("},")
@@ -952,7 +952,7 @@ Partial Public Class frmZALVERIX3
             Jsw.WriteLine("""StclSetoff30Per"":" & 0 & ",")
             Jsw.WriteLine("""StclSetoffAppRate"":" & 0 & ",")
             Jsw.WriteLine("""StclSetoffDTAARate"":" & 0 & ",")
-            Jsw.WriteLine("""CurrYrCapGain"":" & 0 & "")
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(STCG20 > 0, STCG20, 0))
         End If
         Dbstcgltcg.Close()
 
@@ -985,7 +985,7 @@ Partial Public Class frmZALVERIX3
             Jsw.WriteLine("""StclSetoff20Per"":" & 0 & ",")
             Jsw.WriteLine("""StclSetoff30Per"":" & 0 & ",")
             Jsw.WriteLine("""StclSetoffDTAARate"":" & 0 & ",")
-            Jsw.WriteLine("""CurrYrCapGain"":" & 0 & "")
+            Jsw.WriteLine("""CurrYrCapGain"":" & IIf(StcgAppRate > 0, StcgAppRate, 0))
         End If
         Dbstcgltcg.Close()
         WriteJSON("},")

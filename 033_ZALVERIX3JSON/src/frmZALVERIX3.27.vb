@@ -728,7 +728,7 @@ Partial Public Class frmZALVERIX3
             CFIG1 = IIf(CapG15 > 0, CapG15, 0) - Val(ADO_Riginal.Fields("num3").Value & "")
         Else
             LogFile.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
-            LogFile.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            LogFile.WriteLine("<CurrYrCapGain>" & IIf(CapG15 > 0, CapG15, 0) & "</CurrYrCapGain>")
 
         End If
 
@@ -770,7 +770,7 @@ Partial Public Class frmZALVERIX3
         Else
             LogFile.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
             LogFile.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
-            LogFile.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            LogFile.WriteLine("<CurrYrCapGain>" & IIf(CapGAr > 0, CapGAr, 0) & "</CurrYrCapGain>")
         End If
         ADO_Riginal.Close()
 
@@ -808,7 +808,7 @@ Partial Public Class frmZALVERIX3
             LogFile.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
             LogFile.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             LogFile.WriteLine("<LtclSetOff20Per>0</LtclSetOff20Per>")
-            LogFile.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            LogFile.WriteLine("<CurrYrCapGain>" & IIf(CapG10 > 0, CapG10, 0) & "</CurrYrCapGain>")
         End If
         ADO_Riginal.Close()
 
@@ -842,8 +842,8 @@ Partial Public Class frmZALVERIX3
             LogFile.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
             LogFile.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             LogFile.WriteLine("<LtclSetOff10Per>0</LtclSetOff10Per>")
-            ' Without a BCap2014_5 row the positive 20-percent gain is still reported, whereas the
-            ' other categories write 0 in that case. CFIG5 is left unchanged here.
+            ' Without a BCap2014_5 row the positive 20-percent gain is reported, as in the other
+            ' categories. CFIG5 is left unchanged here.
             LogFile.WriteLine("<CurrYrCapGain>" & IIf(CapG20s > 0, CapG20s, 0) & "</CurrYrCapGain>")
         End If
         ADO_Riginal.Close()

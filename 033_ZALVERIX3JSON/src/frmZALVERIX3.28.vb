@@ -735,7 +735,7 @@ Partial Public Class frmZALVERIX3
         Else
             SW.WriteLine("<StclSetoffAppRate>0</StclSetoffAppRate>")
             SW.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
-            SW.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            SW.WriteLine("<CurrYrCapGain>" & IIf(Stt_1 > 0, Stt_1, 0) & "</CurrYrCapGain>")
         End If
         Rs1.Close()
         SW.WriteLine("</InStcg15Per>")
@@ -769,7 +769,7 @@ Partial Public Class frmZALVERIX3
             SW.WriteLine("<StclSetoff15Per>0</StclSetoff15Per>")
             SW.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
             SW.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
-            SW.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            SW.WriteLine("<CurrYrCapGain>" & IIf(Stt_3 > 0, Stt_3, 0) & "</CurrYrCapGain>")
         End If
 
         Rs1.Close()
@@ -813,7 +813,7 @@ Partial Public Class frmZALVERIX3
             SW.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
             SW.WriteLine("<LtclSetOff20Per>0</LtclSetOff20Per>")
             SW.WriteLine("<LtclSetOffDTAARate>0</LtclSetOffDTAARate>")
-            SW.WriteLine("<CurrYrCapGain>0</CurrYrCapGain>")
+            SW.WriteLine("<CurrYrCapGain>" & IIf(Ltt_1 > 0, Ltt_1, 0) + LtCgAmount1 & "</CurrYrCapGain>")
         End If
         Rs1.Close()
         SW.WriteLine("</InLtcg10Per>")
@@ -846,8 +846,8 @@ Partial Public Class frmZALVERIX3
             SW.WriteLine("<StclSetoffDTAARate>0</StclSetoffDTAARate>")
             SW.WriteLine("<LtclSetOff10Per>0</LtclSetOff10Per>")
             SW.WriteLine("<LtclSetOffDTAARate>0</LtclSetOffDTAARate>")
-            ' Without a BCap2014_5 row, the 20% bucket still shows its positive gain, whereas the
-            ' other buckets show 0 here. CFIG5 is left unchanged.
+            ' Without a BCap2014_5 row, the 20% bucket shows its positive gain, as the other
+            ' buckets do. CFIG5 is left unchanged.
             SW.WriteLine("<CurrYrCapGain>" & IIf(Ltt_2 > 0, Ltt_2, 0) & "</CurrYrCapGain>")
         End If
         Rs1.Close()
