@@ -9,7 +9,7 @@ Imports Xunit
 ' xdotool (under Mono every control's X window is named after its text). After Generate the program
 ' shows the upload form Form1, whose WebBrowser has no engine under Mono: the test ends the program there.
 ' Clients of sample/Data/MDATempN.mdb.d/033.sql: Z3012019-20 (CCCPN3301K, ITR-2 XML), Z3022016-17
-' (DDDPV3302L, ITR-3 XML), Z3032024-25 (EEEPR3303M, ITR-2 JSON).
+' (DDDPV3302L, ITR-3 XML), Z3032024-25 (EEEPR3303M, ITR-2 JSON), Z3042025-26 (FFFPS3304N, ITR-2 JSON).
 Public Class GeneratorTests
     Implements IDisposable
 
@@ -276,5 +276,19 @@ Public Class GeneratorTests
             Sql("update ret_misc set sec_1 = '', rate_1 = '0', amtin_1 = '0', amttax_1 = '0' where code = 'Z3032024-25';" &
                 "delete from efile where code = 'Z3032024-25' and type = 'SIBBJ';")
         End Try
+    End Sub
+
+    ' Z3042025-26 (AY 2025-26) has no bond sale, an improvement with cost and index left empty, a short-term
+    ' gain at the applicable rate (30000) with no brought-forward loss set off, and a set-off row left empty.
+    <Fact>
+    Public Sub Generates2025Itr2JsonWithoutABondSaleAndWithEmptyFigures()
+        Dim json = Run("Z3042025-26", "ZALVERIX-2")
+        Using r = JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(json), New Xml.XmlDictionaryReaderQuotas())
+            Dim cg = XDocument.Load(r).Root.Element("ZALVERIX").Element("ZALVERIX2").Element("ScheduleCGFor23")
+            Assert.Equal("0", cg.Descendants("SaleofBondsDebntr").Single().Element("FullConsideration").Value)
+            Assert.Equal({"1", "0", "0"}, cg.Descendants("CostOfImprovementsDtls").Elements().Single().Elements().Where(Function(e) e.Name.LocalName <> "ImproveDate").Select(Function(e) e.Value))
+            Assert.Equal("0", cg.Element("CurrYrLosses").Element("InStcg15Per").Element("StclSetoffAppRate").Value)
+            Assert.Equal("30000", cg.Element("CurrYrLosses").Element("InStcgAppRate").Element("CurrYrCapGain").Value)
+        End Using
     End Sub
 End Class

@@ -1,6 +1,7 @@
 -- 033 ZALVERIX3JSON (ITR-3/ITR-2 generator): the columns its code reads that the base file lacks
--- (041's CREATE repeated where this file may run first), then three clients: Z3012019-20 (ITR-2 XML),
--- Z3022016-17 (ITR-3 XML), Z3032024-25 (ITR-2 JSON). Figures the code reads are 0, not NULL.
+-- (041's CREATE repeated where this file may run first), then four clients: Z3012019-20 (ITR-2 XML),
+-- Z3022016-17 (ITR-3 XML), Z3032024-25 and Z3042025-26 (ITR-2 JSON). Figures the code reads are 0, not NULL,
+-- save those a client's note calls left empty.
 ALTER TABLE efile ADD COLUMN a1 TEXT;
 ALTER TABLE efile ADD COLUMN a2 TEXT;
 ALTER TABLE efile ADD COLUMN a3 TEXT;
@@ -419,3 +420,21 @@ INSERT INTO efile (code, type, num1, num2, num3, num4, num5, num6, num7, num8, n
 INSERT INTO efile (code, type, num1, num2, num3, num4, num5, num6, num7, num8, num9, num10) VALUES ('Z3032024-25', 'BCap2014_3', '0', '0', '0', '0', '0', '0', '0', '0', '0', '0');
 INSERT INTO efile (code, type, num1, num2, num3, num4, num5, num6, num7, num8, num9, num10) VALUES ('Z3032024-25', 'BCap2014_4', '0', '0', '0', '0', '0', '0', '0', '0', '0', '0');
 INSERT INTO efile (code, type, num1, num2, num3, num4, num5, num6, num7, num8, num9, num10) VALUES ('Z3032024-25', 'BCap2014_5', '0', '0', '0', '0', '0', '0', '0', '0', '0', '0');
+-- Z3042025-26 (FFFPS3304N), AY 2025-26: Z3032024-25's rows a year on, with no bond sale (no Cap2014_3 row), a land
+-- sale with an improvement whose cost and index are left empty, a short-term gain at the applicable rate (30000) with no
+-- brought-forward loss set off (no BCap2014_3 row), and a BCap2014_1 set-off row with its columns left empty.
+CREATE TEMP TABLE z AS SELECT * FROM ret_1 WHERE code = 'Z3032024-25'; UPDATE z SET code = 'Z3042025-26'; INSERT INTO ret_1 SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM zalverix_1 WHERE code = 'Z3032024-25'; UPDATE z SET code = 'Z3042025-26'; INSERT INTO zalverix_1 SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM ret_sal WHERE code = 'Z3032024-25'; UPDATE z SET code = 'Z3042025-26'; INSERT INTO ret_sal SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM ret_other WHERE code = 'Z3032024-25'; UPDATE z SET code = 'Z3042025-26'; INSERT INTO ret_other SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM ret_mat WHERE code = 'Z3032024-25'; UPDATE z SET code = 'Z3042025-26'; INSERT INTO ret_mat SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM ret_air WHERE code = 'Z3032024-25'; UPDATE z SET code = 'Z3042025-26'; INSERT INTO ret_air SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM ret_misc WHERE code = 'Z3032024-25'; UPDATE z SET code = 'Z3042025-26'; INSERT INTO ret_misc SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM ret_cgain WHERE code = 'Z3032024-25'; UPDATE z SET code = 'Z3042025-26'; INSERT INTO ret_cgain SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM efile WHERE code = 'Z3032024-25' AND type IN ('USER', 'SCHS_2018', 'Cap2014_4', 'BCap2014_4', 'BCap2014_5'); UPDATE z SET code = 'Z3042025-26'; INSERT INTO efile SELECT * FROM z; DROP TABLE z;
+UPDATE ret_1 SET assyr = '2025-26', pan = 'FFFPS3304N' WHERE code = 'Z3042025-26';
+UPDATE ret_cgain SET fig_607 = '100000', fig_616 = '30000', fig_2f = '30000', fig_3260 = '30000' WHERE code = 'Z3042025-26';
+INSERT INTO efile (code, type) VALUES ('Z3042025-26', 'BCap2014_1'), ('Z3042025-26', 'DateCGS1'), ('Z3042025-26', 'DateCGS2'), ('Z3042025-26', 'DateCGL1'), ('Z3042025-26', 'DateCGL2'), ('Z3042025-26', 'DateCGL3');
+INSERT INTO efile (code, type, txt1, num20, num1, txt5, txt4, num4, num11, num7, num8, num10) VALUES ('Z3042025-26', 'Cap2014_2_Multi', 'L', '1', '900000', '10/05/2024', '01/04/2010', '300000', '500000', '500000', '400000', '400000');
+INSERT INTO efile (code, type, num20, txt1, txt3, num1, txtmem, txt4) VALUES ('Z3042025-26', 'CAP_H_B_Multi', '1', 'Kiran Patel', '100', '900000', 'Plot 3, Athwa Lines, Surat', '395007');
+INSERT INTO efile (code, type, num20, txt1, txt2, txt3, txt4) VALUES ('Z3042025-26', 'C_IMP_Multi', '1', '1', '', '01/04/2015', '');
