@@ -291,4 +291,30 @@ Public Class GeneratorTests
             Assert.Equal("30000", cg.Element("CurrYrLosses").Element("InStcgAppRate").Element("CurrYrCapGain").Value)
         End Using
     End Sub
+
+    ' A short-term gain at the applicable rate (30000) with no brought-forward loss set off (no BCap2014_3 row), and a
+    ' BCap2014_1 set-off row with its applicable-rate loss left empty, in the JSON (Z3032024-25) and XML (Z3012019-20) returns.
+    <Fact>
+    Public Sub TheYearsGainStaysWithoutASetOffRowAndAnEmptySetOffIsRead()
+        Sql("update ret_cgain set fig_607 = '100000', fig_616 = '30000', fig_2f = '30000', fig_3260 = '30000' where code in ('Z3032024-25', 'Z3012019-20');" &
+            "update efile set num3 = NULL where code = 'Z3032024-25' and type = 'BCap2014_1';" &
+            "delete from efile where code = 'Z3032024-25' and type = 'BCap2014_3';" &
+            "insert into efile (code, type, num1) values ('Z3012019-20', 'BCap2014_1', '0');")
+        Try
+            Dim json = Run("Z3032024-25", "ZALVERIX-2")
+            Using r = JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(json), New Xml.XmlDictionaryReaderQuotas())
+                Dim losses = XDocument.Load(r).Root.Element("ZALVERIX").Element("ZALVERIX2").Element("ScheduleCGFor23").Element("CurrYrLosses")
+                Assert.Equal("0", losses.Element("InStcg15Per").Element("StclSetoffAppRate").Value)
+                Assert.Equal("30000", losses.Element("InStcgAppRate").Element("CurrYrCapGain").Value)
+            End Using
+            Dim xml = XDocument.Load(Run("Z3012019-20", "ZALVERIX-2"))
+            Dim appRate = xml.Descendants().Single(Function(e) e.Name.LocalName = "InStcgAppRate")
+            Assert.Equal("30000", appRate.Elements().Single(Function(e) e.Name.LocalName = "CurrYrCapGain").Value)
+        Finally
+            Sql("update ret_cgain set fig_607 = '0', fig_616 = '0', fig_2f = '0', fig_3260 = '0' where code in ('Z3032024-25', 'Z3012019-20');" &
+                "update efile set num3 = '0' where code = 'Z3032024-25' and type = 'BCap2014_1';" &
+                "insert into efile (code, type, num1, num2, num3, num4, num5, num6, num7, num8, num9, num10) values ('Z3032024-25', 'BCap2014_3', '0', '0', '0', '0', '0', '0', '0', '0', '0', '0');" &
+                "delete from efile where code = 'Z3012019-20' and type = 'BCap2014_1';")
+        End Try
+    End Sub
 End Class
