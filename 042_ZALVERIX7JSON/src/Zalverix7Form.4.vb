@@ -403,7 +403,7 @@ Partial Public Class Zalverix7Form
 
                 Do While Not .EOF
                     WriteJSON("{")
-                    WriteJSON("""NameAndAddress"":""" & .Fields("txtmem").Value & """,")
+                    WriteJSON("""NameAndAddress"":""" & JsonText(.Fields("txtmem").Value & "") & """,")
                     If .Fields("txt1").Value & "" = "Company" Then
                         WriteJSON("""ConcernIsCompany"":""Y"",")
                     Else
@@ -451,7 +451,7 @@ Partial Public Class Zalverix7Form
                 WriteJSON("[")
                 Do While Not .EOF
                     WriteJSON("{")
-                    WriteJSON("""NameAndAddress"":""" & .Fields("descr").Value & """,")
+                    WriteJSON("""NameAndAddress"":""" & JsonText(.Fields("descr").Value & "") & """,")
                     ' In 7_JC rows the numbered columns hold text. fig_1 is the concern type,
                     ' fig_2 the share class, fig_3 the share count and fig_4 the nominal value.
                     If .Fields("fig_1").Value & "" = "Company" Then

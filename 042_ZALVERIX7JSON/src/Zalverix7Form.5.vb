@@ -29,7 +29,7 @@ Partial Public Class Zalverix7Form
             WriteJSON("[")
             Do While Not RsTemp.EOF
                 WriteJSON("{")
-                WriteJSON("""Name"":""" & RsTemp!txt1.Value & """" & ",")
+                WriteJSON("""Name"":""" & JsonText(RsTemp!txt1.Value & "") & """" & ",")
                 ' The first four characters of GlYear decide the layout. Before 2023, Relation is
                 ' the stored text. From 2023 on, it is the code from FindCate and EmailAddress is
                 ' added.
@@ -47,9 +47,9 @@ Partial Public Class Zalverix7Form
                     WriteJSON("""UniqueIdentNumber"":""PAN"",")
                     WriteJSON("""IDCode"":""" & RsTemp!txt3.Value & """" & ",")
                 End If
-                WriteJSON("""Address"":""" & RsTemp!txt2.Value & """" & ",")
+                WriteJSON("""Address"":""" & JsonText(RsTemp!txt2.Value & "") & """" & ",")
                 If Val(Mid(GlYear, 1, 4)) >= 2023 Then
-                    WriteJSON("""EmailAddress"":""" & RsTemp!txt6.Value & """" & ",")
+                    WriteJSON("""EmailAddress"":""" & JsonText(RsTemp!txt6.Value & "") & """" & ",")
                 End If
                 ' MobileNo is the last member and has no trailing comma. Val writes it as a bare
                 ' number, so an empty field becomes 0 and "98ab" becomes 98.
@@ -76,8 +76,8 @@ Partial Public Class Zalverix7Form
             WriteJSON("[")
             Do While Not RsTemp.EOF
                 WriteJSON("{")
-                WriteJSON("""Name"":""" & RsTemp!txt1.Value & """" & ",")
-                WriteJSON("""Address"":""" & RsTemp!txt2.Value & """" & ",")
+                WriteJSON("""Name"":""" & JsonText(RsTemp!txt1.Value & "") & """" & ",")
+                WriteJSON("""Address"":""" & JsonText(RsTemp!txt2.Value & "") & """" & ",")
                 WriteJSON("""PAN"":""" & RsTemp!txt3.Value & """" & "")
                 RsTemp.MoveNext()
                 If RsTemp.EOF Then
@@ -97,8 +97,8 @@ Partial Public Class Zalverix7Form
             WriteJSON("[")
             Do While Not RsTemp.EOF
                 WriteJSON("{")
-                WriteJSON("""Name"":""" & RsTemp!txt1.Value & """" & ",")
-                WriteJSON("""Address"":""" & RsTemp!txt2.Value & """" & ",")
+                WriteJSON("""Name"":""" & JsonText(RsTemp!txt1.Value & "") & """" & ",")
+                WriteJSON("""Address"":""" & JsonText(RsTemp!txt2.Value & "") & """" & ",")
                 WriteJSON("""PAN"":""" & RsTemp!txt3.Value & """" & "")
                 RsTemp.MoveNext()
                 If RsTemp.EOF Then
@@ -184,8 +184,8 @@ Partial Public Class Zalverix7Form
             WriteJSON("[")
             Do While Not RsTemp.EOF
                 WriteJSON("{")
-                WriteJSON("""Name"":""" & RsTemp!txt1.Value & """" & ",")
-                WriteJSON("""Address"":""" & RsTemp!txt2.Value & """" & ",")
+                WriteJSON("""Name"":""" & JsonText(RsTemp!txt1.Value & "") & """" & ",")
+                WriteJSON("""Address"":""" & JsonText(RsTemp!txt2.Value & "") & """" & ",")
                 WriteJSON("""PAN"":""" & RsTemp!txt3.Value & """" & "")
                 RsTemp.MoveNext()
                 If RsTemp.EOF Then
@@ -205,8 +205,8 @@ Partial Public Class Zalverix7Form
             WriteJSON("[")
             Do While Not RsTemp.EOF
                 WriteJSON("{")
-                WriteJSON("""Name"":""" & RsTemp!txt1.Value & """" & ",")
-                WriteJSON("""Address"":""" & RsTemp!txt2.Value & """" & ",")
+                WriteJSON("""Name"":""" & JsonText(RsTemp!txt1.Value & "") & """" & ",")
+                WriteJSON("""Address"":""" & JsonText(RsTemp!txt2.Value & "") & """" & ",")
                 WriteJSON("""PAN"":""" & RsTemp!txt3.Value & """" & "")
                 RsTemp.MoveNext()
                 If RsTemp.EOF Then
@@ -226,8 +226,8 @@ Partial Public Class Zalverix7Form
             WriteJSON("[")
             Do While Not RsTemp.EOF
                 WriteJSON("{")
-                WriteJSON("""Name"":""" & RsTemp!txt1.Value & """" & ",")
-                WriteJSON("""Address"":""" & RsTemp!txt2.Value & """" & ",")
+                WriteJSON("""Name"":""" & JsonText(RsTemp!txt1.Value & "") & """" & ",")
+                WriteJSON("""Address"":""" & JsonText(RsTemp!txt2.Value & "") & """" & ",")
                 WriteJSON("""PAN"":""" & RsTemp!txt3.Value & """" & "")
                 RsTemp.MoveNext()
                 If RsTemp.EOF Then
@@ -247,8 +247,8 @@ Partial Public Class Zalverix7Form
             WriteJSON("[")
             Do While Not RsTemp.EOF
                 WriteJSON("{")
-                WriteJSON("""Name"":""" & RsTemp!txt1.Value & """" & ",")
-                WriteJSON("""Address"":""" & RsTemp!txt2.Value & """" & ",")
+                WriteJSON("""Name"":""" & JsonText(RsTemp!txt1.Value & "") & """" & ",")
+                WriteJSON("""Address"":""" & JsonText(RsTemp!txt2.Value & "") & """" & ",")
                 WriteJSON("""PAN"":""" & RsTemp!txt3.Value & """" & "")
                 RsTemp.MoveNext()
                 If RsTemp.EOF Then

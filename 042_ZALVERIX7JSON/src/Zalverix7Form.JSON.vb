@@ -45,7 +45,7 @@ Partial Public Class Zalverix7Form
                     If Mid(Keys(i), 1, 1) = "#" Then
                         Item &= IIf(i > 0, ",", "") & """" & Mid(Keys(i), 2) & """:" & Val(rs.Fields("txt" & i + 1).Value & "")
                     Else
-                        Item &= IIf(i > 0, ",", "") & """" & Keys(i) & """:""" & rs.Fields("txt" & i + 1).Value & """"
+                        Item &= IIf(i > 0, ",", "") & """" & Keys(i) & """:""" & JsonText(rs.Fields("txt" & i + 1).Value & "") & """"
                     End If
                 Next
                 rs.MoveNext()

@@ -78,26 +78,26 @@ Partial Public Class Zalverix7Form
         WriteJSON("""Address"":")
         WriteJSON("{")
 
-        ' Backslash is the JSON escape character, so it is swapped for a forward slash. Only add1
-        ' and add2 get this treatment.
+        ' Backslash is the JSON escape character; add1 and add2 swap it for a forward slash, the
+        ' other lines keep it, escaped by JsonText.
         If RSa.Fields("add1").Value & "" <> "" Then
-            WriteJSON("""ResidenceNo"":""" & Replace(RSa.Fields("add1").Value, "\", "/") & """,")
+            WriteJSON("""ResidenceNo"":""" & JsonText(Replace(RSa.Fields("add1").Value, "\", "/")) & """,")
         End If
 
         If RSa.Fields("add2").Value & "" <> "" Then
-            WriteJSON("""ResidenceName"":""" & Replace(RSa.Fields("add2").Value, "\", "/") & """,")
+            WriteJSON("""ResidenceName"":""" & JsonText(Replace(RSa.Fields("add2").Value, "\", "/")) & """,")
         End If
 
         If RSa.Fields("add3").Value & "" <> "" Then
-            WriteJSON("""RoadOrStreet"":""" & RSa.Fields("add3").Value & Chr(34) & ",")
+            WriteJSON("""RoadOrStreet"":""" & JsonText(RSa.Fields("add3").Value & "") & Chr(34) & ",")
         End If
 
         If RSa.Fields("add4").Value & "" <> "" Then
-            WriteJSON("""LocalityOrArea"":""" & RSa.Fields("add4").Value & Chr(34) & ",")
+            WriteJSON("""LocalityOrArea"":""" & JsonText(RSa.Fields("add4").Value & "") & Chr(34) & ",")
         End If
 
         If RSa.Fields("add5").Value & "" <> "" Then
-            WriteJSON("""CityOrTownOrDistrict"":""" & RSa.Fields("add5").Value & Chr(34) & ",")
+            WriteJSON("""CityOrTownOrDistrict"":""" & JsonText(RSa.Fields("add5").Value & "") & Chr(34) & ",")
         End If
 
         ' A missing or zero state code stops the program. End terminates the application at once,
@@ -131,7 +131,7 @@ Partial Public Class Zalverix7Form
 
         WriteJSON("""CountryCodeMobile"":91,")
         WriteJSON("""MobileNo"":" & RSa.Fields("Mobile").Value & ",")
-        WriteJSON("""EmailAddress"":""" & RSa.Fields("email").Value & Chr(34) & "")
+        WriteJSON("""EmailAddress"":""" & JsonText(RSa.Fields("email").Value & "") & Chr(34) & "")
         WriteJSON("},")
 
         WriteJSON("""DateOFFormOrIncorp"":""" & MdaDate(RSa.Fields("dob").Value & "") & """,")
@@ -279,9 +279,9 @@ Partial Public Class Zalverix7Form
             WriteJSON("""AssesseeRep"":")
             WriteJSON("{")
 
-            WriteJSON("""RepName"":""" & RSa.Fields("q_rep_capa").Value & Chr(34) & ",")
+            WriteJSON("""RepName"":""" & JsonText(RSa.Fields("q_rep_capa").Value & "") & Chr(34) & ",")
             WriteJSON("""RepCapacity"":""O"",")
-            WriteJSON("""RepAddress"":""" & RSa.Fields("q_rep_add1").Value & Chr(34) & ",")
+            WriteJSON("""RepAddress"":""" & JsonText(RSa.Fields("q_rep_add1").Value & "") & Chr(34) & ",")
             WriteJSON("""RepPAN"":""" & RSa.Fields("q_rep_pan").Value & Chr(34) & "")
             WriteJSON("},")
         End If
@@ -299,7 +299,7 @@ Partial Public Class Zalverix7Form
             ' otherwise. The same pattern is used in every list below.
             While Not RS1.EOF
                 WriteJSON("{")
-                WriteJSON("""NameOfCompany"":""" & RS1.Fields("txt1").Value & Chr(34) & ",")
+                WriteJSON("""NameOfCompany"":""" & JsonText(RS1.Fields("txt1").Value & "") & Chr(34) & ",")
                 ' CompanyType takes only the first character of txt14.
                 WriteJSON("""CompanyType"":""" & Mid(RS1.Fields("txt14").Value, 1, 1) & """,")
                 WriteJSON("""PAN"":""" & RS1.Fields("txt2").Value & Chr(34) & ",")
@@ -405,8 +405,8 @@ Partial Public Class Zalverix7Form
 
                 WriteJSON("""AddressDetailWithZipCode"":")
                 WriteJSON("{")
-                WriteJSON("""AddrDetail"":""" & RSa.Fields("add_H1").Value & "" & Chr(34) & ",")
-                WriteJSON("""CityOrTownOrDistrict"":""" & RSa.Fields("City").Value & "" & Chr(34) & ",")
+                WriteJSON("""AddrDetail"":""" & JsonText(RSa.Fields("add_H1").Value & "") & Chr(34) & ",")
+                WriteJSON("""CityOrTownOrDistrict"":""" & JsonText(RSa.Fields("City").Value & "") & Chr(34) & ",")
                 WriteJSON("""StateCode"":""" & clsMain.GetStateCode(RSa.Fields("state").Value & "") & """,")
 
                 ' A state code of "99" takes the country and a ZipCode from the row. Any other
@@ -427,7 +427,7 @@ Partial Public Class Zalverix7Form
                     WriteJSON("{")
                     WriteJSON("""TenantSNo"":1,")
                     If Trim(RSa.Fields("ten_pan").Value & "") <> "" Then WriteJSON("""PANofTenant"":""" & RSa.Fields("ten_pan").Value & "" & Chr(34) & ",")
-                    WriteJSON("""NameofTenant"":""" & RSa.Fields("ten_name").Value & "" & Chr(34) & "")
+                    WriteJSON("""NameofTenant"":""" & JsonText(RSa.Fields("ten_name").Value & "") & Chr(34) & "")
                     WriteJSON("}")
                     WriteJSON("],")
                 End If
@@ -446,7 +446,7 @@ Partial Public Class Zalverix7Form
                     If RSa.Fields("Co1_1").Value & "" <> "" Then
                         WriteJSON(mxp_coon & "{")
                         WriteJSON("""CoOwnersSNo"":1,")
-                        WriteJSON("""NameCoOwner"":""" & RSa.Fields("Co1_1").Value & "" & Chr(34) & ",")
+                        WriteJSON("""NameCoOwner"":""" & JsonText(RSa.Fields("Co1_1").Value & "") & Chr(34) & ",")
                         WriteJSON("""PAN_CoOwner"":""" & RSa.Fields("Co1_2").Value & "" & Chr(34) & ",")
                         WriteJSON("""PercentShareProperty"":" & Val(RSa.Fields("Co1_3").Value & "") & "")
                         WriteJSON("}")
@@ -455,7 +455,7 @@ Partial Public Class Zalverix7Form
                     If RSa.Fields("Co2_1").Value & "" <> "" Then
                         WriteJSON(mxp_coon & "{")
                         WriteJSON("""CoOwnersSNo"":2,")
-                        WriteJSON("""NameCoOwner"":""" & RSa.Fields("Co2_1").Value & "" & Chr(34) & ",")
+                        WriteJSON("""NameCoOwner"":""" & JsonText(RSa.Fields("Co2_1").Value & "") & Chr(34) & ",")
                         WriteJSON("""PAN_CoOwner"":""" & RSa.Fields("Co2_2").Value & "" & Chr(34) & ",")
                         WriteJSON("""PercentShareProperty"":" & Val(RSa.Fields("Co2_3").Value & "") & "")
                         WriteJSON("}")
@@ -464,7 +464,7 @@ Partial Public Class Zalverix7Form
                     If RSa.Fields("Co3_1").Value & "" <> "" Then
                         WriteJSON(mxp_coon & "{")
                         WriteJSON("""CoOwnersSNo"":3,")
-                        WriteJSON("""NameCoOwner"":""" & RSa.Fields("Co3_1").Value & "" & Chr(34) & ",")
+                        WriteJSON("""NameCoOwner"":""" & JsonText(RSa.Fields("Co3_1").Value & "") & Chr(34) & ",")
                         WriteJSON("""PAN_CoOwner"":""" & RSa.Fields("Co3_2").Value & "" & Chr(34) & ",")
                         WriteJSON("""PercentShareProperty"":" & Val(RSa.Fields("Co3_3").Value & "") & "")
                         WriteJSON("}")
@@ -473,7 +473,7 @@ Partial Public Class Zalverix7Form
                     If RSa.Fields("Co4_1").Value & "" <> "" Then
                         WriteJSON(mxp_coon & "{")
                         WriteJSON("""CoOwnersSNo"":4,")
-                        WriteJSON("""NameCoOwner"":""" & RSa.Fields("Co4_1").Value & "" & Chr(34) & ",")
+                        WriteJSON("""NameCoOwner"":""" & JsonText(RSa.Fields("Co4_1").Value & "") & Chr(34) & ",")
                         WriteJSON("""PAN_CoOwner"":""" & RSa.Fields("Co4_2").Value & "" & Chr(34) & ",")
                         WriteJSON("""PercentShareProperty"":" & Val(RSa.Fields("Co4_3").Value & "") & "")
                         WriteJSON("}")
@@ -486,7 +486,7 @@ Partial Public Class Zalverix7Form
                     If RS1.RecordCount > 0 Then
                         WriteJSON(mxp_coon & "{")
                         WriteJSON("""CoOwnersSNo"":5,")
-                        WriteJSON("""NameCoOwner"":""" & RS1.Fields("txt1").Value & "" & Chr(34) & ",")
+                        WriteJSON("""NameCoOwner"":""" & JsonText(RS1.Fields("txt1").Value & "") & Chr(34) & ",")
                         WriteJSON("""PAN_CoOwner"":""" & RS1.Fields("txt2").Value & "" & Chr(34) & ",")
                         WriteJSON("""PercentShareProperty"":" & Val(RS1.Fields("txt3").Value & "") & "")
                         WriteJSON("}")
@@ -498,7 +498,7 @@ Partial Public Class Zalverix7Form
                     If RS1.RecordCount > 0 Then
                         WriteJSON(mxp_coon & "{")
                         WriteJSON("""CoOwnersSNo"":6,")
-                        WriteJSON("""NameCoOwner"":""" & RS1.Fields("txt1").Value & "" & Chr(34) & ",")
+                        WriteJSON("""NameCoOwner"":""" & JsonText(RS1.Fields("txt1").Value & "") & Chr(34) & ",")
                         WriteJSON("""PAN_CoOwner"":""" & RS1.Fields("txt2").Value & "" & Chr(34) & ",")
                         WriteJSON("""PercentShareProperty"":" & Val(RS1.Fields("txt3").Value & "") & "")
                         WriteJSON("}")
@@ -750,7 +750,7 @@ Partial Public Class Zalverix7Form
             While Not RS1.EOF
                 WriteJSON("{")
                 WriteJSON("""IFSCCode"":""" & RS1.Fields("Fig_1").Value & "" & Chr(34) & ",")
-                WriteJSON("""BankName"":""" & RS1.Fields("Fig_2").Value & "" & Chr(34) & ",")
+                WriteJSON("""BankName"":""" & JsonText(RS1.Fields("Fig_2").Value & "") & Chr(34) & ",")
                 WriteJSON("""BankAccountNo"":""" & RS1.Fields("Fig_3").Value & "" & Chr(34) & ",")
                 ' For 2024 AccountType is not written. In other years SAVING, SAVINGS and SB map
                 ' to OTH, CASH CREDIT and CC to CC, and CURRENT to CA. Anything else is passed
@@ -985,7 +985,7 @@ Partial Public Class Zalverix7Form
                             WriteJSON("""EmployerOrDeductorOrCollectDetl"":")
                             WriteJSON("{")
                             WriteJSON("""TAN"":""" & RSa.Fields("tan").Value & Chr(34) & ",")
-                            WriteJSON("""EmployerOrDeductorOrCollecterName"":""" & RSa.Fields("name_bank").Value & "" & Chr(34) & "")
+                            WriteJSON("""EmployerOrDeductorOrCollecterName"":""" & JsonText(RSa.Fields("name_bank").Value & "") & Chr(34) & "")
                             WriteJSON("},")
 
                             If Val(Mid(GlYear, 1, 4)) < 2021 Then WriteJSON("""CollectedYr"":" & RSa.Fields("year").Value & ",")
@@ -1052,10 +1052,10 @@ Partial Public Class Zalverix7Form
             WriteJSON("""Declaration"":")
             WriteJSON("{")
 
-            WriteJSON("""AssesseeVerName"":""" & RSa.Fields("ver_name").Value & "" & Chr(34) & ",")
+            WriteJSON("""AssesseeVerName"":""" & JsonText(RSa.Fields("ver_name").Value & "") & Chr(34) & ",")
             ' FatherName is cut to 25 characters. Capacity is also matched on the first 25
             ' characters, upper-cased.
-            WriteJSON("""FatherName"":""" & Mid(RSa.Fields("ver_fname").Value & "", 1, 25) & """,")
+            WriteJSON("""FatherName"":""" & JsonText(Mid(RSa.Fields("ver_fname").Value & "", 1, 25)) & """,")
             WriteJSON("""AssesseeVerPAN"":""" & RSa.Fields("ver_pan").Value & "" & Chr(34) & ",")
 
             ' Before 2022 the listed capacities map to their codes and anything else becomes PA.
@@ -1084,7 +1084,7 @@ Partial Public Class Zalverix7Form
             ' ret_1 row, Verification is written as an empty object.
             If Val(Mid(GlYear, 1, 4)) >= 2022 Then
                 WriteJSON(",""Date"":""" & MdaDate(RSa.Fields("ver_date").Value & "") & """,")
-                WriteJSON("""Place"":""" & RSa.Fields("ver_place").Value & "" & Chr(34) & "")
+                WriteJSON("""Place"":""" & JsonText(RSa.Fields("ver_place").Value & "") & Chr(34) & "")
             End If
             WriteJSON("}")
 
@@ -1103,7 +1103,7 @@ Partial Public Class Zalverix7Form
             WriteJSON("{")
 
             WriteJSON("""IdentificationNoOfTRP"":""" & RSa.Fields("name_bank").Value & "" & Chr(34) & ",")
-            WriteJSON("""NameOfTRP"":""" & RSa.Fields("add_bank1").Value & "" & Chr(34) & ",")
+            WriteJSON("""NameOfTRP"":""" & JsonText(RSa.Fields("add_bank1").Value & "") & Chr(34) & ",")
             WriteJSON("""ReImbFrmGov"":" & Val(RSa.Fields("add_bank2").Value & "") & "")
             WriteJSON("}")
         End If
