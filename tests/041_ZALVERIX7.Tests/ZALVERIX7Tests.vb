@@ -116,8 +116,8 @@ Public Class ZALVERIX7Tests
         Assert.Equal("150000.1", XDocument.Load(xml).Descendants(cm + "ProfGainNoSpecBus").Single().Value)
     End Sub
 
-    ' Z7Q2021-22: quotes in the trust's and the auditor's names, a backslash in the audit firm's name, and a
-    ' phone number without STD code.
+    ' Z7Q2021-22: quotes in the trust's, the auditor's and the verifier's names and in the street, a backslash in
+    ' the audit firm's name, and a phone number without STD code.
     <Fact>
     Public Sub WritesTheAy2021JsonReturnWithQuotedNamesAndAPhoneWithoutStdCode()
         Dim xmlDir = NewFolder()
@@ -126,10 +126,12 @@ Public Class ZALVERIX7Tests
             Dim z = XElement.Load(r).Element("ZALVERIX").Element("ZALVERIX7")
             Dim org = z.Element("PartA_GEN1").Element("OrgFirmInfo")
             Assert.Equal("Shri ""Amrit"" Jal Nyas", org.Element("AssesseeName").Element("SurNameOrOrgName").Value)
+            Assert.Equal("Lake ""Upper"" Road", org.Element("Address").Element("RoadOrStreet").Value)
             Assert.Equal("2555123", org.Element("Address").Element("Phone").Element("PhoneNo").Value)
             Dim audit = z.Element("PartA_GEN2").Element("AuditDetails")
             Assert.Equal("K ""Raj"" Shah", audit.Element("AuditorName").Value)
             Assert.Equal("Shah \ Co", audit.Element("AudFrmName").Value)
+            Assert.Equal("A ""Anil"" Jain", z.Element("Verification").Element("Declaration").Element("AssesseeVerName").Value)
         End Using
     End Sub
 

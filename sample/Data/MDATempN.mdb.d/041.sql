@@ -230,10 +230,11 @@ INSERT INTO efile (code, type, txt1, txt2, txt3, txt4, num1, num2, num3) VALUES 
 INSERT INTO efile (code, type, num1, num2, num3) VALUES ('Z7T2018-19', 'MATT', '0', '0', '0');
 -- Z7P2019-20 and Z7Q2021-22: copies of Z7T2019-20 and Z7T2021-22. Z7P's business profit carries paise
 -- (150000.10 + 25000.20 = 175000.30) and its ret_pgbp row has no PGBP_FI row (no salary/interest split); Z7Q has
--- quotes in the trust's and the auditor's names, a backslash in the audit firm's and a phone number without STD code.
+-- quotes in the trust's, the auditor's and the verifier's names and in the street, a backslash in the audit firm's
+-- name and a phone number without STD code.
 CREATE TEMP TABLE z7 AS SELECT * FROM ret_1 WHERE code IN ('Z7T2019-20', 'Z7T2021-22');
 UPDATE z7 SET code = 'Z7P2019-20', pan = 'AAATZ7004D', ass_name = 'Paisa Trust' WHERE code = 'Z7T2019-20';
-UPDATE z7 SET code = 'Z7Q2021-22', pan = 'AAATZ7005E', ass_name = 'Shri "Amrit" Jal Nyas', tel_no = '2555123', q_44ab_a = '1', a_name = 'K "Raj" Shah', a_memno = '123456', a_firm = 'Shah \ Co', a_pan = 'ABCFS1234K', q_44ab_a_date = '15/09/2021' WHERE code = 'Z7T2021-22';
+UPDATE z7 SET code = 'Z7Q2021-22', pan = 'AAATZ7005E', ass_name = 'Shri "Amrit" Jal Nyas', tel_no = '2555123', q_44ab_a = '1', a_name = 'K "Raj" Shah', a_memno = '123456', a_firm = 'Shah \ Co', a_pan = 'ABCFS1234K', q_44ab_a_date = '15/09/2021', add3 = 'Lake "Upper" Road', ver_name = 'A "Anil" Jain' WHERE code = 'Z7T2021-22';
 INSERT INTO ret_1 SELECT * FROM z7; DROP TABLE z7;
 CREATE TEMP TABLE z7 AS SELECT * FROM zalverix_1 WHERE code IN ('Z7T2019-20', 'Z7T2021-22');
 UPDATE z7 SET code = 'Z7P2019-20', fig_pgbp = '175000.30', fig_3i = '150000.10', fig_3ii = '25000.20' WHERE code = 'Z7T2019-20';
