@@ -206,25 +206,17 @@ Partial Public Class frmZALVERIX5
         End If
         ' With no Cap2014_3 row the block is written with zeros.
         rsG.Open("select * from efile where code = '" + Replace(Trim(Glcode), "'", "''") + "' and type = 'Cap2014_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
-        If rsG.RecordCount > 0 Then
         _jsonWriter.WriteLine("""SaleofBondsDebntr"":") : WriteJSON("{")
         _jsonWriter.WriteLine("""DeductSec48"":") : WriteJSON("{")
         If Val(Mid(GlYear, 1, 4)) >= 2022 Then _jsonWriter.WriteLine("""Reduction48iii"":0,")
-        _jsonWriter.WriteLine("""AquisitCost"":" & Val(rsG.Fields("num2").Value & "") & ",")
-        _jsonWriter.WriteLine("""ImproveCost"":" & Val(rsG.Fields("num3").Value & "") & ",")
-        _jsonWriter.WriteLine("""ExpOnTrans"":" & Val(rsG.Fields("num4").Value & "") & ",")
-        _jsonWriter.WriteLine("""TotalDedn"":" & Val(rsG.Fields("num5").Value & ""))
+        _jsonWriter.WriteLine("""AquisitCost"":" & RowFieldVal(rsG, "num2") & ",")
+        _jsonWriter.WriteLine("""ImproveCost"":" & RowFieldVal(rsG, "num3") & ",")
+        _jsonWriter.WriteLine("""ExpOnTrans"":" & RowFieldVal(rsG, "num4") & ",")
+        _jsonWriter.WriteLine("""TotalDedn"":" & RowFieldVal(rsG, "num5"))
         WriteJSON("},")
-        _jsonWriter.WriteLine("""FullConsideration"":" & Val(rsG.Fields("num1").Value & "") & ",") : _jsonWriter.WriteLine("""BalanceCG"":" & Val(rsG.Fields("num8").Value & ""))
+        _jsonWriter.WriteLine("""FullConsideration"":" & RowFieldVal(rsG, "num1") & ",") : _jsonWriter.WriteLine("""BalanceCG"":" & RowFieldVal(rsG, "num8"))
         ' The bond balance in num8 goes into the 20 percent LTCG total.
-        TempIncChrgbleLtcg = TempIncChrgbleLtcg + Val(rsG.Fields("num8").Value & "") : WriteJSON("},")
-        Else
-            _jsonWriter.WriteLine("""SaleofBondsDebntr"":") : WriteJSON("{")
-            _jsonWriter.WriteLine("""DeductSec48"":") : WriteJSON("{")
-            If Val(Mid(GlYear, 1, 4)) >= 2022 Then _jsonWriter.WriteLine("""Reduction48iii"":0,")
-            _jsonWriter.WriteLine("""AquisitCost"":0,") : _jsonWriter.WriteLine("""ImproveCost"":0,") : _jsonWriter.WriteLine("""ExpOnTrans"":0,") : _jsonWriter.WriteLine("""TotalDedn"":0") : WriteJSON("},")
-            _jsonWriter.WriteLine("""FullConsideration"":0,") : _jsonWriter.WriteLine("""BalanceCG"":0") : WriteJSON("},")
-        End If
+        TempIncChrgbleLtcg = TempIncChrgbleLtcg + RowFieldVal(rsG, "num8") : WriteJSON("},")
         rsG.Close()
         rsJ.Open("select * from efile where code = '" + Replace(Trim(Glcode), "'", "''") + "' and type = 'OLDCAP1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsJ.RecordCount > 0 Then

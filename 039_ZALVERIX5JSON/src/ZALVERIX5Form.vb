@@ -26,47 +26,47 @@ Partial Public Class frmZALVERIX5
             ' Field txtN of the SCH80P_1J row pairs with field txtN of the SCH80P_2J row. Both
             ' rows must keep the same field order.
             WriteJSON("""Sec80P2ai"":" & Val(rs.Fields("txt1").Value & "") & ",")
-            WriteJSON("""Sec80P2aiAmt"":" & Sch80PAmt(rs1, "txt1") & ",")
+            WriteJSON("""Sec80P2aiAmt"":" & RowFieldVal(rs1, "txt1") & ",")
             If Val(rs.Fields("txt2").Value & "") > 0 Then WriteJSON("""Sec80P2aiiCode"":""23002"",")
             WriteJSON("""Sec80P2aii"":" & Val(rs.Fields("txt2").Value & "") & ",")
-            WriteJSON("""Sec80P2aiiAmt"":" & Sch80PAmt(rs1, "txt2") & ",")
+            WriteJSON("""Sec80P2aiiAmt"":" & RowFieldVal(rs1, "txt2") & ",")
             If Val(rs.Fields("txt3").Value & "") > 0 Then WriteJSON("""Sec80P2aiiiCode"":""23003"",")
             WriteJSON("""Sec80P2aiii"":" & Val(rs.Fields("txt3").Value & "") & ",")
-            WriteJSON("""Sec80P2aiiiAmt"":" & Sch80PAmt(rs1, "txt3") & ",")
+            WriteJSON("""Sec80P2aiiiAmt"":" & RowFieldVal(rs1, "txt3") & ",")
             If Val(rs.Fields("txt4").Value & "") > 0 Then WriteJSON("""Sec80P2aivCode"":""23004"",")
             WriteJSON("""Sec80P2aiv"":" & Val(rs.Fields("txt4").Value & "") & ",")
-            WriteJSON("""Sec80P2aivAmt"":" & Sch80PAmt(rs1, "txt4") & ",")
+            WriteJSON("""Sec80P2aivAmt"":" & RowFieldVal(rs1, "txt4") & ",")
             If Val(rs.Fields("txt5").Value & "") > 0 Then WriteJSON("""Sec80P2avCode"":""23005"",")
             WriteJSON("""Sec80P2av"":" & Val(rs.Fields("txt5").Value & "") & ",")
-            WriteJSON("""Sec80P2avAmt"":" & Sch80PAmt(rs1, "txt5") & ",")
+            WriteJSON("""Sec80P2avAmt"":" & RowFieldVal(rs1, "txt5") & ",")
             If Val(rs.Fields("txt6").Value & "") > 0 Then WriteJSON("""Sec80P2aviCode"":""23006"",")
             WriteJSON("""Sec80P2avi"":" & Val(rs.Fields("txt6").Value & "") & ",")
-            WriteJSON("""Sec80P2aviAmt"":" & Sch80PAmt(rs1, "txt6") & ",")
+            WriteJSON("""Sec80P2aviAmt"":" & RowFieldVal(rs1, "txt6") & ",")
             If Val(rs.Fields("txt7").Value & "") > 0 Then WriteJSON("""Sec80P2aviiCode"":""23007"",")
             WriteJSON("""Sec80P2avii"":" & Val(rs.Fields("txt7").Value & "") & ",")
-            WriteJSON("""Sec80P2aviiAmt"":" & Sch80PAmt(rs1, "txt7") & ",")
+            WriteJSON("""Sec80P2aviiAmt"":" & RowFieldVal(rs1, "txt7") & ",")
             If Val(rs.Fields("txt8").Value & "") > 0 Then WriteJSON("""Sec80P2bCode"":""23008"",")
             WriteJSON("""Sec80P2b"":" & Val(rs.Fields("txt8").Value & "") & ",")
-            WriteJSON("""Sec80P2bAmt"":" & Sch80PAmt(rs1, "txt8") & ",")
+            WriteJSON("""Sec80P2bAmt"":" & RowFieldVal(rs1, "txt8") & ",")
             If Val(rs.Fields("txt9").Value & "") > 0 Then WriteJSON("""Sec80P2ciCode"":""23009"",")
             WriteJSON("""Sec80P2ci"":" & Val(rs.Fields("txt9").Value & "") & ",")
-            WriteJSON("""Sec80P2ciAmt"":" & Sch80PAmt(rs1, "txt9") & ",")
+            WriteJSON("""Sec80P2ciAmt"":" & RowFieldVal(rs1, "txt9") & ",")
             If Val(rs.Fields("txt10").Value & "") > 0 Then WriteJSON("""Sec80P2ciiCode"":""23010"",")
             WriteJSON("""Sec80P2cii"":" & Val(rs.Fields("txt10").Value & "") & ",")
-            WriteJSON("""Sec80P2ciiAmt"":" & Sch80PAmt(rs1, "txt10") & ",")
+            WriteJSON("""Sec80P2ciiAmt"":" & RowFieldVal(rs1, "txt10") & ",")
             If Val(rs.Fields("txt11").Value & "") > 0 Then WriteJSON("""Sec80P2dCode"":""23011"",")
             WriteJSON("""Sec80P2d"":" & Val(rs.Fields("txt11").Value & "") & ",")
-            WriteJSON("""Sec80P2dAmt"":" & Sch80PAmt(rs1, "txt11") & ",")
+            WriteJSON("""Sec80P2dAmt"":" & RowFieldVal(rs1, "txt11") & ",")
             If Val(rs.Fields("txt12").Value & "") > 0 Then WriteJSON("""Sec80P2eCode"":""23012"",")
             WriteJSON("""Sec80P2e"":" & Val(rs.Fields("txt12").Value & "") & ",")
-            WriteJSON("""Sec80P2eAmt"":" & Sch80PAmt(rs1, "txt12") & ",")
+            WriteJSON("""Sec80P2eAmt"":" & RowFieldVal(rs1, "txt12") & ",")
             If Val(rs.Fields("txt13").Value & "") > 0 Then WriteJSON("""Sec80P2fCode"":""23013"",")
             WriteJSON("""Sec80P2f"":" & Val(rs.Fields("txt13").Value & "") & ",")
-            WriteJSON("""Sec80P2fAmt"":" & Sch80PAmt(rs1, "txt13") & ",")
+            WriteJSON("""Sec80P2fAmt"":" & RowFieldVal(rs1, "txt13") & ",")
             WriteJSON("""Sec80PTotal"":" & Val(rs.Fields("txt14").Value & "") & ",")
             ' This is the last member, so it has no comma. The closing "}," assumes the enclosing
             ' object has another member after this schedule.
-            WriteJSON("""Sec80PTotalAmt"":" & Sch80PAmt(rs1, "txt14") & "")
+            WriteJSON("""Sec80PTotalAmt"":" & RowFieldVal(rs1, "txt14") & "")
             WriteJSON("},")
 
 
@@ -77,10 +77,10 @@ Partial Public Class frmZALVERIX5
         rs1 = Nothing
     End Sub
 
-    ' Reads an amount from the SCH80P_2J row; with no such row the amount is 0.
-    Private Function Sch80PAmt(ByVal rsAmt As ADODB.Recordset, ByVal fieldName As String) As Double
-        If rsAmt.EOF Then Return 0
-        Return Val(rsAmt.Fields(fieldName).Value & "")
+    ' Reads a field of the recordset's row as a number; with no row (EOF) it is 0.
+    Private Function RowFieldVal(ByVal Rs As ADODB.Recordset, ByVal FieldName As String) As Double
+        If Rs.EOF Then Return 0
+        Return Val(Rs.Fields(FieldName).Value & "")
     End Function
 
     ''' <summary>
