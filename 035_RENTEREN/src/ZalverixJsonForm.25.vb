@@ -283,42 +283,25 @@ Partial Public Class ZalverixJsonForm
         ' With no Cap2014_3 row the block is written with zeros. Its num7 is added to Net54F,
         ' which later caps the 54F deductions.
         RS.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
-        If RS.RecordCount > 0 Then
 
         _jsonWriter.WriteLine(Chr(34) & "SaleofBondsDebntr" & Chr(34) & ":")
         WriteJSON("{")
         _jsonWriter.WriteLine(Chr(34) & "DeductSec48" & Chr(34) & ":")
         WriteJSON("{")
-        _jsonWriter.WriteLine(Chr(34) & "AquisitCost" & Chr(34) & ":" & Val(RS.Fields("num2").Value & "") & ",")
-        _jsonWriter.WriteLine(Chr(34) & "ImproveCost" & Chr(34) & ":" & Val(RS.Fields("num3").Value & "") & ",")
-        _jsonWriter.WriteLine(Chr(34) & "ExpOnTrans" & Chr(34) & ":" & Val(RS.Fields("num4").Value & "") & ",")
-        _jsonWriter.WriteLine(Chr(34) & "TotalDedn" & Chr(34) & ":" & Val(RS.Fields("num5").Value & ""))
+        _jsonWriter.WriteLine(Chr(34) & "AquisitCost" & Chr(34) & ":" & RowFieldVal(RS, "num2") & ",")
+        _jsonWriter.WriteLine(Chr(34) & "ImproveCost" & Chr(34) & ":" & RowFieldVal(RS, "num3") & ",")
+        _jsonWriter.WriteLine(Chr(34) & "ExpOnTrans" & Chr(34) & ":" & RowFieldVal(RS, "num4") & ",")
+        _jsonWriter.WriteLine(Chr(34) & "TotalDedn" & Chr(34) & ":" & RowFieldVal(RS, "num5"))
         WriteJSON("},")
 
-        _jsonWriter.WriteLine(Chr(34) & "FullConsideration" & Chr(34) & ":" & Val(RS.Fields("num1").Value & "") & ",") 'add 1.3
-        _jsonWriter.WriteLine(Chr(34) & "BalanceCG" & Chr(34) & ":" & Val(RS.Fields("num6").Value & "") & ",")
-        _jsonWriter.WriteLine(Chr(34) & "DeductionUs54F" & Chr(34) & ":" & Val(RS.Fields("num7").Value & "") & ",")
-        Net54F = Net54F + Val(RS.Fields("num7").Value & "")
-        _jsonWriter.WriteLine(Chr(34) & "CapgainonAssets" & Chr(34) & ":" & Val(RS.Fields("num8").Value & ""))
+        _jsonWriter.WriteLine(Chr(34) & "FullConsideration" & Chr(34) & ":" & RowFieldVal(RS, "num1") & ",") 'add 1.3
+        _jsonWriter.WriteLine(Chr(34) & "BalanceCG" & Chr(34) & ":" & RowFieldVal(RS, "num6") & ",")
+        _jsonWriter.WriteLine(Chr(34) & "DeductionUs54F" & Chr(34) & ":" & RowFieldVal(RS, "num7") & ",")
+        Net54F = Net54F + RowFieldVal(RS, "num7")
+        _jsonWriter.WriteLine(Chr(34) & "CapgainonAssets" & Chr(34) & ":" & RowFieldVal(RS, "num8"))
 
-        SummCg5 = SummCg5 + Val(RS.Fields("num8").Value & "")
+        SummCg5 = SummCg5 + RowFieldVal(RS, "num8")
         WriteJSON("},")
-        Else
-            _jsonWriter.WriteLine(Chr(34) & "SaleofBondsDebntr" & Chr(34) & ":")
-            WriteJSON("{")
-            _jsonWriter.WriteLine(Chr(34) & "DeductSec48" & Chr(34) & ":")
-            WriteJSON("{")
-            _jsonWriter.WriteLine(Chr(34) & "AquisitCost" & Chr(34) & ":0,")
-            _jsonWriter.WriteLine(Chr(34) & "ImproveCost" & Chr(34) & ":0,")
-            _jsonWriter.WriteLine(Chr(34) & "ExpOnTrans" & Chr(34) & ":0,")
-            _jsonWriter.WriteLine(Chr(34) & "TotalDedn" & Chr(34) & ":0")
-            WriteJSON("},")
-            _jsonWriter.WriteLine(Chr(34) & "FullConsideration" & Chr(34) & ":0,")
-            _jsonWriter.WriteLine(Chr(34) & "BalanceCG" & Chr(34) & ":0,")
-            _jsonWriter.WriteLine(Chr(34) & "DeductionUs54F" & Chr(34) & ":0,")
-            _jsonWriter.WriteLine(Chr(34) & "CapgainonAssets" & Chr(34) & ":0")
-            WriteJSON("},")
-        End If
         RS.Close()
 
         rsdeem.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'OLDCAP1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)

@@ -319,38 +319,23 @@ Partial Public Class frmZALVERIX6
         ' With no Cap2014_3 row the block is written with zeros. num7 joins the
         ' 54F pool, and num8 goes to both the 20% bucket and LTCGTOT.
         rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_3'", con, adOpenStatic, adLockOptimistic)
-        If rs.RecordCount > 0 Then
         Jsw.WriteLine("""SaleofBondsDebntr"":")
         WriteJSON("{")
         Jsw.WriteLine("""DeductSec48"":")
         WriteJSON("{")
-        Jsw.WriteLine("""AquisitCost"":" & Val(rs.Fields("num2").Value & "") & ",")
-        Jsw.WriteLine("""ImproveCost"":" & Val(rs.Fields("num3").Value & "") & ",")
-        Jsw.WriteLine("""ExpOnTrans"":" & Val(rs.Fields("num4").Value & "") & ",")
-        Jsw.WriteLine("""TotalDedn"":" & Val(rs.Fields("num5").Value & "") & "")
+        Jsw.WriteLine("""AquisitCost"":" & RowFieldVal(rs, "num2") & ",")
+        Jsw.WriteLine("""ImproveCost"":" & RowFieldVal(rs, "num3") & ",")
+        Jsw.WriteLine("""ExpOnTrans"":" & RowFieldVal(rs, "num4") & ",")
+        Jsw.WriteLine("""TotalDedn"":" & RowFieldVal(rs, "num5") & "")
         WriteJSON("},")
-        Jsw.WriteLine("""FullConsideration"":" & Val(rs.Fields("num1").Value & "") & ",")
-        Jsw.WriteLine("""BalanceCG"":" & Val(rs.Fields("num6").Value & "") & "")
-        Net54F = Net54F + Val(rs.Fields("num7").Value & "")
+        Jsw.WriteLine("""FullConsideration"":" & RowFieldVal(rs, "num1") & ",")
+        Jsw.WriteLine("""BalanceCG"":" & RowFieldVal(rs, "num6") & "")
+        Net54F = Net54F + RowFieldVal(rs, "num7")
 
-        LTCG20 = LTCG20 + Val(rs.Fields("num8").Value & "")
-        LTCGTOT = LTCGTOT + Val(rs.Fields("num8").Value & "")
+        LTCG20 = LTCG20 + RowFieldVal(rs, "num8")
+        LTCGTOT = LTCGTOT + RowFieldVal(rs, "num8")
 
         WriteJSON("},")
-        Else
-            Jsw.WriteLine("""SaleofBondsDebntr"":")
-            WriteJSON("{")
-            Jsw.WriteLine("""DeductSec48"":")
-            WriteJSON("{")
-            Jsw.WriteLine("""AquisitCost"":0,")
-            Jsw.WriteLine("""ImproveCost"":0,")
-            Jsw.WriteLine("""ExpOnTrans"":0,")
-            Jsw.WriteLine("""TotalDedn"":0")
-            WriteJSON("},")
-            Jsw.WriteLine("""FullConsideration"":0,")
-            Jsw.WriteLine("""BalanceCG"":0")
-            WriteJSON("},")
-        End If
         rs.Close()
 
 

@@ -259,6 +259,12 @@ Partial Public Class frmZALVERIX6
         Return s
     End Function
 
+    ' Reads a field of the recordset's row as a number; with no row (EOF) it is 0.
+    Private Function RowFieldVal(ByVal Rs As ADODB.Recordset, ByVal FieldName As String) As Double
+        If Rs.EOF Then Return 0
+        Return Val(Rs.Fields(FieldName).Value & "")
+    End Function
+
 #End Region
 
 End Class
