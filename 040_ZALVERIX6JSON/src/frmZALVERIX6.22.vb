@@ -149,26 +149,26 @@ Partial Public Class frmZALVERIX6
                                 Do While rs1.EOF = False
                                     Call WriteJSON("{")
 
-                                    Call WriteJSON("""" & "Name" & """" & ":" & """" & rs1.Fields("txt1").Value.ToString & """" & ",")
+                                    Call WriteJSON("""" & "Name" & """" & ":" & """" & JsonText(rs1.Fields("txt1").Value.ToString) & """" & ",")
 
                                     If rs1.Fields("txt2").Value.ToString & "" <> "" Then
-                                        Call WriteJSON("""" & "FlatDoorBlockNumber" & """" & ":" & """" & rs1.Fields("txt2").Value.ToString & """" & ",")
+                                        Call WriteJSON("""" & "FlatDoorBlockNumber" & """" & ":" & """" & JsonText(rs1.Fields("txt2").Value.ToString) & """" & ",")
                                     End If
 
                                     If rs1.Fields("txt3").Value.ToString & "" <> "" Then
-                                        Call WriteJSON("""" & "PremisesBuildingName" & """" & ":" & """" & rs1.Fields("txt3").Value.ToString & """" & ",")
+                                        Call WriteJSON("""" & "PremisesBuildingName" & """" & ":" & """" & JsonText(rs1.Fields("txt3").Value.ToString) & """" & ",")
                                     End If
 
                                     If rs1.Fields("txt4").Value.ToString & "" <> "" Then
-                                        Call WriteJSON("""" & "RoadStreetPostOffice" & """" & ":" & """" & rs1.Fields("txt4").Value.ToString & """" & ",")
+                                        Call WriteJSON("""" & "RoadStreetPostOffice" & """" & ":" & """" & JsonText(rs1.Fields("txt4").Value.ToString) & """" & ",")
                                     End If
 
                                     If rs1.Fields("txt5").Value.ToString & "" <> "" Then
-                                        Call WriteJSON("""" & "AreaLocality" & """" & ":" & """" & rs1.Fields("txt5").Value.ToString & """" & ",")
+                                        Call WriteJSON("""" & "AreaLocality" & """" & ":" & """" & JsonText(rs1.Fields("txt5").Value.ToString) & """" & ",")
                                     End If
 
                                     If rs1.Fields("txt6").Value.ToString & "" <> "" Then
-                                        Call WriteJSON("""" & "TownCityDistrict" & """" & ":" & """" & rs1.Fields("txt6").Value.ToString & """" & ",")
+                                        Call WriteJSON("""" & "TownCityDistrict" & """" & ":" & """" & JsonText(rs1.Fields("txt6").Value.ToString) & """" & ",")
                                     End If
                                     Call WriteJSON("""" & "StateCode" & """" & ":" & """" & rs1.Fields("txt7").Value.ToString & """" & ",")
 
@@ -182,7 +182,7 @@ Partial Public Class frmZALVERIX6
                                         End If
                                     Else
                                         If rs1.Fields("txt10").Value.ToString & "" <> "" Then
-                                            Call WriteJSON("""" & "ZipCode" & """" & ":" & """" & rs1.Fields("txt10").Value.ToString & """" & ",")
+                                            Call WriteJSON("""" & "ZipCode" & """" & ":" & """" & JsonText(rs1.Fields("txt10").Value.ToString) & """" & ",")
                                         End If
                                     End If
 
@@ -363,6 +363,7 @@ nextstep:
                 Call WriteJSON("},")
             End If
         End If
+        rs.Close()
         rs = Nothing
 
     End Sub
