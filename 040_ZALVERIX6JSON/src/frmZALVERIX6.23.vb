@@ -97,7 +97,8 @@ Partial Public Class frmZALVERIX6
                 rs1.MoveNext()
             Loop
         End If
-        ' rs1 is released here without an explicit Close.
+        ' rs1 is closed and released here.
+        rs1.Close()
         rs1 = Nothing
     End Sub
 
