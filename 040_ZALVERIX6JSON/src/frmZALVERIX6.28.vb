@@ -34,11 +34,13 @@ Partial Public Class frmZALVERIX6
     Private Sub Fill_Ori_2019()
         Dim fStream As New FileStream(ClientPath & "_Dup", FileMode.Append)
         Dim w1 As New StreamWriter(fStream)
+        Try
         Dim temp1 As String
         Dim rs As New Recordset
         temp1 = ""
         rs.CursorLocation = CursorLocationEnum.adUseClient
         rs.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
+        If rs.RecordCount > 0 Then
         ' A value of "1" marks an original filing, which takes receipt and date from the DATE9
         ' entry in efile. Any other value takes them from ret_1's revision fields.
         If rs.Fields("ori_rev").Value <> "1" Then     '1 Orginal Filing
@@ -56,8 +58,11 @@ Partial Public Class frmZALVERIX6
                 If rs.Fields("date1").Value & "" <> "" Then w1.WriteLine("      <NoticeDateUnderSec>" & MdaDate(rs.Fields("date1").Value & "") & "</NoticeDateUnderSec>")
             End If
         End If
+        End If
         rs.Close()
-        w1.Close()
+        Finally
+            w1.Close()
+        End Try
     End Sub
 
 End Class
