@@ -19,6 +19,7 @@ Partial Public Class frmZALVERIX6
         ' Append mode keeps whatever earlier sections already wrote to the same file.
         Dim fobj As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
         Dim ObjWriter As New System.IO.StreamWriter(fobj)
+        Try
         Dim blnDisallUs40Applied, blnAmtUs43BApplied, blnExciseCustomsVATApp, blnAmtCapExpdr As Boolean
         Dim Spaces As String
         Dim Spaces_05 As String
@@ -164,7 +165,7 @@ Partial Public Class frmZALVERIX6
                                     ObjWriter.WriteLine("           <MethodOfAcct>MERC</MethodOfAcct>")
                                 End If
                                 GrsRec.MoveNext()
-                                If Not IsDBNull(GrsRec.Fields("Figure").Value) Then
+                                If Not GrsRec.EOF AndAlso Not IsDBNull(GrsRec.Fields("Figure").Value) Then
                                     If GrsRec.Fields("Figure").Value = "Yes" Then
                                         ObjWriter.WriteLine("           <ChangeInAcctMethFlg>Y</ChangeInAcctMethFlg>")
                                     Else
@@ -197,7 +198,7 @@ Partial Public Class frmZALVERIX6
                                         ' A blank descr3 or the "__" placeholder falls back to the
                                         ' name "Others".
                                         If Trim(rs.Fields("descr3").Value & "") <> "" And Trim(rs.Fields("descr3").Value & "") <> "__" Then
-                                            ObjWriter.WriteLine(Spaces_03 & "<OperatingRevenueName>" & Trim(rs.Fields("descr3").Value & "") & "</OperatingRevenueName>")
+                                            ObjWriter.WriteLine(Spaces_03 & "<OperatingRevenueName>" & System.Security.SecurityElement.Escape(Trim(rs.Fields("descr3").Value & "")) & "</OperatingRevenueName>")
                                         Else
                                             ObjWriter.WriteLine(Spaces_03 & "<OperatingRevenueName>Others</OperatingRevenueName>")
                                         End If
@@ -206,8 +207,8 @@ Partial Public Class frmZALVERIX6
                                     End If
                                 End If
                             ElseIf (Mid(Trim(tVar), 1, Len("<OtherIncDtlsAmt>")) = "<OtherIncDtlsAmt>") Then
-                                FCnt = 21
-                                tfig = InStr(Trim(tVar), "</OtherIncDtls>", CompareMethod.Text)
+                                FCnt = 17
+                                tfig = InStr(Trim(tVar), "</OtherIncDtlsAmt>", CompareMethod.Text)
                                 If tfig > FCnt Then
                                     If Val(Mid(Trim(tVar), FCnt + 1, tfig - FCnt - 1)) <> 0 Then
                                         ObjWriter.WriteLine(Spaces_03 & "<OtherIncDtls>")
@@ -470,7 +471,9 @@ Partial Public Class frmZALVERIX6
         End If
         rs.Close()
         rs = Nothing
+        Finally
         ' Closing the writer flushes the buffered lines to the file.
         ObjWriter.Close()
+        End Try
     End Sub
 End Class
