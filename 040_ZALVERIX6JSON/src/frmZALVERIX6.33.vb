@@ -515,7 +515,7 @@ Partial Public Class frmZALVERIX6
                 While rs.EOF = False
                     ' Quotes in Glcode and grp are doubled so the values stay inside the SQL
                     ' string literals. The '%' character is removed from grp before QRY runs.
-                    con.Execute("UPDate ret_dep1 set grp='" & Replace(Replace(Trim(rs.Fields("grp").Value & ""), "%", ""), "'", "''") & "' where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10B'")
+                    con.Execute("UPDate ret_dep1 set grp='" & Replace(Replace(Trim(rs.Fields("grp").Value & ""), "%", ""), "'", "''") & "' where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10B' and grp='" & Replace(rs.Fields("grp").Value & "", "'", "''") & "'")
                     rs.MoveNext()
                 End While
 
@@ -559,6 +559,7 @@ Partial Public Class frmZALVERIX6
                 aswr.WriteLine("    " & edStr2)
             End If
         End If
+        rs.Close()
         asr.Close()
         aswr.Close()
     End Sub
@@ -603,6 +604,7 @@ Partial Public Class frmZALVERIX6
                 aswr.WriteLine("      " & edStr1)
             End If
         End If
+        rs.Close()
         asr.Close()
         aswr.Close()
     End Sub
