@@ -41,7 +41,7 @@ Partial Public Class frmZALVERIX6
                 If Val(Mid(GlYear, 1, 4)) < 2011 Then
                     ' The four held lines are written after the bank block ends, which moves them
                     ' below it.
-                    While InStr(Str2, "</NameOfBankAndBranch>", CompareMethod.Text) = 0
+                    While InStr(Str2, "</NameOfBankAndBranch>", CompareMethod.Text) = 0 AndAlso fr.Peek <> -1
                         Str2 = fr.ReadLine
                         FW.WriteLine(Str2)
                     End While
@@ -98,7 +98,7 @@ Partial Public Class frmZALVERIX6
                     Str = Fr.ReadLine
                     Str7 = Str
                 End If
-                While InStr(Str, "</EmployerOrDeductorOrCollectDetl>", CompareMethod.Text) = 0
+                While InStr(Str, "</EmployerOrDeductorOrCollectDetl>", CompareMethod.Text) = 0 AndAlso Fr.Peek <> -1
                     Str = Fr.ReadLine
                     f.WriteLine(Str)
                 End While
