@@ -196,13 +196,13 @@ Partial Public Class frmZALVERIX6
                     Case "Bonus Shares"
                         WriteJSON("""ShareType"":""BS"",")
                 End Select
-                If rsDepn.Fields("fig_4").Value & "" <> "" Then WriteJSON("""PAN"":""" & rsDepn.Fields("fig_4").Value & "" & "" & """" & ",")
+                If rsDepn.Fields("descr").Value & "" <> "" Then WriteJSON("""PAN"":""" & rsDepn.Fields("descr").Value & "" & "" & """" & ",")
                 WriteJSON("""NumberOfSharesHeld"":" & Val(rsDepn.Fields("fig_6").Value & "") & ",")
                 WriteJSON("""FaceValuePerShare"":" & Val(rsDepn.Fields("fig_7").Value & "") & ",")
                 WriteJSON("""IssuePricePerShare"":" & Val(rsDepn.Fields("fig_8").Value & "") & ",")
                 WriteJSON("""AmountReceived"":" & Val(rsDepn.Fields("fig_9").Value & "") & ",")
                 WriteJSON("""AllotmentDate"":""" & MdaDate(rsDepn.Fields("fig_5").Value & "") & """" & ",")
-                If rsDepn.Fields("fig_10").Value & "" <> "" Then WriteJSON("""CeaseShareholderDate"":""" & rsDepn.Fields("fig_10").Value & "" & "" & """" & ",")
+                If rsDepn.Fields("fig_10").Value & "" <> "" Then WriteJSON("""CeaseShareholderDate"":""" & MdaDate(rsDepn.Fields("fig_10").Value & "") & """" & ",")
                 ' Only an exact "Transfer/Sale" maps to TS. Every other value, including an empty
                 ' one, maps to RR.
                 If rsDepn.Fields("fig_11").Value & "" = "Transfer/Sale" Then
