@@ -560,9 +560,9 @@ Partial Public Class frmZALVERIX6
                     WriteJSON("""AssetParticularsOthers"":""" & JsonText(rsad.Fields("city").Value & "") & Chr(34) & ",")
                 End If
 
-                ' Unlike the other amounts, this value is written as stored, without Val. The
-                ' field must already hold a JSON number.
-                WriteJSON("""Quantity"":" & rsad.Fields("Fig_1").Value & "" & ",")
+                ' Like the other amounts, this value goes through Val, so a blank or null field
+                ' gives 0.
+                WriteJSON("""Quantity"":" & Val(rsad.Fields("Fig_1").Value & "") & ",")
 
                 WriteJSON("""AcquisitionCost"":" & Val(rsad.Fields("fig_2").Value & "") & ",")
                 If (rsad.Fields("Fig_3").Value & "") <> "" Then
