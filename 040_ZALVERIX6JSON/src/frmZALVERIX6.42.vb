@@ -20,6 +20,7 @@ Partial Public Class frmZALVERIX6
         Dim xmlstr As String = ""
         Dim spaceval As Double
         Dim rs As New ADODB.Recordset
+        Try
         ' A client-side cursor (3) makes RecordCount return the real row count, which the check
         ' below relies on.
         rs.CursorLocation = 3
@@ -53,9 +54,6 @@ Partial Public Class frmZALVERIX6
 
                     xmlstr = Space(spaceval) & "<" & Trim(rs.Fields("xmlhead").Value & "") & ">"
 
-                    If Trim(rs.Fields("xmlhead").Value & "") = "TotalNonCurrLiab" Then
-                        MsgBox("A")
-                    End If
                     ' These rows become one complete element; a blank figure gives 0, e.g.
                     ' "<PBT>0</PBT>".
                     If rs.Fields("fig").Value & "" = False Or UCase(Strings.Left(Trim(rs.Fields("xmlhead").Value & ""), 3)) = "TOT" Or UCase(Trim(rs.Fields("xmlhead").Value & "")) = "NETBLOCK" Or UCase(Trim(rs.Fields("xmlhead").Value & "")) = "PBT" Or UCase(Trim(rs.Fields("xmlhead").Value & "")) = "PBIDTA" Or UCase(Trim(rs.Fields("xmlhead").Value & "")) = "PROFITAFTERTAX" Or UCase(Trim(rs.Fields("xmlhead").Value & "")) = "AMTAVLAPPR" Or UCase(Trim(rs.Fields("xmlhead").Value & "")) = UCase("ProprietorAccBalTrf") Or UCase(Trim(rs.Fields("xmlhead").Value & "")) = UCase("PartnerAccBalTrf") Or UCase(Trim(rs.Fields("xmlhead").Value & "")) = UCase("BalToBalSheet") Or UCase(Trim(rs.Fields("xmlhead").Value & "")) = UCase("OthersTotal") Or UCase(Trim(rs.Fields("xmlhead").Value & "")) = UCase("OthersAdvTotal") Or UCase(Trim(rs.Fields("xmlhead").Value & "")) = UCase("CapWrkProg") Or UCase(Trim(rs.Fields("xmlhead").Value & "")) = UCase("InvstPropNetBlock") Then
@@ -130,8 +128,10 @@ Partial Public Class frmZALVERIX6
                 rs.MoveNext()
             Loop
         End If
-        rs.Close()
-        rs = Nothing
-        str1.Close()
+        Finally
+            If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
+            rs = Nothing
+            str1.Close()
+        End Try
     End Sub
 End Class
