@@ -38,6 +38,7 @@ Partial Public Class frmZALVERIX6
         ' A client-side cursor gives an exact RecordCount for the empty check below. With no rows,
         ' the file is opened and closed with nothing appended.
         RsForSummary.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        Try
         If TempType = "BAL" Then
             RsForSummary.Open("select * from ret_taxauditnew where (d_type = 'BS_6' and code = '" & Replace(Trim(Glcode), "'", "''") & "') order by pslno", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         ElseIf TempType = "PL" Then
@@ -186,7 +187,7 @@ Partial Public Class frmZALVERIX6
                                 sw.WriteLine("           <MethodOfAcct>MERC</MethodOfAcct>")
                             End If
                             RsForMeAcc.MoveNext()
-                            If Not IsDBNull(RsForMeAcc.Fields("Figure").Value) = True Then
+                            If Not RsForMeAcc.EOF AndAlso Not IsDBNull(RsForMeAcc.Fields("Figure").Value) = True Then
                                 If RsForMeAcc.Fields("Figure").Value = "Yes" Then
                                     sw.WriteLine("           <ChangeInAcctMethFlg>Y</ChangeInAcctMethFlg>")
                                 Else
@@ -292,6 +293,8 @@ Partial Public Class frmZALVERIX6
                     Else
                         If Trim(varNextXML) <> "<OtherExpensesDtls>" And Trim(varNextXML) <> "<OtherOperatingRevenueDtls>" And Trim(varNextXML) <> "<OtherIncDtls>" Then
                             sw.WriteLine(varSpaceCount & varNextXML)
+                        ElseIf Trim(varMultipleHead) = "</" & Trim(RsForSummary.Fields("xmlhead").Value & "") & ">" Then
+                            varMultipleHead = ""
                         End If
 
                     End If
@@ -472,10 +475,12 @@ Partial Public Class frmZALVERIX6
             End While
 
         End If
-        RsForSummary.Close()
+        Finally
+        If RsForSummary.State = ObjectStateEnum.adStateOpen Then RsForSummary.Close()
         RsForSummary = Nothing
         ' Closing the writer flushes the buffered text and closes the file stream.
         sw.Close()
+        End Try
 
     End Sub
 
