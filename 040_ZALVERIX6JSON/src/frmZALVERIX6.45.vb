@@ -82,9 +82,9 @@ Partial Public Class frmZALVERIX6
             xmlWriter.WriteLine(" <ZALVERIXScheduleFSI>")
             While AdoSp.EOF = False
                 xmlWriter.WriteLine("   <ScheduleFSI>")
-                xmlWriter.WriteLine("     <CountryName>" & AdoSp.Fields("name_bank").Value & "" & "</CountryName>")
-                xmlWriter.WriteLine("     <CountryCode>" & AdoSp.Fields("add_bank1").Value & "" & "</CountryCode>")
-                xmlWriter.WriteLine("     <TaxIdentificationNo>" & AdoSp.Fields("add_bank2").Value & "" & "</TaxIdentificationNo>")
+                xmlWriter.WriteLine("     <CountryName>" & System.Security.SecurityElement.Escape(AdoSp.Fields("name_bank").Value & "") & "</CountryName>")
+                xmlWriter.WriteLine("     <CountryCode>" & System.Security.SecurityElement.Escape(AdoSp.Fields("add_bank1").Value & "") & "</CountryCode>")
+                xmlWriter.WriteLine("     <TaxIdentificationNo>" & System.Security.SecurityElement.Escape(AdoSp.Fields("add_bank2").Value & "") & "</TaxIdentificationNo>")
                 xmlWriter.WriteLine("     <IncFromHPPartBTIA>" & Val(AdoSp.Fields("nat_payment").Value & "") & "</IncFromHPPartBTIA>")
                 xmlWriter.WriteLine("     <IncBusinessPartBTIB>" & Val(AdoSp.Fields("fig_tot1").Value & "") & "</IncBusinessPartBTIB>")
                 xmlWriter.WriteLine("     <IncCapGainPartBTIC>" & Val(AdoSp.Fields("fig_tot2").Value & "") & "</IncCapGainPartBTIC>")
