@@ -39,11 +39,11 @@ Partial Public Class frmZALVERIX6
 
                 ' Appending "" turns a DBNull field into an empty string, so a blank column gives
                 ' an empty element.
-                m_Write.WriteLine("<CountryName>" & rs1.Fields("name_bank").Value & "" & "</CountryName>")
+                m_Write.WriteLine("<CountryName>" & System.Security.SecurityElement.Escape(rs1.Fields("name_bank").Value & "") & "</CountryName>")
 
-                m_Write.WriteLine("<CountryCode>" & rs1.Fields("add_bank1").Value & "" & "</CountryCode>")
+                m_Write.WriteLine("<CountryCode>" & System.Security.SecurityElement.Escape(rs1.Fields("add_bank1").Value & "") & "</CountryCode>")
 
-                m_Write.WriteLine("<TaxIdentificationNo>" & rs1.Fields("add_bank2").Value & "" & "</TaxIdentificationNo>")
+                m_Write.WriteLine("<TaxIdentificationNo>" & System.Security.SecurityElement.Escape(rs1.Fields("add_bank2").Value & "") & "</TaxIdentificationNo>")
 
                 m_Write.WriteLine("<IncFromHP>")
                 ' Val gives 0 for an empty or non-numeric field. Only positive income writes
