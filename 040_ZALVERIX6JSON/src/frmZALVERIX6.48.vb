@@ -256,9 +256,9 @@ Partial Public Class frmZALVERIX6
             sw.WriteLine(" <ScheduleTR1>")
             While Not rsShed.EOF
                 sw.WriteLine("   <ScheduleTR>")
-                sw.WriteLine("     <CountryName>" & rsShed!name_bank & "" & "</CountryName>")
-                sw.WriteLine("     <CountryCode>" & rsShed!add_bank1 & "" & "</CountryCode>")
-                sw.WriteLine("     <TaxIdentificationNo>" & rsShed!add_bank2 & "" & "</TaxIdentificationNo>")
+                sw.WriteLine("     <CountryName>" & System.Security.SecurityElement.Escape(rsShed!name_bank & "") & "</CountryName>")
+                sw.WriteLine("     <CountryCode>" & System.Security.SecurityElement.Escape(rsShed!add_bank1 & "") & "</CountryCode>")
+                sw.WriteLine("     <TaxIdentificationNo>" & System.Security.SecurityElement.Escape(rsShed!add_bank2 & "") & "</TaxIdentificationNo>")
                 ' The first four characters of GlYear are taken as the year, so "2014-15" gives
                 ' 2014. A value that does not start with digits gives 0 and falls below both year
                 ' checks.
