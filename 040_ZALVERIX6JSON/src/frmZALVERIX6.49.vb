@@ -34,6 +34,7 @@ Partial Public Class frmZALVERIX6
         Dim fs As FileStream = New FileStream(ClientPath + "_Dup", FileMode.Append)
         Dim writer As StreamWriter = New StreamWriter(fs)
         Dim fs_year As String = ""
+        Try
 
         ' Val on the first four characters turns a year such as "2019-20" into 2019. Text that is
         ' not a number gives 0, which fails every ">=" year test below and passes every "<" test.
@@ -92,13 +93,13 @@ Partial Public Class frmZALVERIX6
                 writer.WriteLine("<TrnsfImmblPrprty>")
                 Do While RCG.EOF = False
                     writer.WriteLine("<TrnsfImmblPrprtyDtls>")
-                    writer.WriteLine("<NameOfBuyer>" & RCG.Fields("txt1").Value & "</NameOfBuyer>")
+                    writer.WriteLine("<NameOfBuyer>" & System.Security.SecurityElement.Escape(RCG.Fields("txt1").Value & "") & "</NameOfBuyer>")
                     If Trim(RCG.Fields("txt2").Value & "") <> "" Then
                         writer.WriteLine("<PANofBuyer>" & RCG.Fields("txt2").Value & "</PANofBuyer>")
                     End If
                     writer.WriteLine("<PercentageShare>" & RCG.Fields("txt3").Value & "</PercentageShare>")
                     writer.WriteLine("<Amount>" & RCG.Fields("num1").Value & "</Amount>")
-                    writer.WriteLine("<AddressOfProperty>" & RCG.Fields("txtmem").Value & "</AddressOfProperty>")
+                    writer.WriteLine("<AddressOfProperty>" & System.Security.SecurityElement.Escape(RCG.Fields("txtmem").Value & "") & "</AddressOfProperty>")
                     writer.WriteLine("<PinCode>" & RCG.Fields("txt4").Value & "</PinCode>")
                     writer.WriteLine("</TrnsfImmblPrprtyDtls>")
                     RCG.MoveNext()
@@ -181,6 +182,8 @@ Partial Public Class frmZALVERIX6
         ' This ret_cgain row feeds every figure down to TotalSTCG, and RC1 stays open on it until
         ' after that tag.
         RC1.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        ' With no ret_cgain row an unsaved blank row stands in, so the figures below read as 0.
+        If RC1.RecordCount = 0 Then RC1.AddNew()
         writer.WriteLine("<SaleOnOtherAssets>")
         'new for 2018 EA
         If Val(Mid(GlYear, 1, 4)) >= 2018 Then
@@ -331,6 +334,7 @@ Partial Public Class frmZALVERIX6
         ' TotalSTCG is the stored fig_3260, not the sum of the tags above nor lSTGRP. The stored
         ' figure must therefore already agree with them, and it is not reduced by Rs2015.
         writer.WriteLine("<TotalSTCG>" & Val(RC1.Fields("fig_3260").Value & "") & "</TotalSTCG>")
+        If RC1.EditMode = ADODB.EditModeEnum.adEditAdd Then RC1.CancelUpdate()
         RC1.Close()
         writer.WriteLine("</ShortTermCapGain>")
         'end of short term cap gain
@@ -362,13 +366,13 @@ Partial Public Class frmZALVERIX6
                     writer.WriteLine("<TrnsfImmblPrprty>")
                     Do While RCG.EOF = False
                         writer.WriteLine("<TrnsfImmblPrprtyDtls>")
-                        writer.WriteLine("<NameOfBuyer>" & RCG.Fields("txt1").Value & "</NameOfBuyer>")
+                        writer.WriteLine("<NameOfBuyer>" & System.Security.SecurityElement.Escape(RCG.Fields("txt1").Value & "") & "</NameOfBuyer>")
                         If Trim(RCG.Fields("txt2").Value & "") <> "" Then
                             writer.WriteLine("<PANofBuyer>" & RCG.Fields("txt2").Value & "</PANofBuyer>")
                         End If
                         writer.WriteLine("<PercentageShare>" & RCG.Fields("txt3").Value & "</PercentageShare>")
                         writer.WriteLine("<Amount>" & RCG.Fields("num1").Value & "</Amount>")
-                        writer.WriteLine("<AddressOfProperty>" & RCG.Fields("txtmem").Value & "</AddressOfProperty>")
+                        writer.WriteLine("<AddressOfProperty>" & System.Security.SecurityElement.Escape(RCG.Fields("txtmem").Value & "") & "</AddressOfProperty>")
                         writer.WriteLine("<PinCode>" & RCG.Fields("txt4").Value & "</PinCode>")
                         writer.WriteLine("</TrnsfImmblPrprtyDtls>")
                         RCG.MoveNext()
@@ -481,7 +485,7 @@ Partial Public Class frmZALVERIX6
                 writer.WriteLine("</DeductSec48>")
                 writer.WriteLine("<BalanceCG>" & 0 & "</BalanceCG>")
                 If Val(Mid(GlYear, 1, 4)) < 2020 Then
-                    writer.WriteLine("<DeductionUnderSec54>" & 0 & "</DeductionUnderSec54>")
+                    writer.WriteLine("<DeductionUs54F>" & 0 & "</DeductionUs54F>")
                     writer.WriteLine("<CapgainonAssets>" & 0 & "</CapgainonAssets>")
                 End If
                 writer.WriteLine("</Proviso112Applicabledtls>")
@@ -611,6 +615,7 @@ Partial Public Class frmZALVERIX6
             writer.WriteLine("</SaleofAssetNA>")
 
         End If
+        If RC1.RecordCount = 0 Then RC1.AddNew()
         If Val(Mid(GlYear, 1, 4)) < 2015 Then
             writer.WriteLine("<ExemptionOrDednUs54>")
             writer.WriteLine("<ExemptionGrandTotal>" & Val(RC1.Fields("fig_3385").Value & "") & "</ExemptionGrandTotal>")
@@ -677,6 +682,7 @@ Partial Public Class frmZALVERIX6
         writer.WriteLine("<TotalLTCG>" & Val(RC1.Fields("fig_3390").Value & "") + DP_1 & "</TotalLTCG>")
         writer.WriteLine("</LongTermCapGain>")
         writer.WriteLine("<IncChargeableHeadCapGain>" & Val(RC1.Fields("fig_3400").Value & "") + DP_1 & "</IncChargeableHeadCapGain>")
+        If RC1.EditMode = ADODB.EditModeEnum.adEditAdd Then RC1.CancelUpdate()
         RC1.Close()
 
         ' TDC sums num1 over every Cap2014_4 row. From 2018, a row whose section matches no Case
@@ -960,6 +966,7 @@ Partial Public Class frmZALVERIX6
         writer.WriteLine("</LossRemainSetOff>")
         writer.WriteLine("</CurrYrLosses>")
         RC1.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        If RC1.RecordCount = 0 Then RC1.AddNew()
         writer.WriteLine("<AccruOrRecOfCG>")
         writer.WriteLine("<ShortTermUnder15Per>")
         writer.WriteLine("<DateRange>")
@@ -1031,6 +1038,7 @@ Partial Public Class frmZALVERIX6
         writer.WriteLine("</ScheduleCG>")
         ' State 1 means open; at this point RC1 is still open on the ret_cgain row read for the
         ' quarterly figures.
+        If RC1.State = 1 AndAlso RC1.EditMode = ADODB.EditModeEnum.adEditAdd Then RC1.CancelUpdate()
         If RC1.State = 1 Then RC1.Close()
         ' Each LTCG112A row's txtmem is a ready-made line, written verbatim after the schedule has
         ' closed, so it must already be complete tagged text. val(num1) sorts the rows by number,
@@ -1044,7 +1052,9 @@ Partial Public Class frmZALVERIX6
             Loop
         End If
         RC1.Close()
-        ' Closing the writer also closes fs and writes out any lines still buffered.
-        writer.Close()
+        Finally
+            ' Closing the writer also closes fs and writes out any lines still buffered.
+            writer.Close()
+        End Try
     End Sub
 End Class
