@@ -30,6 +30,7 @@ Partial Public Class frmZALVERIX6
 		' the file if it is missing. Running the method twice writes the whole schedule twice.
 		Dim fb As New FileStream(ClientPath & "_Dup", FileMode.Append)
 		Dim sw As New StreamWriter(fb)
+		Try
 		Dim codeSql As String
 		' Single quotes are doubled so the code can sit inside the quoted SQL literals below
 		' without ending them early.
@@ -95,7 +96,7 @@ Partial Public Class frmZALVERIX6
 			sw.WriteLine("<CapgainonAssets>" & Val("" & recCapGain.Fields("txt19").Value) & "</CapgainonAssets>")
 			sw.WriteLine("</SlumpSaleInStcg>")
 			
-			STCG_CurrYr_AppRate = STCG_CurrYr_AppRate + Val(recCapGain.Fields("txt19").Value)
+			STCG_CurrYr_AppRate = STCG_CurrYr_AppRate + Val("" & recCapGain.Fields("txt19").Value)
 		Else
 			' When no slump-sale row exists, the block is still written with zeros rather than
 			' left out.
@@ -240,7 +241,7 @@ Partial Public Class frmZALVERIX6
 			If rec1.RecordCount > 0 Then
 				rec1.Close()
 				rec1.Open("select * from efile where txt2<>'54B' and code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-				rec1.MoveFirst()
+				If rec1.RecordCount > 0 Then rec1.MoveFirst()
 				sw.WriteLine("<UnutilizedStcgFlag>Y</UnutilizedStcgFlag>")
 				sw.WriteLine("<UnutilizedCg>")
 				
@@ -337,7 +338,7 @@ Partial Public Class frmZALVERIX6
 		' slump sale
 		
 		recCapGain.Open("select * from efile where code = '" & codeSql & "' and type = 'CG_2014_B'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-		
+		If recCapGain.RecordCount > 0 Then
 		sw.WriteLine("<SlumpSaleInLtcg>")
 		sw.WriteLine("<FullConsideration>" & Val("" & recCapGain.Fields("txt17").Value) & "</FullConsideration>")
 		sw.WriteLine("<NetWorthOfDivision>" & Val("" & recCapGain.Fields("txt18").Value) & "</NetWorthOfDivision>")
@@ -347,6 +348,17 @@ Partial Public Class frmZALVERIX6
 		sw.WriteLine("</ExemptionOrDednUs54>")
 		sw.WriteLine("<CapgainonAssets>" & Val("" & recCapGain.Fields("date1").Value) & "</CapgainonAssets>")
 		sw.WriteLine("</SlumpSaleInLtcg>")
+		Else
+			sw.WriteLine("<SlumpSaleInLtcg>")
+			sw.WriteLine("<FullConsideration>" & 0 & "</FullConsideration>")
+			sw.WriteLine("<NetWorthOfDivision>" & 0 & "</NetWorthOfDivision>")
+			sw.WriteLine("<SlumpBalance>" & 0 & "</SlumpBalance>")
+			sw.WriteLine("<ExemptionOrDednUs54>")
+			sw.WriteLine("<ExemptionGrandTotal>" & 0 & "</ExemptionGrandTotal>")
+			sw.WriteLine("</ExemptionOrDednUs54>")
+			sw.WriteLine("<CapgainonAssets>" & 0 & "</CapgainonAssets>")
+			sw.WriteLine("</SlumpSaleInLtcg>")
+		End If
 		recCapGain.Close()
 		recCapGain.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_3'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 		If recCapGain.RecordCount > 0 Then
@@ -455,7 +467,7 @@ Partial Public Class frmZALVERIX6
 			If rec1.RecordCount > 0 Then
 				rec1.Close()
 				rec1.Open("select * from efile where txt2<>'54B' and code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-				rec1.MoveFirst()
+				If rec1.RecordCount > 0 Then rec1.MoveFirst()
 				sw.WriteLine("<UnutilizedLtcgFlag>Y</UnutilizedLtcgFlag>")
 				sw.WriteLine("<UnutilizedCg>")
 				While Not rec1.EOF
@@ -626,6 +638,8 @@ Partial Public Class frmZALVERIX6
 			sw.WriteLine("<StclSetoff30Per>" & recCapGain.Fields("num4_3").Value & "</StclSetoff30Per>")
 			sw.WriteLine("<CurrYrCapGain>" & recCapGain.Fields("num4_7").Value & "</CurrYrCapGain>")
 			CFIG3 = CDbl(recCapGain.Fields("num4_7").Value)
+			TLsstcg_15 = TLsstcg_15 + Val("" & recCapGain.Fields("num4_2").Value & "")
+			TLstcg_30 = TLstcg_30 + Val("" & recCapGain.Fields("num4_3").Value & "")
 		Else
 			sw.WriteLine("<CurrYearIncome>" & IIf(STCG_CurrYr_AppRate > 0, STCG_CurrYr_AppRate, 0) & "</CurrYearIncome>")
 			sw.WriteLine("<StclSetoff15Per>" & 0 & "</StclSetoff15Per>")
@@ -764,6 +778,8 @@ Partial Public Class frmZALVERIX6
 		sw.WriteLine("</" & "ScheduleCG" & ">")
 		' Closing the writer also closes the FileStream it wraps, which flushes the schedule to
 		' the file.
-		sw.Close()
+		Finally
+			sw.Close()
+		End Try
 	End Sub
 End Class
