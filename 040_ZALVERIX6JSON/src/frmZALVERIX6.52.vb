@@ -24,6 +24,7 @@ Partial Public Class frmZALVERIX6
                 RSEX.MoveNext()
             End While
         End If
+        RSEX.Close()
         RSEX = Nothing
 
     End Sub
@@ -538,7 +539,7 @@ Partial Public Class frmZALVERIX6
         SW.WriteLine("<AmountsDebited>0</AmountsDebited>")
         SW.WriteLine("<OneFifthTransitionAmt>0</OneFifthTransitionAmt>")
         SW.WriteLine("<OthersInclResidualAdjust>0</OthersInclResidualAdjust>")
-        SW.WriteLine("<TotalAdditions>0</TotalAdditions>")
+        SW.WriteLine("<TotalDeductions>0</TotalDeductions>")
         SW.WriteLine("</DeductionsProfUs115JB>")
         SW.Close()
         fs = Nothing
