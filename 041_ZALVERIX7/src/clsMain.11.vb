@@ -185,9 +185,15 @@ Partial Public Class clsMain
         rsQ.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type = 'ADVTAX' or d_type = 'SELFTAX') order by srno", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsQ.RecordCount > 0 Then
             rsQ.MoveFirst()
-            ' The ScheduleIT header is added only if the first row has a BSR code. If it has none,
-            ' no payment rows are written, even when later rows have codes.
-            If (rsQ.Fields("BSR_bank").Value & "") <> "" Then
+            ' The ScheduleIT header is added only if at least one row has a BSR code. If none has,
+            ' no payment rows are written.
+            Dim hasBsr As Boolean = False
+            Do While rsQ.EOF = False
+                If (rsQ.Fields("BSR_bank").Value & "") <> "" Then hasBsr = True
+                rsQ.MoveNext()
+            Loop
+            rsQ.MoveFirst()
+            If hasBsr Then
                 newRow = dtScheduleIT.NewRow
                 ' ID 52 ties the TaxPayment rows below to this header row.
                 newRow("ScheduleIT_Id") = Val("52")
