@@ -55,6 +55,7 @@ Partial Public Class clsMain
         rs.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         Dim rs1 As New ADODB.Recordset
         rs1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        Try
         ' The sections below are built only when ret_1 has a row for Glcode. MainFlag is set only
         ' in that case.
         If rs.RecordCount > 0 Then
@@ -169,13 +170,16 @@ Partial Public Class clsMain
                 Dim rs2 As New ADODB.Recordset
                 rs2.CursorLocation = ADODB.CursorLocationEnum.adUseClient
                 rs2.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='NewRetSec'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+                Try
                 If rs2.RecordCount > 0 Then
                     If Val(Mid(GlYear, 1, 4)) < 2019 Then
                         rowFilingStatus.Item("ReturnType") = rs2.Fields("txt1").Value & ""
                     End If
                     GLRetType = rs2.Fields("txt1").Value & ""
                 End If
-                rs2.Close()
+                Finally
+                    rs2.Close()
+                End Try
             End If
 
             If Val(Mid(GlYear, 1, 4)) >= 2019 Then
@@ -259,7 +263,6 @@ Partial Public Class clsMain
                 End If
                 rs1.Close()
             End If
-        End If
         FilingStatus.Rows.Add(rowFilingStatus)
 
         rs1.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='D_SECN'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -292,9 +295,14 @@ Partial Public Class clsMain
             rowDesigTaxOfficeInfo.Item("FilingStatus_Id") = Val("5")
             DesigTaxOfficeInfo.Rows.Add(rowDesigTaxOfficeInfo)
         End If
+        End If
 
         rs.Close()
         rs = Nothing
+        Finally
+            If rs IsNot Nothing AndAlso rs.State = 1 Then rs.Close()
+            If rs1.State = 1 Then rs1.Close()
+        End Try
 
     End Sub
 
