@@ -116,7 +116,7 @@ Partial Public Class clsMain
                 ' gives 700.
                 drowParentPartB_TI.Item("ExemptionOtherthenUs10") = Val(rsCount3.Fields("txt4").Value & "")
             End If
-            If Val(Mid(GlYear, 1, 4)) >= 2017 Then
+            If rsCount3.RecordCount > 0 And Val(Mid(GlYear, 1, 4)) >= 2017 Then
                 If rsCount3.Fields("txt7").Value & "" <> "" Then
                     ' Labels are matched as exact strings, so each Case text must equal the stored
                     ' code character for character. A code with no matching Case writes nothing.
@@ -178,7 +178,7 @@ Partial Public Class clsMain
                     End Select
                 End If
             End If
-            If Val(Mid(GlYear, 1, 4)) >= 2018 Then
+            If rsCount3.RecordCount > 0 And Val(Mid(GlYear, 1, 4)) >= 2018 Then
                 ' From 2018 this total is txt3 whatever code txt8 holds, including one that
                 ' matched no Case above.
                 drowParentPartB_TI.Item("TotExemptionUs10_23Cto10_47") = Val(rsCount3.Fields("txt3").Value & "")
@@ -275,12 +275,18 @@ Partial Public Class clsMain
                 End If
                 ' Sum of business profit, total capital gains, short-term total and other sources.
                 drowParentPartB_TI.Item("TotIncNotPart7And11Abv") = Val(rs6debo.Fields("fig_3i").Value & "") + Val(rs6debo.Fields("fig_total_cap").Value & "") + Val(rs6debo.Fields("fig_s_cap3").Value & "") + Val(rs6debo.Fields("fig_other").Value & "")
+                Dim exTxt2, exTxt3, exTxt4 As Double
+                If rsCount3.RecordCount > 0 Then
+                    exTxt2 = Val(rsCount3.Fields("txt2").Value & "")
+                    exTxt3 = Val(rsCount3.Fields("txt3").Value & "")
+                    exTxt4 = Val(rsCount3.Fields("txt4").Value & "")
+                End If
                 ' GrossIncome from 2017 is floored at 0. For example, fig_tot_heads 50000 -
                 ' adjust2018 5000 + Y_2017_Tot2 result 2000 - txt2 1000 - txt3 0 - txt4 500 gives
                 ' 45500. Y_2017_Tot2 is called twice with the same argument, here and on the next
                 ' line.
-                If Val(rs6debo.Fields("fig_tot_heads").Value & "") - adjust2018 + Y_2017_Tot2(Val(rs6debo.Fields("fig_3i").Value & "")) - Val(rsCount3.Fields("txt2").Value & "") - Val(rsCount3.Fields("txt3").Value & "") - Val(rsCount3.Fields("txt4").Value & "") > 0 Then
-                    drowParentPartB_TI.Item("GrossIncome") = Val(rs6debo.Fields("fig_tot_heads").Value & "") - adjust2018 + Y_2017_Tot2(Val(rs6debo.Fields("fig_3i").Value & "")) - Val(rsCount3.Fields("txt2").Value & "") - Val(rsCount3.Fields("txt3").Value & "") - Val(rsCount3.Fields("txt4").Value & "")
+                If Val(rs6debo.Fields("fig_tot_heads").Value & "") - adjust2018 + Y_2017_Tot2(Val(rs6debo.Fields("fig_3i").Value & "")) - exTxt2 - exTxt3 - exTxt4 > 0 Then
+                    drowParentPartB_TI.Item("GrossIncome") = Val(rs6debo.Fields("fig_tot_heads").Value & "") - adjust2018 + Y_2017_Tot2(Val(rs6debo.Fields("fig_3i").Value & "")) - exTxt2 - exTxt3 - exTxt4
                 Else
                     drowParentPartB_TI.Item("GrossIncome") = 0
                 End If
@@ -524,6 +530,7 @@ Partial Public Class clsMain
         ' rs6debo is closed whether or not it had a row.
         rs6debo.Close()
         rs6debo = Nothing
+        rsCount3.Close()
 
     End Sub
 
