@@ -162,7 +162,7 @@ Partial Public Class clsMain
                                     DR_IncOthThanOwnRaceHorse.Item("Anyotherpropwithoutcons562x") = Val(EFRS.Fields("Fig_1").Value & "")
                                     OTH464 = OTH464 + Val(EFRS.Fields("Fig_1").Value & "")
                                 Case "anyotherpropinadeqcons562x"
-                                    DR_IncOthThanOwnRaceHorse.Item("Anyotherpropwithoutcons562x") = Val(EFRS.Fields("Fig_1").Value & "")
+                                    DR_IncOthThanOwnRaceHorse.Item("Anyotherpropinadeqcons562x") = Val(EFRS.Fields("Fig_1").Value & "")
                                     OTH464 = OTH464 + Val(EFRS.Fields("Fig_1").Value & "")
                                 Case "Winnings from lotteries, crossword puzzles etc."
                                     ' LOTTInc holds the lottery amount. If there are several such
