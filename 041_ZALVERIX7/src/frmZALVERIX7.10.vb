@@ -28,6 +28,7 @@ Partial Public Class frmZALVERIX7
         Ok5 = False
         HeadStr = ""
         Dim Rs As ADODB.Recordset = New ADODB.Recordset
+        Try
         Rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         If TempType = "BAL" Then
             Rs.Open("select * from ret_taxauditnew where (d_type = 'BS_6' and code = '" & Replace(Trim(Glcode), "'", "''") & "') order by pslno", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -146,7 +147,7 @@ Partial Public Class frmZALVERIX7
                                 SWrec.WriteLine("           <MethodOfAcct>MERC</MethodOfAcct>")
                             End If
                             Rs1.MoveNext()
-                            If Not IsDBNull(Rs1.Fields("Figure").Value & "") Then
+                            If Not Rs1.EOF AndAlso Not IsDBNull(Rs1.Fields("Figure").Value & "") Then
                                 If Trim(Rs1.Fields("Figure").Value & "") = "Yes" Then
                                     SWrec.WriteLine("           <ChangeInAcctMethFlg>Y</ChangeInAcctMethFlg>")
                                 Else
@@ -282,7 +283,10 @@ Partial Public Class frmZALVERIX7
         End If
         Rs.Close()
         Rs = Nothing
-        SWrec.Close()
+        Finally
+            If Rs IsNot Nothing AndAlso Rs.State = ADODB.ObjectStateEnum.adStateOpen Then Rs.Close()
+            SWrec.Close()
+        End Try
 
     End Sub
 End Class
