@@ -43,6 +43,8 @@ Partial Public Class frmZALVERIX7
         rs_39 = New Recordset
         ' A client-side cursor gives a real RecordCount, which the empty check below relies on.
         rs_39.CursorLocation = CursorLocationEnum.adUseClient
+        Dim rsJV As Recordset = Nothing
+        Try
         With rs_39
             If TempType = "BAL" Then
                 ' Doubling quotes keeps a code containing an apostrophe inside the SQL literal.
@@ -151,7 +153,6 @@ Partial Public Class frmZALVERIX7
                         End If
                     ElseIf (InStr(1, ProductInfo, "<MethodOfAcct>", vbTextCompare)) And TempType = "OI" Then
 
-                        Dim rsJV As Recordset
                         rsJV = New Recordset
                         ' The first OI_5 row, by slno, gives the accounting method and the second
                         ' gives the change flag. If no row is found, MERC and N are written.
@@ -173,7 +174,7 @@ Partial Public Class frmZALVERIX7
 
                             rsJV.MoveNext()
 
-                            If Not IsDBNull(rsJV.Fields("Figure").Value) Then
+                            If Not rsJV.EOF AndAlso Not IsDBNull(rsJV.Fields("Figure").Value) Then
                                 If rsJV.Fields("Figure").Value = "Yes" Then
                                     sw.WriteLine("           <ChangeInAcctMethFlg>Y</ChangeInAcctMethFlg>")
                                 Else
@@ -437,8 +438,12 @@ Partial Public Class frmZALVERIX7
             End If
             .Close()
         End With
-        ' Closing the writer flushes any buffered lines and releases the file for the next call.
-        sw.Close()
+        Finally
+            If rsJV IsNot Nothing AndAlso rsJV.State = ObjectStateEnum.adStateOpen Then rsJV.Close()
+            If rs_39.State = ObjectStateEnum.adStateOpen Then rs_39.Close()
+            ' Closing the writer flushes any buffered lines and releases the file for the next call.
+            sw.Close()
+        End Try
     End Sub
 
 #End Region
