@@ -129,7 +129,7 @@ Partial Public Class frmZALVERIX7
                                 m_Write.WriteLine("           <MethodOfAcct>MERC</MethodOfAcct>")
                             End If
                             Rs.MoveNext()
-                            If Not IsDBNull(Rs.Fields("Figure").Value & "") Then
+                            If Not Rs.EOF AndAlso Not IsDBNull(Rs.Fields("Figure").Value & "") Then
                                 If Trim(Rs.Fields("Figure").Value & "") = "Yes" Then
                                     m_Write.WriteLine("           <ChangeInAcctMethFlg>Y</ChangeInAcctMethFlg>")
                                 Else
@@ -228,7 +228,7 @@ Partial Public Class frmZALVERIX7
                     End If
                     ' A headbreak row closes the group open at its own indent level. At level 13,
                     ' any inserted wrapper is closed first and its flag and indent are reset.
-                    If rsCode.Fields("headbreak").Value & "" = True Then
+                    If Not rsCode.EOF AndAlso rsCode.Fields("headbreak").Value & "" = True Then
                         If Spc_Count = 13 Then
                             If FlagYes = True Then
                                 FlagYes = False
@@ -268,7 +268,7 @@ Partial Public Class frmZALVERIX7
                             End If
                         End If
                     End If
-                    rsCode.MoveNext()
+                    If Not rsCode.EOF Then rsCode.MoveNext()
                 Loop
             End If
             .Close()
