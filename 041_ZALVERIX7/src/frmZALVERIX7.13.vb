@@ -111,9 +111,9 @@ Partial Public Class frmZALVERIX7
             While Not rs1.EOF
 
                 sw3.WriteLine("   <ScheduleFSI>")
-                sw3.WriteLine("     <CountryName>" & "" & rs1.Fields.Item("name_bank").Value & "" & "</CountryName>")
-                sw3.WriteLine("     <CountryCode>" & "" & rs1.Fields.Item("add_bank1").Value & "" & "</CountryCode>")
-                sw3.WriteLine("     <TaxIdentificationNo>" & "" & rs1.Fields.Item("add_bank2").Value & "" & "</TaxIdentificationNo>")
+                sw3.WriteLine("     <CountryName>" & System.Security.SecurityElement.Escape("" & rs1.Fields.Item("name_bank").Value & "") & "</CountryName>")
+                sw3.WriteLine("     <CountryCode>" & System.Security.SecurityElement.Escape("" & rs1.Fields.Item("add_bank1").Value & "") & "</CountryCode>")
+                sw3.WriteLine("     <TaxIdentificationNo>" & System.Security.SecurityElement.Escape("" & rs1.Fields.Item("add_bank2").Value & "") & "</TaxIdentificationNo>")
                 sw3.WriteLine("     <IncFromHPPartBTIA>" & Val("" & rs1.Fields.Item("nat_payment").Value & "") & "</IncFromHPPartBTIA>")
                 sw3.WriteLine("     <IncBusinessPartBTIB>" & Val("" & rs1.Fields.Item("fig_tot1").Value & "") & "</IncBusinessPartBTIB>")
                 sw3.WriteLine("     <IncCapGainPartBTIC>" & Val("" & rs1.Fields.Item("fig_tot2").Value & "") & "</IncCapGainPartBTIC>")
@@ -302,6 +302,8 @@ Partial Public Class frmZALVERIX7
                 If Trim(line2str) = "<DeductedYr>0</DeductedYr>" Then line2str = "<DeductedYr>0000</DeductedYr>"
 
                 If Trim(line2str) = "<BroughtFwdTDSAmt>0</BroughtFwdTDSAmt>" Then line2str = ""
+
+                If linestr <> "" Then sw3.WriteLine(linestr)
 
                 If Trim(line2str) <> Trim("        <UniqueTDSCerNo />") And line2str <> "" Then sw3.WriteLine(line2str)
 
