@@ -360,7 +360,7 @@ Partial Public Class frmZALVERIX7
 				InsideData = Split(data(i), "^")
 
 				sWriter.WriteLine("<OthersIncDtls>")
-				sWriter.WriteLine("<OthNatOfInc>" & InsideData(0) & "</OthNatOfInc>")
+				sWriter.WriteLine("<OthNatOfInc>" & System.Security.SecurityElement.Escape(InsideData(0)) & "</OthNatOfInc>")
 				sWriter.WriteLine("<OthAmount>" & InsideData(1) & "</OthAmount>")
 				sWriter.WriteLine("</OthersIncDtls>")
 			End If
