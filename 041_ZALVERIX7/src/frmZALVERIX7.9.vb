@@ -64,9 +64,9 @@ Partial Public Class frmZALVERIX7
                 strLine = Read1.ReadLine()
                 w.WriteLine(strLine)
 
-                ' The block must contain </CapGainSlumpSale>; this loop ends only on that line,
-                ' which it writes.
-                Do While InStr(strLine, "</CapGainSlumpSale>", CompareMethod.Text) = 0
+                ' The block must contain </CapGainSlumpSale>; this loop ends on that line, which
+                ' it writes, or at the end of the file.
+                Do While InStr(strLine, "</CapGainSlumpSale>", CompareMethod.Text) = 0 AndAlso Read1.Peek() > -1
                     strLine = Read1.ReadLine()
                     w.WriteLine(strLine)
 
@@ -93,7 +93,7 @@ Partial Public Class frmZALVERIX7
                 ' The loop starts from the last held line, so if that line already holds
                 ' </DeductSec48> it does not run. Otherwise it stops at </OtherAssetNoProviso112>
                 ' without writing that line.
-                Do While InStr(strLine, "</DeductSec48>", CompareMethod.Text) = 0
+                Do While InStr(strLine, "</DeductSec48>", CompareMethod.Text) = 0 AndAlso Read1.Peek() > -1
                     strLine = Read1.ReadLine()
                     If InStr(strLine, "</OtherAssetNoProviso112>", CompareMethod.Text) Then
                         Exit Do
@@ -136,7 +136,7 @@ Partial Public Class frmZALVERIX7
                 Dim PrevLTCGCol2NotExmt As String
                 PrevLTCGCol2NotExmt = strLine
 
-                Do While InStr(strLine, "</DeductSec48>", CompareMethod.Text) = 0
+                Do While InStr(strLine, "</DeductSec48>", CompareMethod.Text) = 0 AndAlso Read1.Peek() > -1
                     strLine = Read1.ReadLine()
                     If InStr(strLine, "</OtherAssetProviso112>", CompareMethod.Text) Then
                         Exit Do
@@ -290,7 +290,7 @@ Partial Public Class frmZALVERIX7
                     End If
                 End If
 
-                Do While InStr(strLine, "</DeductSec48>", CompareMethod.Text) = 0
+                Do While InStr(strLine, "</DeductSec48>", CompareMethod.Text) = 0 AndAlso Read1.Peek() > -1
                     strLine = Read1.ReadLine()
                     w.WriteLine(strLine)
 
@@ -335,7 +335,7 @@ Partial Public Class frmZALVERIX7
 
                 ' The loop starts from the fourth held line, so if that line closes the section
                 ' the loop does not run.
-                Do While InStr(strLine, "</DeductSec48>", CompareMethod.Text) = 0
+                Do While InStr(strLine, "</DeductSec48>", CompareMethod.Text) = 0 AndAlso Read1.Peek() > -1
 
                     strLine = Read1.ReadLine()
                     w.WriteLine(strLine)
@@ -413,7 +413,7 @@ Partial Public Class frmZALVERIX7
                 ' writing, so this line is not duplicated.
                 PrevSTCG2 = strLine
 
-                Do While InStr(strLine, "</CapGainSlumpSale>", CompareMethod.Text) = 0
+                Do While InStr(strLine, "</CapGainSlumpSale>", CompareMethod.Text) = 0 AndAlso Read1.Peek() > -1
                     strLine = Read1.ReadLine()
                     w.WriteLine(strLine)
 
@@ -444,7 +444,7 @@ Partial Public Class frmZALVERIX7
                 Dim PrevSTCG55P As String
                 PrevSTCG55P = strLine
 
-                Do While InStr(strLine, "</DeductSec48>", CompareMethod.Text) = 0
+                Do While InStr(strLine, "</DeductSec48>", CompareMethod.Text) = 0 AndAlso Read1.Peek() > -1
                     strLine = Read1.ReadLine()
                     w.WriteLine(strLine)
 
@@ -512,7 +512,7 @@ Partial Public Class frmZALVERIX7
                 Dim PrevLTCG5 As String
                 PrevLTCG5 = strLine
 
-                Do While InStr(strLine, "</CapGainSlumpSale>", CompareMethod.Text) = 0
+                Do While InStr(strLine, "</CapGainSlumpSale>", CompareMethod.Text) = 0 AndAlso Read1.Peek() > -1
                     strLine = Read1.ReadLine()
                     w.WriteLine(strLine)
 
@@ -536,7 +536,7 @@ Partial Public Class frmZALVERIX7
                 Dim PrevLTCGCol1NotExmt As String
                 PrevLTCGCol1NotExmt = strLine
 
-                Do While InStr(strLine, "</DeductSec48>", CompareMethod.Text) = 0
+                Do While InStr(strLine, "</DeductSec48>", CompareMethod.Text) = 0 AndAlso Read1.Peek() > -1
                     strLine = Read1.ReadLine()
                     If InStr(strLine, "</OtherAssetNoProviso112>", CompareMethod.Text) Then
                         Exit Do
@@ -574,7 +574,7 @@ Partial Public Class frmZALVERIX7
                 Dim PrevLTCGCol2NotExmt As String
                 PrevLTCGCol2NotExmt = strLine
 
-                Do While InStr(strLine, "</DeductSec48>", CompareMethod.Text) = 0
+                Do While InStr(strLine, "</DeductSec48>", CompareMethod.Text) = 0 AndAlso Read1.Peek() > -1
                     strLine = Read1.ReadLine()
                     If InStr(strLine, "</OtherAssetProviso112>", CompareMethod.Text) Then
                         Exit Do
