@@ -32,6 +32,7 @@ ReadNextLine:
             str = Replace(str, "<", "<ZALVERIXForm:")
             str = Replace(str, "DeductUndChapVIA", "UsrDeductUndChapVIA")
             If Trim(str) = "<ZALVERIXForm:UsrDeductUndChapVIA>" Then
+                ComboBox1.Items.Clear()
                 Do While sr.Peek > -1
                     If Trim(str) = "<ZALVERIXForm:/UsrDeductUndChapVIA>" Then
                         sw.WriteLine(str)
@@ -89,6 +90,7 @@ ReadNextLine:
             str = Replace(str, "<", "<ZALVERIXForm:")
             str = Replace(str, "DeductUndChapVIA", "UsrDeductUndChapVIA")
             If Trim(str) = "<ZALVERIXForm:UsrDeductUndChapVIA>" Then
+                ComboBox1.Items.Clear()
                 Do While sr.Peek > -1
                     If Trim(str) = "<ZALVERIXForm:/UsrDeductUndChapVIA>" Then
                         sw.WriteLine(str)
