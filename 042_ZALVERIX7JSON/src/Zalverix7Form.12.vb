@@ -634,11 +634,13 @@ Partial Public Class Zalverix7Form
                 Do While Not rsEd10B.EOF
                     ' A percent sign is removed from grp, so "15%" is stored as "15".
                     Dim grpValue As String = Replace(Trim(rsEd10B.Fields("grp").Value & ""), "%", "")
+                    Dim oldGrpValue As String = rsEd10B.Fields("grp").Value & ""
                     Dim cmdUpdate10B As New ADODB.Command
                     cmdUpdate10B.ActiveConnection = con
-                    cmdUpdate10B.CommandText = "UPDate ret_dep1 set grp=? where code = ? and d_type='10B'"
+                    cmdUpdate10B.CommandText = "UPDate ret_dep1 set grp=? where code = ? and d_type='10B' and grp = ?"
                     cmdUpdate10B.Parameters.Append(cmdUpdate10B.CreateParameter("grp", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(grpValue)), grpValue))
                     cmdUpdate10B.Parameters.Append(cmdUpdate10B.CreateParameter("code", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(clientCode)), clientCode))
+                    cmdUpdate10B.Parameters.Append(cmdUpdate10B.CreateParameter("oldgrp", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(oldGrpValue)), oldGrpValue))
                     cmdUpdate10B.Execute()
                     rsEd10B.MoveNext()
                 Loop
@@ -686,6 +688,7 @@ Partial Public Class Zalverix7Form
                 swSingleCoOwner.WriteLine("    " & edStr2)
             End If
         End If
+        rsEd10B.Close()
 
         sr.Close()
         swSingleCoOwner.Close()
@@ -743,6 +746,7 @@ Partial Public Class Zalverix7Form
                 swSingleCoOwner.WriteLine("      " & edStr1)
             End If
         End If
+        rsEd10B.Close()
 
         sr.Close()
         swSingleCoOwner.Close()
@@ -878,12 +882,11 @@ Partial Public Class Zalverix7Form
                 swSingleCoOwner.WriteLine(strSingleCoOwner2)
                 swSingleCoOwner.WriteLine(strSingleCoOwner3)
                 strLine = sr.ReadLine
-                swSingleCoOwner.WriteLine(strLine)
+                If InStr(strLine, EndStr, CompareMethod.Text) = 0 Then swSingleCoOwner.WriteLine(strLine)
                 ' StartStr is passed ByVal, so switching it to TaxPayment affects only this call
                 ' and lets later payments match.
                 StartStr = "<TaxPayment>"
                 If InStr(strLine, EndStr, CompareMethod.Text) Then
-                    swSingleCoOwner.WriteLine(strLine)
                     Exit Do
                 End If
             End If
@@ -950,10 +953,9 @@ Partial Public Class Zalverix7Form
                 swSingleCoOwner.WriteLine(strSingleCoOwner2)
                 swSingleCoOwner.WriteLine(strSingleCoOwner3)
                 strLine = sr.ReadLine
-                swSingleCoOwner.WriteLine(strLine)
+                If InStr(strLine, EndStr, CompareMethod.Text) = 0 Then swSingleCoOwner.WriteLine(strLine)
                 StartStr = "<TaxPayment>"
                 If InStr(strLine, EndStr, CompareMethod.Text) Then
-                    swSingleCoOwner.WriteLine(strLine)
                     Exit Do
                 End If
 
