@@ -147,7 +147,7 @@ Partial Public Class Zalverix7Form
                                     sw.WriteLine("           <MethodOfAcct>" & "MERC" & "</MethodOfAcct>")
                                 End If
                                 rs1.MoveNext()
-                                If Not IsDBNull(rs1.Fields("Figure").Value) Then
+                                If Not rs1.EOF AndAlso Not IsDBNull(rs1.Fields("Figure").Value) Then
                                     If rs1.Fields("Figure").Value = "Yes" Then
                                         sw.WriteLine("           <ChangeInAcctMethFlg>" & "Y" & "</ChangeInAcctMethFlg>")
                                     Else
@@ -179,7 +179,7 @@ Partial Public Class Zalverix7Form
                                     If Val(Mid(Trim(vLine), (vStartPos + 1), vEndPos - vStartPos - 1)) <> 0 Then
                                         sw.WriteLine(vInd_Head & "<OtherOperatingRevenueDtls>")
                                         If Trim(rsPl.Fields("descr3").Value & "") <> "" And Trim(rsPl.Fields("descr3").Value & "") <> "__" Then
-                                            sw.WriteLine(vInd_Head & "<OperatingRevenueName>" & Trim(rsPl.Fields("descr3").Value & "") & "</OperatingRevenueName>")
+                                            sw.WriteLine(vInd_Head & "<OperatingRevenueName>" & System.Security.SecurityElement.Escape(Trim(rsPl.Fields("descr3").Value & "")) & "</OperatingRevenueName>")
                                         Else
                                             sw.WriteLine(vInd_Head & "<OperatingRevenueName>Others</OperatingRevenueName>")
                                         End If
