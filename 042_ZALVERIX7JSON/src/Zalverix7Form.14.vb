@@ -22,6 +22,7 @@ Partial Public Class Zalverix7Form
         Dim indent As Double
         Dim rsAudit As New ADODB.Recordset
         rsAudit.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        Try
         With rsAudit
             If TempType = "BAL" Then
                 .Open("select * from ret_taxauditnew where (d_type = 'BS_6' and code = '" & Replace(Trim(mdMain.Glcode), "'", "''") & "') order by pslno", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -268,8 +269,11 @@ Partial Public Class Zalverix7Form
             End If
             .Close()
         End With
-        ' Closing the writer also closes dupStream.
-        writer.Close()
+        Finally
+            If (rsAudit.State And ADODB.ObjectStateEnum.adStateOpen) <> 0 Then rsAudit.Close()
+            ' Closing the writer also closes dupStream.
+            writer.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -280,9 +284,11 @@ Partial Public Class Zalverix7Form
     Private Sub edfunGeneral_S(ByVal StartStr As String, ByVal EndStr As String)
 
         _sourceStream = New FileStream(ClientPath, FileMode.Open)
-        Dim FN As New FileStream(ClientPath & "_Dup", FileMode.Append)
-        Dim SW As StreamWriter = New StreamWriter(FN)
         Dim RDR As StreamReader = New StreamReader(_sourceStream)
+        Dim SW As StreamWriter = Nothing
+        Try
+        Dim FN As New FileStream(ClientPath & "_Dup", FileMode.Append)
+        SW = New StreamWriter(FN)
         Dim ln As String
         Dim count As Integer
         Do While RDR.Peek > -1
@@ -301,9 +307,11 @@ Partial Public Class Zalverix7Form
             If InStr(ln, EndStr, CompareMethod.Text) <> 0 Then Exit Do
             count = 1
         Loop
-        ' Closing the reader also closes _sourceStream.
-        RDR.Close()
-        SW.Close()
+        Finally
+            ' Closing the reader also closes _sourceStream.
+            RDR.Close()
+            If SW IsNot Nothing Then SW.Close()
+        End Try
     End Sub
 
 End Class
