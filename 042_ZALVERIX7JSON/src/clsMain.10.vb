@@ -185,9 +185,9 @@ Partial Public Class clsMain
         rs01.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type = 'ADVTAX' or d_type = 'SELFTAX') order by srno", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs01.RecordCount > 0 Then
             rs01.MoveFirst()
-            ' Only the first record, in srno order, decides whether the ScheduleIT parent row (id
-            ' 52) and any payments are written. If its BSR code is blank, nothing is added.
-            If (rs01!BSR_bank.Value & "") <> "" Then
+            ' The ScheduleIT parent row (id 52) and payments are written only if some record has
+            ' a BSR code. If every BSR code is blank, nothing is added.
+            If HasBsrRow(rs01) Then
                 drow = dt.NewRow()
                 drow("ScheduleIT_Id") = Val("52")
                 drow("ZALVERIX7_Id") = Val("1")
@@ -213,6 +213,14 @@ Partial Public Class clsMain
         rs01 = Nothing
 
     End Sub
+    Private Function HasBsrRow(ByVal rs As ADODB.Recordset) As Boolean
+        HasBsrRow = False
+        Do While rs.EOF <> True
+            If (rs!BSR_bank.Value & "") <> "" Then HasBsrRow = True
+            rs.MoveNext()
+        Loop
+        rs.MoveFirst()
+    End Function
     Public Sub ScheduleTDS2_Details(ByRef das As DataSet)
         ' This is reset so that the sum of claimed TDS (last_amt) covers only this call.
         TDSOTHSAL_2015 = 0
