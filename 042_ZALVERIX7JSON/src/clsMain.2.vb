@@ -93,7 +93,7 @@ Partial Public Class clsMain
                 End If
                 RS1("ExemptionOtherthenUs10") = Val(rs2014.Fields("txt4").Value & "")
             End If
-            If Val(Mid(GlYear, 1, 4)) >= 2017 Then
+            If rs2014.RecordCount > 0 And Val(Mid(GlYear, 1, 4)) >= 2017 Then
                 If rs2014.Fields("txt7").Value & "" <> "" Then
                     ' txt7 must match one of these labels exactly; any other text leaves all the
                     ' section columns below unset.
@@ -127,7 +127,7 @@ Partial Public Class clsMain
             End If
             ' From 2018 the combined total takes T_F_2014 txt3, the same amount placed in the
             ' single txt8 column above.
-            If Val(Mid(GlYear, 1, 4)) >= 2018 Then RS1("TotExemptionUs10_23Cto10_47") = Val(rs2014.Fields("txt3").Value & "")
+            If rs2014.RecordCount > 0 And Val(Mid(GlYear, 1, 4)) >= 2018 Then RS1("TotExemptionUs10_23Cto10_47") = Val(rs2014.Fields("txt3").Value & "")
             If Val(Mid(GlYear, 1, 4)) >= 2014 And Val(Mid(GlYear, 1, 4)) < 2017 Then RS1("TotalIncomeChargeable") = dbltemp + Val(rsitr1.Fields("fig_loss_set").Value & "")
             RS1("CurrentYearLoss") = Val(rsitr1.Fields("fig_loss_set").Value & "")
             RS1("GrossTotalIncome") = dbltemp
@@ -210,7 +210,9 @@ Partial Public Class clsMain
                 ' From 2017 gross income is rebuilt and floored at zero: fig_tot_heads - GLED1 +
                 ' ComputeEfileTotal2(fig_3i) - T_F_2014 txt2, txt3 and txt4. Example: 500000 -
                 ' 100000 + 20000 - 50000 - 30000 - 10000 = 330000.
-                If Val(rsitr1.Fields("fig_tot_heads").Value & "") - GLED1 + ComputeEfileTotal2(Val(rsitr1.Fields("fig_3i").Value & "")) - Val(rs2014.Fields("txt2").Value & "") - Val(rs2014.Fields("txt3").Value & "") - Val(rs2014.Fields("txt4").Value & "") > 0 Then RS1("GrossIncome") = Val(rsitr1.Fields("fig_tot_heads").Value & "") - GLED1 + ComputeEfileTotal2(Val(rsitr1.Fields("fig_3i").Value & "")) - Val(rs2014.Fields("txt2").Value & "") - Val(rs2014.Fields("txt3").Value & "") - Val(rs2014.Fields("txt4").Value & "") Else RS1("GrossIncome") = 0
+                Dim GLExempt2014 As Double = 0
+                If rs2014.RecordCount > 0 Then GLExempt2014 = Val(rs2014.Fields("txt2").Value & "") + Val(rs2014.Fields("txt3").Value & "") + Val(rs2014.Fields("txt4").Value & "")
+                If Val(rsitr1.Fields("fig_tot_heads").Value & "") - GLED1 + ComputeEfileTotal2(Val(rsitr1.Fields("fig_3i").Value & "")) - GLExempt2014 > 0 Then RS1("GrossIncome") = Val(rsitr1.Fields("fig_tot_heads").Value & "") - GLED1 + ComputeEfileTotal2(Val(rsitr1.Fields("fig_3i").Value & "")) - GLExempt2014 Else RS1("GrossIncome") = 0
                 ' Not floored, so a set-off loss larger than gross income gives a negative value.
                 RS1("GrossTotalIncome") = Val(RS1("GrossIncome") & "") - Val(rsitr1.Fields("fig_loss_set").Value & "")
             End If
@@ -397,6 +399,7 @@ Partial Public Class clsMain
         End If
         rsitr1.Close()
         rsitr1 = Nothing
+        rs2014.Close()
     End Sub
 
 
