@@ -91,8 +91,10 @@ Partial Public Class clsMain
 
             If Val(Mid(GlYear, 1, 4)) < 2019 Then
                 FRTaxPayableOnDeemedTI = FTaxPayableOnDeemedTI.NewRow
-                FRTaxPayableOnDeemedTI("Surcharge") = Val(Rs1.Fields("num1").Value & "")
-                FRTaxPayableOnDeemedTI("EducationCess") = Val(Rs1.Fields("num2").Value & "")
+                If Rs1.RecordCount > 0 Then
+                    FRTaxPayableOnDeemedTI("Surcharge") = Val(Rs1.Fields("num1").Value & "")
+                    FRTaxPayableOnDeemedTI("EducationCess") = Val(Rs1.Fields("num2").Value & "")
+                End If
                 ' Before 2014 the total adds TaxDeemedTISec115JB from this same new row, which
                 ' nothing above sets, so only surcharge and cess count; for 2014 and 2015
                 ' TotalTaxSec115JB stays unset.
@@ -175,6 +177,8 @@ Partial Public Class clsMain
             FTaxesPaid.Rows.Add(FRTaxesPaid)
 
         End If
+        Rs1.Close()
+        Rs1 = Nothing
         Rs.Close()
         Rs = Nothing
 
