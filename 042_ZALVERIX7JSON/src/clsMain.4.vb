@@ -15,7 +15,7 @@ Partial Public Class clsMain
         '---14-Jul-2021
         rs2.Open("select * from ret_PGBP where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' With no saved figures, nothing is added to any table and GLPGBP keeps its prior value.
-        If rs2.RecordCount = 0 Then Exit Sub
+        If rs2.RecordCount = 0 Then rs2.Close() : rs1.Close() : Exit Sub
         ' Links each record's BusinessIncOthThanSpec row to its IncCredPL, DeemedProfitBusUs and
         ' DeductionUs10s rows. The first record gets 17 and the third gets 19.
         Dim Id As Double = 17
@@ -86,7 +86,7 @@ Partial Public Class clsMain
                 rs.Close()
                 ' For example, FIG_23 of 1000 with salary 300 and interest 200 leaves 500 for
                 ' other expenses.
-                nrow1("OthersExpDisallowPL") = Val(rs2.Fields("FIG_23").Value & "") - Val(nrow1("SalaryExpDisallowPL")) - Val(nrow1("InterestExpDisallowPL") & "")
+                nrow1("OthersExpDisallowPL") = Val(rs2.Fields("FIG_23").Value & "") - Val(nrow1("SalaryExpDisallowPL") & "") - Val(nrow1("InterestExpDisallowPL") & "")
             End If
             nrow1("AnyOthIncNotInclInExpDisallowPL") = Val(rs2.Fields("FIG_23").Value & "")
             '---End Change on 12-Jun-2018.
