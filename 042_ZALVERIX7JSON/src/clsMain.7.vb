@@ -145,7 +145,7 @@ Partial Public Class clsMain
                                     drIncOthThanOwnRaceHorse("Anyotherpropwithoutcons562x") = Val(rsTemp2.Fields("Fig_1").Value & "")
                                     OTH464 += Val(rsTemp2.Fields("Fig_1").Value & "")
                                 Case "anyotherpropinadeqcons562x"
-                                    drIncOthThanOwnRaceHorse("Anyotherpropwithoutcons562x") = Val(rsTemp2.Fields("Fig_1").Value & "")
+                                    drIncOthThanOwnRaceHorse("Anyotherpropinadeqcons562x") = Val(rsTemp2.Fields("Fig_1").Value & "")
                                     OTH464 += Val(rsTemp2.Fields("Fig_1").Value & "")
                                 Case "Winnings from lotteries, crossword puzzles etc."
                                     ' This is assigned, not added, so if several lottery rows
