@@ -95,6 +95,7 @@ Partial Public Class clsMain
         ' A client-side static cursor makes RecordCount the real row count. Without it the check
         ' below would not be reliable.
         rs.Open(cmd, , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        Try
         ' Only the first matching row is read. When nothing matches, only the parent schedule row
         ' is added and the head tables stay empty.
         If rs.RecordCount > 0 Then
@@ -241,9 +242,11 @@ Partial Public Class clsMain
             dttLossRemAftSetOff_Node.Rows.Add(dttrLossRemAftSetOff_Node)
 
         End If
+        Finally
         ' The recordset is closed whether or not a row was found.
         rs.Close()
         rs = Nothing
+        End Try
         Exit Sub
 
     End Sub
