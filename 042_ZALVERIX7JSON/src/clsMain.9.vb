@@ -37,6 +37,7 @@ Partial Public Class clsMain
 				dr = dt.NewRow
 				' For example, taxes of 1500, 2000, 0 and 0 give a total of 3500.
 				dr("TotSplRateIncTax") = Val(rs.Fields("amttax_1").Value & "") + Val(rs.Fields("amttax_2").Value & "") + Val(rs.Fields("amttax_3").Value & "") + Val(rs.Fields("amttax_4").Value & "")
+				dr("TotSplRateInc") = Val(rs.Fields("amtin_1").Value & "") + Val(rs.Fields("amtin_2").Value & "") + Val(rs.Fields("amtin_3").Value & "") + Val(rs.Fields("amtin_4").Value & "")
 				' 49 is also written on every SplCodeRateTax row below. The two values must stay
 				' equal for the child rows to belong to this schedule.
 				dr("ScheduleSI_Id") = Val("49")
@@ -47,7 +48,7 @@ Partial Public Class clsMain
 				' in the total above either way.
 				If Val(rs.Fields("amtin_1").Value & "") <> 0 Then
 					dr1 = dt1.NewRow
-					dr1("SecCode") = ChkSecCode(CStr(rs.Fields("sec_1").Value), Val(rs.Fields("rate_1").Value & ""))
+					dr1("SecCode") = ChkSecCode(rs.Fields("sec_1").Value & "", Val(rs.Fields("rate_1").Value & ""))
 					dr1("SplRatePercent") = Val(rs.Fields("rate_1").Value & "")
 					dr1("SplRateInc") = Val(rs.Fields("amtin_1").Value & "")
 					dr1("SplRateIncTax") = Val(rs.Fields("amttax_1").Value & "")
@@ -58,7 +59,7 @@ Partial Public Class clsMain
 				
 				If Val(rs.Fields("amtin_2").Value & "") <> 0 Then
 					dr1 = dt1.NewRow
-					dr1("SecCode") = ChkSecCode(CStr(rs.Fields("sec_2").Value), Val(rs.Fields("rate_2").Value & ""))
+					dr1("SecCode") = ChkSecCode(rs.Fields("sec_2").Value & "", Val(rs.Fields("rate_2").Value & ""))
 					dr1("SplRatePercent") = Val(rs.Fields("rate_2").Value & "")
 					dr1("SplRateInc") = Val(rs.Fields("amtin_2").Value & "")
 					dr1("SplRateIncTax") = Val(rs.Fields("amttax_2").Value & "")
@@ -69,7 +70,7 @@ Partial Public Class clsMain
 				
 				If Val(rs.Fields("amtin_3").Value & "") <> 0 Then
 					dr1 = dt1.NewRow
-					dr1("SecCode") = ChkSecCode(CStr(rs.Fields("sec_3").Value), Val(rs.Fields("rate_3").Value & ""))
+					dr1("SecCode") = ChkSecCode(rs.Fields("sec_3").Value & "", Val(rs.Fields("rate_3").Value & ""))
 					dr1("SplRatePercent") = Val(rs.Fields("rate_3").Value & "")
 					dr1("SplRateInc") = Val(rs.Fields("amtin_3").Value & "")
 					dr1("SplRateIncTax") = Val(rs.Fields("amttax_3").Value & "")
@@ -80,7 +81,7 @@ Partial Public Class clsMain
 				
 				If Val(rs.Fields("amtin_4").Value & "") <> 0 Then
 					dr1 = dt1.NewRow
-					dr1("SecCode") = ChkSecCode(CStr(rs.Fields("sec_4").Value), Val(rs.Fields("rate_4").Value & ""))
+					dr1("SecCode") = ChkSecCode(rs.Fields("sec_4").Value & "", Val(rs.Fields("rate_4").Value & ""))
 					dr1("SplRatePercent") = Val(rs.Fields("rate_4").Value & "")
 					dr1("SplRateInc") = Val(rs.Fields("amtin_4").Value & "")
 					dr1("SplRateIncTax") = Val(rs.Fields("amttax_4").Value & "")
