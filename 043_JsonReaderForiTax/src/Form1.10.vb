@@ -68,7 +68,7 @@ Partial Public Class Form1
                 End If
                 TAD = AD.SelectToken("TotAdditions")
                 If TAD IsNot Nothing Then
-                    ExecuteSQL("Insert Into business1 (Code,Name1,amt1,amt2,Type) VALUES ( '" & GlCode & "','" & Mid("Income tax paid or payable or its provision (other than FBT)", 1, 50) & "'," & Val(TAD) & ",0,'115JBA' )", dCompany)
+                    ExecuteSQL("Insert Into business1 (Code,Name1,amt1,amt2,Type) VALUES ( '" & GlCode & "','" & Mid("Total additions", 1, 50) & "'," & Val(TAD) & ",0,'115JBA' )", dCompany)
                 End If
             End If
             'Deductions
