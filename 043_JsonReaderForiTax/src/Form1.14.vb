@@ -2,7 +2,7 @@ Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
     Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
-        If My.Application.CommandLineArgs.Count > 1 Then
+        If My.Application.CommandLineArgs.Count > 6 Then
             GlPackage = Trim(My.Application.CommandLineArgs.Item(0))
             ' "~" stands for an empty value, so a blank server, login or password can still be
             ' passed in its position.
