@@ -57,7 +57,7 @@ Partial Public Class Form1
 
             ' Other income is nested under CreditsToPL, beside the three amounts above, not
             ' directly under PARTA_PL.
-            Dim OthIncome As JObject = Credits.SelectToken("OthIncome")
+            Dim OthIncome As JObject = If(Credits Is Nothing, Nothing, Credits.SelectToken("OthIncome"))
             If OthIncome Is Nothing = False Then
                 Dim RentInc, Comissions, Dividends, InterestInc, ProfitOnSaleFixedAsset, ProfitOnInvChrSTT, ProfitOnOthInv, ProfitOnCurrFluct, ProfitOnAgriIncome, MiscOthIncome, TotOthIncome As String
                 RentInc = OthIncome.SelectToken("RentInc")
