@@ -147,13 +147,15 @@ Partial Public Class Form1
                 If dCompany.State <> ConnectionState.Open Then dCompany.Open()
             Catch ex As Exception
                 MsgBox("[" & ex.Message & "]" & vbCrLf & " Error in SQL Connection.", MsgBoxStyle.Critical, GLMDATitle & ":- Information")
+                Return False
             End Try
 
             GLDbName = "Jalrivia_iTaxBalance"
             CnnDBs = "Driver={SQL Server};server=" & GLSvrName & ";app=Microsoft Data Access Components;database=" & GLDbName & ";uid=" & Trim(LoginNM) & ";pwd=" & Trim(LoginPwd)
             Try
                 dBalance.ConnectionString = CnnDBs
-                If dBalance.State <> ConnectionState.Open Then dBalance.Open() : Return True
+                If dBalance.State <> ConnectionState.Open Then dBalance.Open()
+                Return True
             Catch ex As Exception
                 MsgBox("[" & ex.Message & "]" & vbCrLf & " Error in SQL Connection.", MsgBoxStyle.Critical, GLMDATitle & ":- Information")
             End Try
@@ -188,7 +190,8 @@ Partial Public Class Form1
                 Dim CnnDBs As String
                 CnnDBs = "DBQ=" & GlServer & "\balance.mdb;DefaultDir=" & GlServer & ";Driver={Microsoft Access Driver (*.mdb)};DriverId=25;FIL=MS Access;FILEDSN=" & Application.StartupPath & "\Temp8.dsn;MaxBufferSize=2048;MaxScanRows=8;PageTimeout=5;PWD=YOUR_DB_PASSWORD;SafeTransactions=0;Threads=3;UID=admin;UserCommitSync=Yes;"
                 dBalance.ConnectionString = CnnDBs
-                If dBalance.State <> ConnectionState.Open Then dBalance.Open() : Return True
+                If dBalance.State <> ConnectionState.Open Then dBalance.Open()
+                Return True
             Else
                 If CnnMDB.State <> ConnectionState.Open Then CnnMDB.Open() : Return True
             End If
@@ -213,7 +216,12 @@ Partial Public Class Form1
     Private Sub CmdRead_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles CmdRead.Click
         Dim ZALVERIX As String
         ZALVERIX = TxtPath.Text
-        ReadiTaxJsonDetail(ZALVERIX)
+        Try
+            ReadiTaxJsonDetail(ZALVERIX)
+        Catch ex As Exception
+            MsgBox("[" & ex.Message & "]" & vbCrLf & " Error in reading file.", MsgBoxStyle.Critical, GLMDATitle & ":- Information")
+            Return
+        End Try
         End
     End Sub
 
