@@ -16,7 +16,8 @@ Partial Public Class Form1
                     Dim Tan = CType(His.SelectToken("EmployerOrDeductorOrCollectDetl"), JObject)
                     Dim TAN_NO = CType(Tan.SelectToken("TAN"), String)
                     Dim Nme = CType(Tan.SelectToken("EmployerOrDeductorOrCollecterName"), String)
-                    ExecuteSQL("Insert Into Misc_Items(Code,Type,Name1,Amt1,Sno,Date1,TDS,Cess,Na3) Values ('" & GlCode & "','27D','" & Replace(Nme, "'", "''") & "'," & Val(Y_TDS & "") & "," & i & ",'31-Mar-" & Mid(GLYear, 1, 4) & "'," & Val(Y_TDS & "") & "," & Val(Y_TDS & "") & ",'" & Replace(TAN_NO, "'", "''") & "')", dCompany)
+                    ExecuteSQL("Insert Into Misc_Items(Code,Type,Name1,Amt1,Sno,Date1,TDS,Cess,Na3) Values ('" & GlCode & "','27D','" & Replace(Nme, "'", "''") & "'," & Val(Y_TDS & "") & "," & i & ",'31-Mar-" & Mid(GLYear, 1, 4) & "'," & Val(Y_TDS & "") & "," & Val(Claimed & "") & ",'" & Replace(TAN_NO, "'", "''") & "')", dCompany)
+                    i += 1
                 Next
             End If
         End If
