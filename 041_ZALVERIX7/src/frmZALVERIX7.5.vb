@@ -186,6 +186,7 @@ Partial Public Class frmZALVERIX7
 
         srmWrite_File.WriteLine("</Refund>")
         srmWrite_File.WriteLine("<AssetOutsideIndiaFlg>NO</AssetOutsideIndiaFlg>")
+        rsEmp.Close()
 
         srmWrite_File.Close()
     End Sub
