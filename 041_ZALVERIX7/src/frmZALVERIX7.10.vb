@@ -247,7 +247,7 @@ Partial Public Class frmZALVERIX7
                 ' A headbreak row closes its parent group. A row at indent 13 writes the saved
                 ' indent-11 tag, 15 writes the 13 one and 17 writes the 15 one. At most one
                 ' wrapper (Ok1, then Ok2, then Ok3) closes per break.
-                ChkDoneDisAsDed = (Rs.Fields("headbreak").Value & "") = True
+                ChkDoneDisAsDed = Not Rs.EOF AndAlso (Rs.Fields("headbreak").Value & "") = True
                 If ChkDoneDisAsDed Then
                     ChkDoneDisAsDed = (HeadSpaces = 13)
                     If ChkDoneDisAsDed Then
@@ -278,7 +278,7 @@ Partial Public Class frmZALVERIX7
                     End If
                 End If
 
-                Rs.MoveNext()
+                If Not Rs.EOF Then Rs.MoveNext()
             Loop
         End If
         Rs.Close()

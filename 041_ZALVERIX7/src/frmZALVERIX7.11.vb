@@ -368,7 +368,7 @@ Partial Public Class frmZALVERIX7
                         sw.WriteLine("       </NoBooksOfAccPL>")
                     End If
 
-                    If .Fields("headbreak").Value & "" = True Then
+                    If Not .EOF AndAlso .Fields("headbreak").Value & "" = True Then
 
                         '13 is the xml tag level
                         If sp7 = 13 Then
@@ -433,7 +433,7 @@ Partial Public Class frmZALVERIX7
                         End If
 
                     End If
-                    rs_39.MoveNext()
+                    If Not .EOF Then rs_39.MoveNext()
                 Loop
             End If
             .Close()
