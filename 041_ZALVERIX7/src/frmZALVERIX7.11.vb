@@ -209,7 +209,7 @@ Partial Public Class frmZALVERIX7
                                 sw.WriteLine(Indent & "<OtherOperatingRevenueDtls>")
                                 ' A descr value of "__" counts as blank and gets the default name.
                                 If Trim(.Fields("descr3").Value & "") <> "" And Trim(.Fields("descr3").Value & "") <> "__" Then
-                                    sw.WriteLine(Indent & "<OperatingRevenueName>" & Trim(.Fields("descr3").Value & "") & "</OperatingRevenueName>")
+                                    sw.WriteLine(Indent & "<OperatingRevenueName>" & System.Security.SecurityElement.Escape(Trim(.Fields("descr3").Value & "")) & "</OperatingRevenueName>")
                                 Else
                                     sw.WriteLine(Indent & "<OperatingRevenueName>Others</OperatingRevenueName>")
                                 End If
@@ -226,7 +226,7 @@ Partial Public Class frmZALVERIX7
                             If Val(Mid(Trim(ProductInfo), SrcCol + 1, i - SrcCol - 1)) <> 0 Then
                                 sw.WriteLine(Indent & "<OtherIncDtls>")
                                 If Trim(.Fields("descr3").Value & "") <> "" And Trim(.Fields("descr3").Value & "") <> "__" Then
-                                    sw.WriteLine(Indent & "<NatureOfIncome>" & Trim(.Fields("descr3").Value & "") & "</NatureOfIncome>")
+                                    sw.WriteLine(Indent & "<NatureOfIncome>" & System.Security.SecurityElement.Escape(Trim(.Fields("descr3").Value & "")) & "</NatureOfIncome>")
                                 Else
                                     sw.WriteLine(Indent & "<NatureOfIncome>Others</NatureOfIncome>")
                                 End If
@@ -245,7 +245,7 @@ Partial Public Class frmZALVERIX7
                             If Val(Mid(Trim(ProductInfo), SrcCol + 1, i - SrcCol - 1)) <> 0 Then
                                 sw.WriteLine(Indent & "<OtherExpensesDtls>")
                                 If Trim(.Fields("descr2").Value & "") <> "" And Trim(.Fields("descr2").Value & "") <> "__" Then
-                                    sw.WriteLine(Indent & "<ExpenseNature>" & Trim(.Fields("descr2").Value & "") & "</ExpenseNature>")
+                                    sw.WriteLine(Indent & "<ExpenseNature>" & System.Security.SecurityElement.Escape(Trim(.Fields("descr2").Value & "")) & "</ExpenseNature>")
                                 Else
                                     sw.WriteLine(Indent & "<ExpenseNature>Other Expenses</ExpenseNature>")
                                 End If
@@ -277,7 +277,7 @@ Partial Public Class frmZALVERIX7
                             If Val(Mid(Trim(ProductInfo), SrcCol + 1, i - SrcCol - 1)) <> 0 Then
                                 sw.WriteLine(Indent & "<OtherResrvDtls>")
                                 If Trim(.Fields("descr4").Value & "") <> "" And Trim(.Fields("descr4").Value & "") <> "__" Then
-                                    sw.WriteLine(Indent & "<Nature>" & Trim(.Fields("descr4").Value & "") & "</Nature>")
+                                    sw.WriteLine(Indent & "<Nature>" & System.Security.SecurityElement.Escape(Trim(.Fields("descr4").Value & "")) & "</Nature>")
                                 Else
                                     sw.WriteLine(Indent & "<Nature>Other Reserve</Nature>")
                                 End If

@@ -159,7 +159,7 @@ Partial Public Class frmZALVERIX7
                                 m_Write.WriteLine(Aln_line & "<OtherResrvDtls>")
                                 ' "__" in descr4 counts as no description.
                                 If Trim(rsCode.Fields("descr4").Value & "") <> "" And Trim(rsCode.Fields("descr4").Value & "") <> "__" Then
-                                    m_Write.WriteLine(Aln_line & "<Nature>" & Trim(rsCode.Fields("descr4").Value & "") & "</Nature>")
+                                    m_Write.WriteLine(Aln_line & "<Nature>" & System.Security.SecurityElement.Escape(Trim(rsCode.Fields("descr4").Value & "")) & "</Nature>")
                                 Else
                                     m_Write.WriteLine(Aln_line & "<Nature>Other Reserve</Nature>")
                                 End If
