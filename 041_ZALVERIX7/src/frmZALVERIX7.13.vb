@@ -171,9 +171,9 @@ Partial Public Class frmZALVERIX7
             sw3.WriteLine(" <ScheduleTR1>")
             While Not rs1.EOF
                 sw3.WriteLine("   <ScheduleTR>")
-                sw3.WriteLine("     <CountryName>" & "" & rs1.Fields.Item("name_bank").Value & "" & "</CountryName>")
-                sw3.WriteLine("     <CountryCode>" & "" & rs1.Fields.Item("add_bank1").Value & "" & "</CountryCode>")
-                sw3.WriteLine("     <TaxIdentificationNo>" & "" & rs1.Fields.Item("add_bank2").Value & "" & "</TaxIdentificationNo>")
+                sw3.WriteLine("     <CountryName>" & System.Security.SecurityElement.Escape("" & rs1.Fields.Item("name_bank").Value & "") & "</CountryName>")
+                sw3.WriteLine("     <CountryCode>" & System.Security.SecurityElement.Escape("" & rs1.Fields.Item("add_bank1").Value & "") & "</CountryCode>")
+                sw3.WriteLine("     <TaxIdentificationNo>" & System.Security.SecurityElement.Escape("" & rs1.Fields.Item("add_bank2").Value & "") & "</TaxIdentificationNo>")
                 sw3.WriteLine("     <TotTaxIncScheduleFSI>" & Val("" & rs1.Fields.Item("rate_intt").Value & "") & "</TotTaxIncScheduleFSI>")
                 sw3.WriteLine("     <ReleifClaimedUS9090A>" & Val("" & rs1.Fields.Item("last_amt").Value & "") & "</ReleifClaimedUS9090A>")
                 ' Relief under section 91 is always written as 0.
