@@ -38,6 +38,7 @@ Partial Public Class clsMain
                 ' nonzero but whose income is 0 adds to this total without getting a detail row
                 ' below.
                 drnew("TotSplRateIncTax") = Val((rs.Fields("amttax_1").Value) & "") + Val((rs.Fields("amttax_2").Value) & "") + Val((rs.Fields("amttax_3").Value) & "") + Val((rs.Fields("amttax_4").Value) & "")
+                drnew("TotSplRateInc") = Val((rs.Fields("amtin_1").Value) & "") + Val((rs.Fields("amtin_2").Value) & "") + Val((rs.Fields("amtin_3").Value) & "") + Val((rs.Fields("amtin_4").Value) & "")
                 ' The value 49 ties this ScheduleSI row to its SplCodeRateTax rows, so every
                 ' detail row below must carry the same value.
                 drnew("ScheduleSI_Id") = Val("49")
@@ -94,8 +95,6 @@ Partial Public Class clsMain
             If Val(Mid(GlYear, 1, 4)) >= 2016 Then
                 drnew = dt.NewRow()
                 drnew("TotSplRateIncTax") = 0
-                ' TotSplRateInc is set only on this default row; the filled row above leaves it
-                ' unset.
                 drnew("TotSplRateInc") = 0
                 drnew("ScheduleSI_Id") = Val("49")
                 drnew("ZALVERIX7_Id") = Val("1")
