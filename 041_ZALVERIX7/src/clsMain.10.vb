@@ -50,7 +50,7 @@ Partial Public Class clsMain
                 If Val((rs.Fields("amtin_1").Value) & "") <> 0 Then
                     bsnew = dt1.NewRow()
                     ' ChkSecCode gets both the stored section and its rate.
-                    bsnew("SecCode") = ChkSecCode(rs.Fields("sec_1").Value, Val((rs.Fields("rate_1").Value) & ""))
+                    bsnew("SecCode") = ChkSecCode(rs.Fields("sec_1").Value & "", Val((rs.Fields("rate_1").Value) & ""))
                     bsnew("SplRatePercent") = Val((rs.Fields("rate_1").Value) & "")
                     bsnew("SplRateInc") = Val((rs.Fields("amtin_1").Value) & "")
                     bsnew("SplRateIncTax") = Val((rs.Fields("amttax_1").Value) & "")
@@ -59,7 +59,7 @@ Partial Public Class clsMain
                 End If
                 If Val((rs.Fields("amtin_2").Value) & "") <> 0 Then
                     bsnew = dt1.NewRow()
-                    bsnew("SecCode") = ChkSecCode(rs.Fields("sec_2").Value, Val((rs.Fields("rate_2").Value) & ""))
+                    bsnew("SecCode") = ChkSecCode(rs.Fields("sec_2").Value & "", Val((rs.Fields("rate_2").Value) & ""))
                     bsnew("SplRatePercent") = Val((rs.Fields("rate_2").Value) & "")
                     bsnew("SplRateInc") = Val((rs.Fields("amtin_2").Value) & "")
                     bsnew("SplRateIncTax") = Val((rs.Fields("amttax_2").Value) & "")
@@ -68,7 +68,7 @@ Partial Public Class clsMain
                 End If
                 If Val((rs.Fields("amtin_3").Value) & "") <> 0 Then
                     bsnew = dt1.NewRow()
-                    bsnew("SecCode") = ChkSecCode(rs.Fields("sec_3").Value, Val((rs.Fields("rate_3").Value) & ""))
+                    bsnew("SecCode") = ChkSecCode(rs.Fields("sec_3").Value & "", Val((rs.Fields("rate_3").Value) & ""))
                     bsnew("SplRatePercent") = Val((rs.Fields("rate_3").Value) & "")
                     bsnew("SplRateInc") = Val((rs.Fields("amtin_3").Value) & "")
                     bsnew("SplRateIncTax") = Val((rs.Fields("amttax_3").Value) & "")
@@ -77,7 +77,7 @@ Partial Public Class clsMain
                 End If
                 If Val((rs.Fields("amtin_4").Value) & "") <> 0 Then
                     bsnew = dt1.NewRow()
-                    bsnew("SecCode") = ChkSecCode(rs.Fields("sec_4").Value, Val((rs.Fields("rate_4").Value) & ""))
+                    bsnew("SecCode") = ChkSecCode(rs.Fields("sec_4").Value & "", Val((rs.Fields("rate_4").Value) & ""))
                     bsnew("SplRatePercent") = Val((rs.Fields("rate_4").Value) & "")
                     bsnew("SplRateInc") = Val((rs.Fields("amtin_4").Value) & "")
                     bsnew("SplRateIncTax") = Val((rs.Fields("amttax_4").Value) & "")
