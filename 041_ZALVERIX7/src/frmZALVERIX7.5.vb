@@ -41,11 +41,13 @@ Partial Public Class frmZALVERIX7
         End If
 
         If Val(Mid(GlYear, 1, 4)) < 2015 Then
-            srmWrite_File.WriteLine("<BankAccountNumber>" & rsEmp!bank_acc_no & "" & "</BankAccountNumber>")
-            srmWrite_File.WriteLine("<DepositToBankAccount>")
-            srmWrite_File.WriteLine("<IFSCCode>" & rsEmp!bank_micr & "</IFSCCode>")
-            srmWrite_File.WriteLine("<BankAccountType>" & IIf(Val(rsEmp!bank_acc_type & "") = 1, "SAV", "CUR") & "</BankAccountType>")
-            srmWrite_File.WriteLine("</DepositToBankAccount>")
+            If rsEmp.RecordCount > 0 Then
+                srmWrite_File.WriteLine("<BankAccountNumber>" & rsEmp!bank_acc_no & "" & "</BankAccountNumber>")
+                srmWrite_File.WriteLine("<DepositToBankAccount>")
+                srmWrite_File.WriteLine("<IFSCCode>" & rsEmp!bank_micr & "</IFSCCode>")
+                srmWrite_File.WriteLine("<BankAccountType>" & IIf(Val(rsEmp!bank_acc_type & "") = 1, "SAV", "CUR") & "</BankAccountType>")
+                srmWrite_File.WriteLine("</DepositToBankAccount>")
+            End If
         Else
             rsEmp1.Open("select * from ret_Dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'NEWBA' and descr = 'YES'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsEmp1.RecordCount > 0 Then
