@@ -116,6 +116,7 @@ Partial Public Class clsMain
         ' The code is trimmed, so stored codes must match without surrounding spaces.
         cmdConst.Parameters.Append(cmdConst.CreateParameter("code", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 255, Trim(Glcode)))
         rsConst.Open(cmdConst, , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+        Try
         If rsConst.RecordCount > 0 Then
             ' Only the first matching row is read.
             rsConst.MoveFirst()
@@ -276,9 +277,11 @@ Partial Public Class clsMain
             dtLossRemAftSetOff.Rows.Add(drLossRemAftSetOff)
             '--------------------------------------------
         End If
+        Finally
         ' The recordset is closed whether or not a row was found.
         rsConst.Close()
         rsConst = Nothing
+        End Try
     End Sub
     ''' <summary>
     ''' Maps a section and rate to the return's section code. Any pair not listed gives "1A". For
