@@ -15,6 +15,7 @@ Partial Public Class frmZALVERIX7
 
         Dim rsEmp As New ADODB.Recordset : rsEmp.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim rsEmp1 As New ADODB.Recordset : rsEmp1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        Try
 
         ' Quotes in the client code are doubled so that the value stays inside the SQL string
         ' literal.
@@ -188,9 +189,10 @@ Partial Public Class frmZALVERIX7
 
         srmWrite_File.WriteLine("</Refund>")
         srmWrite_File.WriteLine("<AssetOutsideIndiaFlg>NO</AssetOutsideIndiaFlg>")
-        rsEmp.Close()
-
-        srmWrite_File.Close()
+        Finally
+            If rsEmp.State = ADODB.ObjectStateEnum.adStateOpen Then rsEmp.Close()
+            srmWrite_File.Close()
+        End Try
     End Sub
     Private Sub Fill_TI_2014_2()
         Dim fsfsFile As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
