@@ -116,6 +116,29 @@ Public Class ZALVERIX7Tests
         Assert.Equal("150000.1", XDocument.Load(xml).Descendants(cm + "ProfGainNoSpecBus").Single().Value)
     End Sub
 
+    ' Z7R2019-20: no T_F_2014 (exemption) row, an empty self-assessment line without BSR code before the advance
+    ' tax, and foreign income from "Trinidad & Tobago".
+    <Fact>
+    Public Sub GeneratesTheAy2019XmlReturnWithoutExemptionRowWithAPaymentAfterAnEmptyLineAndAnAmpersandCountry()
+        Dim xml = Path.Combine(NewFolder(), "r.xml")
+        Assert.Equal(0, Generate("Z7R2019-20", xml))
+        Dim x = XDocument.Load(xml)
+        Dim cm As XNamespace = "http://incometaxindiaefiling.gov.in/Corpmaster"
+        Assert.Equal("0510309", x.Descendants(cm + "TaxPayment").Single().Element(cm + "BSRCode").Value)
+        Assert.Equal({"Trinidad & Tobago", "Trinidad & Tobago"}, x.Descendants(cm + "CountryName").Select(Function(e) e.Value).ToArray())
+    End Sub
+
+    ' Z7S2018-19: income at a special rate (30%) whose section is not filled in.
+    <Fact>
+    Public Sub GeneratesTheAy2018XmlReturnWithTheSpecialRateIncomeTotal()
+        Dim xml = Path.Combine(NewFolder(), "r.xml")
+        Assert.Equal(0, Generate("Z7S2018-19", xml))
+        Dim cm As XNamespace = "http://incometaxindiaefiling.gov.in/Corpmaster"
+        Dim si = XDocument.Load(xml).Descendants(cm + "ScheduleSI").Single()
+        Assert.Equal("10000", si.Element(cm + "TotSplRateInc").Value)
+        Assert.Equal("3000", si.Element(cm + "TotSplRateIncTax").Value)
+    End Sub
+
     ' Z7Q2021-22: quotes in the trust's, the auditor's and the verifier's names and in the street, a backslash in
     ' the audit firm's name, and a phone number without STD code.
     <Fact>

@@ -253,3 +253,42 @@ CREATE TEMP TABLE z7 AS SELECT * FROM ret_curloss WHERE code IN ('Z7T2019-20', '
 UPDATE z7 SET code = CASE code WHEN 'Z7T2019-20' THEN 'Z7P2019-20' ELSE 'Z7Q2021-22' END;
 INSERT INTO ret_curloss SELECT * FROM z7; DROP TABLE z7;
 INSERT INTO ret_pgbp (code, fig_23) VALUES ('Z7P2019-20', '5000');
+-- Z7R2019-20: a copy of Z7T2019-20 without a T_F_2014 row, with an empty self-assessment line (no BSR code) before
+-- its advance tax and foreign income from Trinidad & Tobago.
+CREATE TEMP TABLE z7 AS SELECT * FROM ret_1 WHERE code = 'Z7T2019-20';
+UPDATE z7 SET code = 'Z7R2019-20', pan = 'AAATZ7006F', ass_name = 'Rahat Trust';
+INSERT INTO ret_1 SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM zalverix_1 WHERE code = 'Z7T2019-20';
+UPDATE z7 SET code = 'Z7R2019-20';
+INSERT INTO zalverix_1 SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM efile WHERE code = 'Z7T2019-20' AND type <> 'T_F_2014';
+UPDATE z7 SET code = 'Z7R2019-20';
+INSERT INTO efile SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM ret_taxes WHERE code = 'Z7T2019-20';
+UPDATE z7 SET code = 'Z7R2019-20';
+INSERT INTO ret_taxes SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM ret_house WHERE code = 'Z7T2019-20';
+UPDATE z7 SET code = 'Z7R2019-20';
+INSERT INTO ret_house SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM ret_curloss WHERE code = 'Z7T2019-20';
+UPDATE z7 SET code = 'Z7R2019-20';
+INSERT INTO ret_curloss SELECT * FROM z7; DROP TABLE z7;
+INSERT INTO ret_taxes (code, d_type, srno, bsr_bank, date_dep, sno_chal, bank_amt) VALUES ('Z7R2019-20', 'SELFTAX', 1, '', '', '', '');
+INSERT INTO ret_taxes (code, d_type, srno, name_bank, add_bank1, add_bank2, nat_payment, fig_tot1, fig_tot2, circle, amt_recd, pin, rate_intt, last_amt) VALUES ('Z7R2019-20', 'REB90', 3, 'Trinidad & Tobago', 'TT', 'TT-4471', '0', '0', '0', '12000', '12000', '0', '12000', '0');
+-- Z7S2018-19: a copy of Z7T2018-19 with income at a special rate (30%) whose section is not filled in.
+CREATE TEMP TABLE z7 AS SELECT * FROM ret_1 WHERE code = 'Z7T2018-19';
+UPDATE z7 SET code = 'Z7S2018-19', pan = 'AAATZ7007G', ass_name = 'Sahyog Trust';
+INSERT INTO ret_1 SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM zalverix_1 WHERE code = 'Z7T2018-19';
+UPDATE z7 SET code = 'Z7S2018-19';
+INSERT INTO zalverix_1 SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM efile WHERE code = 'Z7T2018-19';
+UPDATE z7 SET code = 'Z7S2018-19';
+INSERT INTO efile SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM ret_taxes WHERE code = 'Z7T2018-19';
+UPDATE z7 SET code = 'Z7S2018-19';
+INSERT INTO ret_taxes SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM ret_curloss WHERE code = 'Z7T2018-19';
+UPDATE z7 SET code = 'Z7S2018-19';
+INSERT INTO ret_curloss SELECT * FROM z7; DROP TABLE z7;
+INSERT INTO ret_misc (code, amtin_1, amttax_1, rate_1) VALUES ('Z7S2018-19', '10000', '3000', '30');
