@@ -908,7 +908,7 @@ Partial Public Class Zalverix7Form
         RSa.Open("select * from ret_taxes where nat_payment='Sale of Property' and (val(bank_amt & '')<>'0' or val(circle & '')<>'0') and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TDS'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RSa.RecordCount > 0 Then
             RSa.MoveFirst()
-            While RSa.EOF = False AndAlso Val(RSa.Fields("bank_amt").Value & "") = 0
+            While RSa.EOF = False AndAlso Val(RSa.Fields("bank_amt").Value & "") = 0 AndAlso Val(RSa.Fields("circle").Value & "") = 0
                 RSa.MoveNext()
             End While
 
@@ -918,7 +918,7 @@ Partial Public Class Zalverix7Form
 
                 While Not RSa.EOF
 
-                    If Val(RSa.Fields("bank_amt").Value & "") <> 0 Then
+                    If Val(RSa.Fields("bank_amt").Value & "") <> 0 Or Val(RSa.Fields("circle").Value & "") <> 0 Then
                         WriteJSON("{")
 
                         WriteJSON("""TaxDeductCreditDtls"":")
