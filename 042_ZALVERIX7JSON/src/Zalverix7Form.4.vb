@@ -20,8 +20,9 @@ Partial Public Class Zalverix7Form
             ' non-zero checks below rely on that count.
             .CursorLocation = CursorLocationEnum.adUseClient
             ' The whole ZALVERIXScheduleJ member is written only when at least one of these four
-            ' sources has rows. Otherwise the method returns before writing anything.
-            .Open("select * from efile where code = '" & codeValue & "' and (type = 'SCHJJSON' or type ='7_JB')", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+            ' sources (from 2022 also the corpus and loan rows) has rows. Otherwise the method
+            ' returns before writing anything.
+            .Open("select * from efile where code = '" & codeValue & "' and (type = 'SCHJJSON' or type ='7_JB'" & If(Val(Mid$(GlYear, 1, 4)) >= 2022, " or type = 'SCH-J-COR' or type = 'SCH-J-LAB'", "") & ")", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If .RecordCount = 0 Then
                 .Close()
                 .Open("select * from ret_dep1 where code = '" & codeValue & "' and ((d_type = '7_JA' and fig_3 is not null) or d_type = '7_JC' )", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
