@@ -294,10 +294,8 @@ Partial Public Class Zalverix7Form
                     WriteJSON("""BalanceNonCorpusFund"":" & .Fields("txt2").Value & "")
                     comma = ","
                 End If
-                ' CDbl is used without Val here, so txt3 and txt4 must hold numeric values rather
-                ' than nulls.
-                Fig1 = CDbl(.Fields("txt3").Value)
-                Fig3 = CDbl(.Fields("txt4").Value)
+                Fig1 = Val(.Fields("txt3").Value & "")
+                Fig3 = Val(.Fields("txt4").Value & "")
             Else
                 If Val(Mid$(GlYear, 1, 4)) < 2022 Then
                     WriteJSON("""BalanceCorpusFund"":0,")
