@@ -409,17 +409,14 @@ Partial Public Class Zalverix7Form
                         WriteJSON("""ConcernIsCompany"":""N"",")
                     End If
                     WriteJSON("""NoOfSharesHeld"":" & .Fields("txt2").Value & "" & ",")
-                    ' + binds tighter than &, so the share count is added first. The appended
-                    ' empty string only turns the sum into text, which converts back to Double on
-                    ' assignment.
-                    Fig1 = Fig1 + .Fields("txt2").Value & ""
+                    Fig1 = Fig1 + Val(.Fields("txt2").Value & "")
                     WriteJSON("""ClassOfSharesHeld"":""" & .Fields("txt3").Value & "" & """,")
                     WriteJSON("""NominalaValueOfInvestment"":" & .Fields("txt4").Value & "" & ",")
                     ' The value of investment is shares times nominal value per row. For example,
                     ' 100 shares at 10 adds 1000.
                     Fig3 = Fig3 + (Val(.Fields("txt2").Value & "") * Val(.Fields("txt4").Value & ""))
                     WriteJSON("""IncFromInvestment"":" & .Fields("txt5").Value & "" & ",")
-                    Fig4 = Fig4 + .Fields("txt5").Value & ""
+                    Fig4 = Fig4 + Val(.Fields("txt5").Value & "")
                     ' Only the first character of txt6 is written as the percentage.
                     WriteJSON("""PercentOfCapitalConcern"":""" & Mid$(.Fields("txt6").Value & "", 1, 1) & """" & "")
                     .MoveNext()
@@ -460,7 +457,7 @@ Partial Public Class Zalverix7Form
                     End If
                     WriteJSON("""ClassOfSharesHeld"":""" & .Fields("fig_2").Value & "" & """,")
                     WriteJSON("""NoOfSharesHeld"":" & .Fields("fig_3").Value & "" & ",")
-                    Fig1 = Fig1 + .Fields("fig_3").Value & ""
+                    Fig1 = Fig1 + Val(.Fields("fig_3").Value & "")
                     WriteJSON("""NominalaValueOfInvestment"":" & .Fields("fig_4").Value & "")
                     ' The value total follows the same shares-times-nominal rule as the block
                     ' above.
