@@ -18,7 +18,7 @@ Partial Public Class Zalverix7Form
             Exit Sub
         End If
         RsTemp.Close()
-        SchReq = ""
+        SchReq = ","
         ' In this layout, SchK_1JSON and SchK_2JSON rows go into one array rather than two.
         RsTemp.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (type = 'SchK_1JSON' or type = 'SchK_2JSON')", con, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
         If RsTemp.RecordCount > 0 Then
@@ -64,8 +64,8 @@ Partial Public Class Zalverix7Form
                 End If
             Loop
             WriteJSON("]")
-            ' Once an array has been written, SchReq holds the comma that each later array needs
-            ' before its key.
+            ' Each array follows a member already written, by the caller or by an earlier array,
+            ' so SchReq is the comma before every array key.
             SchReq = ","
         End If
         RsTemp.Close()
