@@ -4,7 +4,7 @@ Imports System.Threading
 Imports System.Xml.Linq
 Imports Xunit
 
-' ZALVERIX7.exe (ITR-7 generator) on the sample MDATempN.mdb (clients Z7T2018-19, Z7T2019-20, Z7T2021-22 and the copies Z7P2019-20, Z7Q2021-22):
+' ZALVERIX7.exe (ITR-7 generator) on the sample MDATempN.mdb (clients Z7T2018-19, Z7T2019-20, Z7T2021-22 and the copies Z7P2019-20, Z7Q2021-22, Z7R2021-22, Z7S2018-19):
 ' the form is worked with xdotool as a user would (Browse, Save As, Generate, the upload dialog Form2).
 Public Class ZALVERIX7Tests
     Private Shared Function Xdo(ParamArray a() As String) As String
@@ -155,6 +155,20 @@ Public Class ZALVERIX7Tests
             Assert.Equal("K ""Raj"" Shah", audit.Element("AuditorName").Value)
             Assert.Equal("Shah \ Co", audit.Element("AudFrmName").Value)
             Assert.Equal("A ""Anil"" Jain", z.Element("Verification").Element("Declaration").Element("AssesseeVerName").Value)
+        End Using
+    End Sub
+
+    ' Z7R2021-22: a property-sale TDS row with tax deducted and one with only a brought-forward amount.
+    <Fact>
+    Public Sub WritesTheBroughtForwardOnlyPropertySaleTdsRowIntoScheduleTds3()
+        Dim xmlDir = NewFolder()
+        Assert.Equal(0, Generate("Z7R2021-22", "", xmlDir))
+        Using r = Runtime.Serialization.Json.JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(Path.Combine(xmlDir, "2021-22", "AAATZ7006F_ZALVERIX7.json")), Xml.XmlDictionaryReaderQuotas.Max)
+            Dim tds3 = XElement.Load(r).Element("ZALVERIX").Element("ZALVERIX7").Element("ScheduleTDS3")
+            Dim rows = tds3.Element("TDS3onOthThanSalDtls").Elements().ToList()
+            Assert.Equal(2, rows.Count)
+            Assert.Equal("1500", rows(1).Element("BroughtFwdTDSAmt").Value)
+            Assert.Equal("3500", tds3.Element("TotalTDS3OnOthThanSal").Value)
         End Using
     End Sub
 
