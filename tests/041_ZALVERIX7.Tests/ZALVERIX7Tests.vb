@@ -172,6 +172,16 @@ Public Class ZALVERIX7Tests
         End Using
     End Sub
 
+    ' Z7R2021-22: a SCHJJSON row (Schedule J balances) without total investment or maturity amount.
+    <Fact>
+    Public Sub WritesScheduleJOfASchjjsonRowWithoutInvestmentTotals()
+        Dim xmlDir = NewFolder()
+        Assert.Equal(0, Generate("Z7R2021-22", "", xmlDir))
+        Using r = Runtime.Serialization.Json.JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(Path.Combine(xmlDir, "2021-22", "AAATZ7006F_ZALVERIX7.json")), Xml.XmlDictionaryReaderQuotas.Max)
+            Assert.Equal("0", XElement.Load(r).Element("ZALVERIX").Element("ZALVERIX7").Element("ZALVERIXScheduleJ").Element("BalanceCorpusFund").Value)
+        End Using
+    End Sub
+
     ' Yes, then With DSC (Y) or Without DSC (N): pjtonline1.exe serves the login page and the browser opens it;
     ' the page logs in to the portal stand-in (web.config's 127.0.0.1:8010) with the assessee's PAN, password
     ' and date of birth, which the portal accepts (303). Form2 shows the two buttons only after its Activated

@@ -292,8 +292,8 @@ CREATE TEMP TABLE z7 AS SELECT * FROM ret_curloss WHERE code = 'Z7T2018-19';
 UPDATE z7 SET code = 'Z7S2018-19';
 INSERT INTO ret_curloss SELECT * FROM z7; DROP TABLE z7;
 INSERT INTO ret_misc (code, amtin_1, amttax_1, rate_1) VALUES ('Z7S2018-19', '10000', '3000', '30');
--- Z7R2021-22: copy of Z7T2021-22 with two property-sale TDS rows (the second only brought forward).
--- Z7U2018-19: copy of Z7T2018-19 without its MATT row.
+-- Z7R2021-22: copy of Z7T2021-22 with two property-sale TDS rows (the second only brought forward) and a SCHJJSON
+-- row without total investment or maturity amount. Z7U2018-19: copy of Z7T2018-19 without its MATT row.
 CREATE TEMP TABLE z7 AS SELECT * FROM ret_1 WHERE code IN ('Z7T2018-19', 'Z7T2021-22');
 UPDATE z7 SET code = CASE code WHEN 'Z7T2018-19' THEN 'Z7U2018-19' ELSE 'Z7R2021-22' END, pan = CASE code WHEN 'Z7T2018-19' THEN 'AAATZ7008H' ELSE 'AAATZ7006F' END;
 INSERT INTO ret_1 SELECT * FROM z7; DROP TABLE z7;
@@ -310,3 +310,4 @@ CREATE TEMP TABLE z7 AS SELECT * FROM ret_curloss WHERE code IN ('Z7T2018-19', '
 UPDATE z7 SET code = CASE code WHEN 'Z7T2018-19' THEN 'Z7U2018-19' ELSE 'Z7R2021-22' END;
 INSERT INTO ret_curloss SELECT * FROM z7; DROP TABLE z7;
 INSERT INTO ret_taxes (code, d_type, srno, nat_payment, tan, bank_amt, last_amt, circle, amt_recd, year) VALUES ('Z7R2021-22', 'TDS', 5, 'Sale of Property', 'ABCPB1111K', '2000', '2000', '0', '200000', '2021'), ('Z7R2021-22', 'TDS', 6, 'Sale of Property', 'ABCPC2222L', '0', '1500', '1500', '0', '2020');
+INSERT INTO efile (code, type, txt1, txt2) VALUES ('Z7R2021-22', 'SCHJJSON', '0', '0');
