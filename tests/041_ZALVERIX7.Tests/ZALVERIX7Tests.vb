@@ -4,7 +4,7 @@ Imports System.Threading
 Imports System.Xml.Linq
 Imports Xunit
 
-' ZALVERIX7.exe (ITR-7 generator) on the sample MDATempN.mdb (clients Z7T2018-19, Z7T2019-20, Z7T2021-22 and the copies Z7P2019-20, Z7Q2021-22, Z7R2021-22, Z7S2018-19):
+' ZALVERIX7.exe (ITR-7 generator) on the sample MDATempN.mdb (clients Z7T2018-19, Z7T2019-20, Z7T2021-22 and the copies Z7P2019-20, Z7Q2021-22, Z7R2019-20, Z7R2021-22, Z7S2018-19, Z7U2018-19):
 ' the form is worked with xdotool as a user would (Browse, Save As, Generate, the upload dialog Form2).
 Public Class ZALVERIX7Tests
     Private Shared Function Xdo(ParamArray a() As String) As String
@@ -180,6 +180,15 @@ Public Class ZALVERIX7Tests
         Using r = Runtime.Serialization.Json.JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(Path.Combine(xmlDir, "2021-22", "AAATZ7006F_ZALVERIX7.json")), Xml.XmlDictionaryReaderQuotas.Max)
             Assert.Equal("0", XElement.Load(r).Element("ZALVERIX").Element("ZALVERIX7").Element("ZALVERIXScheduleJ").Element("BalanceCorpusFund").Value)
         End Using
+    End Sub
+
+    ' Z7U2018-19: an AY 2018-19 trust without a MATT row (no surcharge or cess on deemed income).
+    <Fact>
+    Public Sub GeneratesTheAy2018XmlReturnWithoutAMattRow()
+        Dim xml = Path.Combine(NewFolder(), "r.xml")
+        Assert.Equal(0, Generate("Z7U2018-19", xml))
+        Dim cm As XNamespace = "http://incometaxindiaefiling.gov.in/Corpmaster"
+        Assert.Equal("AAATZ7008H", XDocument.Load(xml).Descendants(cm + "PAN").First().Value)
     End Sub
 
     ' Yes, then With DSC (Y) or Without DSC (N): pjtonline1.exe serves the login page and the browser opens it;
