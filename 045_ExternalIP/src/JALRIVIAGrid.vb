@@ -80,9 +80,6 @@ Class JALRIVIAGrid
         GObj.MultiSelect = False
         ' Setting a smaller ColumnCount removes columns from the end.
         GObj.ColumnCount = rCols
-        If rRows > -1 Then
-            GObj.RowCount = IIf(rRows = 0, 1, rRows)
-        End If
         GObj.ColumnHeadersVisible = rHeader
         GObj.RowHeadersVisible = False
         ' The row template is two pixels taller than asked for. The default of 15 gives rows 17
@@ -91,6 +88,9 @@ Class JALRIVIAGrid
         GObj.RowTemplate.Resizable = DataGridViewTriState.False
         GObj.AllowUserToAddRows = AllowUserAddRow
         GObj.Rows.Clear()
+        If rRows > -1 Then
+            GObj.RowCount = IIf(rRows = 0, 1, rRows)
+        End If
     End Sub
 
 #End Region
