@@ -98,4 +98,11 @@ Public Class JsonReaderTests
         Assert.Equal("115JBA|300000 115JBO|1200000", Sql("company.mdb", "SELECT group_concat(Type || '|' || Amt1, ' ') FROM Business1 WHERE Code='" & code & "'"))
         Assert.Equal("0|2018-19|1|70000", Sql("company.mdb", "SELECT Type || '|' || Ass_year || '|' || (Return_date IS NULL) || '|' || U_loss FROM Losses WHERE Code='" & code & "'"))
     End Sub
+
+    <Fact>
+    Public Sub ImportsTheDebitsOfAProfitAndLossWithoutCredits()
+        Dim code = NewCode()
+        Assert.Equal(0, Start("zalverix4.json", Path.Combine(Install, "Data"), "False", "~", "~", "~", code).Item1)
+        Assert.Equal("188|60000 189|840000", Sql("balance.mdb", "SELECT group_concat(x, ' ') FROM (SELECT Amt1 || '|' || Name8 AS x FROM MDAGeneral WHERE Code='" & code & "' AND Type='NEWPL' AND Amt1 IN (188, 189) ORDER BY Amt1)"))
+    End Sub
 End Class
