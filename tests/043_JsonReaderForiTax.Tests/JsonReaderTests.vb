@@ -105,4 +105,11 @@ Public Class JsonReaderTests
         Assert.Equal(0, Start("zalverix4.json", Path.Combine(Install, "Data"), "False", "~", "~", "~", code).Item1)
         Assert.Equal("188|60000 189|840000", Sql("balance.mdb", "SELECT group_concat(x, ' ') FROM (SELECT Amt1 || '|' || Name8 AS x FROM MDAGeneral WHERE Code='" & code & "' AND Type='NEWPL' AND Amt1 IN (188, 189) ORDER BY Amt1)"))
     End Sub
+
+    <Fact>
+    Public Sub ImportsEachTcsEntryWithItsSerialAndClaimedAmount()
+        Dim code = NewCode()
+        Assert.Equal(0, Start("zalverix4.json", Path.Combine(Install, "Data"), "False", "~", "~", "~", code).Item1)
+        Assert.Equal("1|1500|1000 2|800|800", Sql("company.mdb", "SELECT group_concat(x, ' ') FROM (SELECT Sno || '|' || TDS || '|' || Cess AS x FROM Misc_Items WHERE Code='" & code & "' AND Type='27D' ORDER BY Sno)"))
+    End Sub
 End Class
