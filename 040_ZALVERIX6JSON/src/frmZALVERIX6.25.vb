@@ -86,7 +86,7 @@ Partial Public Class frmZALVERIX6
         Dim AuditInformatn As String = "N"
         Dim TaxAud As String = "N"
         If Val(RsRet2.Fields("Q_44AB_A").Value & "") = 1 Then AuditedByAccountantFlg = "N"
-        If (RsRet2.Fields("Q_44AB_A").Value & "") = 1 And (RsRet2.Fields("A_NAME").Value & "") <> "" Then
+        If Val(RsRet2.Fields("Q_44AB_A").Value & "") = 1 And (RsRet2.Fields("A_NAME").Value & "") <> "" Then
             AuditedByAccountantFlg = "Y"
 
         End If
