@@ -121,7 +121,7 @@ Partial Public Class frmZALVERIX6
             WriteJSON("""AudFrmName"":""" & JsonText(RsRet2.Fields("A_FIRM").Value & "") & """" & ",")
             ' A 7-character firm registration number gets a leading zero, e.g. 1234567 becomes
             ' 01234567. Other lengths are written unchanged.
-            If RsRet2.Fields("nat_oth").Value <> "" Then WriteJSON("""AudFrmRegNo"":""" & IIf(Len(RsRet2.Fields("nat_oth").Value & "") = 7, "0", "") & RsRet2.Fields("nat_oth").Value & """" & ",")
+            If (RsRet2.Fields("nat_oth").Value & "") <> "" Then WriteJSON("""AudFrmRegNo"":""" & IIf(Len(RsRet2.Fields("nat_oth").Value & "") = 7, "0", "") & RsRet2.Fields("nat_oth").Value & """" & ",")
             WriteJSON("""AudFrmPAN"":""" & RsRet2.Fields("A_PAN").Value & "" & """" & ",")
             ' AuditDate is the last member, so it has no comma. The "}," below closes AuditInfo.
             WriteJSON("""AuditDate"":""" & MdaDate(RsRet2.Fields("Q_44AB_A_DATE").Value & "") & """" & "")
