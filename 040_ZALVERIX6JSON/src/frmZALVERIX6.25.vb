@@ -253,8 +253,8 @@ Partial Public Class frmZALVERIX6
         ' Values 2 and 3 write the holding company, and 1 and 3 write subsidiaries. 4 writes
         ' neither, so HoldingStatus holds only the flag.
         If NatOfComp <> 4 Then
-            WriteJSON(",")
             If NatOfComp = 2 Or NatOfComp = 3 Then
+                WriteJSON(",")
                 WriteJSON("""HoldingCompDetail"":")
                 WriteJSON("[")
                 WriteJSON("{")
@@ -290,16 +290,12 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("}")
 
                 WriteJSON("]")
-                ' Only value 3 is followed by the subsidiary array, so only it needs the
-                ' separator.
-                If NatOfComp = 3 Then
-                    WriteJSON(",")
-                End If
             End If
             If NatOfComp = 1 Or NatOfComp = 3 Then
                 RsNew.Open("select * from ret_md_be where code = '" & SqlCode & "' AND D_TYPE='SUB'", con, 3, 3)
                 If RsNew.RecordCount > 0 Then
 
+                    WriteJSON(",")
                     WriteJSON("""SubsidiaryCompDetail"":")
                     WriteJSON("[")
                     While Not RsNew.EOF
