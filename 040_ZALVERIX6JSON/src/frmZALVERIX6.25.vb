@@ -416,14 +416,14 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("{")
                 WriteJSON("""AddrDetail"":" & """" & JsonText(RsNew.Fields("add1").Value & "") & """" & ",")
                 WriteJSON("""CityOrTownOrDistrict"":""" & JsonText(RsNew.Fields("city").Value & "") & """" & ",")
-                WriteJSON("""StateCode"":""" & GetStateCode(Trim(RsNew.Fields("state").Value & "")) & """" & ",")
+                WriteJSON("""StateCode"":""" & GetStateCode(Trim(RsNew.Fields("state").Value & "")) & """")
                 ' An Indian pin takes precedence. A foreign country and zip are used only when the
                 ' pin is blank and the zip is neither blank nor "0".
                 If Trim(RsNew.Fields("pin").Value & "") <> "" Then
-                    WriteJSON("""CountryCode"":""" & "91" & """,")
+                    WriteJSON(",""CountryCode"":""" & "91" & """,")
                     WriteJSON("""PinCode"":" & Val(RsNew.Fields("pin").Value & "") & "")
                 ElseIf Trim(RsNew.Fields("foreign_zip").Value & "") <> "0" And Trim(RsNew.Fields("foreign_zip").Value & "") <> "" Then
-                    WriteJSON("""CountryCode"":""" & RsNew.Fields("foreign_country").Value & "" & """" & ",")
+                    WriteJSON(",""CountryCode"":""" & RsNew.Fields("foreign_country").Value & "" & """" & ",")
                     WriteJSON("""ZipCode"":""" & RsNew.Fields("foreign_zip").Value & "" & """")
                 End If
                 WriteJSON("}")
@@ -453,12 +453,12 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("{")
                 WriteJSON("""AddrDetail"":""" & JsonText(RsNew.Fields("add1").Value & "") & """" & ",")
                 WriteJSON("""CityOrTownOrDistrict"":""" & JsonText(RsNew.Fields("city").Value & "") & """" & ",")
-                WriteJSON("""StateCode"":""" & GetStateCode(Trim(RsNew.Fields("state").Value & "")) & """" & ",")
+                WriteJSON("""StateCode"":""" & GetStateCode(Trim(RsNew.Fields("state").Value & "")) & """")
                 If Trim(RsNew.Fields("pin").Value & "") <> "" Then
-                    WriteJSON("""CountryCode"":""" & "91" & """,")
+                    WriteJSON(",""CountryCode"":""" & "91" & """,")
                     WriteJSON("""PinCode"":" & Val(RsNew.Fields("pin").Value & "") & "")
                 ElseIf Trim(RsNew.Fields("foreign_zip").Value & "") <> "0" And Trim(RsNew.Fields("foreign_zip").Value & "") <> "" Then
-                    WriteJSON("""CountryCode"":""" & RsNew.Fields("foreign_country").Value & "" & """" & ",")
+                    WriteJSON(",""CountryCode"":""" & RsNew.Fields("foreign_country").Value & "" & """" & ",")
                     WriteJSON("""ZipCode"":""" & RsNew.Fields("foreign_zip").Value & "" & """")
                 End If
                 WriteJSON("}")
@@ -483,12 +483,12 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("{")
                 WriteJSON("""AddrDetail"":""" & JsonText(RsNew.Fields("add1").Value & "") & """" & ",")
                 WriteJSON("""CityOrTownOrDistrict"":""" & JsonText(RsNew.Fields("city").Value & "") & """" & ",")
-                WriteJSON("""StateCode"":""" & GetStateCode(Trim(RsNew.Fields("state").Value & "")) & """" & ",")
+                WriteJSON("""StateCode"":""" & GetStateCode(Trim(RsNew.Fields("state").Value & "")) & """")
                 If Trim(RsNew.Fields("pin").Value & "") <> "" Then
-                    WriteJSON("""CountryCode"":""" & "91" & """,")
+                    WriteJSON(",""CountryCode"":""" & "91" & """,")
                     WriteJSON("""PinCode"":" & Val(RsNew.Fields("pin").Value & "") & "")
                 ElseIf Trim(RsNew.Fields("foreign_zip").Value & "") <> "0" And Trim(RsNew.Fields("foreign_zip").Value & "") <> "" Then
-                    WriteJSON("""CountryCode"":""" & RsNew.Fields("foreign_country").Value & "" & """" & ",")
+                    WriteJSON(",""CountryCode"":""" & RsNew.Fields("foreign_country").Value & "" & """" & ",")
                     ' In this block the foreign zip goes out under PinCode, unquoted. The two
                     ' blocks above use a quoted ZipCode instead.
                     WriteJSON("""PinCode"":" & RsNew.Fields("foreign_zip").Value & "")
