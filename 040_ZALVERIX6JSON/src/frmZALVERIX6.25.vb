@@ -489,9 +489,7 @@ Partial Public Class frmZALVERIX6
                     WriteJSON("""PinCode"":" & Val(RsNew.Fields("pin").Value & "") & "")
                 ElseIf Trim(RsNew.Fields("foreign_zip").Value & "") <> "0" And Trim(RsNew.Fields("foreign_zip").Value & "") <> "" Then
                     WriteJSON(",""CountryCode"":""" & RsNew.Fields("foreign_country").Value & "" & """" & ",")
-                    ' In this block the foreign zip goes out under PinCode, unquoted. The two
-                    ' blocks above use a quoted ZipCode instead.
-                    WriteJSON("""PinCode"":" & RsNew.Fields("foreign_zip").Value & "")
+                    WriteJSON("""ZipCode"":""" & RsNew.Fields("foreign_zip").Value & "" & """")
                 End If
 
                 ' The address closes with a comma because PercentageOfShare follows.
