@@ -92,7 +92,7 @@ Partial Public Class frmZALVERIX6
                                 Call WriteJSON("{")
                                 ' A descr3 of "__" is written as "Others".
                                 If rs1.Fields("descr3").Value.ToString & "" <> "__" Then
-                                    Call WriteJSON("""" & "OperatingRevenueName" & """" & ":" & """" & rs1.Fields("descr3").Value.ToString & """" & ",")
+                                    Call WriteJSON("""" & "OperatingRevenueName" & """" & ":" & """" & JsonText(rs1.Fields("descr3").Value) & """" & ",")
                                 Else
                                     Call WriteJSON("""" & "OperatingRevenueName" & """" & ":" & """" & "Others" & """" & ",")
                                 End If
@@ -122,7 +122,7 @@ Partial Public Class frmZALVERIX6
                             Do While rs1.EOF = False
                                 Call WriteJSON("{")
                                 If rs1.Fields("descr3").Value.ToString & "" <> "__" Then
-                                    Call WriteJSON("""" & "NatureOfIncome" & """" & ":" & """" & rs1.Fields("descr3").Value.ToString & """" & ",")
+                                    Call WriteJSON("""" & "NatureOfIncome" & """" & ":" & """" & JsonText(rs1.Fields("descr3").Value) & """" & ",")
                                 Else
                                     Call WriteJSON("""" & "NatureOfIncome" & """" & ":" & """" & "Others" & """" & ",")
                                 End If
@@ -274,7 +274,7 @@ MiscOthIncm:
                                     Do While rs2.EOF = False
                                         Call WriteJSON("{")
 
-                                        Call WriteJSON("""" & "NatureOfDirectExpense" & """" & ":" & """" & rs2.Fields("txt2").Value & "" & """" & ",")
+                                        Call WriteJSON("""" & "NatureOfDirectExpense" & """" & ":" & """" & JsonText(rs2.Fields("txt2").Value) & """" & ",")
                                         Call WriteJSON("""" & "Amount" & """" & ":" & Val(rs2.Fields("txt3").Value & "") & "")
                                         rs2.MoveNext()
                                         If rs2.EOF = True Then
@@ -328,7 +328,7 @@ MiscOthIncm:
                             Do While rs2.EOF = False
                                 Call WriteJSON("{")
 
-                                Call WriteJSON("""" & "ExpenseNature" & """" & ":" & """" & rs2.Fields("txt2").Value & "" & """" & ",")
+                                Call WriteJSON("""" & "ExpenseNature" & """" & ":" & """" & JsonText(rs2.Fields("txt2").Value) & """" & ",")
                                 Call WriteJSON("""" & "Amount" & """" & ":" & Val(rs2.Fields("txt3").Value & "") & "")
                                 rs2.MoveNext()
                                 If rs2.EOF = True Then
@@ -384,7 +384,7 @@ nextstep:
             Do While rs.EOF = False
                 Call WriteJSON("{")
 
-                Call WriteJSON("""" & "NameOfBusiness" & """" & ":" & """" & rs.Fields("descr").Value & """" & ",")
+                Call WriteJSON("""" & "NameOfBusiness" & """" & ":" & """" & JsonText(rs.Fields("descr").Value) & """" & ",")
                 Call WriteJSON("""" & "CodeAE" & """" & ":" & """" & rs.Fields("fig_1").Value & """")
 
                 rs.MoveNext()

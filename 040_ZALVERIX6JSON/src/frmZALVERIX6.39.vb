@@ -71,7 +71,7 @@ Partial Public Class frmZALVERIX6
                         WriteJSON("""ShareType"":""PS"",")
                     Case "Others"
                         WriteJSON("""ShareType"":""OT"",")
-                        WriteJSON("""ShareTypeOthers"":""" & rsDepn.Fields("fig_4").Value & "" & "" & """" & ",")
+                        WriteJSON("""ShareTypeOthers"":""" & JsonText(rsDepn.Fields("fig_4").Value) & """" & ",")
                     Case "Right Shares"
                         WriteJSON("""ShareType"":""RS"",")
                     Case "Sweat Equity Shares"
@@ -132,7 +132,7 @@ Partial Public Class frmZALVERIX6
                         WriteJSON("""ShareType"":""PS"",")
                     Case "Others"
                         WriteJSON("""ShareType"":""OT"",")
-                        WriteJSON("""ShareTypeOthers"":""" & rsDepn.Fields("fig_4").Value & "" & "" & """" & ",")
+                        WriteJSON("""ShareTypeOthers"":""" & JsonText(rsDepn.Fields("fig_4").Value) & """" & ",")
                     Case "Right Shares"
                         WriteJSON("""ShareType"":""RS"",")
                     Case "Sweat Equity Shares"
@@ -184,7 +184,7 @@ Partial Public Class frmZALVERIX6
                         WriteJSON("""ShareType"":""PS"",")
                     Case "Others"
                         WriteJSON("""ShareType"":""OT"",")
-                        WriteJSON("""ShareTypeOthers"":""" & rsDepn.Fields("fig_4").Value & "" & "" & """" & ",")
+                        WriteJSON("""ShareTypeOthers"":""" & JsonText(rsDepn.Fields("fig_4").Value) & """" & ",")
                     Case "Right Shares"
                         WriteJSON("""ShareType"":""RS"",")
                     Case "Sweat Equity Shares"

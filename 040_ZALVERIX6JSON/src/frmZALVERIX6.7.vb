@@ -45,7 +45,7 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("[")
                 Do While Not rs.EOF
                     WriteJSON("{")
-                    WriteJSON(Chr(34) & "NameOfDistrict" & Chr(34) + ":" & Chr(34) & rs.Fields("txt1").Value & "" & Chr(34) & ",")
+                    WriteJSON(Chr(34) & "NameOfDistrict" & Chr(34) + ":" & Chr(34) & JsonText(rs.Fields("txt1").Value) & Chr(34) & ",")
                     WriteJSON(Chr(34) & "PinCode" & Chr(34) + ":" & Val(rs.Fields("txt2").Value & "") & ",")
                     WriteJSON(Chr(34) & "MeasurementOfLand" & Chr(34) + ":" & Val(rs.Fields("txt3").Value & "") & ",")
                     ' Only the exact text "False" gives "H". Any other stored value gives "O". The
@@ -84,7 +84,7 @@ Partial Public Class frmZALVERIX6
                     Do While Not rs.EOF
                         WriteJSON("{")
                         WriteJSON(Chr(34) & "AmountOfIncome" & Chr(34) & ":" & Val(rs.Fields("num1").Value & "") & ",")
-                        WriteJSON(Chr(34) & "CountryName" & Chr(34) & ":" & Chr(34) & rs.Fields("txt2").Value & "" & Chr(34) & ",")
+                        WriteJSON(Chr(34) & "CountryName" & Chr(34) & ":" & Chr(34) & JsonText(rs.Fields("txt2").Value) & Chr(34) & ",")
                         WriteJSON(Chr(34) & "CountryCode" & Chr(34) & ":" & Chr(34) & rs.Fields("txt6").Value & "" & Chr(34) & ",")
                         WriteJSON(Chr(34) & "ArticleOfDTAA" & Chr(34) & ":" & Chr(34) & rs.Fields("txt3").Value & "" & Chr(34) & ",")
                         WriteJSON(Chr(34) & "HeadOfIncome" & Chr(34) & ":" & Chr(34) & rs.Fields("txt4").Value & "" & Chr(34) & ",")
