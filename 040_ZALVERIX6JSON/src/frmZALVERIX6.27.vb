@@ -185,7 +185,7 @@ Partial Public Class frmZALVERIX6
                 edfunGeneral_WL("   <PARTA_BSIndAS>")
                 edfunGeneral_WL("   <EquityAndLiablities>")
                 F_INDBSXML("BAL")
-                edfunGeneral_WL("   <</PARTA_BSIndAS>")
+                edfunGeneral_WL("   </PARTA_BSIndAS>")
             Else
                 ' With no INDBS rows for the client, the Ind AS balance sheet comes from
                 ' edfunGeneral_BSInsAS instead of from the table.
