@@ -530,12 +530,13 @@ ReadNextLine:
                         Sw.WriteLine(sData)
                         ' Each line of the block is collected here, and the whole block is written
                         ' again below under the original name, so it appears twice in the output.
-                        ' Items is not cleared in this routine, so a later block also re-emits
-                        ' every line collected before it.
+                        ' Items is cleared once the block is written, so a later block re-emits
+                        ' only its own lines.
                         ComboBox1.Items.Add(sData)
                         For i = 0 To ComboBox1.Items.Count - 1
                             Sw.WriteLine(Replace(ComboBox1.Items(i), "UsrDeductUndChapVIA", "DeductUndChapVIA"))
                         Next i
+                        ComboBox1.Items.Clear()
                         ' Jumps back past the Peek check, so the next read starts right after the
                         ' closing tag.
                         GoTo ReadNextLine
