@@ -156,4 +156,24 @@ Public Class ZALVERIX6JSONTests
         Assert.Equal("21ciii 10 0", rows(Array.IndexOf(rows, "22 10 100000") + 1))
         Assert.Contains("5BBJ 0 20000", rows)
     End Sub
+
+    <Fact>
+    Public Sub WritesTheAy2024Gen2WithAnEmpty44abFlagNatureOneWithoutSubsidiariesAndAddressesWithoutPin()
+        Dim text = ""
+        Dim gen2 = Generate("Z6P2024-25", text).Element("PartA_GEN2For6")
+        ' No object or array ends on a comma (the reader above lets one pass).
+        Assert.DoesNotMatch(",\s*[}\]]", text)
+        Assert.Equal("N", gen2.Element("AuditedByAccountantFlg").Value)
+        Dim holding = gen2.Element("HoldingStatus")
+        Assert.Equal("1", holding.Element("NatOfCompFlg").Value)
+        Assert.Null(holding.Element("SubsidiaryCompDetail"))
+        ' The key person has neither pin nor foreign zip: the address ends with its state.
+        Dim addr = gen2.Element("KeyPersons").Elements().Single().Element("AddressDetailWithZipCode")
+        Assert.Equal("MYSURU", addr.Element("CityOrTownOrDistrict").Value)
+        Assert.Null(addr.Element("CountryCode"))
+        ' The owner abroad has a foreign zip of letters and digits.
+        Dim owner = gen2.Element("OwnershipInfo").Elements().Single().Element("AddressDetailWithZipCode")
+        Assert.Equal("44", owner.Element("CountryCode").Value)
+        Assert.Equal("SW1A 1AA", owner.Element("ZipCode").Value)
+    End Sub
 End Class

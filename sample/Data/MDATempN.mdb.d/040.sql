@@ -273,3 +273,12 @@ INSERT INTO efile (code, type) VALUES ('Z6N2025-26', 'DateCGL3');
 -- Z6N2025-26 also has a section 112 entry at 10% (ret_misc) and a SIBBJ entry with its rate left empty.
 INSERT INTO ret_misc (code, sec_1, rate_1, amtin_1, amttax_1) VALUES ('Z6N2025-26', '112', '10', '100000', '10000');
 INSERT INTO efile (code, type, txt2, txt3, txt4, txt5) VALUES ('Z6N2025-26', 'SIBBJ', '5BBJ', '', '20000', '6000');
+-- Z6P2024-25 (AAACZ6005K), AY 2024-25: the 44AB flag left empty; nature of company 1 with no SUB rows; a key person
+-- with neither pin nor foreign zip; an owner abroad (BE1) with a foreign zip of letters and digits.
+INSERT INTO ret_1 (code, assyr, pan, ass_name, add1, add5, add6, pincode, dob, status, r_sec, q_resident, ver_name, ver_place, ver_date, n_company, q_44aa, q_44ab_a) VALUES
+ ('Z6P2024-25', '2024-25', 'AAACZ6005K', 'ZETA FIVE FOODS PVT LTD', '5 FORT ROAD', 'MYSURU', 'KARNATAKA', '570001', '01/04/2011', '2', '11', '1', 'SUNIL RAO', 'MYSURU', '30/10/2024', '1', '0', NULL);
+INSERT INTO ret_md_be (code, d_type, name, pan, add1, city, state, pin, desig, ownership, foreign_country, foreign_zip) VALUES
+ ('Z6P2024-25', 'MD', 'SUNIL RAO', 'ABCPR2222G', '8 PALACE ROAD', 'MYSURU', 'KARNATAKA', '', 'Director', '', '', ''),
+ ('Z6P2024-25', 'BE1', 'ORBIT HOLDINGS LTD', '', '1 KING STREET', 'LONDON', 'FOREIGN', '', '', '75', '44', 'SW1A 1AA');
+INSERT INTO efile (code, type) VALUES ('Z6P2024-25', 'Cap2014_3');
+INSERT INTO ret_cgain (code,fig_2biv,fig_2d,fig_2e,fig_2f,fig_3255,fig_3260,fig_3385,fig_3390,fig_3400,fig_3d,fig_3e,fig_607,fig_609,fig_610,fig_611,fig_616,fig_643,fig_657,fig_659,fig_660,fig_661,fig_666,fig_947,fig_biv,fig_l1,fig_l1_1,fig_l1_2,fig_l1_3,fig_l1_4,fig_l1_5,fig_l1_c,fig_l2,fig_l3,fig_l4,fig_s1,fig_s1_1,fig_s1_2,fig_s1_3,fig_s1_4,fig_s1_5,fig_s1_c,fig_s2,fig_s3,fig_s4) VALUES ('Z6P2024-25','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0');
