@@ -176,4 +176,13 @@ Public Class ZALVERIX6JSONTests
         Assert.Equal("44", owner.Element("CountryCode").Value)
         Assert.Equal("SW1A 1AA", owner.Element("ZipCode").Value)
     End Sub
+
+    <Fact>
+    Public Sub WritesTheAuditInfoOfAnAuditorWithoutFirmRegistrationNumber()
+        Dim text = ""
+        Dim audit = Generate("Z6Q2024-25", text).Element("PartA_GEN2For6").Element("AuditInfo")
+        Assert.Equal("IYER AND CO", audit.Element("AudFrmName").Value)
+        Assert.Null(audit.Element("AudFrmRegNo"))
+        Assert.Equal("AAAFI4567D", audit.Element("AudFrmPAN").Value)
+    End Sub
 End Class
