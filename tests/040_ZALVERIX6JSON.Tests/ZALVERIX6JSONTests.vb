@@ -185,4 +185,18 @@ Public Class ZALVERIX6JSONTests
         Assert.Null(audit.Element("AudFrmRegNo"))
         Assert.Equal("AAAFI4567D", audit.Element("AudFrmPAN").Value)
     End Sub
+
+    <Fact>
+    Public Sub WritesAQuotedPayeeNameACeasedShareholderAndBullionWithoutQuantity()
+        Dim text = ""
+        Dim z = Generate("Z6R2024-25", text)
+        Dim payee = z.Element("PARTA_PL").Element("DebitsToPL").Element("DebitPlAcnt").Element("OthersPANNotAvlblDtl").Elements().Single()
+        Assert.Equal("SHREE ""GANESH"" TRADERS", payee.Element("Name").Value)
+        Assert.Equal("5000", payee.Element("Amount").Value)
+        ' The shareholder's PAN is stored in descr, as in the other ScheduleSH arrays.
+        Dim ceased = z.Element("ScheduleSH").Descendants("SHDtlsAnyTimePrevYearUC").Single().Elements().Single()
+        Assert.Equal("ABCPS1111K", ceased.Element("PAN").Value)
+        Assert.Equal("2023-12-31", ceased.Element("CeaseShareholderDate").Value)
+        Assert.Equal("0", z.Element("ScheduleAL").Descendants("Quantity").Single().Value)
+    End Sub
 End Class

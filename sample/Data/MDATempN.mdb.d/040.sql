@@ -287,3 +287,19 @@ INSERT INTO ret_1 (code, assyr, pan, ass_name, add1, add5, add6, pincode, dob, s
  ('Z6Q2024-25', '2024-25', 'AAACZ6006L', 'ZETA SIX METALS PVT LTD', '2 STATION ROAD', 'SALEM', 'TAMIL NADU', '636001', '01/04/2013', '2', '11', '1', 'LATHA IYER', 'SALEM', '30/10/2024', '4', '1', '1', '20/09/2024', 'R IYER', '204567', 'IYER AND CO', 'AAAFI4567D', NULL);
 INSERT INTO efile (code, type) VALUES ('Z6Q2024-25', 'Cap2014_3');
 INSERT INTO ret_cgain (code,fig_2biv,fig_2d,fig_2e,fig_2f,fig_3255,fig_3260,fig_3385,fig_3390,fig_3400,fig_3d,fig_3e,fig_607,fig_609,fig_610,fig_611,fig_616,fig_643,fig_657,fig_659,fig_660,fig_661,fig_666,fig_947,fig_biv,fig_l1,fig_l1_1,fig_l1_2,fig_l1_3,fig_l1_4,fig_l1_5,fig_l1_c,fig_l2,fig_l3,fig_l4,fig_s1,fig_s1_1,fig_s1_2,fig_s1_3,fig_s1_4,fig_s1_5,fig_s1_c,fig_s2,fig_s3,fig_s4) VALUES ('Z6Q2024-25','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0');
+-- Z6R2024-25 (AAACZ6007M), AY 2024-25: a P&L whose payee without PAN (BD1JSON) has a name with quotes; a shareholder
+-- who ceased during the year (SCH_SH1C, PAN in descr); bullion (SCHALH) with its quantity left empty.
+INSERT INTO ret_1 (code, assyr, pan, ass_name, add1, add5, add6, pincode, dob, status, r_sec, q_resident, ver_name, ver_place, ver_date, n_company, q_44aa, q_44ab_a) VALUES
+ ('Z6R2024-25', '2024-25', 'AAACZ6007M', 'ZETA SEVEN TEXTILES PVT LTD', '7 MILL LANE', 'SURAT', 'GUJARAT', '395003', '01/04/2014', '2', '11', '1', 'NEHA SHAH', 'SURAT', '30/10/2024', '4', '0', '0');
+INSERT INTO ret_taxauditnew (code, d_type, slno, pslno, j_field, j_brac, j_val_text, figure, j_comma) VALUES
+ ('Z6R2024-25', 'PL_6', 1, 1, 'GrossProfitTrnsfFrmTrdAcc', '', 'V', '100000', ','),
+ ('Z6R2024-25', 'PL_6', 2, 2, 'TotCreditsToPL', '', 'V', '100000', '},'),
+ ('Z6R2024-25', 'PL_6', 3, 3, 'Freight', '', 'V', '0', ','),
+ ('Z6R2024-25', 'PL_6', 4, 4, 'OthersPANNotAvlblDtlTotal', '', 'V', '5000', '}}');
+INSERT INTO efile (code, type, txt1, txt2, txt3, txt4, txt5, txt6, txt7, txt8, txt9, txt10, txt11) VALUES
+ ('Z6R2024-25', 'BD1JSON', 'SHREE "GANESH" TRADERS', '', '', '', '', 'SURAT', '11', '91', '395003', '', '5000');
+INSERT INTO ret_dep1 (code, d_type, slno, name, descr, city, fig_1, fig_2, fig_3, fig_4, fig_5, fig_6, fig_7, fig_8, fig_9, fig_10, fig_11, fig_13) VALUES
+ ('Z6R2024-25', 'SCH_SH1C', 1, 'VIJAY SHAH', 'ABCPS1111K', '', '', 'Resident', 'Equity Shares', '', '01/04/2012', '1000', '10', '10', '10000', '31/12/2023', 'Transfer/Sale', ''),
+ ('Z6R2024-25', 'SCHALH', 1, 'Bullion', '', '', NULL, '500000', '01/04/2018', 'Investment', '', '', '', '', '', '', '', '');
+INSERT INTO efile (code, type) VALUES ('Z6R2024-25', 'Cap2014_3');
+INSERT INTO ret_cgain (code,fig_2biv,fig_2d,fig_2e,fig_2f,fig_3255,fig_3260,fig_3385,fig_3390,fig_3400,fig_3d,fig_3e,fig_607,fig_609,fig_610,fig_611,fig_616,fig_643,fig_657,fig_659,fig_660,fig_661,fig_666,fig_947,fig_biv,fig_l1,fig_l1_1,fig_l1_2,fig_l1_3,fig_l1_4,fig_l1_5,fig_l1_c,fig_l2,fig_l3,fig_l4,fig_s1,fig_s1_1,fig_s1_2,fig_s1_3,fig_s1_4,fig_s1_5,fig_s1_c,fig_s2,fig_s3,fig_s4) VALUES ('Z6R2024-25','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0');
