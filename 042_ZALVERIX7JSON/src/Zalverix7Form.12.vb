@@ -882,13 +882,13 @@ Partial Public Class Zalverix7Form
                 swSingleCoOwner.WriteLine(strSingleCoOwner2)
                 swSingleCoOwner.WriteLine(strSingleCoOwner3)
                 strLine = sr.ReadLine
-                If InStr(strLine, EndStr, CompareMethod.Text) = 0 Then swSingleCoOwner.WriteLine(strLine)
                 ' StartStr is passed ByVal, so switching it to TaxPayment affects only this call
                 ' and lets later payments match.
                 StartStr = "<TaxPayment>"
                 If InStr(strLine, EndStr, CompareMethod.Text) Then
                     Exit Do
                 End If
+                swSingleCoOwner.WriteLine(strLine)
             End If
         Loop
 
@@ -953,11 +953,11 @@ Partial Public Class Zalverix7Form
                 swSingleCoOwner.WriteLine(strSingleCoOwner2)
                 swSingleCoOwner.WriteLine(strSingleCoOwner3)
                 strLine = sr.ReadLine
-                If InStr(strLine, EndStr, CompareMethod.Text) = 0 Then swSingleCoOwner.WriteLine(strLine)
                 StartStr = "<TaxPayment>"
                 If InStr(strLine, EndStr, CompareMethod.Text) Then
                     Exit Do
                 End If
+                swSingleCoOwner.WriteLine(strLine)
 
             End If
         Loop
