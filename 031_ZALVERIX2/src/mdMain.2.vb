@@ -4,7 +4,7 @@ Partial Module mdMain
     Public TempT3 As Boolean = False
     Public CFIG1, CFIG2, CFIG3, CFIG4, CFIG5 As Double
     Public Temp92e As String
-    ' 033's clsmain.2.vb (PartA_GEN1_Details, built here) names the connection Connection2 and the
+    ' 033's clsMain.PartA_GEN1.vb (PartA_GEN1_Details, built here) names the connection Connection2 and the
     ' return ITRNO.
     Public ReadOnly Property Connection2 As ADODB.Connection
         Get

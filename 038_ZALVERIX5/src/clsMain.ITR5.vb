@@ -3,7 +3,7 @@ Imports ADODB
 ' clsMain members that FillMainForm/FillMainForm2019 call and 038 lacks, taken from the suite's models with
 ' the return's id column ZALVERIX5_Id: ScheduleHP_Details_2017 from the VB translation of 034's C#
 ' (035_RENTEREN/src/clsMain.034.vb, which also holds a ScheduleHP_Details this class already has),
-' ScheduleIT_Details and ScheduleTDS3_Details from 041's clsMain. ScheduleTDS2_Details is 033's clsMain.18.vb,
+' ScheduleIT_Details and ScheduleTDS3_Details from 041's clsMain. ScheduleTDS2_Details is 033's clsMain.ScheduleTDS2.vb,
 ' built here (its rows carry UniqueTDSCerNo and DeductedYr, the six lines edfunGeneral_TDS2_2014 moves).
 Partial Public Class clsMain
 
@@ -379,7 +379,7 @@ Partial Public Class clsMain
 
 End Class
 
-' 033's clsMain.18.vb names the connection Connection2 and the return ITRNO.
+' 033's clsMain.ScheduleTDS2.vb names the connection Connection2 and the return ITRNO.
 Partial Module mdMain
     Public ReadOnly Property Connection2 As ADODB.Connection
         Get
