@@ -1,4 +1,4 @@
-' GenAADHAR and ADDSTR of this form, copied from 033_ZALVERIX3JSON/src/frmZALVERIX3.29.vb (there they are
+' GenAADHAR and ADDSTR of this form, copied from 033_ZALVERIX3JSON/src/frmZALVERIX3.GenBank_ScheduleH.vb (there they are
 ' private members of frmZALVERIX3, in a file with members this form has in its own versions, and read
 ' through Connection2; here the connection is con).
 Imports System.IO
