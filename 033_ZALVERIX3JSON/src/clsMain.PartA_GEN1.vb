@@ -155,7 +155,7 @@ Partial Public Class clsMain
 
       If Val(Mid(Glyear, 1, 4)) >= 2013 Then
         ' A value of 1 means open. Opening a recordset that is already open raises an error.
-        If rs19.State = 1 Then
+        If rs19.State = ADODB.ObjectStateEnum.adStateOpen Then
           rs19.Close()
         End If
         rs19.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='COUN'", Connection2, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic, -1)

@@ -254,7 +254,7 @@ Partial Public Class clsMain
             daTotalBFLossSetOff("ScheduleBFLA_Id") = Val("32")
             dtTotalBFLossSetOff.Rows.Add(daTotalBFLossSetOff)
             Finally
-                If ASSTSSSSsP.State = 1 Then ASSTSSSSsP.Close()
+                If ASSTSSSSsP.State = ADODB.ObjectStateEnum.adStateOpen Then ASSTSSSSsP.Close()
             End Try
         End If
         Finally

@@ -21,7 +21,7 @@ Partial Public Class clsMain
         cmd.Parameters.Append(cmd.CreateParameter("code", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 255, Trim(Glcode)))
         ' With 3, 3 the recordset opens as adOpenStatic with adLockOptimistic. Together with the
         ' client-side cursor set above, this gives a real RecordCount rather than -1.
-        rs.Open(cmd, , 3, 3)
+        rs.Open(cmd, , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             ' Only the first matching row is read. Any further rows for the same code are ignored.
             rs.MoveFirst()

@@ -22,7 +22,7 @@ Partial Public Class clsMain
         ' The client-side cursor makes RecordCount return the real row count, which the checks
         ' below rely on. Doubling single quotes keeps a code containing an apostrophe from
         ' breaking the SQL string.
-        RsRetMisc.Open("select * from ret_misc where code = '" & Replace(Trim(Glcode), "'", "''") & "'", Connection2, 3, 3)
+        RsRetMisc.Open("select * from ret_misc where code = '" & Replace(Trim(Glcode), "'", "''") & "'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RsRetMisc.RecordCount > 0 Then
             RsRetMisc.MoveFirst()
             drWX = dtX.NewRow()
@@ -43,7 +43,7 @@ Partial Public Class clsMain
             Else
                 ' Rs80G is reused for each efile lookup, so every Open must be matched by a Close
                 ' before the next one.
-                Rs80G.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80CCD'", Connection2, 3, 3)
+                Rs80G.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80CCD'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If Rs80G.RecordCount > 0 Then
                     ' num2 is the employee or self-employed share and num1 is the employer share.
                     ' Both are added to the total. With no efile row, both fields are written as
@@ -61,7 +61,7 @@ Partial Public Class clsMain
             If Val(Mid(Glyear, 1, 4)) >= 2016 Then
                 ' The field is set to 0 first so it still has a value when no efile row exists.
                 drWX1("Section80CCD1B") = 0
-                Rs80G.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80CCD1B'", Connection2, 3, 3)
+                Rs80G.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80CCD1B'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If Rs80G.RecordCount > 0 Then
                     ' The "###0" format drops grouping and decimals, but the total gets the
                     ' unformatted value. For example, txt1 "1500.6" writes "1501" while 1500.6 is
@@ -82,7 +82,7 @@ Partial Public Class clsMain
             GL80D = Val(RsRetMisc.Fields("fig_236").Value & "")
             GLTOT6A = GLTOT6A + Val(RsRetMisc.Fields("fig_236").Value & "")
             If Val(RsRetMisc.Fields("fig_236").Value & "") > 0 And Val(Mid(Glyear, 1, 4)) >= 2017 Then
-                Rs80G.Open("select txt1 from efile where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and type = '80D_CAT'", Connection2, 3, 3)
+                Rs80G.Open("select txt1 from efile where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and type = '80D_CAT'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If Rs80G.RecordCount > 0 Then
                     If Not Val(Rs80G.Fields("txt1").Value & "") = 0 Then
                         GL80D_CAT = Rs80G.Fields("txt1").Value & ""
@@ -130,7 +130,7 @@ Partial Public Class clsMain
             ' is excluded.
             If Val(Mid(Glyear, 1, 4)) >= 2014 And Val(Mid(Glyear, 1, 4)) < 2016 Or Val(Mid(Glyear, 1, 4)) >= 2017 Then
                 drWX1("Section80EE") = 0
-                Rs80G.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80EE'", Connection2, 3, 3)
+                Rs80G.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80EE'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If Rs80G.RecordCount > 0 Then
                     drWX1("Section80EE") = Format(Val(Rs80G.Fields("txt1").Value & ""), "###0")
                     GLTOT6A = GLTOT6A + Val(Rs80G.Fields("txt1").Value & "")
@@ -165,7 +165,7 @@ Partial Public Class clsMain
 
             If Val(Mid(Glyear, 1, 4)) >= 2019 Then
                 drWX1("Section80TTB") = 0
-                Rs80G.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80TTB'", Connection2, 3, 3)
+                Rs80G.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80TTB'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If Rs80G.RecordCount > 0 Then
                     drWX1("Section80TTB") = Format(Val(Rs80G.Fields("txt1").Value & ""), "###0")
                     GLTOT6A = GLTOT6A + Val(Rs80G.Fields("txt1").Value & "")
@@ -175,14 +175,14 @@ Partial Public Class clsMain
 
             If Val(Mid(Glyear, 1, 4)) >= 2020 Then
                 drWX1("Section80EEA") = 0
-                Rs80G.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80EEA'", Connection2, 3, 3)
+                Rs80G.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80EEA'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If Rs80G.RecordCount > 0 Then
                     drWX1("Section80EEA") = Format(Val(Rs80G.Fields("txt1").Value & ""), "###0")
                     GLTOT6A = GLTOT6A + Val(Rs80G.Fields("txt1").Value & "")
                 End If
                 Rs80G.Close()
                 drWX1("Section80EEB") = 0
-                Rs80G.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80EEB'", Connection2, 3, 3)
+                Rs80G.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80EEB'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If Rs80G.RecordCount > 0 Then
                     drWX1("Section80EEB") = Format(Val(Rs80G.Fields("txt1").Value & ""), "###0")
                     GLTOT6A = GLTOT6A + Val(Rs80G.Fields("txt1").Value & "")
@@ -214,7 +214,7 @@ Partial Public Class clsMain
         dtX1 = das.Tables("SpecifiedPerson")
         Dim RsRetTaxes As New ADODB.Recordset
         RsRetTaxes.CursorLocation = CursorLocationEnum.adUseClient
-        RsRetTaxes.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'CLUB'", Connection2, 3, 3)
+        RsRetTaxes.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'CLUB'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RsRetTaxes.RecordCount > 0 Then
             RsRetTaxes.MoveFirst()
             If Trim((RsRetTaxes.Fields("name_bank").Value & "")) <> "" Then

@@ -975,7 +975,7 @@ Partial Public Class frmZALVERIX3
 
         SW.WriteLine("</ScheduleCGFor23>")
         ' A State of 1 means the recordset is open, so it is closed only then.
-        If Rs1.State = 1 Then Rs1.Close()
+        If Rs1.State = ADODB.ObjectStateEnum.adStateOpen Then Rs1.Close()
 
         ' Each LTCG112A row holds ready-made tag text in txtmem, written verbatim after the
         ' schedule closes. Sorting by val(num1) orders the rows numerically, so 10 follows 9

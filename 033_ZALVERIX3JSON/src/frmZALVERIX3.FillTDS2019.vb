@@ -84,7 +84,7 @@ Partial Public Class frmZALVERIX3
             sw.WriteLine(Str)
         End If
         Finally
-            If rs.State = 1 Then rs.Close()
+            If rs.State = ObjectStateEnum.adStateOpen Then rs.Close()
             sw.Close()
         End Try
     End Sub
@@ -152,7 +152,7 @@ Partial Public Class frmZALVERIX3
             sw.WriteLine(Str)
         End If
         Finally
-            If rs.State = 1 Then rs.Close()
+            If rs.State = ObjectStateEnum.adStateOpen Then rs.Close()
             sw.Close()
         End Try
     End Sub

@@ -70,7 +70,7 @@ Partial Public Class frmZALVERIX3
                         If Val(Mid(mdMain.Glyear, 1, 4)) >= 2019 Then
                             ' Single quotes in the client code are doubled to keep the SQL literal
                             ' intact.
-                            rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EXEMSPE' and txt1='10(10D)'", Connection2, 3, 3)
+                            rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EXEMSPE' and txt1='10(10D)'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                             If rs.RecordCount > 0 Then
                                 sw.WriteLine("<OthersIncDtls>")
                                 sw.WriteLine("<NatureDesc>10(10D)</NatureDesc>")
@@ -100,7 +100,7 @@ Partial Public Class frmZALVERIX3
 
             ' SCHPF memo rows, ordered by num1, go ahead of the closing OthersGross line.
             If InStr(CheckWord, EndStr, CompareMethod.Text) And Trim(EndStr) = "</OthersGross>" Then
-                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "'  and type='SCHPF' order by val(num1)", Connection2, 3, 3)
+                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "'  and type='SCHPF' order by val(num1)", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     rs.MoveFirst()
                     While Not rs.EOF
@@ -114,7 +114,7 @@ Partial Public Class frmZALVERIX3
             ' These notice lines land ahead of the </ResidentialStatus> line, which is written
             ' afterwards. Return type 18 also adds the receipt number and original filing date.
             If Val(Mid(mdMain.Glyear, 1, 4)) >= 2020 And StartStr = "<FilingStatus>" And InStr(CheckWord, "</ResidentialStatus>", CompareMethod.Text) Then
-                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", Connection2, 3, 3)
+                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     sw.WriteLine("      <NoticeNo>" & rs.Fields("txt2").Value & "" & "</NoticeNo>")
                     sw.WriteLine("      <NoticeDate>" & MdaDate(rs.Fields("date1").Value & "") & "</NoticeDate>")
@@ -167,7 +167,7 @@ CheckFiling:
             ' For 2012 and 2013 the acknowledgement and notice numbers are written only when
             ' stored. The notice date is always written.
             If Val(Mid(mdMain.Glyear, 1, 4)) >= 2012 And Val(Mid(mdMain.Glyear, 1, 4)) < 2014 And StartStr = "<FilingStatus>" And InStr(CheckWord, "</ReturnFileSec>", CompareMethod.Text) Then
-                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", Connection2, 3, 3)
+                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     If (rs.Fields("txt1").Value & "") <> "" Then
                         sw.WriteLine("      <AckNoOriginalReturn>" & rs.Fields("txt1").Value & "" & "</AckNoOriginalReturn>")
@@ -182,7 +182,7 @@ CheckFiling:
             ' For 2014 to 2019 nothing is written unless a receipt number is stored. For 2019 with
             ' return type 18, the notice number and ReturnType are left out.
             If Val(Mid(mdMain.Glyear, 1, 4)) >= 2014 And Val(Mid(mdMain.Glyear, 1, 4)) < 2020 And StartStr = "<FilingStatus>" And InStr(CheckWord, "</ReturnFileSec>", CompareMethod.Text) Then
-                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", Connection2, 3, 3)
+                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     If (rs.Fields("txt1").Value & "") <> "" Then
                         If Val(Mid(mdMain.Glyear, 1, 4)) < 2019 Or (TempReturnType <> "18") Then
@@ -199,7 +199,7 @@ CheckFiling:
             End If
             ' Without a stored receipt number, only the notice date follows the ReturnType line.
             If Val(Mid(mdMain.Glyear, 1, 4)) >= 2014 And StartStr = "<FilingStatus>" And InStr(CheckWord, "<ReturnType>", CompareMethod.Text) Then
-                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", Connection2, 3, 3)
+                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     If (rs.Fields("txt1").Value & "") = "" Then
                         sw.WriteLine("      <NoticeDateUnderSec>" & MdaDate(rs.Fields("date1").Value & "") & "</NoticeDateUnderSec>")
@@ -213,9 +213,9 @@ CheckFiling:
             If ExVal = True And InStr(CheckWord, "<NetAgriIncOrOthrIncRule7>", CompareMethod.Text) Then
                 Dim rs3 As Recordset
                 rs3 = New Recordset
-                rs3.CursorLocation = 3
+                rs3.CursorLocation = CursorLocationEnum.adUseClient
                 If Val(Mid(mdMain.Glyear, 1, 4)) >= 2019 Then
-                    rs3.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'AGRI_LAND'", Connection2, 2, 3)
+                    rs3.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'AGRI_LAND'", Connection2, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                     If rs3.RecordCount > 0 Then
                         rs3.MoveFirst()
                         sw.WriteLine("<ExcNetAgriInc>")
@@ -271,10 +271,10 @@ CheckFiling:
         Dim sw As New StreamWriter(fs2)
         Dim CheckWord As String = ""
         Dim rs As New Recordset
-        rs.CursorLocation = 3
+        rs.CursorLocation = CursorLocationEnum.adUseClient
         Dim ExpPresent As Boolean = False
         ' Stored rows are written whole in txt1 order; no template lines are read.
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SCH.D' order by val(txt1)", Connection2, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SCH.D' order by val(txt1)", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             Do While Not rs.EOF
@@ -291,10 +291,10 @@ CheckFiling:
         Dim sw As New StreamWriter(fs2)
         Dim CheckWord As String = ""
         Dim rs As New Recordset
-        rs.CursorLocation = 3
+        rs.CursorLocation = CursorLocationEnum.adUseClient
         Dim ExpPresent As Boolean = False
         ' Y when any SCHDI row exists for the client, otherwise N.
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SCHDI'", Connection2, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SCHDI'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             sw.WriteLine("<DepPayInvClmUndDednVIA>Y</DepPayInvClmUndDednVIA>")
         Else

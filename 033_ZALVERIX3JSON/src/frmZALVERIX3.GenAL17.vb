@@ -82,11 +82,11 @@ Partial Public Class frmZALVERIX3
 
         ' A client-side cursor (3) makes RecordCount return the real row count that the test below
         ' relies on.
-        rs4.CursorLocation = 3
+        rs4.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Only this client's Sch_AL rows are read. Glcode is trimmed and its quotes are doubled so
         ' it stays inside the SQL literal. The mode arguments 3, 3 are a static cursor with
         ' optimistic locking.
-        rs4.Open("select * from ret_taxauditnew where code = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type='Sch_AL'" + " order by slno", Connection2, 3, 3)
+        rs4.Open("select * from ret_taxauditnew where code = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type='Sch_AL'" + " order by slno", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs4.RecordCount > 0 Then
             rs4.MoveFirst()
             While (rs4.EOF <> True)
@@ -368,7 +368,7 @@ Partial Public Class frmZALVERIX3
 
                 'Schedule AL assets
 
-                rs4.Open("select * from ret_taxauditnew where code  = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type='Sch_AL' and slno = " & imtype, Connection2, 3, 3)
+                rs4.Open("select * from ret_taxauditnew where code  = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type='Sch_AL' and slno = " & imtype, Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 ' The slot's row is fetched again for its description and address. If it is gone,
                 ' nothing is written for the slot and its amount is dropped. If several rows share
                 ' the slno, the text comes from the first row, while the amount came from the last
@@ -528,7 +528,7 @@ Partial Public Class frmZALVERIX3
 
                 ' This works like the immovable loop. A slot whose row cannot be re-fetched is
                 ' skipped, together with its investment figure.
-                rs4.Open("select * from ret_taxauditnew where code  = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type='Sch_AL' and slno = " & imtype, Connection2, 3, 3)
+                rs4.Open("select * from ret_taxauditnew where code  = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type='Sch_AL' and slno = " & imtype, Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs4.RecordCount > 0 Then
                     sw1.WriteLine("<InterestHeldInaAsset>")
                     sw1.WriteLine("<NameOfFirm>" & rs4.Fields("descr2").Value & "</NameOfFirm>")

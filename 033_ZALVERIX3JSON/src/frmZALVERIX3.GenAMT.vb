@@ -43,14 +43,14 @@ Partial Public Class frmZALVERIX3
         Dim rs As New ADODB.Recordset
         ' A client-side cursor (adUseClient) makes RecordCount reliable, and the checks below
         ' depend on it.
-        rs.CursorLocation = 3
+        rs.CursorLocation = CursorLocationEnum.adUseClient
         Dim TIITot As Double = 0, DCURAS As Double = 0, TIBufSec115JC As Double = 0
         Dim TiiAfterProvision As Double = 0
         Dim AdjSec115JC As Double = 0
         Dim TaxUndrSec115JC As Double = 0
         Dim TotalIncItemPartBTI As Double = 0
         ' Single quotes are doubled so the client code stays inside the SQL string literal.
-        rs.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='DAMT'", Connection2, 3, 3)
+        rs.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='DAMT'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             ' Appending "" turns a Null field into an empty string, which Val reads as 0.
@@ -81,7 +81,7 @@ Partial Public Class frmZALVERIX3
         ' These are zeroed so that, when ret_mat has no row for the client, the ret_dep1 figures
         ' are not carried into ScheduleAMTC.
         TIITot = 0 : DCURAS = 0 : TIBufSec115JC = 0 : TiiAfterProvision = 0 : AdjSec115JC = 0
-        rs.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", Connection2, 3, 3)
+        rs.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             TIITot = Val(rs.Fields("fig_matc_4").Value & "")
@@ -107,7 +107,7 @@ Partial Public Class frmZALVERIX3
         Dim GrosstotAMTC As Double = 0, TAMTETSetOff As Double = 0, TAMTCBFWD As Double = 0, TAMTCUTIL As Double = 0, TAMTCCF As Double = 0
         ' Rows are sorted by the numeric value of the year text, so the detail rows come out in
         ' ascending year order.
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATC' order by val(txt1)", Connection2, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATC' order by val(txt1)", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             While Not rs.EOF
                 strline = "<ScheduleAMTCDtls>"
@@ -176,13 +176,13 @@ Partial Public Class frmZALVERIX3
     Private Sub GenAMTJSON()
         Dim strline As String = ""
         Dim rs As New ADODB.Recordset
-        rs.CursorLocation = 3
+        rs.CursorLocation = CursorLocationEnum.adUseClient
         Dim TIITot As Double = 0, DCURAS As Double = 0, TIBufSec115JC As Double = 0
         Dim TiiAfterProvision As Double = 0
         Dim AdjSec115JC As Double = 0
         Dim TaxUndrSec115JC As Double = 0
         Dim TotalIncItemPartBTI As Double = 0
-        rs.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='DAMT'", Connection2, 3, 3)
+        rs.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='DAMT'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             TIITot = Val(rs.Fields("fig_1").Value & "")
@@ -194,7 +194,7 @@ Partial Public Class frmZALVERIX3
             TotalIncItemPartBTI = Val(rs.Fields("fig_7").Value & "")
         End If
         rs.Close()
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type = 'TAXNEW'", Connection2, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type = 'TAXNEW'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         ' ScheduleAMT is written only when the client has no TAXNEW row. Otherwise the key is left
         ' out entirely.
         If rs.RecordCount = 0 Then
@@ -215,7 +215,7 @@ Partial Public Class frmZALVERIX3
         ' These are zeroed so that, when ret_mat has no row, the ScheduleAMT figures do not leak
         ' into ScheduleAMTC.
         TIITot = 0 : DCURAS = 0 : TIBufSec115JC = 0 : TiiAfterProvision = 0 : AdjSec115JC = 0
-        rs.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", Connection2, 3, 3)
+        rs.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             TIITot = Val(rs.Fields("fig_matc_4").Value & "")
@@ -234,7 +234,7 @@ Partial Public Class frmZALVERIX3
         WriteJSON("""AmtTaxCreditAvailable"":" & TIBufSec115JC & ",")
         ' Unlike the XML writer, the JSON writer splits the rows in two. Rows of other years
         ' become ScheduleAMTCDtls, and the row for Glyear is read separately below.
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATC' and txt1 <>'" & Replace(Glyear, "'", "''") & "' order by val(txt1)", Connection2, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATC' and txt1 <>'" & Replace(Glyear, "'", "''") & "' order by val(txt1)", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             WriteJSON("""ScheduleAMTCDtls"":")
             WriteJSON("[")
@@ -266,7 +266,7 @@ Partial Public Class frmZALVERIX3
             WriteJSON("],")
         End If
         rs.Close()
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATC' and txt1 = '" & Replace(Glyear, "'", "''") & "' order by val(txt1)", Connection2, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATC' and txt1 = '" & Replace(Glyear, "'", "''") & "' order by val(txt1)", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
 
             WriteJSON("""CurrAssYr"":""" & Glyear & """,")

@@ -17,7 +17,7 @@ Partial Public Class frmZALVERIX3
         Rs2.CursorLocation = CursorLocationEnum.adUseClient
 
         ' Doubling quotes keeps the code and type values inside the SQL string literal.
-        Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_2_Multi' and txt1 = '" & Replace(TempType, "'", "''") & "'", Connection2, 3, 3)
+        Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_2_Multi' and txt1 = '" & Replace(TempType, "'", "''") & "'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If Rs1.RecordCount > 0 Then
             Jsw.WriteLine("""SaleofLandBuild"":")
             WriteJSON("{")
@@ -33,7 +33,7 @@ Partial Public Class frmZALVERIX3
 
                 ' Buyer rows are linked to the sale by its num20. Rs2 is reused, so it must be
                 ' closed before each reopen.
-                Rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CAP_H_B_Multi' and num20 = '" & Val(Rs1("num20").Value & "") & "'", Connection2, 3, 3)
+                Rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CAP_H_B_Multi' and num20 = '" & Val(Rs1("num20").Value & "") & "'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If Rs2.RecordCount > 0 Then
                     Do While Not Rs2.EOF
                         WriteJSON("{")
@@ -71,7 +71,7 @@ Partial Public Class frmZALVERIX3
                 ' block.
                 WriteJSON("},")
                 If TempType = "L" Then
-                    Rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'C_IMP_Multi' and num20 = '" & Val(Rs1("num20").Value & "") & "'", Connection2, 3, 3)
+                    Rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'C_IMP_Multi' and num20 = '" & Val(Rs1("num20").Value & "") & "'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                     If Rs2.RecordCount > 0 Then
                         Jsw.WriteLine("""CostOfImprovements"":")
                         WriteJSON("{")

@@ -34,7 +34,7 @@ Partial Public Class frmZALVERIX3
         Dim TotNonSpecialRateAgriIncome As Double = 0
         ' Single quotes in the code are doubled so it fits inside the SQL literal. Only the first
         ' '5A1a' row by slno is used.
-        rs2.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = '" & "FINC" & "' and city ='5A1a' order by slno", Connection2, 3, 3)
+        rs2.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = '" & "FINC" & "' and city ='5A1a' order by slno", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
         If rs2.RecordCount > 0 Then
             rs2.MoveFirst()
@@ -45,7 +45,7 @@ Partial Public Class frmZALVERIX3
         ' First pass: named cities are skipped and handled later. Every other row is appended as
         ' "#name^amount". For example, rows A 100 and B 50 give "#A^100#B^50". Names must not
         ' contain # or ^, which are the separators.
-        rs2.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = '" & "OTHS1" & "' order by slno", Connection2, 3, 3)
+        rs2.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = '" & "OTHS1" & "' order by slno", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
         If rs2.RecordCount > 0 Then
             rs2.MoveFirst()
@@ -83,14 +83,14 @@ Partial Public Class frmZALVERIX3
             Loop
         End If
         rs2.Close()
-        rs2.Open("select * from ret_dep1 where city = 'Family Pension' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = '" & "OTHS1" & "' order by slno", Connection2, 3, 3)
+        rs2.Open("select * from ret_dep1 where city = 'Family Pension' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = '" & "OTHS1" & "' order by slno", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs2.RecordCount > 0 Then
             rs2.MoveFirst()
             FPENSION = Val(rs2.Fields("Fig_5").Value & "")
         End If
         rs2.Close()
 
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = '" & "PF111" & "'", Connection2, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = '" & "PF111" & "'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             PF111 = Val(rs.Fields("num1").Value & "")
@@ -100,14 +100,14 @@ Partial Public Class frmZALVERIX3
 
         Dim ptios As Double = 0
 
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = '" & "PTIOS" & "'", Connection2, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = '" & "PTIOS" & "'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             ptios = Val(rs.Fields("num1").Value & "")
         End If
         rs.Close()
 
-        rs.Open("select * from ret_other where code = '" & Replace(Trim(Glcode), "'", "''") & "'", Connection2, 3, 3)
+        rs.Open("select * from ret_other where code = '" & Replace(Trim(Glcode), "'", "''") & "'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             WriteJSON("""ScheduleOS"":")
@@ -146,7 +146,7 @@ Partial Public Class frmZALVERIX3
             WriteJSON("{")
             ' If there are no PF111_1 rows, the details array is left out, but the totals are
             ' still written.
-            rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = '" & "PF111_1" & "'", Connection2, 3, 3)
+            rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = '" & "PF111_1" & "'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If rs2.RecordCount > 0 Then
                 WriteJSON("""TaxAccmltdBalRecPFDtls"":")
                 WriteJSON("[")
@@ -179,7 +179,7 @@ Partial Public Class frmZALVERIX3
             Dim TotAmtTaxUsDTAA As Double = 0
             ' Only the first OTHS2 row is used. The rates of 10, 30 and 10 are fixed. If there is
             ' no row, TotAmtTaxUsDTAA stays 0 in every total that uses it.
-            rs3.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = '" & "OTHS2" & "' order by slno", Connection2, 3, 3)
+            rs3.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = '" & "OTHS2" & "' order by slno", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If rs3.RecordCount > 0 Then
                 WriteJSON("""NRIOsDTAA"":")
                 WriteJSON("{")
@@ -248,7 +248,7 @@ Partial Public Class frmZALVERIX3
 
             ' Second pass over the same rows, in slno order. Each key ends with a comma because
             ' OthersGross always follows.
-            rs2.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = '" & "OTHS1" & "' order by slno", Connection2, 3, 3)
+            rs2.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = '" & "OTHS1" & "' order by slno", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If rs2.RecordCount > 0 Then
                 rs2.MoveFirst()
                 Do While rs2.EOF = False
@@ -344,7 +344,7 @@ Partial Public Class frmZALVERIX3
             WriteJSON("},")
 
             ' Without a DIVBI row, the whole dividend goes to the last period.
-            rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = '" & "DIVBI" & "'", Connection2, 3, 3)
+            rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = '" & "DIVBI" & "'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If rs2.RecordCount > 0 Then
                 WriteJSON("""DividendIncUs115BBDA"":")
                 WriteJSON("{")

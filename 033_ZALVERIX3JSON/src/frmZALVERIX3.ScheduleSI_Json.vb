@@ -16,11 +16,11 @@ Partial Public Class frmZALVERIX3
         Dim rs As New ADODB.Recordset
         ' Client-side cursors (3) make RecordCount return a real count, so the "> 0" tests below
         ' work; a server-side forward cursor would report -1.
-        rs.CursorLocation = 3
+        rs.CursorLocation = CursorLocationEnum.adUseClient
         Dim rsADVTAX As New ADODB.Recordset
-        rsADVTAX.CursorLocation = 3
+        rsADVTAX.CursorLocation = CursorLocationEnum.adUseClient
         Dim rsKrishi As New ADODB.Recordset
-        rsKrishi.CursorLocation = 3
+        rsKrishi.CursorLocation = CursorLocationEnum.adUseClient
         Dim splCode10 As String = ""
         Dim splCode11 As String = ""
         Dim DAPPTRate As Double = 0
@@ -29,14 +29,14 @@ Partial Public Class frmZALVERIX3
         ' Single quotes in the code are doubled so the value stays inside the SQL literal. Only
         ' the first matching row is read, and an empty or null field gives 0 through Val(... &
         ' "").
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'DIV17'", Connection2, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'DIV17'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             DAPPTRate = Val(rs.Fields("txt1").Value & "")
             DACapsRate = Val(rs.Fields("txt2").Value & "")
         End If
         rs.Close()
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SIBBJ'", Connection2, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SIBBJ'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             DACRate = Val(rs.Fields("txt5").Value & "")
@@ -44,7 +44,7 @@ Partial Public Class frmZALVERIX3
         rs.Close()
         Dim prvsltcg20p As Double = 0
         Dim prvsltcg10p As Double = 0
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'PF111'", Connection2, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'PF111'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             prvsltcg20p = Val(rs.Fields("num1").Value & "")
@@ -58,7 +58,7 @@ Partial Public Class frmZALVERIX3
         Dim rltcg10p As Double = 0
         Dim rstcg15p As Double = 0
 
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'APTIINC'", Connection2, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'APTIINC'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             ltcg20p = Val(rs.Fields("num1").Value & "")
@@ -73,7 +73,7 @@ Partial Public Class frmZALVERIX3
         WriteJSON("""ScheduleSI"":")
         WriteJSON("{")
 
-        rs.Open("select * from ret_misc where code = '" & Replace(Trim(Glcode), "'", "''") & "'", Connection2, 3, 3)
+        rs.Open("select * from ret_misc where code = '" & Replace(Trim(Glcode), "'", "''") & "'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             WriteJSON("""SplCodeRateTax"":")
             WriteJSON("[")
@@ -191,7 +191,7 @@ L4b:
                 If Val(Mid(Glyear, 1, 4)) >= 2024 Then
                     ' For 2024 onward the first SIBBJ row supplies the 5BBJ-type row, or a zero
                     ' 5BBJ row is written when none exists.
-                    rsADVTAX.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SIBBJ'", Connection2, 3, 3)
+                    rsADVTAX.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SIBBJ'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                     If rsADVTAX.RecordCount > 0 Then
                         WriteJSON(cSeparator & "{")
                         ' txt2 is written as stored; txt3 to txt5 as numbers read by Val.

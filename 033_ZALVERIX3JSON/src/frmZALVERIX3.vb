@@ -462,9 +462,9 @@ check:
         rs2 = Nothing
         ' State 1 is an open recordset. Rs1 was already closed inside the loop, so closing it
         ' again without this check would fail.
-        If rs3.State = 1 Then rs3.Close()
+        If rs3.State = ADODB.ObjectStateEnum.adStateOpen Then rs3.Close()
         rs3 = Nothing
-        If Rs1.State = 1 Then Rs1.Close()
+        If Rs1.State = ADODB.ObjectStateEnum.adStateOpen Then Rs1.Close()
         Rs1 = Nothing
     End Sub
 

@@ -26,7 +26,7 @@ Partial Public Class clsMain
 
         ' A client-side cursor makes RecordCount return the real count, which every "> 0" test
         ' relies on. Doubling single quotes keeps the code inside the SQL literal.
-        rs.Open("select * from ZALVERIX_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rs.Open("select * from ZALVERIX_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             dtrow = dtitem.NewRow()
@@ -49,7 +49,7 @@ Partial Public Class clsMain
                 dtrow("DeductionUs16") = 0 '"16"
             End If
             If Val(Mid(GlYear, 1, 4)) >= 2018 Then
-                rs1.Open("Select * from ret_sal where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+                rs1.Open("Select * from ret_sal where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then
                     ' Year 2018 fills only Salary and AlwnsNotExempt here. grossSalary, NetSalary
                     ' and the 16(ia)/16(ii)/16(iii) cells stay unset for that year.
@@ -61,7 +61,7 @@ Partial Public Class clsMain
                         ' bb sums txt3 over the 10(10), 10(10A), 10(10C) and 10(10AA) rows not
                         ' marked Exempt. The type is SCHS_2018 for every year from 2019 on. bb is
                         ' added into Salary and grossSalary and taken back out of NetSalary.
-                        rs2.Open("select txt3 from efile where txt4<>'Exempt' and (txt1='10(10)' or txt1='10(10A)' or  txt1='10(10C)' or  txt1='10(10AA)' ) and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SCHS_2018'", con, 3, 3)
+                        rs2.Open("select txt3 from efile where txt4<>'Exempt' and (txt1='10(10)' or txt1='10(10A)' or  txt1='10(10C)' or  txt1='10(10AA)' ) and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SCHS_2018'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         If rs2.RecordCount > 0 Then
                             Do While Not rs2.EOF
                                 bb = bb + Val("" & rs2.Fields("txt3").Value & "")
@@ -95,7 +95,7 @@ Partial Public Class clsMain
                 ' cells stay unset unless the block after HPNIL zeroes them, which it does only
                 ' from 2019. For 2013 and 2014 the reads happen even when the figure is zero.
                 If Val("" & rs.Fields("fig_hp").Value & "") = 0 And Val(Mid(GlYear, 1, 4)) >= 2015 Then GoTo HPNIL
-                rs1.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='COUN'", con, 3, 3)
+                rs1.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='COUN'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then
                     ' txt2 of 2 gives "L", 1 gives "S", and any other value gives an empty string.
                     ' Without a COUN row TypeofHP is left unset.
@@ -111,7 +111,7 @@ Partial Public Class clsMain
                 rs1.Close()
 
                 If Val(Mid(GlYear, 1, 4)) >= 2018 Then
-                    rs1.Open("Select * from ret_house where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+                    rs1.Open("Select * from ret_house where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If rs1.RecordCount > 0 Then
                         dtrow("GrossRentReceived") = Val("" & rs1.Fields("fig_3_h1").Value & "") '"19. Gross Rent Received or Receivable or Lettable value"
                         dtrow("TaxPaidlocalAuth") = Val("" & rs1.Fields("fig_5_h1").Value & "")
@@ -175,7 +175,7 @@ HPNIL:
             chapVIA_row("Section80D") = Val("" & rs.Fields("fig_ded_80d").Value & "") '80D
             GL80D = Val("" & rs.Fields("fig_ded_80d").Value & "") '80D
             If Val("" & rs.Fields("fig_ded_80d").Value & "") > 0 And Val(Mid(GlYear, 1, 4)) >= 2017 Then
-                rs1.Open("select txt1 from efile where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and type = '80D_CAT'", con, 3, 3)
+                rs1.Open("select txt1 from efile where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and type = '80D_CAT'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then
                     ' The category is kept only when txt1 is numerically non-zero, and it is
                     ' stored as the raw text.
@@ -219,7 +219,7 @@ HPNIL:
             ' before 2014. It defaults to 0 when no efile row exists.
             If (Val(Mid(GlYear, 1, 4)) >= 2014 And Val(Mid(GlYear, 1, 4)) < 2016) Or Val(Mid(GlYear, 1, 4)) >= 2017 Then
                 chapVIA_row("Section80EE") = 0
-                rs1.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80EE'", con, 3, 3)
+                rs1.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80EE'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then
                     ' Format "###0" rounds and drops grouping, so 1234.6 becomes "1235".
                     chapVIA_row("Section80EE") = Format(Val("" & rs1.Fields("txt1").Value & ""), "###0")
@@ -247,7 +247,7 @@ HPNIL:
                 chapVIA_row("Section80CCDEmployer") = Val("" & rs.Fields("fig_fbt").Value & "") '80CCDEmployer
                 If Val(Mid(GlYear, 1, 4)) >= 2016 Then
                     chapVIA_row("Section80CCD1B") = 0
-                    rs1.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80CCD1B'", con, 3, 3)
+                    rs1.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80CCD1B'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If rs1.RecordCount > 0 Then
                         chapVIA_row("Section80CCD1B") = Format(Val("" & rs1.Fields("txt1").Value & ""), "###0")
                     End If
@@ -266,7 +266,7 @@ HPNIL:
 
             If Val(Mid(GlYear, 1, 4)) >= 2019 Then
                 chapVIA_row("Section80TTB") = 0
-                rs1.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80TTB'", con, 3, 3)
+                rs1.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80TTB'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then
                     chapVIA_row("Section80TTB") = Format(Val("" & rs1.Fields("txt1").Value & ""), "###0")
                 End If
@@ -275,14 +275,14 @@ HPNIL:
 
             If Val(Mid(GlYear, 1, 4)) >= 2020 Then
                 chapVIA_row("Section80EEA") = 0
-                rs1.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80EEA'", con, 3, 3)
+                rs1.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80EEA'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then
                     chapVIA_row("Section80EEA") = Format(Val("" & rs1.Fields("txt1").Value & ""), "###0")
                 End If
                 rs1.Close()
 
                 chapVIA_row("Section80EEB") = 0
-                rs1.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80EEB'", con, 3, 3)
+                rs1.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='80EEB'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then
                     chapVIA_row("Section80EEB") = Format(Val("" & rs1.Fields("txt1").Value & ""), "###0")
                 End If

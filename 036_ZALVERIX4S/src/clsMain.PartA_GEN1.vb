@@ -148,7 +148,7 @@ Partial Public Class clsMain
             If Val(Mid(GlYear, 1, 4)) >= 2013 Then
                 ' rs2 can still be open here, because the emp_cate query above closes it only when
                 ' it returned a row. A State of 1 means open.
-                If rs2.State = 1 Then rs2.Close()
+                If rs2.State = ObjectStateEnum.adStateOpen Then rs2.Close()
                 rs2.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='COUN'", con, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
                 If rs2.RecordCount > 0 Then
                     newRow3("CountryCode") = rs2.Fields("txt3").Value
