@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-' The pieces shared with 035 (clsMain.031.vb, 035_RENTEREN/src/clsMain.034.vb) name the connection
+' The pieces shared with 035 (clsMain.031.vb, 035_RENTEREN/src/clsMain.ScheduleS_HP.vb) name the connection
 ' `con`: here that is Connection2.
 Partial Public Class clsMain
 

@@ -2,7 +2,7 @@ Imports ADODB
 
 ' clsMain members that FillMainForm/FillMainForm2019 call and 038 lacks, taken from the suite's models with
 ' the return's id column ZALVERIX5_Id: ScheduleHP_Details_2017 from the VB translation of 034's C#
-' (035_RENTEREN/src/clsMain.034.vb, which also holds a ScheduleHP_Details this class already has),
+' (035_RENTEREN/src/clsMain.ScheduleS_HP.vb, which also holds a ScheduleHP_Details this class already has),
 ' ScheduleIT_Details and ScheduleTDS3_Details from 041's clsMain. ScheduleTDS2_Details is 033's clsMain.18.vb,
 ' built here (its rows carry UniqueTDSCerNo and DeductedYr, the six lines edfunGeneral_TDS2_2014 moves).
 Partial Public Class clsMain
