@@ -3,7 +3,7 @@ Imports ADODB
 ' VB rendering of five clsMain members that exist only in the C# copy 034_ZALVERIX4 (which stays out of
 ' the build), statement for statement: PartA_GEN2_Details (034 clsMain.cs), PartB_TI_Details
 ' (clsMain.PartB_TI.cs), ScheduleVIA_Details (clsMain.ScheduleVIA.cs), ScheduleSTTR_Details and ScheduleSPI_Details
-' (clsMain.ScheduleSTTR_SPI.cs). The other three (ScheduleS_DetailsMulti, ScheduleHP_Details(_2017)) are clsMain.034.vb.
+' (clsMain.ScheduleSTTR_SPI.cs). The other three (ScheduleS_DetailsMulti, ScheduleHP_Details(_2017)) are clsMain.ScheduleS_HP.vb.
 Partial Public Class clsMain
 
     ''' <summary>
