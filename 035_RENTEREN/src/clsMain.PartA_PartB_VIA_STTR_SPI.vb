@@ -416,7 +416,7 @@ Partial Public Class clsMain
             If Val(rs.Fields("fig_236").Value & "") > 0 And Val(Mid(GlYear, 1, 4)) >= 2017 Then
                 rst.Open("select txt1 from efile where code  = '" & glcode & "' and type = '80D_CAT'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If rst.RecordCount > 0 Then
-                    If Val(rst.Fields("txt1").Value & "") <> 0 Then GL80D_CAT = CStr(rst.Fields("txt1").Value & "")
+                    If Val(rst.Fields("txt1").Value & "") <> 0 Then GL80D_CAT = rst.Fields("txt1").Value & ""
                 End If
                 rst.Close()
             End If
@@ -610,13 +610,13 @@ Partial Public Class clsMain
         rsdb.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'CLUB'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic, -1)
         If rsdb.RecordCount > 0 Then
             rsdb.MoveFirst()
-            If Trim(CStr(rsdb.Fields("name_bank").Value & "")) <> "" Then
+            If Trim(rsdb.Fields("name_bank").Value & "") <> "" Then
                 drow = currentTable.NewRow()
                 drow("ScheduleSPI_Id") = Val("48")
                 drow(ITRNO & "_Id") = Val("1")
                 currentTable.Rows.Add(drow)
                 While Not rsdb.EOF
-                    If Trim(CStr(rsdb.Fields("name_bank").Value & "")) <> "" Then
+                    If Trim(rsdb.Fields("name_bank").Value & "") <> "" Then
                         drow = dtbl.NewRow()
                         drow("SpecifiedPersonName") = rsdb.Fields("name_bank").Value & ""
                         If rsdb.Fields("TAN").Value & "" <> "" Then drow("PANofSpecPerson") = rsdb.Fields("TAN").Value & ""

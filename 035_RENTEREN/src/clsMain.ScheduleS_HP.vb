@@ -98,8 +98,8 @@ Partial Public Class clsMain
                     dr2("AddrDetail") = oRs.Fields("add1").Value & ""
                     dr2("CityOrTownOrDistrict") = oRs.Fields("city").Value & ""
                     ' A state whose code has Val 0 stops the whole application.
-                    If Val(GetStateCode(CStr(oRs.Fields("state").Value & ""))) <> 0 Then
-                        dr2("StateCode") = GetStateCode(CStr(oRs.Fields("state").Value & ""))
+                    If Val(GetStateCode(oRs.Fields("state").Value & "")) <> 0 Then
+                        dr2("StateCode") = GetStateCode(oRs.Fields("state").Value & "")
                     Else
                         MsgBox("Please fill the State in Employer Address in Salary Section correctly...", MsgBoxStyle.Information, "XML Generator Error :- ZALVERIX-1")
                         End
@@ -161,7 +161,7 @@ Partial Public Class clsMain
                     g_dt.Rows.Add(dr3)
                     If Val(Mid(GlYear, 1, 4)) = 2018 Then
                         ' Other-allowance rows are matched to this employer by name through txt4.
-                        oRs1.Open("select * from efile where code = '" & SqlText(Trim(Glcode)) & "' and type = 'SCHS_2018' and txt4 = '" & SqlText(CStr(oRs.Fields("name").Value & "")) & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+                        oRs1.Open("select * from efile where code = '" & SqlText(Trim(Glcode)) & "' and type = 'SCHS_2018' and txt4 = '" & SqlText(oRs.Fields("name").Value & "") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         If oRs1.RecordCount > 0 Then
                             Dim otinv As Double = 0
                             Dim dr5 As DataRow = o_dt.NewRow()
