@@ -119,14 +119,14 @@ Partial Public Class ZalverixJsonForm
     Private Sub FillBusLossJSON()
         Dim LossSet, CurYrIncomeSpec, CurYrSpecLoss, SetOff As Double
         Dim rs As New ADODB.Recordset
-        rs.CursorLocation = 3
-        rs.Open(CodeCommand("select * from ret_PGBP where code = ?"), , 3, 3)
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rs.Open(CodeCommand("select * from ret_PGBP where code = ?"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             If Val(rs.Fields("FIG_A37").Value & "") < 0 Then LossSet = Val(rs.Fields("FIG_A37").Value & "") * -1
             If Val(rs.Fields("FIG_2615").Value & "") > 0 Then CurYrIncomeSpec = Val(rs.Fields("FIG_2615").Value & "")
         End If
         rs.Close()
-        rs.Open(CodeCommand("select * from efile where code = ? and type = 'SP35'"), , 3, 3)
+        rs.Open(CodeCommand("select * from efile where code = ? and type = 'SP35'"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             If Val(rs.Fields("num3").Value & "") > 0 Then CurYrSpecLoss = Val(rs.Fields("num3").Value & "")
         End If
