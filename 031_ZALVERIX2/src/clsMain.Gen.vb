@@ -1,7 +1,7 @@
 ' The clsMain members this ITR-2 program calls that no ITR-2 file in the repo holds, taken from
 ' their nearest versions (table root key ZALVERIX2_Id, connection con): GetStateCode, CreationInfo_Details
 ' and Form_ZALVERIX2_Details from 030_ZALVERIX1JSON/src/clsMain.vb; PartB_TI_Details from
-' 033_ZALVERIX3JSON/src/clsMain.3.vb; ScheduleHP_Details from 038_ZALVERIX5/src/clsMain.8.vb.
+' 033_ZALVERIX3JSON/src/clsMain.3.vb; ScheduleHP_Details from 038_ZALVERIX5/src/clsMain.ScheduleHP.vb.
 ' PartA_GEN1_Details is built from 033_ZALVERIX3JSON/src/clsmain.2.vb itself (linked).
 Imports ADODB
 Partial Public Class clsMain

@@ -249,7 +249,7 @@ Partial Public Class frmZALVERIX6
 
     ''' <summary>
     ''' The Chapter VI-A part B (DedTot1), part C (DedTot2) and 80JJAA-type (DedTot3) totals from ret_misc,
-    ''' as 038's clsMain.ScheduleVIA_Details sums them (clsMain.28.vb:91-123).
+    ''' as 038's clsMain.ScheduleVIA_Details sums them (clsMain.ScheduleVIA_STTC.vb:91-123).
     ''' </summary>
     Private Sub SetDedTot()
         DedTot1 = 0 : DedTot2 = 0 : DedTot3 = 0
