@@ -51,18 +51,18 @@ Partial Public Class clsMain
         Dim dblTemp As Double
         ' Client-side cursors (3), opened static and optimistic (3, 3), give the RecordCount that
         ' the checks below depend on.
-        rs_A.CursorLocation = 3
+        rs_A.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Single quotes in Glcode are doubled so the code can sit inside the SQL string literal.
-        rs_A.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rs_A.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
-        rs_Res.CursorLocation = 3
-        rs_Aop.CursorLocation = 3
+        rs_Res.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rs_Aop.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
-        rs1.CursorLocation = 3
-        rs2.CursorLocation = 3
-        rs.CursorLocation = 3
-        rs_Res.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' ORDER BY SLNO", con, 3, 3)
-        rs_Aop.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='PART' ORDER BY SLNO", con, 3, 3)
+        rs1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rs2.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rs_Res.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' ORDER BY SLNO", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        rs_Aop.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='PART' ORDER BY SLNO", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         ' Before 2016, each Business row and its matching Trade row share this Id. It starts at
         ' 903 and rises by one for each code kept, so the first two codes get 903 and 904.
@@ -84,7 +84,7 @@ Partial Public Class clsMain
                 drPartA_GEN2("IncDclrdUs") = "N"
                 drPartA_GEN2("TotalSalesExcOneCr") = "N"
 
-                rs.Open("select * from ret_PGBP where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+                rs.Open("select * from ret_PGBP where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
 
                     ' Income counts as declared only when the three FIG values add up exactly to
@@ -95,7 +95,7 @@ Partial Public Class clsMain
                         ' rs is reused for the second query, and whichever query is open is closed
                         ' once below.
                         rs.Close()
-                        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type = 'R44AB_2020'", con, 3, 3)
+                        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type = 'R44AB_2020'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         If rs.RecordCount > 0 Then
                             drPartA_GEN2("TotalSalesExcOneCr") = rs.Fields("txt1").Value & ""
                             ' Only "Y" fills the two agreement fields. They default to "N" and
@@ -162,8 +162,8 @@ Partial Public Class clsMain
                 ' contains.
                 drPartA_GEN2("LiableSec92Eflg") = "N"
                 Dim rs3 As New ADODB.Recordset
-                rs3.CursorLocation = 3
-                rs3.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_92E'", con, 3, 3)
+                rs3.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+                rs3.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_92E'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs3.RecordCount > 0 Then
                     drPartA_GEN2("LiableSec92Eflg") = "Y"
                 End If
@@ -188,7 +188,7 @@ Partial Public Class clsMain
                     End If
                     drAuditInfo("AuditDate") = MdaDate(rs_A.Fields("Q_44AB_A_DATE").Value & "")
                     If Val(Mid(GlYear, 1, 4)) >= 2013 Then
-                        rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_Furn'", con, 3, 3)
+                        rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_Furn'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         If rs2.RecordCount > 0 Then
                             drAuditInfo("AuditReportFurnishDate") = rs2.Fields("txt1").Value & ""
 
@@ -205,11 +205,11 @@ Partial Public Class clsMain
             End If
 
             Dim rs92E As New ADODB.Recordset
-            rs92E.CursorLocation = 3
+            rs92E.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             ' Only 2013 to 2016 report 92E as an audit row. From 2017 it is carried by
             ' LiableSec92Eflg instead.
             If Val(Mid(GlYear, 1, 4)) >= 2013 And Val(Mid(GlYear, 1, 4)) < 2017 Then
-                rs92E.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_92E'", con, 3, 3)
+                rs92E.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_92E'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs92E.RecordCount > 0 Then
                     rs92E.MoveFirst()
                     drAuditDetails = dtAuditDetails.NewRow
@@ -230,7 +230,7 @@ Partial Public Class clsMain
 
 
             If Val(Mid(GlYear, 1, 4)) >= 2014 Then
-                rs92E.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_MAT'", con, 3, 3)
+                rs92E.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_MAT'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs92E.RecordCount > 0 Then
                     rs92E.MoveFirst()
                     drAuditDetails = dtAuditDetails.NewRow
@@ -247,7 +247,7 @@ Partial Public Class clsMain
 
                 ' Each remaining D_M6 record becomes its own audit row, with the act name from
                 ' txt1 and the date from txt2.
-                rs92E.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_M6' and (txt1 <> 'LLP Act' and txt1 <> 'MPT Act' and txt1 <> 'MCS Act')", con, 3, 3)
+                rs92E.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_M6' and (txt1 <> 'LLP Act' and txt1 <> 'MPT Act' and txt1 <> 'MCS Act')", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
                 If rs92E.RecordCount > 0 Then
                     rs92E.MoveFirst()
@@ -333,7 +333,7 @@ Partial Public Class clsMain
                             ' the current one, so each partner row gets the same flag and
                             ' percentage. For example, flagged shares of 30 and 20 give "YES" and
                             ' "50".
-                            rs2.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='PART' and fig_10 = 'f'", con, 3, 3)
+                            rs2.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='PART' and fig_10 = 'f'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                             If rs2.RecordCount > 0 Then
                                 rs2.MoveFirst()
                                 Do While Not rs2.EOF
@@ -354,7 +354,7 @@ Partial Public Class clsMain
 
                             ' Only the first PART record returned decides this flag, so all
                             ' partners get the same answer.
-                            rs2.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='PART'", con, 3, 3)
+                            rs2.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='PART'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
                             If rs2.RecordCount > 0 Then
                                 rs2.MoveFirst()

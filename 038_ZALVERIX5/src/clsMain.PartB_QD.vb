@@ -29,7 +29,7 @@ Partial Public Class clsMain
         Tr52D.CursorLocation = CursorLocationEnum.adUseClient
 
         ' Single quotes in Glcode are doubled so the code stays one quoted SQL string.
-        Tr52D.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='QD_T' or d_type='QD_M' or d_type='QD_F') and (grp is not null)", con, 3, 3)
+        Tr52D.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='QD_T' or d_type='QD_M' or d_type='QD_F') and (grp is not null)", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         ' With no QD_T, QD_M or QD_F row that has a grp, this returns before any table is touched,
         ' so PARTA_QD gets no row and GLManu is left unchanged.
         If Tr52D.RecordCount = 0 Then
@@ -47,7 +47,7 @@ Partial Public Class clsMain
         daPartAQD.Rows.Add(drPartAQD)
         Tr52D.Close()
 
-        Tr52D.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='QD_T' and (grp is not null)", con, 3, 3)
+        Tr52D.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='QD_T' and (grp is not null)", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If Tr52D.RecordCount > 0 Then
 
             drTradConcern = daTradConcern.NewRow
@@ -78,7 +78,7 @@ Partial Public Class clsMain
 
         ' This query has no grp filter, so GLManu is set and ManfactrConcern is added even when
         ' the QD_M or QD_F rows have no grp.
-        Tr52D.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='QD_M' or d_type='QD_F')", con, 3, 3)
+        Tr52D.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='QD_M' or d_type='QD_F')", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If Tr52D.RecordCount > 0 Then
 
             drManfacConcern = daManfacConcern.NewRow
@@ -92,7 +92,7 @@ Partial Public Class clsMain
         ' Val reads the leading number of GlYear's first four characters and gives 0 when they are
         ' not numeric, so such a year counts as before 2018.
         If Val(Mid(GlYear, 1, 4)) < 2018 Then
-            Tr52D.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='QD_M')", con, 3, 3)
+            Tr52D.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='QD_M')", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If Tr52D.RecordCount > 0 Then
 
                 drRawMaterial = daRawMaterial.NewRow
@@ -122,7 +122,7 @@ Partial Public Class clsMain
             Tr52D.Close()
         End If
 
-        Tr52D.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='QD_F')", con, 3, 3)
+        Tr52D.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='QD_F')", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If Tr52D.RecordCount > 0 Then
 
             drFinishBp = daFinishBp.NewRow

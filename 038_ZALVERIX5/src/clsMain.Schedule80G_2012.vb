@@ -83,13 +83,13 @@ Partial Public Class clsMain
         rsdep = New ADODB.Recordset
         ' A client-side cursor (3) gives a real RecordCount after Open, which the If checks below
         ' rely on. Open's 3, 3 are a static cursor with optimistic locking.
-        rsdep.CursorLocation = 3
+        rsdep.CursorLocation = CursorLocationEnum.adUseClient
         rsdep1 = New ADODB.Recordset
-        rsdep1.CursorLocation = 3
+        rsdep1.CursorLocation = CursorLocationEnum.adUseClient
 
         ' Quotes in Glcode are doubled so the code stays a single SQL string literal. fig_1 is
         ' compared as text, so a stored '0.00' still passes this filter.
-        rsdep.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GA' OR d_type='80GB' OR d_type='80GC' OR d_type='80GD') and fig_1 <>'0'", con, 3, 3)
+        rsdep.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GA' OR d_type='80GB' OR d_type='80GC' OR d_type='80GD') and fig_1 <>'0'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         ' With no rows, neither the Schedule80G row nor any category rows are added, and rsdep1 is
         ' never opened.
         If rsdep.RecordCount > 0 Then
@@ -126,7 +126,7 @@ Partial Public Class clsMain
             dtSch80G_2012.Rows.Add(drSch80G_2012)
 
             ' rsdep1 is reused for each category and must be closed before the next Open.
-            rsdep1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GA') and fig_1 <> '0'", con, 3, 3)
+            rsdep1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GA') and fig_1 <> '0'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If rsdep1.RecordCount > 0 Then
 
                 ' The totals still hold the all-category sums from above and must be cleared
@@ -216,7 +216,7 @@ Partial Public Class clsMain
             ' Runs whether or not 80GA returned rows, since the recordset was opened either way.
             rsdep1.Close()
 
-            rsdep1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GB') and fig_1 <> '0'", con, 3, 3)
+            rsdep1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GB') and fig_1 <> '0'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If rsdep1.RecordCount > 0 Then
 
                 totel = 0
@@ -291,7 +291,7 @@ Partial Public Class clsMain
             End If
             rsdep1.Close()
 
-            rsdep1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GC') and fig_1 <> '0'", con, 3, 3)
+            rsdep1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GC') and fig_1 <> '0'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If rsdep1.RecordCount > 0 Then
 
                 totel = 0
@@ -366,7 +366,7 @@ Partial Public Class clsMain
             End If
             rsdep1.Close()
 
-            rsdep1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GD') and fig_1 <> '0'", con, 3, 3)
+            rsdep1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GD') and fig_1 <> '0'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If rsdep1.RecordCount > 0 Then
 
                 totel = 0

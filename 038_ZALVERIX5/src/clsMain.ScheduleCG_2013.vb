@@ -71,7 +71,7 @@ Partial Public Class clsMain
         Dim sqlCode As String = Replace(Trim(Glcode), "'", "''")
         ' Only the first matching row is read. The arguments 3, 3 open it as a static cursor with
         ' optimistic locking.
-        dtrec.Open("select * from ret_cgain where code = '" & sqlCode & "'", con, 3, 3)
+        dtrec.Open("select * from ret_cgain where code = '" & sqlCode & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
         If dtrec.RecordCount > 0 Then
             dtrec.MoveFirst()
@@ -115,12 +115,12 @@ Partial Public Class clsMain
                 dr6_5.Item("BalanceCG") = 0
                 dr6_5.Item("LossSec94of7Or94of8") = 0
                 dr6_5.Item("BalCG") = 0
-                dtrec1.Open("select * from efile where code = '" & sqlCode & "' and type = 'NCAP1'", con, 3, 3)
+                dtrec1.Open("select * from efile where code = '" & sqlCode & "' and type = 'NCAP1'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If dtrec1.RecordCount > 0 Then
                     dr6_5.Item("FullConsideration") = Val(dtrec1.Fields("txt1").Value & "")
                 End If
                 dtrec1.Close()
-                dtrec1.Open("select * from efile where code = '" & sqlCode & "' and type = 'NCAP2'", con, 3, 3)
+                dtrec1.Open("select * from efile where code = '" & sqlCode & "' and type = 'NCAP2'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If dtrec1.RecordCount > 0 Then
                     dr6_5.Item("BalanceCG") = Val(dtrec1.Fields("txt2").Value & "")
 
@@ -145,7 +145,7 @@ Partial Public Class clsMain
                 dtrec1.Close()
                 ' NCAP1 is queried again because dtrec1 was reused for NCAP2. Its txt2, txt3 and
                 ' num1 fill the cost columns of this deduction row.
-                dtrec1.Open("select * from efile where code = '" & sqlCode & "' and type = 'NCAP1'", con, 3, 3)
+                dtrec1.Open("select * from efile where code = '" & sqlCode & "' and type = 'NCAP1'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If dtrec1.RecordCount > 0 Then
                     dr8.Item("AquisitCost") = Val(dtrec1.Fields("txt2").Value & "")
 

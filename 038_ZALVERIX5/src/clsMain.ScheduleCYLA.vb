@@ -105,7 +105,7 @@ Public Partial Class clsMain
         ' Single quotes in the code are doubled so the value stays inside the SQL literal,
         ' e.g. AB'C becomes AB''C. The arguments 3, 3 open a static cursor with optimistic
         ' locking. With client-side cursors this gives a usable RecordCount.
-        Rs1.Open("select * from ret_curloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        Rs1.Open("select * from ret_curloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         Try
         ' If the assessee has no stored loss record, only the ScheduleCYLA header row is
         ' added, with no heads and no totals.
@@ -295,7 +295,7 @@ Public Partial Class clsMain
                 ' CYLA_1 whose num6 letter picks the head: A for 15%, C for the applicable
                 ' rate, D for LTCG at 10% and E for LTCG at 20%; without such a row the head
                 ' is zero. Appending "" turns a Null field into an empty string, so Val yields 0.
-                RsCYLA.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'A'", con, 3, 3)
+                RsCYLA.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'A'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 r1 = dtIncCYLA.NewRow
                 If Not RsCYLA.EOF Then
                 r1.Item("IncOfCurYrUnderThatHead") = Val(RsCYLA.Fields("num1").Value & "")
@@ -333,7 +333,7 @@ Public Partial Class clsMain
                 dtsptatachangerate.Rows.Add(r15)
 
 
-                RsCYLA.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'C'", con, 3, 3)
+                RsCYLA.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'C'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
                 r1 = dtIncCYLA.NewRow
                 If Not RsCYLA.EOF Then
@@ -355,7 +355,7 @@ Public Partial Class clsMain
                 r15.Item("ScheduleCYLA_Id") = Val("28")
                 dtsptatach10.Rows.Add(r15)
 
-                RsCYLA.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'D'", con, 3, 3)
+                RsCYLA.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'D'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
                 r1 = dtIncCYLA.NewRow
                 If Not RsCYLA.EOF Then
@@ -376,7 +376,7 @@ Public Partial Class clsMain
                 r15.Item("ScheduleCYLA_Id") = Val("28")
                 dtsptatach20.Rows.Add(r15)
 
-                RsCYLA.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'E'", con, 3, 3)
+                RsCYLA.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'E'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 r1 = dtIncCYLA.NewRow
                 If Not RsCYLA.EOF Then
                 r1.Item("IncOfCurYrUnderThatHead") = Val(RsCYLA.Fields("num1").Value & "")

@@ -24,7 +24,7 @@ Partial Public Class clsMain
         ' Doubling quotes keeps an apostrophe in Glcode inside the SQL literal. Open arguments 3,
         ' 3 are a static cursor with optimistic locking. This recordset only tests whether the
         ' client has any such assets.
-        rsSched.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc<>'Machinery & Plant'", con, 3, 3)
+        rsSched.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc<>'Machinery & Plant'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' With no assets, no rows at all are added, not even the ScheduleDOA parent.
         If rsSched.RecordCount = 0 Then rsSched.Close() : Exit Sub
 
@@ -59,10 +59,10 @@ Partial Public Class clsMain
         ' Rates go 5, then 10, then 100, and then the loop exits. Only these three values reach
         ' the Select Case below.
         Do While True
-            rsSched1.Open("select sum(f_opbal) as opBal, sum(f_pur1) as pur1,sum(f_sales1) as sales1,sum(f_sales2) as sales2,sum(f_pur2) as pur2,sum(f_dep) as dep,sum(f_dep1) as dep1,sum(f_dep2) as dep2,sum(f_add1) as add1,sum(f_add2) as add2,sum(f_exps) as exps,sum(f_clbal) as clbal from ret_fassets where f_deprate=" & Val(depratep) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Buildings'", con, 3, 3)
+            rsSched1.Open("select sum(f_opbal) as opBal, sum(f_pur1) as pur1,sum(f_sales1) as sales1,sum(f_sales2) as sales2,sum(f_pur2) as pur2,sum(f_dep) as dep,sum(f_dep1) as dep1,sum(f_dep2) as dep2,sum(f_add1) as add1,sum(f_add2) as add2,sum(f_exps) as exps,sum(f_clbal) as clbal from ret_fassets where f_deprate=" & Val(depratep) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Buildings'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             ' The sum query always returns one row even when nothing matches, so this plain query
             ' is what shows whether the rate has any records. Its first row also supplies f_block.
-            rsZalverix5.Open("select f_block from ret_fassets where f_deprate=" & Val(depratep) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Buildings'", con, 3, 3)
+            rsZalverix5.Open("select f_block from ret_fassets where f_deprate=" & Val(depratep) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Buildings'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsZalverix5.RecordCount > 0 Then
 
                 ' The Building parent row is added once, on the first rate that has records.
@@ -152,8 +152,8 @@ Partial Public Class clsMain
         ' Rates go 10, then 25, then 20. This query leaves out both Buildings and 'Machinery &
         ' Plant'.
         Do While True
-            rsSched1.Open("select sum(f_opbal) as opBal, sum(f_pur1) as pur1,sum(f_sales1) as sales1,sum(f_sales2) as sales2,sum(f_pur2) as pur2,sum(f_dep) as dep,sum(f_dep1) as dep1,sum(f_dep2) as dep2,sum(f_add1) as add1,sum(f_add2) as add2,sum(f_exps) as exps,sum(f_clbal) as clbal from ret_fassets where f_deprate=" & Val(depratep) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and (ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant')", con, 3, 3)
-            rsZalverix5.Open("select f_block from ret_fassets where f_deprate=" & Val(depratep) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant'", con, 3, 3)
+            rsSched1.Open("select sum(f_opbal) as opBal, sum(f_pur1) as pur1,sum(f_sales1) as sales1,sum(f_sales2) as sales2,sum(f_pur2) as pur2,sum(f_dep) as dep,sum(f_dep1) as dep1,sum(f_dep2) as dep2,sum(f_add1) as add1,sum(f_add2) as add2,sum(f_exps) as exps,sum(f_clbal) as clbal from ret_fassets where f_deprate=" & Val(depratep) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and (ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant')", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+            rsZalverix5.Open("select f_block from ret_fassets where f_deprate=" & Val(depratep) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsZalverix5.RecordCount > 0 Then
                 ' The row is created before the Select Case because each case sets its own rate id
                 ' on it.

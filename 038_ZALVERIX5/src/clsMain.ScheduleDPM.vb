@@ -7,7 +7,7 @@ Partial Public Class clsMain
         rsmainOpBal.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         rsmainrate.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Single quotes in the code are doubled so the value stays inside the SQL string literal.
-        rsmain.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Machinery & Plant'", con, 3, 3)
+        rsmain.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Machinery & Plant'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' With no plant and machinery rows, the dataset is left untouched.
         If rsmain.RecordCount = 0 Then
             rsmain.Close()
@@ -38,8 +38,8 @@ Partial Public Class clsMain
             dtPlantMachinery.Rows.Add(drPlantMachinery)
             intDeprRate = 15
             Do
-                rsmainOpBal.Open("select sum(f_opbal) as opBal, sum(f_pur1) as pur1,sum(f_sales1) as sales1,sum(f_sales2) as sales2,sum(f_pur2) as pur2,sum(f_dep) as dep,sum(f_dep1) as dep1,sum(f_dep2) as dep2,sum(f_add1) as add1,sum(f_add2) as add2,sum(f_exps) as exps,sum(f_clbal) as clbal from ret_fassets where f_deprate=" & Val(intDeprRate) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Machinery & Plant'", con, 3, 3)
-                rsmainrate.Open("select f_block from ret_fassets where f_deprate=" & Val(intDeprRate) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Machinery & Plant'", con, 3, 3)
+                rsmainOpBal.Open("select sum(f_opbal) as opBal, sum(f_pur1) as pur1,sum(f_sales1) as sales1,sum(f_sales2) as sales2,sum(f_pur2) as pur2,sum(f_dep) as dep,sum(f_dep1) as dep1,sum(f_dep2) as dep2,sum(f_add1) as add1,sum(f_add2) as add2,sum(f_exps) as exps,sum(f_clbal) as clbal from ret_fassets where f_deprate=" & Val(intDeprRate) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Machinery & Plant'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+                rsmainrate.Open("select f_block from ret_fassets where f_deprate=" & Val(intDeprRate) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Machinery & Plant'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 ' Rate and detail rows are added only for rates that have at least one asset row.
                 If rsmainrate.RecordCount > 0 Then
                     ' Each rate's id must be the same here and in the detail Select below. Rate45

@@ -41,12 +41,12 @@ Partial Public Class clsMain
         rsScheduleOs = New Recordset
         ' Client-side cursor (adUseClient), so RecordCount gives the real count instead of -1 and
         ' the "> 0" checks work.
-        rsScheduleOs.CursorLocation = 3
+        rsScheduleOs.CursorLocation = CursorLocationEnum.adUseClient
         rsOthSource = New Recordset
-        rsOthSource.CursorLocation = 3
+        rsOthSource.CursorLocation = CursorLocationEnum.adUseClient
 
         ' Doubling single quotes keeps a code that contains an apostrophe inside the SQL literal.
-        rsScheduleOs.Open("select * from ret_other where code = '" + Replace(Trim(Glcode), "'", "''") + "'", con, 3, 3)
+        rsScheduleOs.Open("select * from ret_other where code = '" + Replace(Trim(Glcode), "'", "''") + "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         Dim row As DataRow
         Dim CDA As Object
         If rsScheduleOs.RecordCount > 0 Then
@@ -118,7 +118,7 @@ Partial Public Class clsMain
                 ' after every city test fails. If a city key repeats, the last row's amount stays
                 ' in the column, while OTH464 adds them all.
                 If Val(Mid(GlYear, 1, 4)) >= 2019 Then
-                    rsOthSource.Open("select * from ret_dep1 where code = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type = 'OTHS1' order by slno", con, 3, 3)
+                    rsOthSource.Open("select * from ret_dep1 where code = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type = 'OTHS1' order by slno", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                     If rsOthSource.RecordCount > 0 Then
                         rsOthSource.MoveFirst()
                         Do While Not rsOthSource.EOF
@@ -200,7 +200,7 @@ Partial Public Class clsMain
                 ' This year band does not overlap the 2019 branch, so rsOthSource is opened at
                 ' most once per call.
                 If Val(Mid(GlYear, 1, 4)) >= 2013 And Val(Mid(GlYear, 1, 4)) < 2019 Then
-                    rsOthSource.Open("select * from ret_dep1 where code = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type = 'OTHS1' order by slno", con, 3, 3)
+                    rsOthSource.Open("select * from ret_dep1 where code = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type = 'OTHS1' order by slno", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                     If rsOthSource.RecordCount > 0 Then
                         rsOthSource.MoveFirst()
                         Do While Not rsOthSource.EOF

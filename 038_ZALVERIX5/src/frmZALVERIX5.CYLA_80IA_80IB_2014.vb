@@ -13,7 +13,7 @@ Partial Public Class frmZALVERIX5
 
         ' TempNO is joined as text, so 3 selects type 'EX_3'. Quotes in Glcode are doubled so the
         ' code stays one SQL string literal.
-        RsEx.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EX_" & TempNO & "'", con, 3, 3)
+        RsEx.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EX_" & TempNO & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 		
 		' With no matching rows nothing is written; otherwise each row yields one
 		' ExemptionOrDednUs54Dtls block. The writer is left open because the caller owns it.
@@ -47,8 +47,8 @@ Partial Public Class frmZALVERIX5
         Try
         Temp = ""
         rsretloss = New ADODB.Recordset
-        rsretloss.CursorLocation = 3
-        rsretloss.Open("select * from ret_curloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rsretloss.CursorLocation = CursorLocationEnum.adUseClient
+        rsretloss.Open("select * from ret_curloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
 
         SW.WriteLine("<IncCYLA>")
@@ -86,8 +86,8 @@ Partial Public Class frmZALVERIX5
 
         Dim rst As New ADODB.Recordset
         ' A client-side cursor gives an exact RecordCount, which the check below relies on.
-        rst.CursorLocation = 3
-        rst.Open("select * from ret_Dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='80IA'", con, 3, 3)
+        rst.CursorLocation = CursorLocationEnum.adUseClient
+        rst.Open("select * from ret_Dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='80IA'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         Dim income As Double
         ' With no 80IA row the whole Schedule80_IA element is omitted; only the first row's
         ' figures are used.
@@ -147,8 +147,8 @@ Partial Public Class frmZALVERIX5
         Dim sr As New StreamReader(fs)
 
         Dim rst As New ADODB.Recordset
-        rst.CursorLocation = 3
-        rst.Open("select * from ret_Dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='80IB'", con, 3, 3)
+        rst.CursorLocation = CursorLocationEnum.adUseClient
+        rst.Open("select * from ret_Dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='80IB'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         Dim income As Double
         ' Same rules as the 80-IA schedule: no row means no element, and only the first row is
         ' read.

@@ -375,8 +375,8 @@ Partial Public Class frmZALVERIX5
         rs = New ADODB.Recordset
         ' Single quotes in Glcode are doubled so it stays one SQL string literal. Cursor type 3 is
         ' a static cursor, which reports a real RecordCount instead of -1.
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATT'", con, 3, 3)
-        rsnew.Open("select * from zalverix_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATT'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        rsnew.Open("select * from zalverix_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         sw.WriteLine(" <TaxPayableOnDeemedTI>")
         If rsnew.RecordCount > 0 Then
             ' Appending "" turns a Null field into an empty string, and Val of that gives 0; Val
@@ -428,11 +428,11 @@ Partial Public Class frmZALVERIX5
         Dim strSection20 As String
         rs = New ADODB.Recordset
         ' Cursor location 3 is a client-side cursor, so RecordCount holds the real row count.
-        rs.CursorLocation = 3
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         mattax = 0
         mateduce = 0
-        rs.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rs.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         sw.WriteLine("  <ZALVERIXScheduleAMT>")
         If rs.RecordCount > 0 Then
             sw.WriteLine("    <TotalIncItem11>" & Val(rs.Fields("fig_3").Value & "") & "</TotalIncItem11>")
@@ -482,11 +482,11 @@ Partial Public Class frmZALVERIX5
         Dim rs As ADODB.Recordset
         Dim strSection20 As String
         rs = New ADODB.Recordset
-        rs.CursorLocation = 3
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         mattax = 0
         mateduce = 0
-        rs.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rs.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         sw.WriteLine("  <ScheduleAMT>")
         If rs.RecordCount > 0 Then
             If Val(Mid(GlYear, 1, 4)) < 2020 Then

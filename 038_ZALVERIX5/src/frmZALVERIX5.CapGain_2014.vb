@@ -43,13 +43,13 @@ Partial Public Class frmZALVERIX5
         ' and gain, and added back into the deemed totals. If there are no rows, SUM returns one
         ' row holding Null, which becomes "" and then Val gives 0. Before 2015 both stay 0.
         If Val(Mid(GlYear, 1, 4)) >= 2015 Then
-            rs_newF.Open("select sum(num3) as [TTT] from efile where code = '" & codeSql & "' and type = 'L_2015_DEEM'", con, 3, 3)
+            rs_newF.Open("select sum(num3) as [TTT] from efile where code = '" & codeSql & "' and type = 'L_2015_DEEM'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_newF.RecordCount > 0 Then
                 rs_newF.MoveLast()
                 lonTransfer = Val(rs_newF.Fields("ttt").Value & "")
             End If
             rs_newF.Close()
-            rs_newF.Open("select sum(num3) as [TTT] from efile where code = '" & codeSql & "' and type = 'S_2015_DEEM'", con, 3, 3)
+            rs_newF.Open("select sum(num3) as [TTT] from efile where code = '" & codeSql & "' and type = 'S_2015_DEEM'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_newF.RecordCount > 0 Then
                 rs_newF.MoveLast()
                 shrTransfer = Val(rs_newF.Fields("ttt").Value & "")
@@ -64,7 +64,7 @@ Partial Public Class frmZALVERIX5
         oWrite.WriteLine("<ShortTermCapGain>")
 
         ' Only the first matching row is read; any further Cap2014_1 rows are ignored.
-        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_1'", con, 3, 3)
+        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             oWrite.WriteLine("<SaleofLandBuild>")
             ' Appending "" before Val turns a Null field into 0. This pattern is used throughout.
@@ -94,7 +94,7 @@ Partial Public Class frmZALVERIX5
         oWrite.WriteLine("<CapgainonAssets>" & 0 & "</CapgainonAssets>")
         oWrite.WriteLine("</SlumpSaleInStcg>")
 
-        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'NCAP1'", con, 3, 3)
+        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'NCAP1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             oWrite.WriteLine("<EquityMFonSTT>")
             oWrite.WriteLine("<MFSectionCode>1A</MFSectionCode>")
@@ -107,7 +107,7 @@ Partial Public Class frmZALVERIX5
             ' The equity element continues from a second row (NCAP2). rs now holds NCAP2, and the
             ' Close after End If closes that recordset.
             rs.Close()
-            rs.Open("select * from efile where code = '" & codeSql & "' and type = 'NCAP2'", con, 3, 3)
+            rs.Open("select * from efile where code = '" & codeSql & "' and type = 'NCAP2'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             oWrite.WriteLine("<TotalDedn>" & Val(rs.Fields("txt1").Value & "") & "</TotalDedn>")
             oWrite.WriteLine("</DeductSec48>")
             oWrite.WriteLine("<BalanceCG>" & Val(rs.Fields("txt2").Value & "") & "</BalanceCG>")
@@ -149,13 +149,13 @@ Partial Public Class frmZALVERIX5
 
         ' This recordset stays open until TotalSTCG. It feeds SaleOnOtherAssets, the deemed
         ' amounts and the total.
-        rs.Open("select * from ret_cgain where code = '" & codeSql & "'", con, 3, 3)
+        rs.Open("select * from ret_cgain where code = '" & codeSql & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         oWrite.WriteLine("<SaleOnOtherAssets>")
 
         If Val(Mid(GlYear, 1, 4)) >= 2018 Then
             ' From 2018 the short-term block takes txt1 for three tags and txt2 for the fourth.
             ' The long-term block uses txt3 and txt4 of the same SHR_OTH row.
-            rs_newF.Open("select * from efile  where code  = '" & codeSql & "' and  type  = 'SHR_OTH'", con, 3, 3)
+            rs_newF.Open("select * from efile  where code  = '" & codeSql & "' and  type  = 'SHR_OTH'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_newF.RecordCount > 0 Then
                 oWrite.WriteLine("<FullValueConsdRecvUnqshr>" & Val(rs_newF.Fields("txt1").Value & "") & "</FullValueConsdRecvUnqshr>")
                 oWrite.WriteLine("<FairMrktValueUnqshr>" & Val(rs_newF.Fields("txt1").Value & "") & "</FairMrktValueUnqshr>")
@@ -220,10 +220,10 @@ Partial Public Class frmZALVERIX5
         Else
             ' This first query only tests whether any deemed rows exist, which sets the flag to Y.
             ' Non-54B rows are then listed in UnutilizedCg, ordered by num1.
-            rs_newF.Open("select * from efile where code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
+            rs_newF.Open("select * from efile where code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_newF.RecordCount > 0 Then
                 rs_newF.Close()
-                rs_newF.Open("select * from efile where txt2<>'54B' and code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
+                rs_newF.Open("select * from efile where txt2<>'54B' and code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 oWrite.WriteLine("<UnutilizedStcgFlag>Y</UnutilizedStcgFlag>")
                 If rs_newF.RecordCount > 0 Then
                 rs_newF.MoveFirst()
@@ -244,7 +244,7 @@ Partial Public Class frmZALVERIX5
                 oWrite.WriteLine("</UnutilizedCg>")
                 End If
                 rs_newF.Close()
-                rs_newF.Open("select * from efile where txt2='54B' and code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
+                rs_newF.Open("select * from efile where txt2='54B' and code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 ' Only the first 54B row is written, even if more exist.
                 If rs_newF.RecordCount > 0 Then
                     rs_newF.MoveFirst()
@@ -290,7 +290,7 @@ Partial Public Class frmZALVERIX5
         oWrite.WriteLine("</ShortTermCapGain>")
 
         oWrite.WriteLine("<LongTermCapGain>")
-        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_2'", con, 3, 3)
+        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_2'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             oWrite.WriteLine("<SaleofLandBuild>")
             oWrite.WriteLine("<FullConsideration>" & Val(rs.Fields("num1").Value & "") & "</FullConsideration>")
@@ -313,7 +313,7 @@ Partial Public Class frmZALVERIX5
         End If
         rs.Close()
 
-        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'CG_2014_B'", con, 3, 3)
+        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'CG_2014_B'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             oWrite.WriteLine("<SlumpSaleInLtcg>")
             oWrite.WriteLine("<FullConsideration>" & Val(rs.Fields("txt17").Value & "") & "</FullConsideration>")
@@ -339,7 +339,7 @@ Partial Public Class frmZALVERIX5
         End If
         rs.Close()
 
-        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_3'", con, 3, 3)
+        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             oWrite.WriteLine("<SaleofBondsDebntr>")
             oWrite.WriteLine("<FullConsideration>" & Val(rs.Fields("num1").Value & "") & "</FullConsideration>")
@@ -362,7 +362,7 @@ Partial Public Class frmZALVERIX5
 
         ' ret_cgain is opened again for the Proviso 112 block. Nothing is written when the client
         ' has no row.
-        rs.Open("select * from ret_cgain where code = '" & codeSql & "'", con, 3, 3)
+        rs.Open("select * from ret_cgain where code = '" & codeSql & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             oWrite.WriteLine("<Proviso112Applicable>")
             oWrite.WriteLine("<Proviso112SectionCode>22</Proviso112SectionCode>")
@@ -401,11 +401,11 @@ Partial Public Class frmZALVERIX5
 
         ' This recordset stays open until IncChargeableHeadCapGain. The deemed LTCG, TotalLTCG and
         ' the head total below read from it.
-        rs.Open("select * from ret_cgain where code = '" & codeSql & "'", con, 3, 3)
+        rs.Open("select * from ret_cgain where code = '" & codeSql & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             oWrite.WriteLine("<SaleofAssetNA>")
             If Val(Mid(GlYear, 1, 4)) >= 2018 Then
-                rs_newF.Open("select * from efile  where code  = '" & codeSql & "' and  type  = 'SHR_OTH'", con, 3, 3)
+                rs_newF.Open("select * from efile  where code  = '" & codeSql & "' and  type  = 'SHR_OTH'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs_newF.RecordCount > 0 Then
                     oWrite.WriteLine("<FullValueConsdRecvUnqshr>" & Val(rs_newF.Fields("txt3").Value & "") & "</FullValueConsdRecvUnqshr>")
                     oWrite.WriteLine("<FairMrktValueUnqshr>" & Val(rs_newF.Fields("txt3").Value & "") & "</FairMrktValueUnqshr>")
@@ -446,10 +446,10 @@ Partial Public Class frmZALVERIX5
             oWrite.WriteLine("<ExemptionGrandTotal>" & Val(rs.Fields("fig_3385").Value & "") & "</ExemptionGrandTotal>")
             oWrite.WriteLine("</ExemptionOrDednUs54>")
         Else
-            rs_newF.Open("select * from efile where code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, 3, 3)
+            rs_newF.Open("select * from efile where code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_newF.RecordCount > 0 Then
                 rs_newF.Close()
-                rs_newF.Open("select * from efile where txt2<>'54B' and code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, 3, 3)
+                rs_newF.Open("select * from efile where txt2<>'54B' and code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 oWrite.WriteLine("<UnutilizedLtcgFlag>Y</UnutilizedLtcgFlag>")
                 If rs_newF.RecordCount > 0 Then
                 rs_newF.MoveFirst()
@@ -467,7 +467,7 @@ Partial Public Class frmZALVERIX5
                 oWrite.WriteLine("</UnutilizedCg>")
                 End If
                 rs_newF.Close()
-                rs_newF.Open("select * from efile where txt2='54B' and code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, 3, 3)
+                rs_newF.Open("select * from efile where txt2='54B' and code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs_newF.RecordCount > 0 Then
                     rs_newF.MoveFirst()
                     oWrite.WriteLine("<UnutilizedCgConst>")
@@ -508,7 +508,7 @@ Partial Public Class frmZALVERIX5
         ' Before 2018 every Cap2014_4 row is written as a generic DeducClaimDtls. From 2018 only
         ' 54EC rows are accepted, ordered by txt1, and any other section stops the application.
         If Val(Mid(GlYear, 1, 4)) < 2018 Then
-            rs.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_4'", con, 3, 3)
+            rs.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_4'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.RecordCount > 0 Then
                 rs.MoveFirst()
                 Do While rs.EOF = False
@@ -527,7 +527,7 @@ Partial Public Class frmZALVERIX5
             End If
             rs.Close()
         Else
-            rs.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_4' order by txt1", con, 3, 3)
+            rs.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_4' order by txt1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.RecordCount > 0 Then
                 rs.MoveFirst()
                 Do While rs.EOF = False
@@ -580,7 +580,7 @@ Partial Public Class frmZALVERIX5
         oWrite.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
         ' BCap2014_1 num3 is the applicable-rate loss set against the 15% gain. For example, a
         ' gain of 40000 less 10000 gives 30000. When no row exists, CFIG1 is not assigned here.
-        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_1'", con, 3, 3)
+        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             oWrite.WriteLine("<StclSetoffAppRate>" & rs.Fields("num3").Value & "</StclSetoffAppRate>")
             ' Each set-off is counted against the loss column it comes from, not the block it
@@ -609,7 +609,7 @@ Partial Public Class frmZALVERIX5
         oWrite.WriteLine("<CurrYearIncome>" & IIf(STCG_Sp_Old > 0, STCG_Sp_Old, 0) & "</CurrYearIncome>")
         ' BCap2014_3 num1 is the 15% loss set against applicable-rate gain. CFIG3 is assigned only
         ' when the row exists.
-        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_3'", con, 3, 3)
+        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             oWrite.WriteLine("<StclSetoff15Per>" & rs.Fields("num1").Value & "</StclSetoff15Per>")
             STCG_150 = STCG_150 + Val(rs.Fields("num1").Value & "")
@@ -629,7 +629,7 @@ Partial Public Class frmZALVERIX5
         oWrite.WriteLine("<CurrYearIncome>" & IIf(LTCG_10_Old > 0, LTCG_10_Old, 0) & "</CurrYearIncome>")
         ' The 10% block takes num1, num2, num3 and num5; num4 is not read here. For example, a
         ' gain of 100000 less 5000, 0, 20000 and 10000 gives 65000, and CFIG4 gets the same value.
-        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_4'", con, 3, 3)
+        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_4'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             oWrite.WriteLine("<StclSetoff15Per>" & rs.Fields("num1").Value & "</StclSetoff15Per>")
             oWrite.WriteLine("<StclSetoff30Per>" & rs.Fields("num2").Value & "</StclSetoff30Per>")
@@ -656,7 +656,7 @@ Partial Public Class frmZALVERIX5
         oWrite.WriteLine("<CurrYearIncome>" & IIf(LTCG_20_Old > 0, LTCG_20_Old, 0) & "</CurrYearIncome>")
         ' The 20% block takes num1 to num4. Without a row the full gain is written, but CFIG5 is
         ' not assigned.
-        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_5'", con, 3, 3)
+        rs.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_5'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             oWrite.WriteLine("<StclSetoff15Per>" & rs.Fields("num1").Value & "</StclSetoff15Per>")
             oWrite.WriteLine("<StclSetoff30Per>" & rs.Fields("num2").Value & "</StclSetoff30Per>")
@@ -700,7 +700,7 @@ Partial Public Class frmZALVERIX5
         oWrite.WriteLine("</CurrYrLosses>")
 
         ' This reads the same ret_cgain row again for the quarterly split.
-        rs.Open("select * from ret_cgain where code = '" & codeSql & "'", con, 3, 3)
+        rs.Open("select * from ret_cgain where code = '" & codeSql & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         oWrite.WriteLine("<AccruOrRecOfCG>")
         oWrite.WriteLine("<ShortTermUnder15Per>")
         oWrite.WriteLine("<DateRange>")

@@ -162,10 +162,10 @@ Partial Public Class frmZALVERIX5
 
 		F_BSXML_2019("PL")
 		Dim rsSpecActv As New Recordset
-		rsSpecActv.CursorLocation = 3
+		rsSpecActv.CursorLocation = CursorLocationEnum.adUseClient
 		' CursorLocation 3 is a client-side cursor, and open modes 3,3 are static with optimistic
 		' locking, so RecordCount is an exact count.
-		rsSpecActv.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SPEC19'", con, 3, 3)
+		rsSpecActv.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SPEC19'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 		' With no SPEC19 row, only turnover and net income are written, both as 0. Otherwise just
 		' the first row is used, and & "" turns a Null field into an empty string.
 		If rsSpecActv.RecordCount = 0 Then
@@ -278,7 +278,7 @@ Partial Public Class frmZALVERIX5
 
 		' Sums fig_1 over every 10A group, and a Null fig_1 counts as 0 through Val(... & ""). For
 		' example, rows of 500 and 250 give 750.
-		rs10A.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10A' order by grp", con, 3, 3)
+		rs10A.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10A' order by grp", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
 		If rs10A.RecordCount > 0 Then
 			rs10A.MoveFirst()

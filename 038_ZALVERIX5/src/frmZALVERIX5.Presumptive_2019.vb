@@ -17,9 +17,9 @@ Partial Public Class frmZALVERIX5
         Dim rs As New ADODB.Recordset
         Dim rs1 As New ADODB.Recordset
         Dim rsMV As New ADODB.Recordset
-        rs.CursorLocation = 3
-        rs1.CursorLocation = 3
-        rsMV.CursorLocation = 3
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rs1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rsMV.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim str As String
         Dim str1 As String
         Dim CreditOnReceipt As Double = 0
@@ -30,7 +30,7 @@ Partial Public Class frmZALVERIX5
             str = sr.ReadLine
             If InStr(str, "<NoBooksOfAccPL>") Then
                 ' Doubling single quotes keeps a quote in Glcode inside the SQL string literal.
-                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44AD' ORDER BY SLNO", con, 3, 3)
+                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44AD' ORDER BY SLNO", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     rs.MoveFirst()
                     While Not rs.EOF
@@ -52,7 +52,7 @@ Partial Public Class frmZALVERIX5
 
                 ' Only the first F4S row is read. It holds both the 44AD figures here and the
                 ' 44ADA figures below.
-                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, 3, 3)
+                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
 
                     str1 = "<PersumptiveInc44AD>"
@@ -91,7 +91,7 @@ Partial Public Class frmZALVERIX5
                 End If
                 rs.Close()
 
-                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44ADA' ORDER BY SLNO", con, 3, 3)
+                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44ADA' ORDER BY SLNO", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     rs.MoveFirst()
                     While Not rs.EOF
@@ -111,7 +111,7 @@ Partial Public Class frmZALVERIX5
                 End If
                 rs.Close()
 
-                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, 3, 3)
+                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     ' Kept for the 44AE totals. It stays 0 when there is no F4S row.
                     CreditOnReceipt = Val(rs.Fields("fig_10").Value & "")
@@ -129,7 +129,7 @@ Partial Public Class frmZALVERIX5
                 End If
                 rs.Close()
 
-                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44AE' ORDER BY SLNO", con, 3, 3)
+                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44AE' ORDER BY SLNO", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     rs.MoveFirst()
                     While Not rs.EOF
@@ -151,7 +151,7 @@ Partial Public Class frmZALVERIX5
 
                 Dim TotMonths As Double = 0
                 Dim GoodsCarrige As Double = 0
-                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='VEHTN'", con, 3, 3)
+                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='VEHTN'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     rs.MoveFirst()
                     While Not rs.EOF
@@ -260,8 +260,8 @@ Partial Public Class frmZALVERIX5
         Dim TotLossSetoff As Double = 0
 
         Dim rs As New ADODB.Recordset
-        rs.CursorLocation = 3
-        rs.Open("select * from ret_PGBP where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rs.Open("select * from ret_PGBP where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             ' A negative FIG_A37 is a business loss. It is kept as a positive amount available for
             ' set-off.
@@ -277,7 +277,7 @@ Partial Public Class frmZALVERIX5
             End If
         End If
         rs.Close()
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SP35'", con, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SP35'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             If Val(rs.Fields("num3").Value & "") > 0 Then
                 CurYrSpecLoss = Val(rs.Fields("num3").Value & "")

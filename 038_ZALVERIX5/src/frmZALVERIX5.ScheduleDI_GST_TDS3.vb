@@ -31,7 +31,7 @@ Partial Public Class frmZALVERIX5
 		sFile.Close()
 		fs1.Close()
 		' Doubling single quotes keeps Glcode from ending the SQL literal.
-		cnt11.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SCHDI'", con, 3, 3)
+		cnt11.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SCHDI'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 		If cnt11.RecordCount > 0 Then
 			' Val of a field's text gives 0 for a null field, since DBNull.ToString is empty. Val
 			' also reads only the leading number, so "1500abc" gives 1500.
@@ -240,7 +240,7 @@ Partial Public Class frmZALVERIX5
 			ElseIf InStr(TranStr, "<OthersPANNotAvlblDtl>", CompareMethod.Text) <> 0 Then 
 				' The query is reopened and closed at each marker so that the one recordset can be
 				' reused.
-				cnt11.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'N_2020'", con, 3, 3)
+				cnt11.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'N_2020'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 				If cnt11.RecordCount > 0 Then
 					cnt11.MoveFirst()
 					' RetDuplicate makes sure <BadDebtAmtDtlsTotal> is written at most once. It
@@ -254,7 +254,7 @@ Partial Public Class frmZALVERIX5
 				cnt11.Close()
 				sFile1.WriteLine(TranStr)
 			ElseIf InStr(TranStr, "<OthersAmtLt1Lakh>", CompareMethod.Text) <> 0 Then 
-				cnt11.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'N_2020'", con, 3, 3)
+				cnt11.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'N_2020'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 				If cnt11.RecordCount > 0 Then
 					cnt11.MoveFirst()
 					If RetDuplicate = False Then
@@ -309,7 +309,7 @@ Partial Public Class frmZALVERIX5
 		' "2019-20". The _Dup file is still opened and closed either way.
 		If Val(Mid(GlYear, 1, 4)) >= 2019 Then
 			cnt11.CursorLocation = CursorLocationEnum.adUseClient
-			cnt11.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'GSTR'", con, 3, 3)
+			cnt11.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'GSTR'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 			If cnt11.RecordCount > 0 Then
 				cnt11.MoveFirst()
 				' With no GSTR rows, no <ScheduleGST> element is written at all.
@@ -344,7 +344,7 @@ Partial Public Class frmZALVERIX5
 		Dim cnt11 As New ADODB.Recordset
 		cnt11.CursorLocation = CursorLocationEnum.adUseClient
 		' Ordering by val(num1) sorts numerically, so row 10 follows row 9 rather than row 1.
-		cnt11.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = '" & Replace(TempType, "'", "''") & "' order by val(num1)", con, 3, 3)
+		cnt11.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = '" & Replace(TempType, "'", "''") & "' order by val(num1)", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 		If cnt11.RecordCount > 0 Then
 			cnt11.MoveFirst()
 			Do While Not cnt11.EOF
@@ -368,7 +368,7 @@ Partial Public Class frmZALVERIX5
 		cnt11.CursorLocation = CursorLocationEnum.adUseClient
 		' Only property-sale TDS rows with a nonzero bank_amt or circle are taken. With none,
 		' <ScheduleTDS3> is omitted entirely.
-		cnt11.Open("select * from ret_taxes where nat_payment='Sale of Property' and (val(bank_amt & '')<>'0' or val(circle & '')<>'0') and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TDS'", con, 3, 3)
+		cnt11.Open("select * from ret_taxes where nat_payment='Sale of Property' and (val(bank_amt & '')<>'0' or val(circle & '')<>'0') and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TDS'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 		If cnt11.RecordCount > 0 Then
 			TranStr = "<ScheduleTDS3>"
 			sFile.WriteLine(TranStr)

@@ -302,10 +302,10 @@ Partial Public Class frmZALVERIX5
         If Val(Mid(GlYear, 1, 4)) >= 2019 Then
             RsIrd = New ADODB.Recordset
             ' A client-side cursor is used so that RecordCount gives the real row count.
-            RsIrd.CursorLocation = 3
+            RsIrd.CursorLocation = CursorLocationEnum.adUseClient
 
             ' Single quotes in the code are doubled so they stay inside the SQL string literal.
-            RsIrd.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_M6' and (txt1 = 'LLP Act' or txt1 = 'MPT Act' or txt1 = 'MCS Act')", con, 3, 3)
+            RsIrd.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_M6' and (txt1 = 'LLP Act' or txt1 = 'MPT Act' or txt1 = 'MCS Act')", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
             If RsIrd.RecordCount > 0 Then
                 ' The output file is opened only when at least one matching row exists.

@@ -188,7 +188,7 @@ Partial Public Class frmZALVERIX5
                 ' A static cursor (type 3) gives a real RecordCount. Only the first row is used,
                 ' and & "" turns a Null field into an empty string. These lines are written before
                 ' the closing ReturnFileSec line, which is written later.
-                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, 3, 3)
+                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     If (rs.Fields("txt1").Value & "") <> "" Then
                         sw.WriteLine("      <AckNoOriginalReturn>" & rs.Fields("txt1").Value & "</AckNoOriginalReturn>")
@@ -204,7 +204,7 @@ Partial Public Class frmZALVERIX5
             ' For AY 2020 with TempRetFileSec "14", only the notice number and date are added.
             If (TempRetFileSec = "14" And Val(Mid(GlYear, 1, 4)) = 2020 And (StartStr = "<ReturnFileSec>") And InStr(line, "</ReturnFileSec>", CompareMethod.Text)) _
                 Then
-                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, 3, 3)
+                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
 
                     If (rs.Fields("txt2").Value & "") <> "" Then
@@ -220,7 +220,7 @@ Partial Public Class frmZALVERIX5
             ' GLRetType plus the notice details. With no row, the line is kept.
             If (Val(Mid(GlYear, 1, 4)) >= 2014 And Val(Mid(GlYear, 1, 4)) < 2019) And (StartStr = "<ReturnType>") And _
             InStr(line, "</ReturnType>", CompareMethod.Text) Then
-                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, 3, 3)
+                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     If (rs.Fields("txt1").Value & "") <> "" Then
                         sw.WriteLine("      <ReturnType>" & GLRetType & "</ReturnType>") 'Add Return Type (05-June-2014)

@@ -121,7 +121,7 @@ abc1:
         Dim rssf1 As New ADODB.Recordset
         ' Quotes in the code are doubled so the SQL literal stays intact. A static cursor (3)
         ' makes RecordCount usable.
-        rssf1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_92E'", con, 3, 3)
+        rssf1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_92E'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rssf1.RecordCount > 0 Then
             rssf1.MoveFirst()
             If Val(Mid(GlYear, 1, 4)) >= 2017 Then
@@ -151,8 +151,8 @@ abc1:
         str = ""
         rs = New ADODB.Recordset
         ' A client-side cursor, so RecordCount holds the real row count.
-        rs.CursorLocation = 3
-        rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, 3, 3)
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             ' Appending "" turns a null field into an empty string, which Val reads as 0. fig_10
             ' is stored with the opposite sign.
@@ -161,7 +161,7 @@ abc1:
             PL_FS44ADA = Val(rs.Fields("grp").Value & "")
         End If
         rs.Close()
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='VEHTN'", con, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='VEHTN'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             Do While Not rs.EOF
