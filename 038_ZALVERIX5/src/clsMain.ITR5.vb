@@ -18,7 +18,7 @@ Partial Public Class clsMain
         rsh1.CursorLocation = ADODB.CursorLocationEnum.adUseServer
 
         ' Apostrophes in the client code are doubled so the value stays inside the SQL literal.
-        rsh.Open("select * from ret_house where code = '" & Trim(Glcode).Replace("'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic, -1)
+        rsh.Open("select * from ret_house where code = '" & Trim(Glcode).Replace("'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsh.RecordCount = 0 Then
         Else
             ' DHPS links each property's child rows; HPSNO is DHPS - 16 (first property 101, key 117).
@@ -208,7 +208,7 @@ Partial Public Class clsMain
                             End If
                         End If
                         ' Co-owners 5 and 6 are matched to the property by its exact address text.
-                        rsh1.Open("select * from efile where code = '" & Trim(Glcode).Replace("'", "''") & "' and type = 'CO5' and txt22 = '" & (Convert.ToString(rsh.Fields("add_H1").Value) & "").Replace("'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic, -1)
+                        rsh1.Open("select * from efile where code = '" & Trim(Glcode).Replace("'", "''") & "' and type = 'CO5' and txt22 = '" & (Convert.ToString(rsh.Fields("add_H1").Value) & "").Replace("'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         If rsh1.RecordCount > 0 Then
                             dr_Co = TblCoOwners.NewRow()
                             dr_Co("CoOwnersSNo") = "5"
@@ -219,7 +219,7 @@ Partial Public Class clsMain
                             TblCoOwners.Rows.Add(dr_Co)
                         End If
                         rsh1.Close()
-                        rsh1.Open("select * from efile where code = '" & Trim(Glcode).Replace("'", "''") & "' and type = 'CO6' and txt22 = '" & (Convert.ToString(rsh.Fields("add_H1").Value) & "").Replace("'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic, -1)
+                        rsh1.Open("select * from efile where code = '" & Trim(Glcode).Replace("'", "''") & "' and type = 'CO6' and txt22 = '" & (Convert.ToString(rsh.Fields("add_H1").Value) & "").Replace("'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         If rsh1.RecordCount > 0 Then
                             dr_Co = TblCoOwners.NewRow()
                             dr_Co("CoOwnersSNo") = "6"
