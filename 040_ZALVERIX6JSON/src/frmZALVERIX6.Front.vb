@@ -8,7 +8,7 @@ Imports ADODB
 Partial Public Class frmZALVERIX6
     Dim ClientPath As String
     Dim Net54F As Double
-    ' The quote and the indentation prefixes of ScheduleUD_JSON (.15.vb).
+    ' The quote and the indentation prefixes of ScheduleUD_JSON (frmZALVERIX6.ScheduleUD.vb).
     Const qs As String = """"
     Const i6 As String = "", i7 As String = "", i8 As String = "", i9 As String = ""
 
