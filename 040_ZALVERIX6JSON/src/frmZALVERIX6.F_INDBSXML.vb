@@ -23,13 +23,13 @@ Partial Public Class frmZALVERIX6
         Try
         ' A client-side cursor (3) makes RecordCount return the real row count, which the check
         ' below relies on.
-        rs.CursorLocation = 3
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         If TempType = "BAL" Then
             ' Rows are read in pslno order, and tags open and close in that order, so nesting
             ' depends on the pslno sequence.
-            rs.Open("select * from ret_taxauditnew where (d_type = 'INDBS' and code = '" + Replace(Trim(Glcode), "'", "''") + "') order by pslno", con, 3, 3)
+            rs.Open("select * from ret_taxauditnew where (d_type = 'INDBS' and code = '" + Replace(Trim(Glcode), "'", "''") + "') order by pslno", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         Else
-            rs.Open("select * from ret_taxauditnew where (d_type = 'INDPL' and code = '" + Replace(Trim(Glcode), "'", "''") + "') order by pslno", con, 3, 3)
+            rs.Open("select * from ret_taxauditnew where (d_type = 'INDPL' and code = '" + Replace(Trim(Glcode), "'", "''") + "') order by pslno", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         End If
         If rs.RecordCount > 0 Then

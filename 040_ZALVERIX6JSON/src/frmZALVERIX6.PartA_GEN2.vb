@@ -32,7 +32,7 @@ Partial Public Class frmZALVERIX6
         ' The 3, 3 arguments are adOpenStatic and adLockOptimistic. Together with the client-side
         ' cursor set above, RecordCount returns a real count, which every "RecordCount > 0" test
         ' here relies on.
-        RsRet2.Open("select * from ret_1 where code = '" & SqlCode & "'", con, 3, 3)
+        RsRet2.Open("select * from ret_1 where code = '" & SqlCode & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RsRet2.RecordCount > 0 Then
             WriteJSON("""LiableSec44AAflg"":""" & IIf(Val(RsRet2.Fields("Q_44AA").Value & "") = 1, "Y", "N") & """" & ",")
         Else
@@ -44,7 +44,7 @@ Partial Public Class frmZALVERIX6
         Dim AgrOFAllAmtRcvd As String = "Y"
         Dim AgrOFAllPayMade As String = "Y"
 
-        RsRet2.Open("select * from ret_PGBP where code = '" & SqlCode & "'", con, 3, 3)
+        RsRet2.Open("select * from ret_PGBP where code = '" & SqlCode & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RsRet2.RecordCount > 0 Then
             ' When the three FIG_2535..2537 figures do not add up to FIG_A37, IncDclrdUs is N and
             ' the sales and agreement answers come from efile. Otherwise IncDclrdUs is Y and those
@@ -55,7 +55,7 @@ Partial Public Class frmZALVERIX6
                 ' The ret_PGBP recordset is reused for the efile query here. Each path leaves
                 ' exactly one recordset open for the Close below.
                 RsRet2.Close()
-                RsRet2.Open("select * from efile where code = '" & SqlCode & "' and  type = 'R44AB_2020'", con, 3, 3)
+                RsRet2.Open("select * from efile where code = '" & SqlCode & "' and  type = 'R44AB_2020'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If RsRet2.RecordCount > 0 Then
                     ' txt1 is copied as stored. Only the value "Y" lets txt2 and txt3 replace the
                     ' "Y" defaults, and a blank txt2 or txt3 keeps "Y".
@@ -78,7 +78,7 @@ Partial Public Class frmZALVERIX6
         WriteJSON("""AgrOFAllAmtsRcvd"":""" & AgrOFAllAmtRcvd & """" & ",")
         WriteJSON("""AgrOFAllPayMade"":""" & AgrOFAllPayMade & """" & ",")
         '44ab
-        RsRet2.Open("select * from ret_1 where code = '" & SqlCode & "'", con, 3, 3)
+        RsRet2.Open("select * from ret_1 where code = '" & SqlCode & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         ' Fields are read without a RecordCount check, so a ret_1 row must exist for this code.
         WriteJSON("""LiableSec44ABflg"":""" & IIf(Val(RsRet2.Fields("Q_44AB_A").Value & "") = 1, "Y", "N") & """" & ",")
         Dim AuditedByAccountantFlg As String = "N"
@@ -98,7 +98,7 @@ Partial Public Class frmZALVERIX6
 
             WriteJSON("""AuditInfo"":")
             WriteJSON("{")
-            RsNew.Open("select * from efile where code = '" & SqlCode & "' and type = 'D_Furn'", con, 3, 3)
+            RsNew.Open("select * from efile where code = '" & SqlCode & "' and type = 'D_Furn'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If RsNew.RecordCount > 0 Then
 
                 WriteJSON("""AuditReportFurnishDate"":""" & RsNew.Fields("txt1").Value & "" & """" & ",")
@@ -107,7 +107,7 @@ Partial Public Class frmZALVERIX6
             ' The first four characters of GlYear are taken as the year. From 2024 the
             ' acknowledgement number and UDIN are added.
             If Val(Mid(GlYear, 1, 4)) >= 2024 Then
-                RsNew.Open("select * from efile where code = '" & SqlCode & "' and type = 'TA_ACK'", con, 3, 3)
+                RsNew.Open("select * from efile where code = '" & SqlCode & "' and type = 'TA_ACK'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If RsNew.RecordCount > 0 Then
 
                     ' AckNum44AB is written unquoted as a JSON number, while UDIN is quoted.
@@ -130,7 +130,7 @@ Partial Public Class frmZALVERIX6
         RsRet2.Close()
 
         'start 92e
-        RsRet2.Open("select * from efile where code = '" & SqlCode & "' and (type = 'D_92E')", con, 3, 3)
+        RsRet2.Open("select * from efile where code = '" & SqlCode & "' and (type = 'D_92E')", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RsRet2.RecordCount > 0 Then
             WriteJSON("""LiableSec92Eflg"":""" & "Y" & """,")
             RsRet2.MoveFirst()
@@ -150,7 +150,7 @@ Partial Public Class frmZALVERIX6
         RsRet2.Close()
         'end 92e
         'start mat and other
-        RsRet2.Open("select * from efile where code = '" & SqlCode & "' and (type = 'D_MAT' or (type = 'D_M6' and (txt1 <> 'LLP Act' and txt1 <> 'MPT Act' and txt1 <> 'MCS Act' and txt1 <> 'Others' and txt1 <> 'Companies Act' )))", con, 3, 3)
+        RsRet2.Open("select * from efile where code = '" & SqlCode & "' and (type = 'D_MAT' or (type = 'D_M6' and (txt1 <> 'LLP Act' and txt1 <> 'MPT Act' and txt1 <> 'MCS Act' and txt1 <> 'Others' and txt1 <> 'Companies Act' )))", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
         If RsRet2.RecordCount > 0 Then
             WriteJSON("""AccountAuditFlag"":""" & "Y" & """" & ",")
@@ -190,7 +190,7 @@ Partial Public Class frmZALVERIX6
             WriteJSON("""AccountAuditFlag"":""" & "N" & """" & ",")
         End If
         RsRet2.Close()
-        RsRet2.Open("select * from efile where code = '" & SqlCode & "' and type = 'D_M6' and (txt1 = 'LLP Act' or txt1 = 'MPT Act' or txt1 = 'MCS Act' or txt1 = 'Others' or txt1 = 'Companies Act')", con, 3, 3)
+        RsRet2.Open("select * from efile where code = '" & SqlCode & "' and type = 'D_M6' and (txt1 = 'LLP Act' or txt1 = 'MPT Act' or txt1 = 'MCS Act' or txt1 = 'Others' or txt1 = 'Companies Act')", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RsRet2.RecordCount > 0 Then
             WriteJSON("""AuditReportDetails"":")
             WriteJSON("[")
@@ -244,7 +244,7 @@ Partial Public Class frmZALVERIX6
         WriteJSON("""HoldingStatus"":")
         WriteJSON("{")
         Dim NatOfComp As Int16 = 0
-        RsRet2.Open("select * from ret_1 where code = '" & SqlCode & "'", con, 3, 3)
+        RsRet2.Open("select * from ret_1 where code = '" & SqlCode & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         ' NatOfCompFlg is written without a comma, which is added below only when more members
         ' follow.
         WriteJSON("""NatOfCompFlg"":""" & RsRet2.Fields("n_company").Value & "" & """" & "")
@@ -264,7 +264,7 @@ Partial Public Class frmZALVERIX6
                 If Trim(RsRet2.Fields("hold_comp_pan").Value & "") <> "" Then WriteJSON("""CompPAN"":""" & RsRet2.Fields("hold_comp_pan").Value & "" & """" & ",")
                 Dim Rs80GCode As New ADODB.Recordset
                 Rs80GCode.CursorLocation = CursorLocationEnum.adUseClient
-                Rs80GCode.Open("select * from efile where code = '" & SqlCode & "' and type = 'HOLD1'", con, 3, 3)
+                Rs80GCode.Open("select * from efile where code = '" & SqlCode & "' and type = 'HOLD1'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If Rs80GCode.RecordCount > 0 Then
                     Rs80GCode.MoveFirst()
                     ' Only the first HOLD1 row is used. txt2 is the share percent and txt1 is the
@@ -292,7 +292,7 @@ Partial Public Class frmZALVERIX6
                 WriteJSON("]")
             End If
             If NatOfComp = 1 Or NatOfComp = 3 Then
-                RsNew.Open("select * from ret_md_be where code = '" & SqlCode & "' AND D_TYPE='SUB'", con, 3, 3)
+                RsNew.Open("select * from ret_md_be where code = '" & SqlCode & "' AND D_TYPE='SUB'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If RsNew.RecordCount > 0 Then
 
                     WriteJSON(",")
@@ -337,7 +337,7 @@ Partial Public Class frmZALVERIX6
 
         ' Closes HoldingStatus.
         WriteJSON("},")
-        RsDep1.Open("select * from ret_dep1 where code = '" & SqlCode & "' and (d_type = 'AMG1' or d_type = 'AMG2' or d_type = 'AMG3' or d_type = 'AMG4')", con, 3, 3)
+        RsDep1.Open("select * from ret_dep1 where code = '" & SqlCode & "' and (d_type = 'AMG1' or d_type = 'AMG2' or d_type = 'AMG3' or d_type = 'AMG4')", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RsDep1.RecordCount > 0 Then
             WriteJSON("""BusOrganisation"":")
             WriteJSON("[")
@@ -378,7 +378,7 @@ Partial Public Class frmZALVERIX6
             WriteJSON("],")
         End If
         RsDep1.Close()
-        RsNew.Open("select * from ret_md_be where code = '" & SqlCode & "' AND D_TYPE='MD' and name is not null", con, 3, 3)
+        RsNew.Open("select * from ret_md_be where code = '" & SqlCode & "' AND D_TYPE='MD' and name is not null", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RsNew.RecordCount > 0 Then
 
             WriteJSON("""KeyPersons"":")
@@ -437,7 +437,7 @@ Partial Public Class frmZALVERIX6
             WriteJSON("],")
         End If
         RsNew.Close()
-        RsNew.Open("select * from ret_md_be where code = '" & SqlCode & "' and D_TYPE='BE' and name is not null", con, 3, 3)
+        RsNew.Open("select * from ret_md_be where code = '" & SqlCode & "' and D_TYPE='BE' and name is not null", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RsNew.RecordCount > 0 Then
             WriteJSON("""ShareHolderInfo"":")
             WriteJSON("[")
@@ -472,7 +472,7 @@ Partial Public Class frmZALVERIX6
             WriteJSON("],")
         End If
         RsNew.Close()
-        RsNew.Open("select * from ret_md_be where code = '" & SqlCode & "' and D_TYPE='BE1' and name is not null", con, 3, 3)
+        RsNew.Open("select * from ret_md_be where code = '" & SqlCode & "' and D_TYPE='BE1' and name is not null", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RsNew.RecordCount > 0 Then
             WriteJSON("""OwnershipInfo"":")
             WriteJSON("[")
@@ -513,7 +513,7 @@ Partial Public Class frmZALVERIX6
         ' The company is reported as unlisted unless an RMCHK2 row exists and the year is 2023 or
         ' later.
         Dim CompUnlister As String = "Y"
-        RsNew.Open("select * from efile where code = '" & SqlCode & "' and type = 'RMCHK2'", con, 3, 3)
+        RsNew.Open("select * from efile where code = '" & SqlCode & "' and type = 'RMCHK2'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RsNew.RecordCount > 0 And Val(Mid(GlYear, 1, 4)) >= 2023 Then
             CompUnlister = "N"
         End If
@@ -539,7 +539,7 @@ Partial Public Class frmZALVERIX6
         RsRet2.Close()
 
         '-------NAT-BUS--AND TRADE----------
-        RsDep1.Open("select * from ret_DEP1 where code = '" & SqlCode & "' AND D_TYPE='NAT' and fig_1 <>'' ORDER BY SLNO", con, 3, 3)
+        RsDep1.Open("select * from ret_DEP1 where code = '" & SqlCode & "' AND D_TYPE='NAT' and fig_1 <>'' ORDER BY SLNO", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RsDep1.RecordCount > 0 Then
             ' The leading comma is needed because NatureOfComp closes without one. When there are
             ' no rows, nothing is written.

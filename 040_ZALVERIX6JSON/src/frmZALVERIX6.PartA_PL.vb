@@ -24,7 +24,7 @@ Partial Public Class frmZALVERIX6
         rs1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Single quotes in the code are doubled so the value stays inside the SQL literal. Rows
         ' are processed in pslno order, which fixes the JSON field order.
-        rs.Open("select * from ret_taxauditnew where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'PL_6' order by pslno", con, 3, 3)
+        rs.Open("select * from ret_taxauditnew where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'PL_6' order by pslno", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             Do While rs.EOF = False
@@ -82,7 +82,7 @@ Partial Public Class frmZALVERIX6
                         ' The detail list is written only when the total is non-zero, and it comes
                         ' before the total's own field. rs1 is shared by several branches, so it
                         ' must be closed before the next Open.
-                        rs1.Open("select * from ret_taxauditnew where (slno =504 or slno=505 ) and figure<>'' and   code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'PL_6' order by pslno", con, 3, 3)
+                        rs1.Open("select * from ret_taxauditnew where (slno =504 or slno=505 ) and figure<>'' and   code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'PL_6' order by pslno", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         If rs1.RecordCount > 0 Then
                             Call WriteJSON("""" & "OtherOperatingRevenueDtls" & """" & ":")
                             Call WriteJSON("[")
@@ -114,7 +114,7 @@ Partial Public Class frmZALVERIX6
 
                     ElseIf rs.Fields("J_Field").Value.ToString & "" = "MiscOthIncome" And Not Val(rs.Fields("figure").Value.ToString & "") = 0 Then
 
-                        rs1.Open("select * from ret_taxauditnew where (slno =509 or slno=510 ) and figure<>'' and   code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'PL_6' order by pslno", con, 3, 3)
+                        rs1.Open("select * from ret_taxauditnew where (slno =509 or slno=510 ) and figure<>'' and   code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'PL_6' order by pslno", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         If rs1.RecordCount > 0 Then
                             Call WriteJSON("""" & "OtherIncDtls" & """" & ":")
                             Call WriteJSON("[")
@@ -141,7 +141,7 @@ Partial Public Class frmZALVERIX6
                     ElseIf rs.Fields("J_Field").Value.ToString & "" = "OthersPANNotAvlblDtlTotal" Then
                         Dim Amounttot As Double = 0
                         If Val(rs.Fields("figure").Value.ToString & "") > 0 Then
-                            rs1.Open("select * from efile where code =  '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BD1JSON'", con, 3, 3)
+                            rs1.Open("select * from efile where code =  '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BD1JSON'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                             If rs1.RecordCount > 0 Then
                                 rs1.MoveFirst()
                                 Call WriteJSON("""" & "OthersPANNotAvlblDtl" & """" & ":")
@@ -202,7 +202,7 @@ Partial Public Class frmZALVERIX6
                         End If
                         ' Bad debt rows are read whether or not the total above is positive. Rows
                         ' with a figure of '' or '0' are excluded.
-                        rs1.Open("select * from ret_taxauditnew where (slno =537 or slno=538 or slno=539) and figure<>'' and figure <>'0' and   code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'PL_6' order by pslno", con, 3, 3)
+                        rs1.Open("select * from ret_taxauditnew where (slno =537 or slno=538 or slno=539) and figure<>'' and figure <>'0' and   code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'PL_6' order by pslno", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         If rs1.RecordCount > 0 Then
                             Call WriteJSON("""" & "BadDebtAmtDtls" & """" & ":")
                             Call WriteJSON("[")
@@ -267,7 +267,7 @@ MiscOthIncm:
 
                                 Dim rs2 As New ADODB.Recordset
                                 rs2.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                                rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'PLSUB' and txt1='8031'", con, 3, 3)
+                                rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'PLSUB' and txt1='8031'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                                 If rs2.RecordCount > 0 Then
 
                                     rs2.MoveFirst()
@@ -321,7 +321,7 @@ MiscOthIncm:
 
                         Dim rs2 As New ADODB.Recordset
                         rs2.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                        rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'PLSUB' and txt1='534'", con, 3, 3)
+                        rs2.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'PLSUB' and txt1='534'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         If rs2.RecordCount > 0 Then
 
                             rs2.MoveFirst()
@@ -376,7 +376,7 @@ nextstep:
     Private Sub PresJSON()
         Dim rs As New ADODB.Recordset
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44AE' ORDER BY SLNO", con, 3, 3)
+        rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44AE' ORDER BY SLNO", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             Call WriteJSON("""" & "NatOfBus44AE" & """" & ":")
@@ -400,7 +400,7 @@ nextstep:
 
         Dim TotNumMonth As Double = 0
         Dim PresumIncUs44E As Double = 0
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='VEHTN'", con, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='VEHTN'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             Call WriteJSON("""" & "GoodsDtlsUs44AE" & """" & ":")

@@ -14,7 +14,7 @@ Partial Public Class frmZALVERIX6
         rs.CursorLocation = CursorLocationEnum.adUseClient
         ' Single quotes in the client code are doubled so they stay inside the SQL string literal.
         ' The client-side cursor gives a true RecordCount, which the test below relies on.
-        rs.Open("select * from ret_Dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='80IB'", con, 3, 3)
+        rs.Open("select * from ret_Dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='80IB'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             WriteJSON("""Schedule80_IB"":")
             WriteJSON("{")
@@ -197,7 +197,7 @@ Partial Public Class frmZALVERIX6
         rs.CursorLocation = CursorLocationEnum.adUseClient
         ' The val(fig_12)>0 filter runs in the database. A zero, negative or non-numeric stored
         ' total leaves the whole schedule out.
-        rs.Open("select * from ret_Dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='80IC' and val(fig_12)>0", con, 3, 3)
+        rs.Open("select * from ret_Dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='80IC' and val(fig_12)>0", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             WriteJSON("""Schedule80_IC"":")
             WriteJSON("{")

@@ -20,7 +20,7 @@ Partial Public Class frmZALVERIX6
 
         ' Doubling single quotes keeps a code containing an apostrophe inside the SQL string
         ' literal.
-        Rs.Open("select * from ret_cfloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3) '1
+        Rs.Open("select * from ret_cfloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic) '1
         ' With no saved row, the schedule is written as an empty object, "ScheduleCFL":{},
         ' followed by the comma at the end.
         If Rs.RecordCount > 0 Then

@@ -25,14 +25,14 @@ Partial Public Class frmZALVERIX6
         Dim rs As New ADODB.Recordset
         ' A client-side cursor makes RecordCount a real row count; with a server cursor it can be
         ' -1 and the zero-filled branch would run.
-        rs.CursorLocation = 3
+        rs.CursorLocation = CursorLocationEnum.adUseClient
         Dim Flag = False
         str.WriteLine("<ScheduleDI>")
         ' Each helper below opens its own append stream on the same file, so this writer must be
         ' closed first or the second open of the file fails.
         str.Close()
         fs.Close()
-        rs.Open(strsql, mdMain.con, 3, 3)
+        rs.Open(strsql, mdMain.con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
         '################ Schedule DI################################
         If (rs.RecordCount > 0) Then

@@ -19,7 +19,7 @@ Partial Public Class frmZALVERIX6
 
 
         ' Single quotes in Glcode are doubled so the value stays inside the SQL string literal.
-        rs.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc<>'Machinery & Plant'", con, 3, 3)
+        rs.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc<>'Machinery & Plant'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount = 0 Then
             rs.Close()
             Exit Sub
@@ -42,7 +42,7 @@ Partial Public Class frmZALVERIX6
             ' one needs a comma.
             Dim separator As String = ","
 
-            rs.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Buildings'", con, 3, 3)
+            rs.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Buildings'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If rs.RecordCount = 0 Then
                 rs.Close()
             Else
@@ -58,8 +58,8 @@ Partial Public Class frmZALVERIX6
 
                 ' Visits building rates in the order 5, 10, 40, then leaves the loop.
                 Do While True
-                    rs1.Open("select sum(f_opbal) as opBal, sum(f_pur1) as pur1,sum(f_sales1) as sales1,sum(f_sales2) as sales2,sum(f_pur2) as pur2,sum(f_dep) as dep,sum(f_dep1) as dep1,sum(f_dep2) as dep2,sum(f_add1) as add1,sum(f_add2) as add2,sum(f_exps) as exps,sum(f_clbal) as clbal from ret_fassets where f_deprate=" & Val(valCounter) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Buildings'", con, 3, 3)
-                    rsb.Open("select f_block from ret_fassets where f_deprate=" & Val(valCounter) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Buildings'", con, 3, 3)
+                    rs1.Open("select sum(f_opbal) as opBal, sum(f_pur1) as pur1,sum(f_sales1) as sales1,sum(f_sales2) as sales2,sum(f_pur2) as pur2,sum(f_dep) as dep,sum(f_dep1) as dep1,sum(f_dep2) as dep2,sum(f_add1) as add1,sum(f_add2) as add2,sum(f_exps) as exps,sum(f_clbal) as clbal from ret_fassets where f_deprate=" & Val(valCounter) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Buildings'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+                    rsb.Open("select f_block from ret_fassets where f_deprate=" & Val(valCounter) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and ret_fassets.desc='Buildings'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                     ' rsb is used to test whether any rows exist, because a SUM query without
                     ' GROUP BY still returns one row, with Nulls, when nothing matches.
                     If rsb.RecordCount > 0 Then
@@ -142,7 +142,7 @@ Partial Public Class frmZALVERIX6
 
 
             ' Covers every description other than Buildings and Machinery & Plant.
-            rs.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant')", con, 3, 3)
+            rs.Open("select * from ret_fassets where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant')", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If rs.RecordCount = 0 Then
                 rs.Close()
             Else
@@ -152,8 +152,8 @@ Partial Public Class frmZALVERIX6
                 ' FurnitureFittings, IntangibleAssets or Ships.
                 valCounter = 10
                 Do While True
-                    rs1.Open("select sum(f_opbal) as opBal, sum(f_pur1) as pur1,sum(f_sales1) as sales1,sum(f_sales2) as sales2,sum(f_pur2) as pur2,sum(f_dep) as dep,sum(f_dep1) as dep1,sum(f_dep2) as dep2,sum(f_add1) as add1,sum(f_add2) as add2,sum(f_exps) as exps,sum(f_clbal) as clbal from ret_fassets where f_deprate=" & Val(valCounter) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and (ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant')", con, 3, 3)
-                    rsb.Open("select f_block from ret_fassets where f_deprate=" & Val(valCounter) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and (ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant')", con, 3, 3)
+                    rs1.Open("select sum(f_opbal) as opBal, sum(f_pur1) as pur1,sum(f_sales1) as sales1,sum(f_sales2) as sales2,sum(f_pur2) as pur2,sum(f_dep) as dep,sum(f_dep1) as dep1,sum(f_dep2) as dep2,sum(f_add1) as add1,sum(f_add2) as add2,sum(f_exps) as exps,sum(f_clbal) as clbal from ret_fassets where f_deprate=" & Val(valCounter) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and (ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant')", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
+                    rsb.Open("select f_block from ret_fassets where f_deprate=" & Val(valCounter) & " and code = '" & Replace(Trim(Glcode), "'", "''") & "' and (ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant')", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                     If rsb.RecordCount > 0 Then
                         Select Case valCounter
                             Case 10

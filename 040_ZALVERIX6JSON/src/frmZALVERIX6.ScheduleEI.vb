@@ -15,28 +15,28 @@ Partial Public Class frmZALVERIX6
         TT = New ADODB.Recordset
         ' A client-side cursor makes RecordCount give the real row count, which the checks below
         ' depend on.
-        TT.CursorLocation = 3
+        TT.CursorLocation = CursorLocationEnum.adUseClient
         Dim rs As ADODB.Recordset
         rs = New ADODB.Recordset
-        rs.CursorLocation = 3
+        rs.CursorLocation = CursorLocationEnum.adUseClient
         Dim AmtIncDTAA As Double
         Dim TotAmtIncDTAA As Double
         Dim IncDTAA As Boolean
         IncDTAA = False
         ' DTAA rows are checked first because they alone are enough to make the schedule appear,
         ' even with no ret_misc row.
-        TT.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DTAA_IE'", con, 3, 3)
+        TT.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DTAA_IE'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If TT.RecordCount > 0 Then
             IncDTAA = True
         End If
         TT.Close()
         ' TT stays open until the end of the method. All Fig_ and num_ values are read from its
         ' first row.
-        TT.Open("select * from ret_misc where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        TT.Open("select * from ret_misc where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If TT.RecordCount > 0 Or IncDTAA Then
             WriteJSON(Chr(34) & "ScheduleEI" & Chr(34) + ":")
             WriteJSON("{")
-            rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'AGRI_LAND'", con, 2, 3)
+            rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'AGRI_LAND'", con, CursorTypeEnum.adOpenDynamic, LockTypeEnum.adLockOptimistic)
             If rs.RecordCount > 0 Then
                 rs.MoveFirst()
                 WriteJSON(Chr(34) & "ExcNetAgriInc" & Chr(34) + ":")
@@ -74,7 +74,7 @@ Partial Public Class frmZALVERIX6
             End If
             rs.Close()
             If IncDTAA Then
-                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DTAA_IE'", con, 3, 3)
+                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DTAA_IE'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     rs.MoveFirst()
                     WriteJSON(Chr(34) & "IncNotChrgblAsPerDTAA" & Chr(34) + ":")
@@ -111,7 +111,7 @@ Partial Public Class frmZALVERIX6
                     WriteJSON("{")
                     WriteJSON(Chr(34) & "OthersIncDtls" & Chr(34) + ":")
                     WriteJSON("[")
-                    rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EXEMSPE' and txt1='10(10D)'", con, 3, 3)
+                    rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EXEMSPE' and txt1='10(10D)'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                     If rs.RecordCount > 0 Then
                         WriteJSON("{")
                         ' The year comes from the first four characters of GlYear. Up to 2021 the

@@ -20,11 +20,11 @@ Partial Public Class frmZALVERIX6
         iCount = 0
         ' A client-side cursor (3) makes RecordCount return the real row count, so the test below
         ' can rely on it.
-        rsTDS.CursorLocation = 3
+        rsTDS.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' The code is single-quoted with doubled apostrophes so a value containing ' stays inside
         ' the SQL literal. Only rows with rate_intt other than '0' are read, so every country
         ' listed has foreign tax paid.
-        rsTDS.Open("select * from ret_taxes where rate_intt <> '0' and code = '" & Replace(Trim$(Glcode), "'", "''") & "' and d_type = 'REB90'", con, 3, 3)
+        rsTDS.Open("select * from ret_taxes where rate_intt <> '0' and code = '" & Replace(Trim$(Glcode), "'", "''") & "' and d_type = 'REB90'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' With no rows, nothing is written, and the ScheduleFSI key is left out of the output
         ' entirely.
         If rsTDS.RecordCount > 0 Then

@@ -45,7 +45,7 @@ Partial Public Class frmZALVERIX6
         ' Quotes in the client code are doubled so the SQL literal stays closed. The client-side
         ' cursor gives a real RecordCount, and ADO's 3, 3 opens it static with optimistic locking.
         ' Only the first matching row is read, and with no row the values stay 0.
-        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_STCG1'", con, 3, 3)
+        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_STCG1'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If (rsSPI.RecordCount > 0) Then
             rsSPI.MoveFirst()
             ' Appending "" turns a Null field into an empty string, for which Val returns 0.
@@ -55,7 +55,7 @@ Partial Public Class frmZALVERIX6
         ' rsSPI is reused for every query, so each Open must be closed before the next one.
         rsSPI.Close()
 
-        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_STCG2'", con, 3, 3)
+        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_STCG2'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If (rsSPI.RecordCount > 0) Then
             rsSPI.MoveFirst()
             SIBBJ111A = Val(rsSPI("txt1").Value & "")
@@ -63,7 +63,7 @@ Partial Public Class frmZALVERIX6
         End If
         rsSPI.Close()
 
-        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_LTCG1'", con, 3, 3)
+        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_LTCG1'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If (rsSPI.RecordCount > 0) Then
             rsSPI.MoveFirst()
             SIBBJ112A = Val(rsSPI("txt1").Value & "")
@@ -71,7 +71,7 @@ Partial Public Class frmZALVERIX6
         End If
         rsSPI.Close()
 
-        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_LTCG2'", con, 3, 3)
+        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_LTCG2'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If (rsSPI.RecordCount > 0) Then
             rsSPI.MoveFirst()
             SIBBJ2A = Val(rsSPI("txt1").Value & "")
@@ -79,7 +79,7 @@ Partial Public Class frmZALVERIX6
         End If
         rsSPI.Close()
 
-        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_LTCG3'", con, 3, 3)
+        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_LTCG3'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If (rsSPI.RecordCount > 0) Then
             rsSPI.MoveFirst()
             SIBBJ21 = Val(rsSPI("txt1").Value & "")
@@ -87,7 +87,7 @@ Partial Public Class frmZALVERIX6
         End If
         rsSPI.Close()
 
-        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'DIV17'", con, 3, 3)
+        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'DIV17'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If (rsSPI.RecordCount > 0) Then
             rsSPI.MoveFirst()
             DIV17 = Val(rsSPI("txt1").Value & "")
@@ -97,7 +97,7 @@ Partial Public Class frmZALVERIX6
 
         ' Only txt5 of the SIBBJ record is kept here, and it only counts toward the income test
         ' that decides whether slot rows are built.
-        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SIBBJ'", con, 3, 3)
+        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SIBBJ'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If (rsSPI.RecordCount > 0) Then
             rsSPI.MoveFirst()
             SIBBJLFY = Val(rsSPI("txt5").Value & "")
@@ -107,7 +107,7 @@ Partial Public Class frmZALVERIX6
         Dim VDA As Double = 0, VDATAX As Double = 0
         ' PF111 keeps its figures in num1 and num2, not the txt fields. They enter both totals as
         ' VDA and VDATAX.
-        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'PF111'", con, 3, 3)
+        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'PF111'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If (rsSPI.RecordCount > 0) Then
             rsSPI.MoveFirst()
             VDA = Val(rsSPI("num1").Value & "")
@@ -121,7 +121,7 @@ Partial Public Class frmZALVERIX6
         Dim PTI_LTCG10P112A As Double = 0
         Dim PTI_LTCG20P As Double = 0
         ' Of the APTIINC record, num2, num4 and num5 feed the PTI rows written after the list.
-        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'APTIINC'", con, 3, 3)
+        rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'APTIINC'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If (rsSPI.RecordCount > 0) Then
             rsSPI.MoveFirst()
             PTIINC = Val(rsSPI("num1").Value & "")
@@ -137,7 +137,7 @@ Partial Public Class frmZALVERIX6
 
         ' ret_misc holds up to four section slots (sec_n, rate_n, amtin_n, amttax_n), and only its
         ' first row is read.
-        rsSPI.Open("select * from ret_misc where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rsSPI.Open("select * from ret_misc where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rsSPI.RecordCount > 0 Then
 
             WriteJSON("""SplCodeRateTax"":")
@@ -279,7 +279,7 @@ LOOP40:
                     ' From 2024 the SIBBJ record supplies this row's code as stored and its rate, income
                     ' and tax read by Val, and its income and tax are added to the totals. With no record,
                     ' a zero 5BBJ row takes its place.
-                    rsSIBBJ.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SIBBJ'", con, 3, 3)
+                    rsSIBBJ.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SIBBJ'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                     If rsSIBBJ.RecordCount > 0 Then
                         WriteJSON(Str & "{")
                         WriteJSON("""SecCode"":""" & rsSIBBJ("txt2").Value & "" & """" & ",")

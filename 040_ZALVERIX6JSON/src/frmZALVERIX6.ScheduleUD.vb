@@ -32,7 +32,7 @@ Partial Public Class frmZALVERIX6
 
         ' Single quotes in the code are doubled so it stays inside the SQL literal. Rows whose
         ' amt_recd is '0' are left out of every total and entry.
-        rs13.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'SCHUD' and amt_recd <> '0'", con, 3, 3)
+        rs13.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'SCHUD' and amt_recd <> '0'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs13.RecordCount > 0 Then
             rs13.MoveFirst()
             Do While Not rs13.EOF

@@ -65,7 +65,7 @@ Partial Public Class frmZALVERIX6
                 If Schmod = False Then
                     ' Quotes in Glcode are doubled so the code cannot end the SQL string literal
                     ' early.
-                    RsYearly.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'N_2020'", con, 3, 3)
+                    RsYearly.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'N_2020'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                     If RsYearly.RecordCount > 0 Then
                         RsYearly.MoveFirst()
                         If DutyTaxA = False Then
@@ -82,7 +82,7 @@ Partial Public Class frmZALVERIX6
                 End If
                 Sw.WriteLine(sData)
             ElseIf InStr(sData, "<OthersAmtLt1Lakh>", CompareMethod.Text) Then
-                RsYearly.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'N_2020'", con, 3, 3)
+                RsYearly.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'N_2020'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If RsYearly.RecordCount > 0 Then
                     RsYearly.MoveFirst()
                     If DutyTaxA = False Then
@@ -195,7 +195,7 @@ Partial Public Class frmZALVERIX6
     Private Sub Remarks()
         Dim Adoremark As New ADODB.Recordset
         Adoremark.CursorLocation = CursorLocationEnum.adUseClient
-        Adoremark.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "'  and d_type='NOTES'", con, 3, 3)
+        Adoremark.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "'  and d_type='NOTES'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If Adoremark.RecordCount > 0 Then
             Adoremark.MoveFirst()
             ' A Null or blank note leaves the file untouched. Notes is written as it stands into
