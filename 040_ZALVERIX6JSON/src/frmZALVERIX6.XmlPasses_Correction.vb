@@ -38,8 +38,8 @@ Partial Public Class frmZALVERIX6
         ' FileMode.Append adds to any temp file already present, so "_Dup" must not exist when
         ' this starts.
         Dim fs1 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
-        Dim Sw As StreamWriter = New StreamWriter(CType(fs1, Stream))
-        Dim sr As StreamReader = New StreamReader(CType(fs, Stream))
+        Dim Sw As StreamWriter = New StreamWriter(fs1)
+        Dim sr As StreamReader = New StreamReader(fs)
         Dim sData As String
         While sr.Peek() > -1
             sData = sr.ReadLine()
@@ -156,8 +156,8 @@ Partial Public Class frmZALVERIX6
 
         fs = New FileStream(ClientPath, FileMode.Open)
         Dim fs1 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
-        Dim Sw As StreamWriter = New StreamWriter(CType(fs1, Stream))
-        Dim sr As StreamReader = New StreamReader(CType(fs, Stream))
+        Dim Sw As StreamWriter = New StreamWriter(fs1)
+        Dim sr As StreamReader = New StreamReader(fs)
         Dim sData As String
         While sr.Peek() > -1
             sData = sr.ReadLine()
@@ -203,8 +203,8 @@ Partial Public Class frmZALVERIX6
             If Trim(Adoremark.Fields("Notes").Value & "") <> "" Then
                 fs = New FileStream(ClientPath, FileMode.Open)
                 Dim fs1 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
-                Dim Sw As StreamWriter = New StreamWriter(CType(fs1, Stream))
-                Dim sr As StreamReader = New StreamReader(CType(fs, Stream))
+                Dim Sw As StreamWriter = New StreamWriter(fs1)
+                Dim sr As StreamReader = New StreamReader(fs)
                 Dim sData As String
                 While sr.Peek() > -1
                     sData = sr.ReadLine()
@@ -227,8 +227,8 @@ Partial Public Class frmZALVERIX6
 
         fs = New FileStream(ClientPath, FileMode.Open)
         Dim fs1 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
-        Dim Sw As StreamWriter = New StreamWriter(CType(fs1, Stream))
-        Dim sr As StreamReader = New StreamReader(CType(fs, Stream))
+        Dim Sw As StreamWriter = New StreamWriter(fs1)
+        Dim sr As StreamReader = New StreamReader(fs)
         Dim sData As String
         While sr.Peek() > -1
             sData = sr.ReadLine()
@@ -255,8 +255,8 @@ Partial Public Class frmZALVERIX6
         ' the one line after a <TaxPaid> line that contains StartStr, and only the line right
         ' after each <TaxPaid> is tested.
         Dim fs1 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
-        Dim Sw As StreamWriter = New StreamWriter(CType(fs1, Stream))
-        Dim sr As StreamReader = New StreamReader(CType(fs, Stream))
+        Dim Sw As StreamWriter = New StreamWriter(fs1)
+        Dim sr As StreamReader = New StreamReader(fs)
         Dim sData As String
         Do While sr.Peek() > -1
             sData = sr.ReadLine
@@ -276,9 +276,9 @@ Partial Public Class frmZALVERIX6
         fs = New FileStream(ClientPath, FileMode.Open)
 
         Dim fs1 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
-        Dim Sw As StreamWriter = New StreamWriter(CType(fs1, Stream))
+        Dim Sw As StreamWriter = New StreamWriter(fs1)
 
-        Dim sr As StreamReader = New StreamReader(CType(fs, Stream))
+        Dim sr As StreamReader = New StreamReader(fs)
 
         Dim sData As String
         While sr.Peek() > -1
@@ -316,9 +316,9 @@ Partial Public Class frmZALVERIX6
         fs = New FileStream(ClientPath, FileMode.Open)
 
         Dim fs1 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
-        Dim Sw As StreamWriter = New StreamWriter(CType(fs1, Stream))
+        Dim Sw As StreamWriter = New StreamWriter(fs1)
 
-        Dim sr As StreamReader = New StreamReader(CType(fs, Stream))
+        Dim sr As StreamReader = New StreamReader(fs)
 
         Dim sData As String
         sData = sr.ReadLine
@@ -350,9 +350,9 @@ Partial Public Class frmZALVERIX6
         fs = New FileStream(ClientPath, FileMode.Open)
 
         Dim fs1 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
-        Dim Sw As StreamWriter = New StreamWriter(CType(fs1, Stream))
+        Dim Sw As StreamWriter = New StreamWriter(fs1)
 
-        Dim sr As StreamReader = New StreamReader(CType(fs, Stream))
+        Dim sr As StreamReader = New StreamReader(fs)
 
         Dim sData As String
         sData = sr.ReadLine
@@ -379,9 +379,9 @@ Partial Public Class frmZALVERIX6
         fs = New FileStream(ClientPath, FileMode.Open)
 
         Dim fs1 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
-        Dim Sw As StreamWriter = New StreamWriter(CType(fs1, Stream))
+        Dim Sw As StreamWriter = New StreamWriter(fs1)
 
-        Dim sr As StreamReader = New StreamReader(CType(fs, Stream))
+        Dim sr As StreamReader = New StreamReader(fs)
 
         Dim sData As String
         sData = sr.ReadLine
@@ -408,9 +408,9 @@ Partial Public Class frmZALVERIX6
         fs = New FileStream(ClientPath, FileMode.Open)
 
         Dim fs1 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
-        Dim Sw As StreamWriter = New StreamWriter(CType(fs1, Stream))
+        Dim Sw As StreamWriter = New StreamWriter(fs1)
 
-        Dim sr As StreamReader = New StreamReader(CType(fs, Stream))
+        Dim sr As StreamReader = New StreamReader(fs)
 
         Dim sData As String
         sData = sr.ReadLine
@@ -439,9 +439,9 @@ Partial Public Class frmZALVERIX6
         fs = New FileStream(ClientPath, FileMode.Open)
 
         Dim fs1 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
-        Dim Sw As StreamWriter = New StreamWriter(CType(fs1, Stream))
+        Dim Sw As StreamWriter = New StreamWriter(fs1)
 
-        Dim sr As StreamReader = New StreamReader(CType(fs, Stream))
+        Dim sr As StreamReader = New StreamReader(fs)
 
         Dim sData As String
         sData = sr.ReadLine
@@ -469,9 +469,9 @@ Partial Public Class frmZALVERIX6
         fs = New FileStream(ClientPath, FileMode.Open)
 
         Dim fs1 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
-        Dim Sw As StreamWriter = New StreamWriter(CType(fs1, Stream))
+        Dim Sw As StreamWriter = New StreamWriter(fs1)
 
-        Dim sr As StreamReader = New StreamReader(CType(fs, Stream))
+        Dim sr As StreamReader = New StreamReader(fs)
 
         Dim sData As String
         sData = sr.ReadLine
@@ -501,9 +501,9 @@ Partial Public Class frmZALVERIX6
         fs = New FileStream(ClientPath, FileMode.Open)
 
         Dim fs1 As FileStream = New FileStream(ClientPath & "_Dup", FileMode.Append)
-        Dim Sw As StreamWriter = New StreamWriter(CType(fs1, Stream))
+        Dim Sw As StreamWriter = New StreamWriter(fs1)
 
-        Dim sr As StreamReader = New StreamReader(CType(fs, Stream))
+        Dim sr As StreamReader = New StreamReader(fs)
 
         Dim sData As String
         sData = sr.ReadLine
