@@ -1,4 +1,4 @@
-' What the first commit calls and holds nowhere for form 6: the front (038's
+' What the form's pieces call and no other file holds for form 6: the front (038's
 ' Browse/Generate), the JSON file handling (as 039's CreateForm5JSON), the writer WriteJSON, the driver
 ' ReadDataFromTableForJSON (042's shape) and the members the JSON writers call. The XML half
 ' (CreateForm2Xml and its passes) is not in this build, so Generate writes the JSON return only.
