@@ -1,4 +1,4 @@
-' What the first commit calls and holds nowhere for form 6: the front (038's
+' What the form's pieces call and no other file holds for form 6: the front (038's
 ' Browse/Generate), the JSON file handling (as 039's CreateForm5JSON), the writer WriteJSON, the driver
 ' ReadDataFromTableForJSON (042's shape) and the members the JSON writers call. The XML half
 ' (CreateForm2Xml and its passes) is not in this build, so Generate writes the JSON return only.
@@ -8,7 +8,7 @@ Imports ADODB
 Partial Public Class frmZALVERIX6
     Dim ClientPath As String
     Dim Net54F As Double
-    ' The quote and the indentation prefixes of ScheduleUD_JSON (.15.vb).
+    ' The quote and the indentation prefixes of ScheduleUD_JSON (frmZALVERIX6.ScheduleUD.vb).
     Const qs As String = """"
     Const i6 As String = "", i7 As String = "", i8 As String = "", i9 As String = ""
 
