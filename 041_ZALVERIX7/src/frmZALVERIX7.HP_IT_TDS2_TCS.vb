@@ -1,6 +1,7 @@
 ' Members this form calls but lacks. edfunGeneral_H_2012, edfunGeneral_H_2017, edfunGeneral_IT and the
-' field _sourceStream are joined from 042_ZALVERIX7JSON (Zalverix7Form.11.vb:304-420, .12.vb:8-174,
-' .12.vb:821-901, .6.vb:10), whose files also repeat this part's XML code and stay out of the build.
+' field _sourceStream are joined from 042_ZALVERIX7JSON (Zalverix7Form.FilterReturnSection_HP2012.vb:304-420,
+' .HP2017_80_10_IT_FBT.vb:8-174, .HP2017_80_10_IT_FBT.vb:821-901, .FillMainForm.vb:10), whose files also
+' repeat this part's XML code and stay out of the build.
 ' edfunGeneral_TDS2 (3 arguments), edfunGeneral_TCS2014 and edfunGeneral_TCS2018 exist nowhere for
 ' ITR-7 and are written here for its TCSDetails/TDSonOthThanSal layout.
 Imports System.IO
