@@ -127,7 +127,7 @@ Partial Public Class clsMain
             rowAddress.Item("StateCode") = GetStateCode(rs.Fields("add6").Value & "")
             ' rs1 is reused for several queries. Opening an ADO recordset that is already open
             ' raises an error, so each Open is paired with a Close.
-            If rs1.State = 1 Then rs1.Close()
+            If rs1.State = ADODB.ObjectStateEnum.adStateOpen Then rs1.Close()
             If Val(Mid(GlYear, 1, 4)) < 2016 Then
                 rs1.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='COUN'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then
@@ -208,9 +208,8 @@ Partial Public Class clsMain
                     rowFilingStatus.Item("NRI_PE") = "N"
                 End If
             End If
-            ' The arguments 3, 3 are adOpenStatic and adLockOptimistic. The existence of any REB91
-            ' row alone decides the flag.
-            rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'REB91'", con, 3, 3)
+            ' The existence of any REB91 row alone decides the flag.
+            rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'REB91'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
                 rowFilingStatus.Item("ClaimUS9090A91Flg") = "YES"
             Else
@@ -252,7 +251,7 @@ Partial Public Class clsMain
             ' Notice details are read only for section "14". The notice number is copied only from
             ' 2019 and only when txt2 is non-blank.
             If rs.Fields("r_sec").Value & "" = "14" Then
-                rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, 3, 3)
+                rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then
                     If Val(Mid(GlYear, 1, 4)) >= 2019 And (rs1.Fields("txt2").Value & "") <> "" Then
                         rowFilingStatus.Item("UniqueNumNoticeUs") = rs1.Fields("txt2").Value & ""
@@ -300,8 +299,8 @@ Partial Public Class clsMain
         rs.Close()
         rs = Nothing
         Finally
-            If rs IsNot Nothing AndAlso rs.State = 1 Then rs.Close()
-            If rs1.State = 1 Then rs1.Close()
+            If rs IsNot Nothing AndAlso rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
+            If rs1.State = ADODB.ObjectStateEnum.adStateOpen Then rs1.Close()
         End Try
 
     End Sub

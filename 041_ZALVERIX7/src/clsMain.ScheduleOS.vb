@@ -30,15 +30,15 @@ Partial Public Class clsMain
         DT_IncFromOwnHorse = das.Tables("IncFromOwnHorse")
 
         Dim RSOT As New ADODB.Recordset
-        ' A client-side cursor (3) makes RecordCount a real count, which the "> 0" checks depend
+        ' A client-side cursor makes RecordCount a real count, which the "> 0" checks depend
         ' on. EFRS needs the same for the same reason.
-        RSOT.CursorLocation = 3
+        RSOT.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         Dim EFRS As New ADODB.Recordset
-        EFRS.CursorLocation = 3
+        EFRS.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         ' Quotes in Glcode are doubled so that the SQL literal stays intact.
-        RSOT.Open("select * from ret_other where code = '" & Replace(Trim$(Glcode), "'", "''") & "'", con, 3, 3)
+        RSOT.Open("select * from ret_other where code = '" & Replace(Trim$(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         ' Only the first ret_other row is used.
         If RSOT.RecordCount > 0 Then
@@ -83,7 +83,7 @@ Partial Public Class clsMain
                     DR_IncOthThanOwnRaceHorse.Item("ContributionPartOfCorpus") = 0
                     DR_IncOthThanOwnRaceHorse.Item("ContributionPartOfNonCorpus") = 0
 
-                    EFRS.Open("select * from efile where code = '" & Replace(Trim$(Glcode), "'", "''") & "' and type = 'D_CONTR'", con, 3, 3)
+                    EFRS.Open("select * from efile where code = '" & Replace(Trim$(Glcode), "'", "''") & "' and type = 'D_CONTR'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If EFRS.RecordCount > 0 Then
                         DR_IncOthThanOwnRaceHorse.Item("ContributionPartOfCorpus") = Val(EFRS.Fields(("txt1")).Value & "")
                         DR_IncOthThanOwnRaceHorse.Item("ContributionPartOfNonCorpus") = Val(EFRS.Fields(("txt2")).Value & "")
@@ -137,7 +137,7 @@ Partial Public Class clsMain
 
 'CHANGED ON MAR 27 2020 AS GOI CHANGED SCHEDULE DUE TO DIFFERENCE IN RETURN AND ELECTRONIC UTILITY
                 If Val(Mid$(GlYear, 1, 4)) >= 2019 Then
-                    EFRS.Open("select * from ret_dep1 where code = '" & Replace(Trim$(Glcode), "'", "''") & "' and d_type = 'OTHS1' order by slno", con, 3, 3)
+                    EFRS.Open("select * from ret_dep1 where code = '" & Replace(Trim$(Glcode), "'", "''") & "' and d_type = 'OTHS1' order by slno", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If EFRS.RecordCount > 0 Then
                         EFRS.MoveFirst()
                         Do While Not EFRS.EOF
@@ -225,7 +225,7 @@ Partial Public Class clsMain
 
                 'Brkup of other income (Specify nature), (total within limit of 5%) (NOT SHOWN IN PDF)'
                 If Val(Mid(GlYear, 1, 4)) < 2019 Then
-                    EFRS.Open("select * from ret_dep1 where code = '" & Replace(Trim$(Glcode), "'", "''") & "' and d_type = 'OTHS1' order by slno", con, 3, 3)
+                    EFRS.Open("select * from ret_dep1 where code = '" & Replace(Trim$(Glcode), "'", "''") & "' and d_type = 'OTHS1' order by slno", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If EFRS.RecordCount > 0 Then
                         EFRS.MoveFirst()
                         Do While Not EFRS.EOF

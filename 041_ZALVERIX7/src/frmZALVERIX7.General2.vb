@@ -137,9 +137,8 @@ Partial Public Class frmZALVERIX7
                     ElseIf Trim(BuspmOrgType) = "<BusOrgType>RESULTING</BusOrgType>" Then
                         rsta.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'AMG4'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     End If
-                    ' State 1 is adStateOpen. For any other organisation type nothing was opened,
-                    ' so nothing is added.
-                    If rsta.State = 1 Then
+                    ' For any other organisation type nothing was opened, so nothing is added.
+                    If rsta.State = ADODB.ObjectStateEnum.adStateOpen Then
                         If rsta.RecordCount > 0 Then
                             rsta.MoveFirst()
                             Rfile.WriteLine("        <BusOrgPAN>" & rsta.Fields("fig_1").Value & "" & "</BusOrgPAN>")

@@ -482,9 +482,9 @@ Partial Public Class Zalverix7Form
         Dim oSw As New System.IO.StreamWriter(oWriter)
         Dim ln As String = ""
         Dim rs As New ADODB.Recordset
-        ' A client-side cursor (3) makes RecordCount return the real row count, which the check
+        ' A client-side cursor makes RecordCount return the real row count, which the check
         ' below depends on.
-        rs.CursorLocation = 3
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         Dim cmd As New ADODB.Command
         cmd.ActiveConnection = con
@@ -492,7 +492,7 @@ Partial Public Class Zalverix7Form
         ' zero. The client code is passed as a parameter, not built into the SQL text.
         cmd.CommandText = "select * from ret_taxes where nat_payment='Sale of Property' and (val(bank_amt & '')<>'0' or val(circle & '')<>'0') and code = ? and D_type = 'TDS'"
         cmd.Parameters.Append(cmd.CreateParameter("code", DataTypeEnum.adVarWChar, ParameterDirectionEnum.adParamInput, 255, Trim(Glcode)))
-        rs.Open(cmd, , 3, 3)
+        rs.Open(cmd, , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' With no matching rows, the ScheduleTDS3 element is left out entirely.
         If rs.RecordCount > 0 Then
             ln = "<ScheduleTDS3>"

@@ -31,9 +31,9 @@ Partial Public Class Zalverix7Form
         Dim Rs As Recordset = New RecordsetClass
         ' A client-side cursor lets RecordCount give the real row count after Open; a server-side
         ' cursor can report -1.
-        Rs.CursorLocation = 3
+        Rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim Rs1 As Recordset = New RecordsetClass
-        Rs1.CursorLocation = 3
+        Rs1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim mid_bo As String = ""
         While sr.Peek > -1
             CheStr = sr.ReadLine()
@@ -127,7 +127,7 @@ Partial Public Class Zalverix7Form
                 If InStr(CheStr, "</ReturnFileSec>", CompareMethod.Text) Then
                     ' Single quotes in the client code are doubled so the value stays inside the
                     ' SQL string literal.
-                    Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, 3, 3)
+                    Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If Rs.RecordCount > 0 Then
                         If Val(Mid(GlYear, 1, 4)) < 2014 And Rs.Fields("txt1").Value & "" <> "" Then
                             sw.WriteLine("      <AckNoOriginalReturn>" & Rs.Fields("txt1").Value & "" & "</AckNoOriginalReturn>")
@@ -146,7 +146,7 @@ Partial Public Class Zalverix7Form
             ''ack no and date
             If Val(Mid(GlYear, 1, 4)) >= 2014 And StartStr = "<ReturnType>" = True Then
                 If InStr(CheStr, "</ReturnType>", CompareMethod.Text) Then
-                    Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, 3, 3)
+                    Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If Rs.RecordCount > 0 Then
                         If Rs.Fields("txt1").Value & "" <> "" Then
                             sw.WriteLine("      <ReturnType>" & GLRetType & "</ReturnType>")
@@ -200,17 +200,17 @@ Partial Public Class Zalverix7Form
                 ' </BusOrganisation>.
                 If Val(Mid(GlYear, 1, 4)) >= 2012 And EndStr = "</BusOrganisation>" = True And Trim(CheStr) = Trim(EndStr) Then
                     If Trim(mid_bo) = "<BusOrgType>AMALGAMATING</BusOrgType>" Then
-                        Rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'AMG1'", con, 3, 3)
+                        Rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'AMG1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     ElseIf Trim(mid_bo) = "<BusOrgType>AMALGAMATED</BusOrgType>" Then
-                        Rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'AMG2'", con, 3, 3)
+                        Rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'AMG2'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     ElseIf Trim(mid_bo) = "<BusOrgType>DEMERGED</BusOrgType>" Then
-                        Rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'AMG3'", con, 3, 3)
+                        Rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'AMG3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     ElseIf Trim(mid_bo) = "<BusOrgType>RESULTING</BusOrgType>" Then
-                        Rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'AMG4'", con, 3, 3)
+                        Rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'AMG4'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     End If
                     ' The recordset is open only if one of the four organisation types matched;
                     ' any other BusOrgType adds nothing. Only the first row is used.
-                    If Rs1.State = 1 Then
+                    If Rs1.State = ADODB.ObjectStateEnum.adStateOpen Then
                         If Rs1.RecordCount > 0 Then
                             Rs1.MoveFirst()
                             sw.WriteLine("        <BusOrgPAN>" & Rs1.Fields("fig_1").Value & "" & "</BusOrgPAN>")

@@ -39,25 +39,25 @@ Partial Public Class clsMain
         Dim RS4B1 As DataRow
         Dim GLC24A1 = 0.0
         Dim rsitr1 As New ADODB.Recordset
-        ' Client-side cursors (3) let RecordCount report the real row count, which every "> 0"
+        ' Client-side cursors let RecordCount report the real row count, which every "> 0"
         ' test here relies on.
-        rsitr1.CursorLocation = 3
+        rsitr1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim rsitr1a As New ADODB.Recordset
-        rsitr1a.CursorLocation = 3
+        rsitr1a.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim rsitr2 As New ADODB.Recordset
-        rsitr2.CursorLocation = 3
+        rsitr2.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim rs2014 As New ADODB.Recordset
-        rs2014.CursorLocation = 3
+        rs2014.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim GLIncRebate111 As Double = 0
         ' T_F_2014 is read before zalverix_1 because its four amounts feed TotalTI. Its row stays open
         ' for the exemption columns below.
-        rs2014.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'T_F_2014'", con, 3, 3)
+        rs2014.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'T_F_2014'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs2014.RecordCount > 0 Then
             GLIncRebate111 = Val(rs2014.Fields("txt1").Value & "") + Val(rs2014.Fields("txt2").Value & "") + Val(rs2014.Fields("txt3").Value & "") + Val(rs2014.Fields("txt4").Value & "")
         End If
 
         ' Only the first zalverix_1 row for the code is used.
-        rsitr1.Open("select * from zalverix_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rsitr1.Open("select * from zalverix_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsitr1.RecordCount > 0 Then
             rsitr1.MoveFirst()
 
@@ -68,7 +68,7 @@ Partial Public Class clsMain
             RS1("IncChargeableUs11_4") = 0
             ' rsitr1a is reused for every efile lookup, so each Open must be matched by a Close
             ' before the next one.
-            rsitr1a.Open("select txt1 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SEC(11)4'", con, 3, 3)
+            rsitr1a.Open("select txt1 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SEC(11)4'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsitr1a.RecordCount > 0 Then
                 ' Only a positive SEC(11)4 txt1 is subtracted. For example, fig_3i 50000 with txt1
                 ' 12000 gives 38000, while a txt1 of -500 leaves 50000.
@@ -151,13 +151,13 @@ Partial Public Class clsMain
             End If
 
             RS1("DonationsUs115BBC") = 0
-            rsitr1a.Open("Select num1,num2,num3 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='ANNDON'", con, 3, 3)
+            rsitr1a.Open("Select num1,num2,num3 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='ANNDON'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsitr1a.RecordCount > 0 Then
                 RS1("DonationsUs115BBC") = Val(rsitr1a.Fields("num1").Value & "") - Val(rsitr1a.Fields("num2").Value & "")
             End If
             rsitr1a.Close()
             RS1("IncChrgbleMaxMarginalRates") = 0
-            rsitr1a.Open("Select num3 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_3'", con, 3, 3)
+            rsitr1a.Open("Select num3 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsitr1a.RecordCount > 0 Then
                 RS1("IncChrgbleMaxMarginalRates") = Val(rsitr1a.Fields("num3").Value & "")
             End If
@@ -171,7 +171,7 @@ Partial Public Class clsMain
 
             ' Before 2014, T_F_1 num2 is held in GLVCc and reported as ExemptionUs11_1D in the
             ' deductions row.
-            rsitr1a.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_1'", con, 3, 3)
+            rsitr1a.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsitr1a.RecordCount > 0 Then
                 If Val(Mid(GlYear, 1, 4)) >= 2014 Then
                     RS1("VcCorpusSec11") = Val(rsitr1a.Fields("num2").Value & "")
@@ -183,7 +183,7 @@ Partial Public Class clsMain
             rsitr1a.Close()
             Dim GLED1 As Double = 0
             If Val(Mid(GlYear, 1, 4)) >= 2018 Then
-                rsitr1a.Open("select txt1 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_CONTR'", con, 3, 3)
+                rsitr1a.Open("select txt1 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_CONTR'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rsitr1a.RecordCount > 0 Then
                     RS1("VcCorpusSec11") = Val(rsitr1a.Fields("txt1").Value & "")
                 End If
@@ -194,7 +194,7 @@ Partial Public Class clsMain
             ' earlier value (T_F_1 num2, or D_CONTR txt1 from 2018).
             If Val(Mid(GlYear, 1, 4)) > 2013 Then GLED1 = Val(RS1("VcCorpusSec11") & "")
             If Val(Mid(GlYear, 1, 4)) >= 2019 Then
-                rsitr1a.Open("select txt2 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_CONTR'", con, 3, 3)
+                rsitr1a.Open("select txt2 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_CONTR'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rsitr1a.RecordCount > 0 Then
                     RS1("VcCorpusSec11") = Val(rsitr1a.Fields("txt2").Value & "")
                 End If
@@ -242,7 +242,7 @@ Partial Public Class clsMain
             If Val(Mid(GlYear, 1, 4)) < 2014 Then
                 RS2C1("LongTermIndexation") = 0
                 RS2C1("LongTermWOIndexation") = 0
-                rsitr1a.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='LTCG'", con, 3, 3)
+                rsitr1a.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='LTCG'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rsitr1a.RecordCount > 0 Then
                     RS2C1("LongTermIndexation") = Val(rsitr1a.Fields("num1").Value & "")
                     RS2C1("LongTermWOIndexation") = Val(rsitr1a.Fields("num2").Value & "")
@@ -259,7 +259,7 @@ Partial Public Class clsMain
             RS3.Rows.Add(RS31)
 
             Dim GLLtcgNum3 As Double = 0
-            rsitr1a.Open("Select num3 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='LTCG'", con, 3, 3)
+            rsitr1a.Open("Select num3 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='LTCG'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsitr1a.RecordCount > 0 Then
                 rsitr1a.MoveFirst()
                 GLLtcgNum3 = Val(rsitr1a.Fields("num3").Value & "")
@@ -288,14 +288,14 @@ Partial Public Class clsMain
             End If
             RS4A1("AmtFulfilledUs11_2") = 0
             RS4A1("TotalDeductions") = 0
-            rsitr1a.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_1'", con, 3, 3)
+            rsitr1a.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsitr1a.RecordCount > 0 Then
                 RS4A1("AmtAppliedtForCharitablePurpose") = Val(rsitr1a.Fields("txt1").Value & "")
                 If Val(Mid(GlYear, 1, 4)) >= 2014 Then
                     ' From 2014, T_F_2014_1 overrides the applied amount taken from T_F_1. The
                     ' due-date flag is set only when T_F_1 txt2 is positive. Otherwise it keeps
                     ' the "N" set for 2017 onward, or stays unset before 2017.
-                    rsitr2.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_2014_1'", con, 3, 3)
+                    rsitr2.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_2014_1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If rsitr2.RecordCount > 0 Then
                         rsitr2.MoveFirst()
                         RS4A1("AmtAppliedtForCharitablePurpose") = Val(rsitr2.Fields("txt1").Value & "")
@@ -322,7 +322,7 @@ Partial Public Class clsMain
             End If
             rsitr1a.Close()
             If Val(Mid(GlYear, 1, 4)) < 2014 Then
-                rsitr1a.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_2'", con, 3, 3)
+                rsitr1a.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_2'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rsitr1a.RecordCount > 0 Then
                     RS4A1("ExemptionUs10") = Val(rsitr1a.Fields("txt1").Value & "")
                     RS4A1("ExemptionUs13A") = Val(rsitr1a.Fields("txt2").Value & "")
@@ -335,10 +335,10 @@ Partial Public Class clsMain
             ' Only the 2018 return year gets this column.
             If Val(Mid(GlYear, 1, 4)) = 2018 Then
                 RS4A1("AmtAppDeemedIncOfSchERSchEC") = 0
-                rsitr1a.Open("Select A6 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='P_N12_R'", con, 3, 3)
+                rsitr1a.Open("Select A6 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='P_N12_R'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rsitr1a.RecordCount > 0 Then RS4A1("AmtAppDeemedIncOfSchERSchEC") = Val(RS4A1("AmtAppDeemedIncOfSchERSchEC") & "") + Val(rsitr1a.Fields("a6").Value & "")
                 rsitr1a.Close()
-                rsitr1a.Open("Select txt8 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='P_N12_C'", con, 3, 3)
+                rsitr1a.Open("Select txt8 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='P_N12_C'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rsitr1a.RecordCount > 0 Then RS4A1("AmtAppDeemedIncOfSchERSchEC") = Val(RS4A1("AmtAppDeemedIncOfSchERSchEC") & "") + Val(rsitr1a.Fields("txt8").Value & "")
                 rsitr1a.Close()
             End If
@@ -351,7 +351,7 @@ Partial Public Class clsMain
             ' own column is written only before 2020.
             If Val(Mid(GlYear, 1, 4)) >= 2018 Then
                 If Val(Mid(GlYear, 1, 4)) < 2020 Then RS4B1("IncChargeableUs11_1") = 0
-                rsitr1a.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='COR12'", con, 3, 3)
+                rsitr1a.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='COR12'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rsitr1a.RecordCount > 0 Then
                     If Val(Mid(GlYear, 1, 4)) < 2020 Then RS4B1("IncChargeableUs11_1") = Val(rsitr1a.Fields("txt1").Value & "")
                     GLAddTotal = GLAddTotal + Val(rsitr1a.Fields("txt1").Value & "")
@@ -365,7 +365,7 @@ Partial Public Class clsMain
             If Val(Mid(GlYear, 1, 4)) < 2014 Then RS4B1("ExemptionUs11_13") = 0
             RS4B1("IncChargeableUs12_2") = 0
             RS4B1("TotalAdditions") = 0
-            rsitr1a.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_2'", con, 3, 3)
+            rsitr1a.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_2'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsitr1a.RecordCount > 0 Then
                 RS4B1("IncChargeableUs11_1B") = Val(rsitr1a.Fields("num1").Value & "")
                 RS4B1("IncChargeableUs11_3") = Val(rsitr1a.Fields("num2").Value & "")
@@ -375,7 +375,7 @@ Partial Public Class clsMain
                 GLAddTotal = GLAddTotal + Val(rsitr1a.Fields("num1").Value & "") + Val(rsitr1a.Fields("num2").Value & "") + Val(rsitr1a.Fields("num3").Value & "")
             End If
             rsitr1a.Close()
-            rsitr1a.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_3'", con, 3, 3)
+            rsitr1a.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsitr1a.RecordCount > 0 Then
                 RS4B1("IncChargeableUs12_2") = Val(rsitr1a.Fields("txt1").Value & "")
                 GLAddTotal = GLAddTotal + Val(rsitr1a.Fields("txt1").Value & "")

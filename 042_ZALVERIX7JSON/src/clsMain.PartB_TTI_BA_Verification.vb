@@ -42,7 +42,7 @@ Partial Public Class clsMain
 
 
         Dim Rs As New ADODB.Recordset
-        ' A client-side cursor opened static (3) gives a real RecordCount; the checks below depend
+        ' A client-side cursor opened static gives a real RecordCount; the checks below depend
         ' on it.
         Rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim Rs1 As New ADODB.Recordset
@@ -50,8 +50,8 @@ Partial Public Class clsMain
         Dim Rs2 As New ADODB.Recordset
         Rs2.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Doubling single quotes keeps a quote in the client code from ending the SQL literal.
-        Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATT'", con, 3, 3)
-        Rs.Open("select * from zalverix_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATT'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        Rs.Open("select * from zalverix_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' Only the first zalverix_1 row is used; with no row, none of these tables get a row.
         If Rs.RecordCount > 0 Then
             Rs.MoveFirst()
@@ -113,13 +113,13 @@ Partial Public Class clsMain
             FRTaxPayableOnTI("TaxAtMarginalRate") = 0
             FRTaxPayableOnTI("RebateOnAgricultureInc") = 0
             FRTaxPayableOnTI("TaxPayableOnTotInc") = 0
-            Rs2.Open("Select num1,num2,num3 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='ANNDON'", con, 3, 3)
+            Rs2.Open("Select num1,num2,num3 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='ANNDON'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If Rs2.RecordCount > 0 Then
                 FRTaxPayableOnTI("DonationUs115BC") = Val(Rs2.Fields("num3").Value & "")
             End If
             ' Rs2 is reused for the next query and must be closed before it is opened again.
             Rs2.Close()
-            Rs2.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_4'", con, 3, 3)
+            Rs2.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='T_F_4'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If Rs2.RecordCount > 0 Then
 
                 FRTaxPayableOnTI("TaxAtNormalRates") = Val(Rs2.Fields("txt1").Value & "")
@@ -149,7 +149,7 @@ Partial Public Class clsMain
             If Val(Mid(GlYear, 1, 4)) >= 2018 Then
                 Dim Rs4 As New ADODB.Recordset
                 Rs4.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-                Rs4.Open("select txt1 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_FEE'", con, 3, 3)
+                Rs4.Open("select txt1 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_FEE'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Rs4.RecordCount > 0 Then
                     FRIntrstPay("LateFilingFee234F") = Val(Rs4.Fields("txt1").Value & "")
                 End If
@@ -205,7 +205,7 @@ Partial Public Class clsMain
 
         Dim Rs As New ADODB.Recordset
         Rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        Rs.Open("select * from zalverix_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        Rs.Open("select * from zalverix_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             FRScheduleBA = FScheduleBA.NewRow
             FRScheduleBA("BankAccountNumber") = Rs.Fields("bank_acc_no").Value & ""
@@ -238,7 +238,7 @@ Partial Public Class clsMain
 
         Dim Rs As New ADODB.Recordset
         Rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        Rs.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        Rs.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             Rs.MoveFirst()
             FRVerification = FVerification.NewRow

@@ -30,7 +30,7 @@ Partial Public Class clsMain
         Dim strCode As String = Trim(Glcode)
         ' Size stays at least 1 even when the code is empty.
         cmd.Parameters.Append(cmd.CreateParameter("code", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, Math.Max(1, Len(strCode)), strCode))
-        rs.Open(cmd, , 3, 3)
+        rs.Open(cmd, , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             While rs.EOF = False AndAlso Val(rs.Fields("bank_amt").Value & "") = 0
