@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The suite's query table: a DataTable filled from an ODBC query. Written once here and linked into
-''' every program that uses it (009, 022, 045; 025 calls it MDATable, 024/028/043 VallavexTable).
+''' every program that uses it (009, 022, 024, 025, 028, 043, 045).
 ''' </summary>
 Public Class JALRIVIATable
     Inherits DataTable
