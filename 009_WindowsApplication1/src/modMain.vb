@@ -293,37 +293,37 @@ L1:
             Temp = "DBQ=" & Glserver & "\company.mdb;DefaultDir=" & Application.StartupPath & ";Driver={Microsoft Access Driver (*.mdb)};DriverId=25;FIL=MS Access;FILEDSN=" _
         & Application.StartupPath & "\Temp.dsn;MaxBufferSize=2048;MaxScanRows=8;PageTimeout=5;PWD=YOUR_DB_PASSWORD;SafeTransactions=0;" _
         & "Threads=3;UID=admin;UserCommitSync=Yes;"
-            If dCompany.State = 1 Then
+            If dCompany.State = ConnectionState.Open Then
             Else
                 dCompany.ConnectionString = Temp
             End If
-            If dCompany.State <> 1 Then dCompany.Open()
+            If dCompany.State <> ConnectionState.Open Then dCompany.Open()
 
             Temp = "DBQ=" & Glserver & "\balance.mdb;DefaultDir=" & Application.StartupPath & ";Driver={Microsoft Access Driver (*.mdb)};DriverId=25;FIL=MS Access;FILEDSN=" _
             & Application.StartupPath & "\Temp.dsn;MaxBufferSize=2048;MaxScanRows=8;PageTimeout=5;PWD=YOUR_DB_PASSWORD;SafeTransactions=0;" _
             & "Threads=3;UID=admin;UserCommitSync=Yes;"
-            If dBalance.State = 1 Then
+            If dBalance.State = ConnectionState.Open Then
             Else
                 dBalance.ConnectionString = Temp
             End If
-            If dBalance.State <> 1 Then dBalance.Open()
+            If dBalance.State <> ConnectionState.Open Then dBalance.Open()
 
         Else
             DB = "JALRIVIA_iTaxCompany"
             Temp = "Driver={SQL Server};server=" & ServerName & ";app=Microsoft Data Access Components;database=" & DB & ";uid=" & Trim(LoginNM) & ";pwd=" & Trim(LoginPwd)
-            If dCompany.State <> 1 Then
+            If dCompany.State <> ConnectionState.Open Then
                 dCompany.ConnectionTimeout = 600
                 dCompany.ConnectionString = Temp
             End If
-            If dCompany.State <> 1 Then dCompany.Open()
+            If dCompany.State <> ConnectionState.Open Then dCompany.Open()
 
             DB = "JALRIVIA_iTaxBalance"
             Temp = "Driver={SQL Server};server=" & ServerName & ";app=Microsoft Data Access Components;database=" & DB & ";uid=" & Trim(LoginNM) & ";pwd=" & Trim(LoginPwd)
-            If dBalance.State <> 1 Then
+            If dBalance.State <> ConnectionState.Open Then
                 dBalance.ConnectionTimeout = 360
                 dBalance.ConnectionString = Temp
             End If
-            If dBalance.State <> 1 Then dBalance.Open()
+            If dBalance.State <> ConnectionState.Open Then dBalance.Open()
 
         End If
 
