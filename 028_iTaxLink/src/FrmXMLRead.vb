@@ -53,8 +53,8 @@ Public Class FrmXMLRead
         ' Only listing and dropping the old tables may fail; any later error stops the import.
         On Error Resume Next
         Dim tbl As New System.Data.DataTable
-        Dim objADOdb As New OdbcDataAdapter("SELECT Name AS Table_Name FROM MSysObjects WHERE Type=1 AND Flags=0", CnnTemp)
-        objADOdb.Fill(tbl)
+        Dim daTables As New OdbcDataAdapter("SELECT Name AS Table_Name FROM MSysObjects WHERE Type=1 AND Flags=0", CnnTemp)
+        daTables.Fill(tbl)
 
         DataGrid1.DataSource = tbl
 
