@@ -119,7 +119,6 @@ public partial class ITRVRcpt : System.Web.UI.Page
 
 
 
-        //Added for SSL3 on 21-Jul-2017
         ServicePointManager.Expect100Continue = false;
         ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12;
         if (RemoteCertValCallBack == null)

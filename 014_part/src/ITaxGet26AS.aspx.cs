@@ -116,7 +116,6 @@ public partial class ITaxGet26AS : System.Web.UI.Page
 
 
 
-        //Added for SSL3 on 21-Jul-2017
         ServicePointManager.Expect100Continue = false;
         ServicePointManager.SecurityProtocol = SecurityProtocolType.Tls12;
         if (RemoteCertValCallBack == null)
