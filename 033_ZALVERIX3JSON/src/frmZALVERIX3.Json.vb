@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-' The JSON driver the ITR-2 JSON writers imply (they have no caller in the first commit): it opens
+' The JSON driver the ITR-2 JSON writers imply (nothing else calls them): it opens
 ' Jsw on ClientPath, writes the root object {"ZALVERIX":{"ZALVERIX2":{ that 026/043 read, calls the
 ' writers (each writes one member ending "},"), closes with the digest member and adds the digest
 ' as the XML return does. Sections that no writer emits are not written.

@@ -1,4 +1,4 @@
-' Members the form's passes call that the first commit holds nowhere.
+' Members the form's passes call that no other file holds.
 Partial Public Class frmZALVERIX5
 
     ''' <summary>

@@ -1,6 +1,6 @@
 Imports ADODB
 
-' What CreateForm5JSON calls and the first commit holds nowhere: the top writer ReadDataFromTableForJSON
+' What CreateForm5JSON calls and no other file holds: the top writer ReadDataFromTableForJSON
 ' (written on the shape of 042's ITR-7 one, Zalverix7Form.vb:13) and PresJSON (FillPLJSON; the member
 ' of 035_RENTEREN/src/ZalverixJsonForm.Presumptive_Json.vb:12, class ZalverixJsonForm there, copied unchanged).
 Partial Public Class frmZALVERIX5

@@ -1,5 +1,5 @@
-' The My.Settings property that My/MySettings.Designer.vb uses (the settings designer's module, not in the
-' first commit; same as 013_WindowsApplication1/src/My/Settings.Designer.vb).
+' The My.Settings property that My/MySettings.Designer.vb uses (the settings designer's module;
+' same as 013_WindowsApplication1/src/My/Settings.Designer.vb).
 Namespace My
     <Global.Microsoft.VisualBasic.HideModuleNameAttribute()> _
     Friend Module MySettingsProperty
