@@ -1,4 +1,4 @@
-' MDAPDFRead.MDAPDF: the notice reader that ModMain calls (ModMain.3.vb, ModMain.4.vb); not in the repo.
+' MDAPDFRead.MDAPDF: the notice reader that ModMain calls (ModMain.PDFDetails_MailDet.vb, ModMain.ProcessFolder.vb); not in the repo.
 ' Reads an unlocked notice with iTextSharp (the package PelsaVel uses): its Info entries and the text
 ' of its pages (strings shown with a simple font encoding), and takes the values that stand after
 ' their labels ("PAN: ...", "Assessment Year: ...").

@@ -1,5 +1,5 @@
-' FillPDFDetails, called by ProcessFolder for the 143(1) intimations (ModMain.4.vb); not in the repo.
-' Shaped as its siblings FillPDFDetails1 and 2 (ModMain.3.vb).
+' FillPDFDetails, called by ProcessFolder for the 143(1) intimations (ModMain.ProcessFolder.vb); not in the repo.
+' Shaped as its siblings FillPDFDetails1 and 2 (ModMain.PDFDetails_MailDet.vb).
 Imports System.Data.Odbc
 
 Partial Module ModMain
