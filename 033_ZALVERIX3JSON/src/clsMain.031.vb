@@ -4,8 +4,8 @@ Option Explicit On
 Imports VB = Microsoft.VisualBasic
 
 ' Pieces of clsMain that FillMainForm/FillMainForm_2019 call and this part lacks, taken over from the
-' ITR-2 generator 031_ZALVERIX2 (ScheduleS_Details: 031 clsMain.3.vb; ScheduleCFL_Details_2008: 031
-' clsMain.9.vb) with the return id ITRNO in place of 031's ZALVERIX2_Id. Built into 033 and 035;
+' ITR-2 generator 031_ZALVERIX2 (ScheduleS_Details: 031 clsMain.Verification_ScheduleS.vb; ScheduleCFL_Details_2008: 031
+' clsMain.ScheduleCFL_2008.vb) with the return id ITRNO in place of 031's ZALVERIX2_Id. Built into 033 and 035;
 ' `con` is the program's connection (035: mdMain.con; 033: clsMain.con.vb).
 Partial Public Class clsMain
 
