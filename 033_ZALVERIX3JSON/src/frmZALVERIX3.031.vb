@@ -5,7 +5,7 @@ Imports System.IO
 Imports ADODB
 
 ' Form routines that the passes call and this part lacks, taken over from the ITR-2 generator
-' 031_ZALVERIX2 (FillExDet: 031 frmZALVERIX2.frm.vb; ScheduleFSI_2014_Details: 031 frmZALVERIX2.7.vb)
+' 031_ZALVERIX2 (FillExDet: 031 frmZALVERIX2.frm.vb; ScheduleFSI_2014_Details: 031 frmZALVERIX2.ScheduleFSI_2014_Bank.vb)
 ' with this program's connection Connection2 in place of 031's con.
 Partial Public Class frmZALVERIX3
 
