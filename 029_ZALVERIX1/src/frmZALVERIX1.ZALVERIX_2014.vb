@@ -9,10 +9,10 @@ Partial Public Class frmZALVERIX1
 #Region " PAN Data "
     Private Sub edfunGeneral_ZALVERIX_2014()
         Dim RSReturnRs As New Recordset
-        ' 3 is adUseClient. A client cursor gives the RecordCount tested below.
-        RSReturnRs.CursorLocation = 3
+        ' A client cursor gives the RecordCount tested below.
+        RSReturnRs.CursorLocation = CursorLocationEnum.adUseClient
         Dim rs As New Recordset
-        rs.CursorLocation = 3
+        rs.CursorLocation = CursorLocationEnum.adUseClient
         fs = New FileStream(ClientPath, FileMode.Open)
 
         ' Create mode replaces any _Dup file already present.
@@ -178,7 +178,7 @@ Partial Public Class frmZALVERIX1
                         If Val(Mid(mdMain.GlYear, 1, 4)) = 2019 And Not InStr(1, line, "Section80D>") = 0 Then
                             sw.WriteLine("<" & strPrefix & "Section80DHealthInsPremium>")
                             Dim rsPre As New Recordset
-                            rsPre.CursorLocation = 3
+                            rsPre.CursorLocation = CursorLocationEnum.adUseClient
                             rsPre.Open("select * from efile  where code =  '" & Replace(Trim(Glcode), "'", "''") & "' and type =  '80D_PRE'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                             If rsPre.RecordCount > 0 Then
 

@@ -74,10 +74,10 @@ Partial Public Class clsMain
 
 
         rset = New ADODB.Recordset
-        rset.CursorLocation = 3
+        rset.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Apostrophes in the code are doubled so the value stays inside the quoted SQL literal.
-        ' The client-side cursor (3) makes RecordCount return a real count instead of -1.
-        rset.Open("select * from ret_prevloss where code = '" & Replace(Trim(mdMain.Glcode), "'", "''") & "'", mdMain.con, 3, 3, -1)
+        ' The client-side cursor makes RecordCount return a real count instead of -1.
+        rset.Open("select * from ret_prevloss where code = '" & Replace(Trim(mdMain.Glcode), "'", "''") & "'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic, -1)
         ' When no row is stored for this code, no schedule rows are added, but the columns above
         ' stay added. Only the first matching record is read.
         If rset.RecordCount > 0 Then

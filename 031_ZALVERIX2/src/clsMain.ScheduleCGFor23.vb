@@ -73,9 +73,9 @@ Partial Public Class clsMain
         Dim rsFig As New ADODB.Recordset
         rsFig.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Single quotes in the code are doubled so the value cannot end the SQL literal early. The
-        ' client-side cursor (3 = static, 3 = optimistic) gives a usable RecordCount for the check
+        ' client-side cursor gives a usable RecordCount for the check
         ' below.
-        rsFig.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rsFig.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         ' Nothing is added when the client has no stored figures. When there are several records,
         ' only the first is read.

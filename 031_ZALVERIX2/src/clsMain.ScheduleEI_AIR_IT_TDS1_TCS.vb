@@ -11,9 +11,9 @@ Partial Public Class clsMain
         Dim drow As DataRow
         rsOS = New ADODB.Recordset
         rsOS.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        ' A client-side cursor makes RecordCount the real row count. 3, 3 are adOpenStatic and
-        ' adLockOptimistic. Quotes in Glcode are doubled so the code stays a single literal.
-        rsOS.Open("select * from ret_misc where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        ' A client-side cursor makes RecordCount the real row count. Quotes in Glcode are doubled so
+        ' the code stays a single literal.
+        rsOS.Open("select * from ret_misc where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If rsOS.RecordCount > 0 Then
             rsOS.MoveFirst()
@@ -79,7 +79,7 @@ Partial Public Class clsMain
         Dim rsAIR As ADODB.Recordset
         rsAIR = New ADODB.Recordset
         rsAIR.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        rsAIR.Open("select * from ret_air where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rsAIR.Open("select * from ret_air where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If rsAIR.RecordCount > 0 Then
             rsAIR.MoveFirst()
@@ -131,7 +131,7 @@ Partial Public Class clsMain
             rslt.CursorLocation = ADODB.CursorLocationEnum.adUseClient
             Dim srrno As Double
             srrno = 53
-            rslt.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type = 'ADVTAX' or d_type = 'SELFTAX') order by srno", con, 3, 3)
+            rslt.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type = 'ADVTAX' or d_type = 'SELFTAX') order by srno", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
             If rslt.RecordCount > 0 Then
                 rslt.MoveFirst()
@@ -195,7 +195,7 @@ Partial Public Class clsMain
         rslt = New ADODB.Recordset
         rslt.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         srrno = 53
-        rslt.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type = 'ADVTAX' or d_type = 'SELFTAX') order by srno", con, 3, 3)
+        rslt.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type = 'ADVTAX' or d_type = 'SELFTAX') order by srno", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If rslt.RecordCount > 0 Then
             rslt.MoveFirst()
@@ -268,14 +268,14 @@ Partial Public Class clsMain
         rslt.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         sno = 55
         drng = 56
-        rslt.Open("select * from ret_taxded where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (fig_11 is not null)", con, 3, 3)
+        rslt.Open("select * from ret_taxded where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (fig_11 is not null)", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' If no row has fig_11, the empty first recordset stays open, the RecordCount check below
         ' fails, and nothing is added.
         If rslt.RecordCount > 0 Then
             rslt.Close()
             ' Rows with fig_11 are reopened as a single SQL sum, and the total decides whether the
             ' schedule appears. For example, entries "1000" and "0" give TOT 1000.
-            rslt.Open("select sum(val(fig_11)) as [TOT] from ret_taxded where (fig_11 is not null) and code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+            rslt.Open("select sum(val(fig_11)) as [TOT] from ret_taxded where (fig_11 is not null) and code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         End If
         If rslt.RecordCount > 0 Then
 
@@ -283,7 +283,7 @@ Partial Public Class clsMain
             ' From 2015 on, the schedule is written even when total TDS on salary is zero.
             If Val(rslt.Fields("tot").Value & "") <> 0 Or Val(Mid(GlYear, 1, 4)) >= 2015 Then
                 rslt.Close()
-                rslt.Open("select * from ret_taxded where code = '" & Replace(Trim(Glcode), "'", "''") & "' and fig_5 is not null", con, 3, 3)
+                rslt.Open("select * from ret_taxded where code = '" & Replace(Trim(Glcode), "'", "''") & "' and fig_5 is not null", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 ' The recordset is closed before leaving, and no ScheduleTDS1 parent row is added
                 ' when no employer has fig_5.
                 If rslt.RecordCount = 0 Then
@@ -390,7 +390,7 @@ Partial Public Class clsMain
         rslt.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' The SQL filter drops amounts stored exactly as '0'. Val in the loop also drops other
         ' zero forms, such as "0.00".
-        rslt.Open("select * from ret_taxes where bank_amt<>'0' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TCS'", con, 3, 3)
+        rslt.Open("select * from ret_taxes where bank_amt<>'0' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TCS'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rslt.RecordCount > 0 Then
 
             rslt.MoveFirst()

@@ -47,9 +47,9 @@ Partial Public Class clsMain
         AddrDt = das.Tables("AddressDetail")
 
         rs = New ADODB.Recordset
-        ' A client-side cursor (3) makes RecordCount return the real count, which the check below
+        ' A client-side cursor makes RecordCount return the real count, which the check below
         ' relies on.
-        rs.CursorLocation = 3
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         Dim cmd As New ADODB.Command
         cmd.ActiveConnection = con
@@ -62,7 +62,7 @@ Partial Public Class clsMain
 
         End If
         cmd.Parameters.Append(cmd.CreateParameter("code", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Trim(Glcode)))
-        rs.Open(cmd, , 3, 3)
+        rs.Open(cmd, , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
 
@@ -192,14 +192,14 @@ Partial Public Class clsMain
         AddrDt = das.Tables("AddressDetail")
 
         rs = New ADODB.Recordset
-        rs.CursorLocation = 3
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim cmd As New ADODB.Command
         cmd.ActiveConnection = con
         ' Rows count here if either the current-year TDS or the claimed amount is non-zero, unlike
         ' ScheduleTDS2's test on brought-forward.
         cmd.CommandText = "select * from ret_taxes where nat_payment='Sale of Property' and (bank_amt<>'0' or last_amt<>'0') and code = ? and D_type = 'TDS'"
         cmd.Parameters.Append(cmd.CreateParameter("code", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, Trim(Glcode)))
-        rs.Open(cmd, , 3, 3)
+        rs.Open(cmd, , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
 
