@@ -1,5 +1,5 @@
 ''' <summary>
-''' The import routines that the form calls and the first commit lacks, written from their callers and the
+''' The import routines that the form calls and no other file holds, written from their callers and the
 ''' tables they fill: the Tally XML day book (DB.xml: vouchers and their stock items), the voucher types (VM.xml),
 ''' the MDA Tally text file, the FarVision day book sheet and the account summary.
 ''' </summary>
