@@ -402,8 +402,8 @@ L1:
             SQLDate = "'" & rDate & "'"
         End If
     End Function
-    Public Function JALRIVIADate1(ByVal ASDF As String) As Date
-        If ASDF = "" Then
+    Public Function JALRIVIADate1(ByVal DateText As String) As Date
+        If DateText = "" Then
             Exit Function
         End If
         Dim strCurDate As String
@@ -411,12 +411,12 @@ L1:
         strCurDate = Format("01 August, 2005", "Short Date") ' " IN CONTROL PANEL
         TempSTr = InStr(1, strCurDate, "8") ' TO KNOW THE DATE FORMAT
         If TempSTr > 2 Then
-            JALRIVIADate1 = Replace(ASDF, "/", "-")
+            JALRIVIADate1 = Replace(DateText, "/", "-")
         Else
-            JALRIVIADate1 = Mid(ASDF, 4, 2) & "-" & Mid(ASDF, 1, 2) & "-" & Right(ASDF, 4) ' In system controlPanel DD-MM-YYYY
+            JALRIVIADate1 = Mid(DateText, 4, 2) & "-" & Mid(DateText, 1, 2) & "-" & Right(DateText, 4) ' In system controlPanel DD-MM-YYYY
         End If
     End Function
-    Public Function JALRIVIADate(ByVal ASDF As String) As Date
+    Public Function JALRIVIADate(ByVal DateText As String) As Date
         ' WE HAVE TO ALWAYS SEND TO DATE DATA IN DD-MM-YYYY FORMAT
         ' AND IT IS DEPEND ON TYPE OF ACCESS DATABASE IF WE SEND IN DD-MM-YYYY
         ' HAS TO CONVERT THE SAME IN MM-DD-YYYY
@@ -424,17 +424,17 @@ L1:
         Dim TempSTr As String
         Dim DateFormat As String
         Dim TDate As Date
-        If Len(ASDF & "") < 10 Then
+        If Len(DateText & "") < 10 Then
             Exit Function
         End If
         strCurDate = Format("01 August, 2005", "Short Date") ' " IN CONTROL PANEL
         TempSTr = InStr(1, strCurDate, "8") ' TO KNOW THE DATE FORMAT
         If TempSTr > 2 Then
             DateFormat = "MM-dd-yyyy"
-            TDate = Format(CDate(ASDF), "dd-MM-yyyy")
+            TDate = Format(CDate(DateText), "dd-MM-yyyy")
         Else
             DateFormat = "dd-MM-yyyy"
-            TDate = Format(CDate(ASDF), DateFormat)
+            TDate = Format(CDate(DateText), DateFormat)
         End If
 
         JALRIVIADate = TDate

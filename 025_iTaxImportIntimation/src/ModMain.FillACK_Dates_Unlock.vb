@@ -63,18 +63,18 @@ L1:
     End Function
 
 
-    Public Function MDADate1(ByVal ASDF As String) As Date
+    Public Function MDADate1(ByVal DateText As String) As Date
         ' Pads the day and month to two digits, so "5-3-2021" becomes "05-03-2021".
-        If Len(ASDF) < 10 Then
-            ASDF = Replace(Replace(ASDF, ".", "-"), "/", "-")
+        If Len(DateText) < 10 Then
+            DateText = Replace(Replace(DateText, ".", "-"), "/", "-")
 NXTT:
-            If InStr(1, ASDF, "-", vbTextCompare) > 0 AndAlso InStr(1, ASDF, "-", vbTextCompare) < 3 Then
-                ASDF = "0" & ASDF
+            If InStr(1, DateText, "-", vbTextCompare) > 0 AndAlso InStr(1, DateText, "-", vbTextCompare) < 3 Then
+                DateText = "0" & DateText
                 GoTo NXTT
             End If
 NXT:
-            If InStr(4, ASDF, "-", vbTextCompare) > 0 AndAlso InStr(4, ASDF, "-", vbTextCompare) < 6 Then
-                ASDF = Mid(ASDF, 1, 3) & "0" & Mid(ASDF, 4)
+            If InStr(4, DateText, "-", vbTextCompare) > 0 AndAlso InStr(4, DateText, "-", vbTextCompare) < 6 Then
+                DateText = Mid(DateText, 1, 3) & "0" & Mid(DateText, 4)
                 GoTo NXT
             End If
         End If
@@ -85,25 +85,25 @@ NXT:
         On Error GoTo 10
 1:
         DtFmtS = ""
-        If ASDF = "" Then Exit Function
+        If DateText = "" Then Exit Function
         ' If the "8" for August comes after position 2, the short date starts with the day, and
         ' the dd-MM string is returned unchanged. Otherwise day and month are swapped.
         DtFmtL = Format$("01 August, 2005", "Short Date")
         mChk = InStr(1, DtFmtL, "8")
         If mChk > 2 Then
             DtFmtS = "dd-MM-yyyy"
-            Return ASDF
+            Return DateText
         Else
-            Return Mid(ASDF, 4, 2) & "-" & Mid(ASDF, 1, 2) & "-" & Mid(ASDF, 7)
+            Return Mid(DateText, 4, 2) & "-" & Mid(DateText, 1, 2) & "-" & Mid(DateText, 7)
         End If
 
 10:
         ' The first conversion error swaps day and month and retries. A second error gives up and
         ' returns the default Date.
         REMP = REMP + 1
-        If REMP = 2 Then ASDF = "" : GoTo NEX1
-        If ASDF <> "" Then
-            ASDF = Mid(ASDF, 4, 2) & "-" & Mid(ASDF, 1, 2) & "-" & Mid(ASDF, 7)
+        If REMP = 2 Then DateText = "" : GoTo NEX1
+        If DateText <> "" Then
+            DateText = Mid(DateText, 4, 2) & "-" & Mid(DateText, 1, 2) & "-" & Mid(DateText, 7)
             GoTo 1
         End If
 NEX1:
