@@ -1,7 +1,7 @@
 ' What ReadDataFromTableForJSON calls but exists nowhere in this part: the writer WriteJSON and the driver
 ' that opens the file (shape of 039's CreateForm5JSON; ITR-7 JSON has no digest step), the schedule
 ' writers ProjJSON, FillGen2, SchDJSON, SchIJSON, SchBS, SchVCJSON, TotIncFromVC, SchAIJSON, SchERJSON,
-' SchAJSON, SchTIJSON2022 and SchTI2JSON2022 (written from their callers and the ITR-7 tables, shortest),
+' SchAJSON, SchTIJSON2022 and SchTI2JSON2022 (written from their callers and the ITR-7 tables),
 ' and VcCorpusSec11 (Zalverix7Form.Fill_TTI_TI.vb:334-379) and AggregateIncomeUs1112
 ' (.GenAMT_GenAL_Remarks.vb:5-60), joined from the files that also repeat 041's XML code and stay out of
 ' the build.
