@@ -19,7 +19,7 @@ Partial Public Class clsMain
         cmd.ActiveConnection = Connection2
         cmd.CommandText = "select * from ret_cfloss where code = ?"
         cmd.Parameters.Append(cmd.CreateParameter("code", DataTypeEnum.adVarChar, ParameterDirectionEnum.adParamInput, 255, Trim(Glcode)))
-        ' With 3, 3 the recordset opens as adOpenStatic with adLockOptimistic. Together with the
+        ' Opened static with optimistic locking. Together with the
         ' client-side cursor set above, this gives a real RecordCount rather than -1.
         rs.Open(cmd, , CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then

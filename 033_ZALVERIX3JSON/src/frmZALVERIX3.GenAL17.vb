@@ -80,11 +80,11 @@ Partial Public Class frmZALVERIX3
         Dim schf114 As Double = 0
         Dim schf115 As Double = 0
 
-        ' A client-side cursor (3) makes RecordCount return the real row count that the test below
+        ' A client-side cursor makes RecordCount return the real row count that the test below
         ' relies on.
         rs4.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Only this client's Sch_AL rows are read. Glcode is trimmed and its quotes are doubled so
-        ' it stays inside the SQL literal. The mode arguments 3, 3 are a static cursor with
+        ' it stays inside the SQL literal. The mode arguments are a static cursor with
         ' optimistic locking.
         rs4.Open("select * from ret_taxauditnew where code = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type='Sch_AL'" + " order by slno", Connection2, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs4.RecordCount > 0 Then

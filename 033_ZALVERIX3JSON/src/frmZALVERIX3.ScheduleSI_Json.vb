@@ -14,7 +14,7 @@ Partial Public Class frmZALVERIX3
         Dim cSeparator As String = ""
         Dim objMain As New clsMain
         Dim rs As New ADODB.Recordset
-        ' Client-side cursors (3) make RecordCount return a real count, so the "> 0" tests below
+        ' Client-side cursors make RecordCount return a real count, so the "> 0" tests below
         ' work; a server-side forward cursor would report -1.
         rs.CursorLocation = CursorLocationEnum.adUseClient
         Dim rsADVTAX As New ADODB.Recordset

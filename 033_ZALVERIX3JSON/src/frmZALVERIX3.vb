@@ -460,7 +460,7 @@ check:
         End If
 
         rs2 = Nothing
-        ' State 1 is an open recordset. Rs1 was already closed inside the loop, so closing it
+        ' Rs1 was already closed inside the loop, so closing it
         ' again without this check would fail.
         If rs3.State = ADODB.ObjectStateEnum.adStateOpen Then rs3.Close()
         rs3 = Nothing

@@ -49,7 +49,7 @@ Partial Public Class clsMain
         Dim dbPart As Double
 
         Dim dblTemp As Double
-        ' Client-side cursors (3), opened static and optimistic (3, 3), give the RecordCount that
+        ' Client-side cursors, opened static and optimistic, give the RecordCount that
         ' the checks below depend on.
         rs_A.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Single quotes in Glcode are doubled so the code can sit inside the SQL string literal.

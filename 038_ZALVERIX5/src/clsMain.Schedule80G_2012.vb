@@ -81,8 +81,8 @@ Partial Public Class clsMain
 
         Dim rsdep, rsdep1 As ADODB.Recordset
         rsdep = New ADODB.Recordset
-        ' A client-side cursor (3) gives a real RecordCount after Open, which the If checks below
-        ' rely on. Open's 3, 3 are a static cursor with optimistic locking.
+        ' A client-side cursor gives a real RecordCount after Open, which the If checks below
+        ' rely on. Open asks for a static cursor with optimistic locking.
         rsdep.CursorLocation = CursorLocationEnum.adUseClient
         rsdep1 = New ADODB.Recordset
         rsdep1.CursorLocation = CursorLocationEnum.adUseClient

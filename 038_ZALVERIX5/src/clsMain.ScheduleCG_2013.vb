@@ -69,7 +69,7 @@ Partial Public Class clsMain
         ' Single quotes in the code are doubled so the value stays inside the quoted SQL literal.
         ' The same string is reused for the efile queries.
         Dim sqlCode As String = Replace(Trim(Glcode), "'", "''")
-        ' Only the first matching row is read. The arguments 3, 3 open it as a static cursor with
+        ' Only the first matching row is read. It is opened as a static cursor with
         ' optimistic locking.
         dtrec.Open("select * from ret_cgain where code = '" & sqlCode & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 

@@ -103,7 +103,7 @@ Public Partial Class clsMain
         Rs1.CursorLocation = CursorLocationEnum.adUseClientBatch
 
         ' Single quotes in the code are doubled so the value stays inside the SQL literal,
-        ' e.g. AB'C becomes AB''C. The arguments 3, 3 open a static cursor with optimistic
+        ' e.g. AB'C becomes AB''C. The recordset is a static cursor with optimistic
         ' locking. With client-side cursors this gives a usable RecordCount.
         Rs1.Open("select * from ret_curloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         Try

@@ -427,7 +427,7 @@ Partial Public Class frmZALVERIX5
         Dim rs As ADODB.Recordset
         Dim strSection20 As String
         rs = New ADODB.Recordset
-        ' Cursor location 3 is a client-side cursor, so RecordCount holds the real row count.
+        ' A client-side cursor makes RecordCount hold the real row count.
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         mattax = 0

@@ -163,7 +163,7 @@ Partial Public Class frmZALVERIX5
 		F_BSXML_2019("PL")
 		Dim rsSpecActv As New Recordset
 		rsSpecActv.CursorLocation = CursorLocationEnum.adUseClient
-		' CursorLocation 3 is a client-side cursor, and open modes 3,3 are static with optimistic
+		' A client-side cursor, opened static with optimistic
 		' locking, so RecordCount is an exact count.
 		rsSpecActv.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SPEC19'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 		' With no SPEC19 row, only turnover and net income are written, both as 0. Otherwise just

@@ -119,7 +119,7 @@ abc1:
         Dim sw As New System.IO.StreamWriter(fs1)
         Dim sr As New System.IO.StreamReader(fs)
         Dim rssf1 As New ADODB.Recordset
-        ' Quotes in the code are doubled so the SQL literal stays intact. A static cursor (3)
+        ' Quotes in the code are doubled so the SQL literal stays intact. A static cursor
         ' makes RecordCount usable.
         rssf1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_92E'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rssf1.RecordCount > 0 Then

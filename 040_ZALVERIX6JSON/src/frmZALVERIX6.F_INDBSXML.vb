@@ -21,7 +21,7 @@ Partial Public Class frmZALVERIX6
         Dim spaceval As Double
         Dim rs As New ADODB.Recordset
         Try
-        ' A client-side cursor (3) makes RecordCount return the real row count, which the check
+        ' A client-side cursor makes RecordCount return the real row count, which the check
         ' below relies on.
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         If TempType = "BAL" Then

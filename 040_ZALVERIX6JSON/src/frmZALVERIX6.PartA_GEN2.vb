@@ -29,7 +29,7 @@ Partial Public Class frmZALVERIX6
         Dim SqlCode As String = Replace(Trim(Glcode), "'", "''")
         WriteJSON("""PartA_GEN2For6"":")
         WriteJSON("{")
-        ' The 3, 3 arguments are adOpenStatic and adLockOptimistic. Together with the client-side
+        ' Opened static with optimistic locking. Together with the client-side
         ' cursor set above, RecordCount returns a real count, which every "RecordCount > 0" test
         ' here relies on.
         RsRet2.Open("select * from ret_1 where code = '" & SqlCode & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)

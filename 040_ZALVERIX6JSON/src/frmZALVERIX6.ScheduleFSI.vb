@@ -18,7 +18,7 @@ Partial Public Class frmZALVERIX6
         intTemp = 0
 
         iCount = 0
-        ' A client-side cursor (3) makes RecordCount return the real row count, so the test below
+        ' A client-side cursor makes RecordCount return the real row count, so the test below
         ' can rely on it.
         rsTDS.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' The code is single-quoted with doubled apostrophes so a value containing ' stays inside

@@ -43,7 +43,7 @@ Partial Public Class frmZALVERIX6
 
         Str = ""
         ' Quotes in the client code are doubled so the SQL literal stays closed. The client-side
-        ' cursor gives a real RecordCount, and ADO's 3, 3 opens it static with optimistic locking.
+        ' cursor gives a real RecordCount, and it is opened static with optimistic locking.
         ' Only the first matching row is read, and with no row the values stay 0.
         rsSPI.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_STCG1'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If (rsSPI.RecordCount > 0) Then
