@@ -48,15 +48,15 @@ Partial Public Class ZalverixJsonForm
         If Val(Mid(GlYear, 1, 4)) >= 2015 Then
             ' An aggregate query always returns one row, so RecordCount is 1 even when no rows
             ' match. With no match, the sum is Null, and Null & "" gives "", which Val turns into
-            ' 0. The 3, 3 arguments are adOpenStatic and adLockOptimistic.
-            rs1_efile.Open("select sum(num3) as [TTT] from efile where code = '" & codeSql & "' and type = 'L_2015_DEEM'", con, 3, 3)
+            ' 0. It is opened static with optimistic locking.
+            rs1_efile.Open("select sum(num3) as [TTT] from efile where code = '" & codeSql & "' and type = 'L_2015_DEEM'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1_efile.RecordCount > 0 Then
                 rs1_efile.MoveLast()
                 deem_L_15 = Val(rs1_efile.Fields("ttt").Value & "")
 
             End If
             rs1_efile.Close()
-            rs1_efile.Open("select sum(num3) as [TTT] from efile where code = '" & codeSql & "' and type = 'S_2015_DEEM'", con, 3, 3)
+            rs1_efile.Open("select sum(num3) as [TTT] from efile where code = '" & codeSql & "' and type = 'S_2015_DEEM'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1_efile.RecordCount > 0 Then
                 rs1_efile.MoveLast()
                 deem_S_15 = Val(rs1_efile.Fields("ttt").Value & "")
@@ -67,7 +67,7 @@ Partial Public Class ZalverixJsonForm
         sw.WriteLine("<ScheduleCGFor23>")
 
         sw.WriteLine("<ShortTermCapGainFor23>")
-        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_1'", con, 3, 3)
+        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_efile.RecordCount > 0 Then
             sw.WriteLine("<SaleofLandBuild>")
 
@@ -97,7 +97,7 @@ Partial Public Class ZalverixJsonForm
         sw.WriteLine("<NetWorthOfDivision>" & 0 & "</NetWorthOfDivision>")
         sw.WriteLine("<CapgainonAssets>" & 0 & "</CapgainonAssets>")
         sw.WriteLine("</SlumpSaleInStcg>")
-        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'NCAP1'", con, 3, 3)
+        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'NCAP1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_efile.RecordCount > 0 Then
             sw.WriteLine("<EquityMFonSTT>")
             sw.WriteLine("<MFSectionCode>1A</MFSectionCode>")
@@ -113,7 +113,7 @@ Partial Public Class ZalverixJsonForm
             ' NCAP1 row must also have an NCAP2 row, or the Fields reads below have no current
             ' record.
             rs_efile.Close()
-            rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'NCAP2'", con, 3, 3)
+            rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'NCAP2'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             sw.WriteLine("<TotalDedn>" & Val(rs_efile.Fields("txt1").Value & "") & "</TotalDedn>")
             sw.WriteLine("</DeductSec48>")
             sw.WriteLine("<BalanceCG>" & Val(rs_efile.Fields("txt2").Value & "") & "</BalanceCG>")
@@ -157,12 +157,12 @@ Partial Public Class ZalverixJsonForm
         sw.WriteLine("</NRISecur115AD>")
         ' No RecordCount check is made here. The client must have a ret_cgain row, because the
         ' fields from fig_607 to fig_3260 are read without one.
-        rs_efile.Open("select * from ret_cgain where code = '" & codeSql & "'", con, 3, 3)
+        rs_efile.Open("select * from ret_cgain where code = '" & codeSql & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         sw.WriteLine("<SaleOnOtherAssets>")
         If Val(Mid(GlYear, 1, 4)) >= 2018 Then
             ' The same SHR_OTH row is used for both the STCG and LTCG unquoted-share figures. txt1
             ' and txt2 are read here, and txt3 and txt4 later.
-            rs1_efile.Open("select * from efile  where code  = '" & codeSql & "' and  type  = 'SHR_OTH'", con, 3, 3)
+            rs1_efile.Open("select * from efile  where code  = '" & codeSql & "' and  type  = 'SHR_OTH'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1_efile.RecordCount > 0 Then
                 sw.WriteLine("<FullValueConsdRecvUnqshr>" & Val(rs1_efile.Fields("txt1").Value & "") & "</FullValueConsdRecvUnqshr>")
                 sw.WriteLine("<FairMrktValueUnqshr>" & Val(rs1_efile.Fields("txt1").Value & "") & "</FairMrktValueUnqshr>")
@@ -229,10 +229,10 @@ Partial Public Class ZalverixJsonForm
             ' This first query only decides whether the flag is Y or N. Rows are then split into
             ' non-54B rows, which are listed in full, and 54B rows, which go in the separate Const
             ' element.
-            rs1_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
+            rs1_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1_efile.RecordCount > 0 Then
                 rs1_efile.Close()
-                rs1_efile.Open("select * from efile where txt2<>'54B' and code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
+                rs1_efile.Open("select * from efile where txt2<>'54B' and code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 sw.WriteLine("<UnutilizedStcgFlag>Y</UnutilizedStcgFlag>")
                 If rs1_efile.RecordCount > 0 Then
                     rs1_efile.MoveFirst()
@@ -254,7 +254,7 @@ Partial Public Class ZalverixJsonForm
 
                 rs1_efile.Close()
                 ' No loop is used here, so only the first 54B row in num1 order is written.
-                rs1_efile.Open("select * from efile where txt2='54B' and code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
+                rs1_efile.Open("select * from efile where txt2='54B' and code = '" & codeSql & "' and type = 'S_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1_efile.RecordCount > 0 Then
                     rs1_efile.MoveFirst()
                     sw.WriteLine("<UnutilizedCgConst>")
@@ -324,7 +324,7 @@ Partial Public Class ZalverixJsonForm
         rs_efile.Close()
         sw.WriteLine("</ShortTermCapGainFor23>")
         sw.WriteLine("<LongTermCapGain23>")
-        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_2'", con, 3, 3)
+        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_2'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_efile.RecordCount > 0 Then
             sw.WriteLine("<SaleofLandBuild>")
 
@@ -348,7 +348,7 @@ Partial Public Class ZalverixJsonForm
             sw.WriteLine("</SaleofLandBuild>")
         End If
         rs_efile.Close()
-        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'CG_2014_B'", con, 3, 3)
+        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'CG_2014_B'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_efile.RecordCount > 0 Then
             ' The slump sale figures for LTCG come from the CG_2014_B columns txt17 to txt20, and
             ' the gain comes from date1. With no such row the element is still written, filled
@@ -380,7 +380,7 @@ Partial Public Class ZalverixJsonForm
         rs_efile.Close()
 
 
-        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_3'", con, 3, 3)
+        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_efile.RecordCount > 0 Then
             sw.WriteLine("<SaleofBondsDebntr>")
 
@@ -403,7 +403,7 @@ Partial Public Class ZalverixJsonForm
         End If
         rs_efile.Close()
 
-        rs_efile.Open("select * from ret_cgain where code = '" & codeSql & "'", con, 3, 3)
+        rs_efile.Open("select * from ret_cgain where code = '" & codeSql & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_efile.RecordCount > 0 Then
             sw.WriteLine("<Proviso112Applicable>")
             sw.WriteLine("<Proviso112SectionCode>22</Proviso112SectionCode>")
@@ -455,11 +455,11 @@ Partial Public Class ZalverixJsonForm
         ' This recordset stays open until the schedule totals are written. The branch below and
         ' the TotalLTCG and TotScheduleCGFor23 lines read it even when RecordCount is 0, so a
         ' ret_cgain row is required.
-        rs_efile.Open("select * from ret_cgain where code = '" & codeSql & "'", con, 3, 3)
+        rs_efile.Open("select * from ret_cgain where code = '" & codeSql & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_efile.RecordCount > 0 Then
             sw.WriteLine("<SaleofAssetNA>")
             If Val(Mid(GlYear, 1, 4)) >= 2018 Then
-                rs1_efile.Open("select * from efile  where code  = '" & codeSql & "' and  type  = 'SHR_OTH'", con, 3, 3)
+                rs1_efile.Open("select * from efile  where code  = '" & codeSql & "' and  type  = 'SHR_OTH'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1_efile.RecordCount > 0 Then
                     sw.WriteLine("<FullValueConsdRecvUnqshr>" & Val(rs1_efile.Fields("txt3").Value & "") & "</FullValueConsdRecvUnqshr>")
                     sw.WriteLine("<FairMrktValueUnqshr>" & Val(rs1_efile.Fields("txt3").Value & "") & "</FairMrktValueUnqshr>")
@@ -503,11 +503,11 @@ Partial Public Class ZalverixJsonForm
             sw.WriteLine("</ExemptionOrDednUs54>")
         Else
 
-            rs1_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, 3, 3)
+            rs1_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1_efile.RecordCount > 0 Then
                 rs1_efile.Close()
                 sw.WriteLine("<UnutilizedLtcgFlag>Y</UnutilizedLtcgFlag>")
-                rs1_efile.Open("select * from efile where txt2<>'54B' and code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, 3, 3)
+                rs1_efile.Open("select * from efile where txt2<>'54B' and code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1_efile.RecordCount > 0 Then
                     rs1_efile.MoveFirst()
                     sw.WriteLine("<UnutilizedCg>")
@@ -525,7 +525,7 @@ Partial Public Class ZalverixJsonForm
                 End If
 
                 rs1_efile.Close()
-                rs1_efile.Open("select * from efile where txt2='54B' and code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, 3, 3)
+                rs1_efile.Open("select * from efile where txt2='54B' and code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1_efile.RecordCount > 0 Then
                     rs1_efile.MoveFirst()
                     sw.WriteLine("<UnutilizedCgConst>")
@@ -573,7 +573,7 @@ Partial Public Class ZalverixJsonForm
         sw.WriteLine("<DeducClaimInfo>")
         If Val(Mid(GlYear, 1, 4)) < 2018 Then
 
-            rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_4'", con, 3, 3)
+            rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_4'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_efile.RecordCount > 0 Then
                 rs_efile.MoveFirst()
                 While Not rs_efile.EOF
@@ -593,7 +593,7 @@ Partial Public Class ZalverixJsonForm
         Else
             Dim secode As String = ""
             ' Sorting by txt1 keeps each section's rows together in the output.
-            rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_4' order by txt1", con, 3, 3)
+            rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'Cap2014_4' order by txt1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_efile.RecordCount > 0 Then
                 rs_efile.MoveFirst()
                 While Not rs_efile.EOF
@@ -693,7 +693,7 @@ Partial Public Class ZalverixJsonForm
         sw.WriteLine("<CurrYearIncome>" & IIf(reverseltcg > 0, reverseltcg, 0) & "</CurrYearIncome>")
         sw.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
 
-        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_1'", con, 3, 3)
+        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_efile.RecordCount > 0 Then
             ' num3 is written as stored here. exemptionofstcgatapp takes its Val so it can be
             ' added to the total-set-off row.
@@ -723,7 +723,7 @@ Partial Public Class ZalverixJsonForm
         sw.WriteLine("<TypeOfCapGain>STCG_PER_APP_RATE</TypeOfCapGain>")
         sw.WriteLine("<CurrYearIncome>" & IIf(setoffstcg > 0, setoffstcg, 0) & "</CurrYearIncome>")
 
-        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_3'", con, 3, 3)
+        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_efile.RecordCount > 0 Then
             ' The loss of the 15% bucket set against applicable-rate gains goes into
             ' exemptionofStcl15. That total is used later for the remaining-loss row.
@@ -743,7 +743,7 @@ Partial Public Class ZalverixJsonForm
         sw.WriteLine("<InLtcg10Per>")
         sw.WriteLine("<TypeOfCapGain>LTCG_PER_10</TypeOfCapGain>")
         sw.WriteLine("<CurrYearIncome>" & IIf(setofftcg > 0, setofftcg, 0) & "</CurrYearIncome>")
-        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_4'", con, 3, 3)
+        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_4'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_efile.RecordCount > 0 Then
             sw.WriteLine("<StclSetoff15Per>" & rs_efile.Fields("num1").Value & "</StclSetoff15Per>")
             sw.WriteLine("<StclSetoff30Per>" & rs_efile.Fields("num2").Value & "</StclSetoff30Per>")
@@ -773,7 +773,7 @@ Partial Public Class ZalverixJsonForm
         sw.WriteLine("<InLtcg20Per>")
         sw.WriteLine("<TypeOfCapGain>LTCG_PER_20</TypeOfCapGain>")
         sw.WriteLine("<CurrYearIncome>" & IIf(totact > 0, totact, 0) & "</CurrYearIncome>")
-        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_5'", con, 3, 3)
+        rs_efile.Open("select * from efile where code = '" & codeSql & "' and type = 'BCap2014_5'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_efile.RecordCount > 0 Then
 
             sw.WriteLine("<StclSetoff15Per>" & rs_efile.Fields("num1").Value & "</StclSetoff15Per>")
@@ -834,7 +834,7 @@ Partial Public Class ZalverixJsonForm
         sw.WriteLine("</CurrYrLosses>")
         ' The quarterly accrual figures come from the client's ret_cgain row. Like the reads
         ' above, this needs that row to exist.
-        rs_efile.Open("select * from ret_cgain where code = '" & codeSql & "'", con, 3, 3)
+        rs_efile.Open("select * from ret_cgain where code = '" & codeSql & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         sw.WriteLine("<AccruOrRecOfCG>")
         sw.WriteLine("<ShortTermUnder15Per>")
         sw.WriteLine("<DateRange>")

@@ -16,7 +16,7 @@ Partial Public Class ZalverixJsonForm
         Dim CF_STCG15 As Double = 0
         Dim CF_STCG30 As Double = 0
         Dim ltcg112A As Double = 0
-        ' The client-side cursor, opened static (3) with optimistic locking (3), makes RecordCount
+        ' The client-side cursor, opened static with optimistic locking, makes RecordCount
         ' the real row count that every If below relies on.
         Dim rtit As New ADODB.Recordset
         rtit.CursorLocation = ADODB.CursorLocationEnum.adUseClient
@@ -29,7 +29,7 @@ Partial Public Class ZalverixJsonForm
         ' Quotes in Glcode are doubled so the value stays inside the SQL literal. Only the first
         ' PTIINC row is read: num1 to num5 go to the five Pti_ amounts in order, and all stay 0
         ' when no row exists.
-        rtit.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'PTIINC'", con, 3, 3)
+        rtit.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'PTIINC'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If rtit.RecordCount > 0 Then
             rtit.MoveFirst()
@@ -56,14 +56,14 @@ Partial Public Class ZalverixJsonForm
         If Val(Mid(GlYear, 1, 4)) >= 2015 Then
             ' SUM returns one row even when nothing matches, with a Null total. Null & "" gives
             ' "", and Val("") gives 0.
-            Rs.Open("select sum(num3) as [TTT] from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM'", con, 3, 3)
+            Rs.Open("select sum(num3) as [TTT] from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If Rs.RecordCount > 0 Then
                 Rs.MoveLast()
                 L_2015_DEEM = Val(Rs("ttt").Value & "")
             End If
             Rs.Close()
 
-            Rs.Open("select sum(num3) as [TTT] from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM'", con, 3, 3)
+            Rs.Open("select sum(num3) as [TTT] from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If Rs.RecordCount > 0 Then
                 Rs.MoveLast()
                 S_2015_DEEM = Val(Rs("ttt").Value & "")
@@ -74,7 +74,7 @@ Partial Public Class ZalverixJsonForm
         Fin.WriteLine("<ScheduleCGFor23>")
         Fin.WriteLine("<ShortTermCapGainFor23>")
 
-        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_1'", con, 3, 3)
+        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If Rs.RecordCount > 0 Then
             Fin.WriteLine("<SaleofLandBuild>")
@@ -95,7 +95,7 @@ Partial Public Class ZalverixJsonForm
             Fin.WriteLine("<CapgainonAssets>" & Val(Rs("num10").Value & "") & "</CapgainonAssets>")
             ' The short-term land-and-building gain goes to the applicable-rate bucket.
             STcgLSO30 = STcgLSO30 + Val(Rs("num10").Value & "")
-            rtit.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CAP_H_B' and new1 = 'S'", con, 3, 3)
+            rtit.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CAP_H_B' and new1 = 'S'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rtit.RecordCount > 0 Then
                 Fin.WriteLine("<TrnsfImmblPrprty>")
                 While Not rtit.EOF
@@ -122,7 +122,7 @@ Partial Public Class ZalverixJsonForm
 
 
         ' The slump-sale block is always written, with zeros when the client has no ret_cgain row.
-        Rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        Rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             Fin.WriteLine("<SlumpSaleInStcg>")
             Fin.WriteLine("<FullConsideration>" & Val(Rs("fig_s_s1").Value & "") & "</FullConsideration>")
@@ -138,7 +138,7 @@ Partial Public Class ZalverixJsonForm
         End If
         Rs.Close()
 
-        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'NCAP1'", con, 3, 3)
+        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'NCAP1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             Fin.WriteLine("<EquityMFonSTT>")
             Fin.WriteLine("<MFSectionCode>1A</MFSectionCode>")
@@ -152,7 +152,7 @@ Partial Public Class ZalverixJsonForm
             ' reads NCAP2 fields with no RecordCount check, so an NCAP2 row is expected whenever
             ' NCAP1 has one. The Close after End If closes the NCAP2 set.
             Rs.Close()
-            Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'NCAP2'", con, 3, 3)
+            Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'NCAP2'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             Fin.WriteLine("<TotalDedn>" & Val(Rs("txt1").Value & "") & "</TotalDedn>")
             Fin.WriteLine("</DeductSec48>")
             Fin.WriteLine("<BalanceCG>" & Val(Rs("txt2").Value & "") & "</BalanceCG>")
@@ -194,10 +194,10 @@ Partial Public Class ZalverixJsonForm
 
         ' The fields below are read without a RecordCount check, so this block expects the client
         ' to have a ret_cgain row.
-        Rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        Rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         Fin.WriteLine("<SaleOnOtherAssets>")
         If Val(Mid(GlYear, 1, 4)) >= 2018 Then
-            rtit.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SHR_OTH'", con, 3, 3)
+            rtit.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SHR_OTH'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rtit.RecordCount > 0 Then
                 Fin.WriteLine("<FullValueConsdRecvUnqshr>" & Val(rtit("txt1").Value & "") & "</FullValueConsdRecvUnqshr>")
                 Fin.WriteLine("<FairMrktValueUnqshr>" & Val(rtit("txt1").Value & "") & "</FairMrktValueUnqshr>")
@@ -269,10 +269,10 @@ Partial Public Class ZalverixJsonForm
 
             ' This first query only decides the flag. The list is then rebuilt without section 54B
             ' rows, which go to UnutilizedCgConst instead. Rows come in num1 order.
-            rtit.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
+            rtit.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rtit.RecordCount > 0 Then
                 rtit.Close()
-                rtit.Open("select * from efile where txt2<>'54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
+                rtit.Open("select * from efile where txt2<>'54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 Fin.WriteLine("<UnutilizedStcgFlag>Y</UnutilizedStcgFlag>")
                 If rtit.RecordCount > 0 Then
                 rtit.MoveFirst()
@@ -295,7 +295,7 @@ Partial Public Class ZalverixJsonForm
                 rtit.Close()
 
                 ' Only the first 54B row by num1 is written; there is no loop here.
-                rtit.Open("select * from efile where txt2='54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
+                rtit.Open("select * from efile where txt2='54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rtit.RecordCount > 0 Then
                     rtit.MoveFirst()
                     Fin.WriteLine("<UnutilizedCgConst>")
@@ -362,7 +362,7 @@ Partial Public Class ZalverixJsonForm
         Fin.WriteLine("</ShortTermCapGainFor23>")
         Fin.WriteLine("<LongTermCapGain23>")
 
-        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_2'", con, 3, 3)
+        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_2'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If Rs.RecordCount > 0 Then
             Fin.WriteLine("<SaleofLandBuild>")
@@ -383,7 +383,7 @@ Partial Public Class ZalverixJsonForm
             ' The long-term land-and-building gain goes to the 20 percent bucket. The slump sale,
             ' bonds, other assets and fig_3385 below go there too.
             LtcgLSO20 = LtcgLSO20 + Val(Rs("num10").Value & "")
-            rtit.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CAP_H_B' and new1 = 'L'", con, 3, 3)
+            rtit.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CAP_H_B' and new1 = 'L'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rtit.RecordCount > 0 Then
                 Fin.WriteLine("<TrnsfImmblPrprty>")
                 While Not rtit.EOF
@@ -408,7 +408,7 @@ Partial Public Class ZalverixJsonForm
         End If
         Rs.Close()
 
-        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CG_2014_B'", con, 3, 3)
+        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CG_2014_B'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             Fin.WriteLine("<SlumpSaleInLtcg>")
             Fin.WriteLine("<FullConsideration>" & Val(Rs("txt17").Value & "") & "</FullConsideration>")
@@ -435,7 +435,7 @@ Partial Public Class ZalverixJsonForm
         Rs.Close()
 
 
-        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_3'", con, 3, 3)
+        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If Rs.RecordCount > 0 Then
             Fin.WriteLine("<SaleofBondsDebntr>")
@@ -464,7 +464,7 @@ Partial Public Class ZalverixJsonForm
         Rs.Close()
 
 
-        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'OLDCAP1'", con, 3, 3)
+        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'OLDCAP1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             Fin.WriteLine("<Proviso112Applicable>")
             Fin.WriteLine("<Proviso112SectionCode>22</Proviso112SectionCode>")
@@ -516,7 +516,7 @@ Partial Public Class ZalverixJsonForm
         Fin.WriteLine("</Proviso112Applicable>")
 
 
-        Rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        Rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             Fin.WriteLine("<SaleOfEquityShareUs112A>")
             ' From 2020 only BalanceCG onward is written; the consideration and deduction
@@ -526,7 +526,7 @@ Partial Public Class ZalverixJsonForm
                 Fin.WriteLine("<DeductSec48Sec112A>")
                 Fin.WriteLine("<CostOfAquisitionWoInd>" & Val(Rs("fig_bi").Value & "") & "</CostOfAquisitionWoInd>")
 
-                rtit.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type = 'N_2019_Sha'", con, 3, 3)
+                rtit.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type = 'N_2019_Sha'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rtit.RecordCount > 0 Then
                     rtit.MoveFirst()
                     Fin.WriteLine("<AquisitCost>" & Val(rtit("txt1").Value & "") & "</AquisitCost>")
@@ -631,13 +631,13 @@ Partial Public Class ZalverixJsonForm
 
         ' Rs stays open on this row past End If. The deemed-LTCG block, the bucket update,
         ' TotalLTCG and TotScheduleCGFor23 all read it, and it is closed only after those lines.
-        Rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        Rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If Rs.RecordCount > 0 Then
 
             Fin.WriteLine("<SaleofAssetNA>")
             If Val(Mid(GlYear, 1, 4)) >= 2018 Then
-                rtit.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SHR_OTH'", con, 3, 3)
+                rtit.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SHR_OTH'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rtit.RecordCount > 0 Then
                     Fin.WriteLine("<FullValueConsdRecvUnqshr>" & Val(rtit("txt3").Value & "") & "</FullValueConsdRecvUnqshr>")
                     Fin.WriteLine("<FairMrktValueUnqshr>" & Val(rtit("txt3").Value & "") & "</FairMrktValueUnqshr>")
@@ -675,14 +675,14 @@ Partial Public Class ZalverixJsonForm
             Fin.WriteLine("<ExemptionGrandTotal>" & Val(Rs("fig_3385").Value & "") & "</ExemptionGrandTotal>")
             Fin.WriteLine("</ExemptionOrDednUs54>")
         Else
-            rtit.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM' order by num1", con, 3, 3)
+            rtit.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             ' The Y flag depends on any L_2015_DEEM row existing. UnutilizedCg is then written
             ' only if some of those rows are not 54B. The first 54B row by num1 goes to
             ' UnutilizedCgConst.
             If rtit.RecordCount > 0 Then
                 rtit.Close()
                 Fin.WriteLine("<UnutilizedLtcgFlag>Y</UnutilizedLtcgFlag>")
-                rtit.Open("select * from efile where txt2<>'54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM' order by num1", con, 3, 3)
+                rtit.Open("select * from efile where txt2<>'54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rtit.RecordCount > 0 Then
                     rtit.MoveFirst()
 
@@ -702,7 +702,7 @@ Partial Public Class ZalverixJsonForm
                 End If
 
                 rtit.Close()
-                rtit.Open("select * from efile where txt2='54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM' order by num1", con, 3, 3)
+                rtit.Open("select * from efile where txt2='54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rtit.RecordCount > 0 Then
                     rtit.MoveFirst()
                     Fin.WriteLine("<UnutilizedCgConst>")
@@ -757,7 +757,7 @@ Partial Public Class ZalverixJsonForm
         ' Before 2018 every Cap2014_4 row becomes a generic DeducClaimDtls. From 2018 rows are
         ' sorted by txt1 and split into section-specific tags.
         If Val(Mid(GlYear, 1, 4)) < 2018 Then
-            Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_4'", con, 3, 3)
+            Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_4'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If Rs.RecordCount > 0 Then
                 Rs.MoveFirst()
                 While Not Rs.EOF
@@ -776,7 +776,7 @@ Partial Public Class ZalverixJsonForm
             Rs.Close()
         Else
             Dim Pre2019 As String = ""
-            Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_4' order by txt1", con, 3, 3)
+            Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_4' order by txt1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If Rs.RecordCount > 0 Then
                 Rs.MoveFirst()
                 While Not Rs.EOF
@@ -873,7 +873,7 @@ Partial Public Class ZalverixJsonForm
         ' BCap2014_1 num3, e.g. 80000 - 25000 = 55000. CFIG1 receives the same figure.
         Fin.WriteLine("<CurrYearIncome>" & IIf(CF_STCG15 > 0, CF_STCG15, 0) & "</CurrYearIncome>")
         Fin.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
-        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_1'", con, 3, 3)
+        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             Fin.WriteLine("<StclSetoffAppRate>" & Rs("num3").Value & "</StclSetoffAppRate>")
             util_App = util_App + Val(Rs("num3").Value & "")
@@ -905,7 +905,7 @@ Partial Public Class ZalverixJsonForm
         ' percent row.
         Fin.WriteLine("<CurrYearIncome>" & IIf(STcgLSO30 > 0, STcgLSO30, 0) & "</CurrYearIncome>")
 
-        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_3'", con, 3, 3)
+        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             Fin.WriteLine("<StclSetoff15Per>" & Rs("num1").Value & "</StclSetoff15Per>")
             uti15 = uti15 + Val(Rs("num1").Value & "")
@@ -940,7 +940,7 @@ Partial Public Class ZalverixJsonForm
         Fin.WriteLine("<CurrYearIncome>" & IIf(ltcg112A > 0, ltcg112A, 0) + TPTI & "</CurrYearIncome>")
 
 
-        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_4'", con, 3, 3)
+        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_4'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             Fin.WriteLine("<StclSetoff15Per>" & Rs("num1").Value & "</StclSetoff15Per>")
             Fin.WriteLine("<StclSetoff30Per>" & Rs("num2").Value & "</StclSetoff30Per>")
@@ -982,7 +982,7 @@ Partial Public Class ZalverixJsonForm
         Fin.WriteLine("<TypeOfCapGain>LTCG_PER_20</TypeOfCapGain>")
         Fin.WriteLine("<CurrYearIncome>" & IIf(LtcgLSO20 > 0, LtcgLSO20, 0) & "</CurrYearIncome>")
 
-        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_5'", con, 3, 3)
+        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_5'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             Fin.WriteLine("<StclSetoff15Per>" & Val(Rs("num1").Value & "") & "</StclSetoff15Per>")
             Fin.WriteLine("<StclSetoff30Per>" & Rs("num2").Value & "</StclSetoff30Per>")
@@ -1053,7 +1053,7 @@ Partial Public Class ZalverixJsonForm
         ' The quarter-wise accrual figures come from the same ret_cgain row. From 2017 an extra
         ' first period, Upto15Of6, is written, and only a positive value is kept there, otherwise
         ' 0. The other periods are written as stored.
-        Rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        Rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         Fin.WriteLine("<AccruOrRecOfCG>")
         Fin.WriteLine("<ShortTermUnder15Per>")
         Fin.WriteLine("<DateRange>")
@@ -1140,7 +1140,7 @@ Partial Public Class ZalverixJsonForm
 
         ' txtmem holds complete lines that are copied as they stand, in numeric num1 order. They
         ' are written after the closing ScheduleCGFor23 tag, so they sit outside the schedule.
-        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "'  and type='LTCG112A' order by val(num1)", con, 3, 3)
+        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "'  and type='LTCG112A' order by val(num1)", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             Rs.MoveFirst()
             While Not Rs.EOF

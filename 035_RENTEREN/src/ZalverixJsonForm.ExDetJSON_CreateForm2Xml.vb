@@ -22,9 +22,9 @@ Partial Public Class ZalverixJsonForm
         Dim mExemptionGrandTotal As Double
         mExemptionGrandTotal = 0
         Dim mExemptionRECORDSET As New ADODB.Recordset
-        ' A static cursor (3) is needed because RecordCount is only reliable with it. Quotes in
+        ' A static cursor is needed because RecordCount is only reliable with it. Quotes in
         ' Glcode are doubled so they stay inside the SQL string. TempNO 5 gives the type 'EX_5'.
-        mExemptionRECORDSET.Open("select sum(val(txt2)) as [TOTTxt2],txt1 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EX_" & TempNO & "' group by txt1", con, 3, 3)
+        mExemptionRECORDSET.Open("select sum(val(txt2)) as [TOTTxt2],txt1 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EX_" & TempNO & "' group by txt1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If mExemptionRECORDSET.RecordCount > 0 Then
             mExemptionRECORDSET.MoveFirst()
             _jsonWriter.WriteLine("""ExemptionOrDednUs54"":")
@@ -70,7 +70,7 @@ Partial Public Class ZalverixJsonForm
         Dim mExemptionGrandTotal As Double
         mExemptionGrandTotal = 0
         Dim mExemptionRECORDSET As New ADODB.Recordset
-        mExemptionRECORDSET.Open("select sum(val(txt2)) as [TOTTxt2],txt1 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EX_" & TempNO & "'  and txt10 = '" & Replace(TempBEAE, "'", "''") & "' group by txt1", con, 3, 3)
+        mExemptionRECORDSET.Open("select sum(val(txt2)) as [TOTTxt2],txt1 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EX_" & TempNO & "'  and txt10 = '" & Replace(TempBEAE, "'", "''") & "' group by txt1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If mExemptionRECORDSET.RecordCount > 0 Then
             mExemptionRECORDSET.MoveFirst()
             _jsonWriter.WriteLine("""ExemptionOrDednUs54"":")

@@ -20,7 +20,7 @@ Partial Public Class ZalverixJsonForm
         ' A client-side cursor makes RecordCount a real count, so the > 0 tests below are
         ' reliable.
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        rs.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='New_Resi1'", con, 3, 3)
+        rs.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='New_Resi1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             mySWriter.WriteLine("<JurisdictionResPrevYr>")
@@ -51,7 +51,7 @@ Partial Public Class ZalverixJsonForm
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Rows whose name_f is empty or Null fail this filter, so they produce neither a firm
         ' entry nor the Y flag.
-        rs.Open("select * from zalverix_firm where code = '" & Replace(Trim(Glcode), "'", "''") & "' and name_f <> '' order by srno", con, 3, 3)
+        rs.Open("select * from zalverix_firm where code = '" & Replace(Trim(Glcode), "'", "''") & "' and name_f <> '' order by srno", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             mySWriter.WriteLine("<PartnerInFirmFlg>Y</PartnerInFirmFlg>")
@@ -83,7 +83,7 @@ Partial Public Class ZalverixJsonForm
         Dim s As String = ""
         Dim rs As New ADODB.Recordset
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = '" & Replace(TempType, "'", "''") & "' order by val(num1)", con, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = '" & Replace(TempType, "'", "''") & "' order by val(num1)", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             Do While Not rs.EOF
@@ -109,7 +109,7 @@ Partial Public Class ZalverixJsonForm
 
         ' Only the first F4S row is read. fig_2 feeds 44AD and grp feeds 44ADA, and both fall back
         ' to 0 when the row is missing.
-        rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, 3, 3)
+        rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             s = "<ProfitLossUs44AD>" & Val(rs.Fields("fig_2").Value & "") & "</ProfitLossUs44AD>"
             mySWriter.WriteLine(s)
@@ -126,7 +126,7 @@ Partial Public Class ZalverixJsonForm
         Dim cnt2 As Double = 0
         ' 44AE is the sum of txt5 over all VEHTN rows. For example, 7500 + 7500 + 7500 gives
         ' 22500.
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='VEHTN'", con, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='VEHTN'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             Do While Not rs.EOF
@@ -184,7 +184,7 @@ Partial Public Class ZalverixJsonForm
 
         ' The section is written only for non-Exempt SCHS_2018 rows that are MAllow or one of the
         ' listed 10(10...) codes.
-        Rsr.Open("select * from efile where txt4<>'Exempt' and (txt5='MAllow' or  txt1='10(10B)' or  txt1='10(10)' or  txt1='10(10A)' or  txt1='10(10C)' or  txt1='10(10AA)' ) and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SCHS_2018'", con, 3, 3)
+        Rsr.Open("select * from efile where txt4<>'Exempt' and (txt5='MAllow' or  txt1='10(10B)' or  txt1='10(10)' or  txt1='10(10A)' or  txt1='10(10C)' or  txt1='10(10AA)' ) and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SCHS_2018'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If Rsr.RecordCount > 0 Then
             '****7.6.2021
@@ -435,7 +435,7 @@ Partial Public Class ZalverixJsonForm
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         ' Only sale-of-property TDS rows where either bank_amt or circle is non-zero are selected.
-        rs.Open("select * from ret_taxes where nat_payment='Sale of Property' and (val(bank_amt & '')<>'0' or val(circle & '')<>'0') and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TDS'", con, 3, 3)
+        rs.Open("select * from ret_taxes where nat_payment='Sale of Property' and (val(bank_amt & '')<>'0' or val(circle & '')<>'0') and code = '" & Replace(Trim(Glcode), "'", "''") & "' and D_type = 'TDS'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             s = "<ScheduleTDS3>"
             mySWriter.WriteLine(s)

@@ -16,7 +16,7 @@ Partial Public Class ZalverixJsonForm
         WriteJSON("""AuditInfo"":")
         WriteJSON("{")
 
-        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (type = 'D_MAT' or type = 'D_M6')", con, 3, 3)
+        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (type = 'D_MAT' or type = 'D_M6')", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             Rs.MoveFirst()
             WriteJSON("""AuditDetails"":")
@@ -71,7 +71,7 @@ Partial Public Class ZalverixJsonForm
             End If
         End If
         Rs.Close()
-        Rs.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        Rs.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             WriteJSON("""LiableSec44AAflg"":""" & IIf(Val(Rs.Fields("Q_44AA").Value & "") = 1, "Y", "N") & """,")
         Else
@@ -84,7 +84,7 @@ Partial Public Class ZalverixJsonForm
         TotalSalesExcOneCr = "N"
         AgrOFAllAmtsRcvd = "N"
         AgrOFAllPayMade = "N"
-        Rs.Open("select * from ret_PGBP where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        Rs.Open("select * from ret_PGBP where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             ' Income counts as declared under the section only when FIG_2535, FIG_2536 and
             ' FIG_2537 add up exactly to FIG_A37; blank or null fields count as 0.
@@ -93,7 +93,7 @@ Partial Public Class ZalverixJsonForm
                 ' Rs is reused for the efile lookup, so the Close further down shuts whichever
                 ' recordset is open at that point.
                 Rs.Close()
-                Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type = 'R44AB_2020'", con, 3, 3)
+                Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type = 'R44AB_2020'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Rs.RecordCount > 0 Then
                     ' txt1 is copied as stored, so a null writes an empty string; the two
                     ' agreement flags default to Y and are read only when it is exactly "Y".
@@ -125,10 +125,10 @@ Partial Public Class ZalverixJsonForm
         End If
         ' This ret_1 recordset stays open until after the auditor particulars, which read
         ' A_NAME, A_MEMNO, A_FIRM, nat_oth, A_PAN and Q_44AB_A_DATE from it.
-        Rs.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        Rs.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         WriteJSON("""LiableSec44ABflg"":""" & IIf(Rs.RecordCount > 0 AndAlso Val(Rs.Fields("Q_44AB_A").Value & "") = 1, "Y", "N") & """,")
         If (Val(Mid(GlYear, 1, 4)) >= 2024 AndAlso Rs.RecordCount > 0 AndAlso Val(Rs.Fields("Q_44AB_A").Value & "") = 1) Then
-            Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'R_TA'", con, 3, 3)
+            Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'R_TA'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If Rs1.RecordCount > 0 Then
                 ' Num1 to Num3 hold boolean values and are compared with their "True" text,
                 ' while Num4 to Num7 are compared with "1".
@@ -186,13 +186,13 @@ Partial Public Class ZalverixJsonForm
         ' name is present, the same rule that set AuditAccountantFlg.
         If Rs.RecordCount > 0 AndAlso Val(Rs.Fields("Q_44AB_A").Value & "") = 1 AndAlso
                    Rs.Fields("A_NAME").Value & "" <> "" Then
-            Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_Furn'", con, 3, 3)
+            Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_Furn'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If Rs1.RecordCount > 0 Then
                 WriteJSON("""AuditReportFurnishDate"":""" & Rs1.Fields("txt1").Value & "" & Chr(34) & ",")
             End If
             Rs1.Close()
             If Val(Mid(GlYear, 1, 4)) >= 2024 Then
-                Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'TA_ACK'", con, 3, 3)
+                Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'TA_ACK'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Rs1.RecordCount > 0 Then
                     If Rs1.Fields("num1").Value & "" <> "" Then
                         ' The acknowledgement number is written unquoted as a JSON number,
@@ -217,7 +217,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("""AuditDate"":""" & MdaDate(Rs.Fields("Q_44AB_A_DATE").Value & "") & """,")
         End If
         Rs.Close()
-        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_92E'", con, 3, 3)
+        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_92E'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             IncDclrdUs = "Y"
             ' This method only ever sets Temp92e to "Y"; it never resets it.
@@ -227,7 +227,7 @@ Partial Public Class ZalverixJsonForm
 
         WriteJSON("""LiableSec92Eflg"":" & """" & IncDclrdUs & Chr(34) & ",")
 
-        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (type = 'D_92E')", con, 3, 3)
+        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (type = 'D_92E')", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             Rs.MoveFirst()
 
@@ -248,7 +248,7 @@ Partial Public Class ZalverixJsonForm
 
         ' Rows for 44AD, 44ADA and 44AE are excluded here; SLNO keeps the codes in entry
         ' order.
-        Rs2.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and (fig_2<>'44AD' and fig_2<>'44ADA' and fig_2<>'44AE') ORDER BY SLNO", con, 3, 3)
+        Rs2.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and (fig_2<>'44AD' and fig_2<>'44ADA' and fig_2<>'44AE') ORDER BY SLNO", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs2.RecordCount > 0 Then
             ' The leading comma keeps the output valid when no nature-of-business rows exist
             ' and this block is skipped.

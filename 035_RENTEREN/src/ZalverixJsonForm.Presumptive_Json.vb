@@ -16,7 +16,7 @@ Partial Public Class ZalverixJsonForm
         RsTd.CursorLocation = CursorLocationEnum.adUseClient
         ' Single quotes in the client code are doubled so the code stays inside the SQL string
         ' literal.
-        RsJSON.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44AD' ORDER BY SLNO", con, 3, 3)
+        RsJSON.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44AD' ORDER BY SLNO", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If RsJSON.RecordCount > 0 Then RsJSON.MoveFirst()
         If RsJSON.RecordCount > 0 Then
             WriteJSON("""NatOfBus44AD"":")
@@ -36,14 +36,14 @@ Partial Public Class ZalverixJsonForm
         ' The 4S_AD_OTH amount is read before the F4S block because the 2024-onward 44AD totals
         ' need it.
         Dim TrnoverINAnyOther As Double = 0.0
-        RsJSON.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='4S_AD_OTH'", con, 3, 3)
+        RsJSON.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='4S_AD_OTH'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If RsJSON.RecordCount > 0 Then RsJSON.MoveFirst()
         If RsJSON.RecordCount > 0 Then
             TrnoverINAnyOther = Val(RsJSON.Fields("txt1").Value & "")
 
         End If
         RsJSON.Close()
-        RsJSON.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, 3, 3)
+        RsJSON.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If RsJSON.RecordCount > 0 Then
             WriteJSON("""PersumptiveInc44AD"":")
             WriteJSON("{")
@@ -69,7 +69,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("},")
         End If
         RsJSON.Close()
-        RsJSON.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44ADA' ORDER BY SLNO", con, 3, 3)
+        RsJSON.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44ADA' ORDER BY SLNO", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If RsJSON.RecordCount > 0 Then RsJSON.MoveFirst()
         If RsJSON.RecordCount > 0 Then
             WriteJSON("""NatOfBus44ADA"":")
@@ -86,7 +86,7 @@ Partial Public Class ZalverixJsonForm
         End If
         RsJSON.Close()
         ' The same F4S row is opened again, this time for the 44ADA fields.
-        RsJSON.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, 3, 3)
+        RsJSON.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If RsJSON.RecordCount > 0 Then
             WriteJSON("""PersumptiveInc44ADA"":")
             WriteJSON("{")
@@ -94,7 +94,7 @@ Partial Public Class ZalverixJsonForm
                 ' From 2024 onward, the PGBPA row supplies the bank, cash and other-mode split.
                 ' Without that row, the whole receipt in descr is reported as bank, with cash and
                 ' other mode set to 0.
-                RsTd.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='PGBPA'", con, 3, 3)
+                RsTd.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='PGBPA'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If RsTd.RecordCount > 0 Then
                     WriteJSON("""GrsTrnOverBank44ADA"":" & Val(RsTd.Fields("txt2").Value & "") & ",")
                     WriteJSON("""GrsTotalTrnOverInCash44ADA"":" & Val(RsTd.Fields("txt1").Value & "") & ",")
@@ -113,7 +113,7 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("},")
         End If
         RsJSON.Close()
-        RsJSON.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44AE' ORDER BY SLNO", con, 3, 3)
+        RsJSON.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44AE' ORDER BY SLNO", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If RsJSON.RecordCount > 0 Then RsJSON.MoveFirst()
         If RsJSON.RecordCount > 0 Then
             WriteJSON("""NatOfBus44AE"":")
@@ -131,7 +131,7 @@ Partial Public Class ZalverixJsonForm
         RsJSON.Close()
         Dim NoOfMnth As Double = 0.0
         Dim TotPresImcVehcl As Double = 0.0
-        RsJSON.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='VEHTN'", con, 3, 3)
+        RsJSON.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='VEHTN'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If RsJSON.RecordCount > 0 Then
             RsJSON.MoveFirst()
             WriteJSON("""GoodsDtlsUs44AE"":")
@@ -159,7 +159,7 @@ Partial Public Class ZalverixJsonForm
         ' The goods-carriage total is written to both the goods key and the overall 44AE key.
         WriteJSON("""TotalPrsumptvIncUs44E"":" & TotPresImcVehcl & ",")
         RsJSON.Close()
-        RsJSON.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SPEC19'", con, 3, 3)
+        RsJSON.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SPEC19'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' With no SPEC19 row, only turnover and net income are written, as 0. GrossProfit and
         ' Expenditure are left out.
         If RsJSON.RecordCount = 0 Then

@@ -23,12 +23,12 @@ Partial Public Class ZalverixJsonForm
         Dim TempExcess = 0.0
         Dim TempSTCG = 0.0
         Dim Rs, Rs1 As New ADODB.Recordset
-        ' A client-side cursor (3) lets RecordCount report the real row count, which the check
+        ' A client-side cursor lets RecordCount report the real row count, which the check
         ' below depends on.
-        Rs.CursorLocation = 3
-        Rs1.CursorLocation = 3
+        Rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        Rs1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Single quotes are doubled so the values stay inside the SQL string literals.
-        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_2_Multi' and txt1 = '" & Replace(TempType, "'", "''") & "'", con, 3, 3)
+        Rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_2_Multi' and txt1 = '" & Replace(TempType, "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If Rs.RecordCount > 0 Then
             _jsonWriter.WriteLine("""SaleofLandBuild"":")
             WriteJSON("{")
@@ -47,7 +47,7 @@ Partial Public Class ZalverixJsonForm
                 WriteJSON("[")
                 ' num20 links buyer rows to the current sale row. Rs1 is reused for every sale
                 ' row, so it must be closed before the next Open.
-                Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CAP_H_B_Multi' and num20 = '" & Val(Rs.Fields("num20").Value & "") & "'", con, 3, 3)
+                Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CAP_H_B_Multi' and num20 = '" & Val(Rs.Fields("num20").Value & "") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If Rs1.RecordCount > 0 Then
                     While Not Rs1.EOF
                         WriteJSON("{")
@@ -87,7 +87,7 @@ Partial Public Class ZalverixJsonForm
                 Dim TotalImpCost = 0.0
                 Dim TotalIndexCost = 0.0
                 If TempType = "L" Then
-                    Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'C_IMP_Multi' and num20 = '" & Val(Rs.Fields("num20").Value & "") & "'", con, 3, 3)
+                    Rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'C_IMP_Multi' and num20 = '" & Val(Rs.Fields("num20").Value & "") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If Rs1.RecordCount > 0 Then
                         _jsonWriter.WriteLine("""CostOfImprovements"":")
                         WriteJSON("{")

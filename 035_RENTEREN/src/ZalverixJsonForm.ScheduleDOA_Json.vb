@@ -5,14 +5,14 @@ Partial Public Class ZalverixJsonForm
 
     Private Sub DOAJSON()
         Dim rs, rsGross, rsTemp As New ADODB.Recordset
-        ' 3 is a client-side cursor, which gives RecordCount the real row count used by the empty
+        ' A client-side cursor gives RecordCount the real row count used by the empty
         ' checks below.
-        rs.CursorLocation = 3
-        rsGross.CursorLocation = 3
-        rsTemp.CursorLocation = 3
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rsGross.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rsTemp.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Quotes are doubled so the code can sit inside the SQL string literals below.
         Dim safeCode As String = Replace(Trim(Glcode), "'", "''")
-        rs.Open("select * from ret_fassets where code = '" & safeCode & "' and ret_fassets.desc<>'Machinery & Plant'", con, 3, 3)
+        rs.Open("select * from ret_fassets where code = '" & safeCode & "' and ret_fassets.desc<>'Machinery & Plant'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' With no non-Machinery rows, nothing is written, not even the ScheduleDOA key.
         If rs.RecordCount = 0 Then
             rs.Close()
@@ -36,7 +36,7 @@ Partial Public Class ZalverixJsonForm
         ' Land is always written first, so the next group needs a leading comma.
         Dim comma As String = ","
         ''2. BUILDINGS(5,10,40)
-        rs.Open("select * from ret_fassets where code = '" & safeCode & "' and ret_fassets.desc='Buildings'", con, 3, 3)
+        rs.Open("select * from ret_fassets where code = '" & safeCode & "' and ret_fassets.desc='Buildings'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount = 0 Then
             rs.Close()
         Else
@@ -49,8 +49,8 @@ Partial Public Class ZalverixJsonForm
             ' Rates are visited in the order 5, 10, 40, and the loop ends after 40. A rate with no
             ' rows is skipped.
             Do While True
-                rsGross.Open("select sum(f_opbal) as opBal, sum(f_pur1) as pur1,sum(f_sales1) as sales1,sum(f_sales2) as sales2,sum(f_pur2) as pur2,sum(f_dep) as dep,sum(f_dep1) as dep1,sum(f_dep2) as dep2,sum(f_add1) as add1,sum(f_add2) as add2,sum(f_exps) as exps,sum(f_clbal) as clbal,sum(Ded382) as TDed382 from ret_fassets where f_deprate=" & Val(varrate) & " and code = '" & safeCode & "' and ret_fassets.desc='Buildings'", con, 3, 3)
-                rsTemp.Open("select f_block from ret_fassets where f_deprate=" & Val(varrate) & " and code = '" & safeCode & "' and ret_fassets.desc='Buildings'", con, 3, 3)
+                rsGross.Open("select sum(f_opbal) as opBal, sum(f_pur1) as pur1,sum(f_sales1) as sales1,sum(f_sales2) as sales2,sum(f_pur2) as pur2,sum(f_dep) as dep,sum(f_dep1) as dep1,sum(f_dep2) as dep2,sum(f_add1) as add1,sum(f_add2) as add2,sum(f_exps) as exps,sum(f_clbal) as clbal,sum(Ded382) as TDed382 from ret_fassets where f_deprate=" & Val(varrate) & " and code = '" & safeCode & "' and ret_fassets.desc='Buildings'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+                rsTemp.Open("select f_block from ret_fassets where f_deprate=" & Val(varrate) & " and code = '" & safeCode & "' and ret_fassets.desc='Buildings'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rsTemp.RecordCount > 0 Then
                     WriteJSON(comma & """Rate" & varrate & """:")
                     WriteJSON("{")
@@ -121,7 +121,7 @@ Partial Public Class ZalverixJsonForm
         End If
 
         ' All descriptions other than Buildings and Machinery & Plant are grouped by rate alone.
-        rs.Open("select * from ret_fassets where code = '" & safeCode & "' and (ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant')", con, 3, 3)
+        rs.Open("select * from ret_fassets where code = '" & safeCode & "' and (ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant')", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount = 0 Then
             rs.Close()
         Else
@@ -129,8 +129,8 @@ Partial Public Class ZalverixJsonForm
             ' This loop visits 10, 25, then 20, and stops after 20.
             varrate = 10
             Do While True
-                rsGross.Open("select sum(f_opbal) as opBal, sum(f_pur1) as pur1,sum(f_sales1) as sales1,sum(f_sales2) as sales2,sum(f_pur2) as pur2,sum(f_dep) as dep,sum(f_dep1) as dep1,sum(f_dep2) as dep2,sum(f_add1) as add1,sum(f_add2) as add2,sum(f_exps) as exps,sum(f_clbal) as clbal from ret_fassets where f_deprate=" & Val(varrate) & " and code = '" & safeCode & "' and (ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant')", con, 3, 3)
-                rsTemp.Open("select f_block from ret_fassets where f_deprate=" & Val(varrate) & " and code = '" & safeCode & "' and (ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant')", con, 3, 3)
+                rsGross.Open("select sum(f_opbal) as opBal, sum(f_pur1) as pur1,sum(f_sales1) as sales1,sum(f_sales2) as sales2,sum(f_pur2) as pur2,sum(f_dep) as dep,sum(f_dep1) as dep1,sum(f_dep2) as dep2,sum(f_add1) as add1,sum(f_add2) as add2,sum(f_exps) as exps,sum(f_clbal) as clbal from ret_fassets where f_deprate=" & Val(varrate) & " and code = '" & safeCode & "' and (ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant')", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+                rsTemp.Open("select f_block from ret_fassets where f_deprate=" & Val(varrate) & " and code = '" & safeCode & "' and (ret_fassets.desc<>'Buildings' and ret_fassets.desc<>'Machinery & Plant')", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rsTemp.RecordCount > 0 Then
                     ' The rate chooses the group name. Each group holds exactly one Rate object,
                     ' which is closed by the extra brace below.

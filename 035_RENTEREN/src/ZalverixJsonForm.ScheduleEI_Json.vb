@@ -27,7 +27,7 @@ Partial Public Class ZalverixJsonForm
 
         ' This only checks whether DTAA rows exist. The rows themselves are read again further
         ' down when the section is written.
-        rsAgri.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DTAA_IE'", con, 3, 3)
+        rsAgri.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DTAA_IE'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsAgri.RecordCount > 0 Then
             givtaxreliefOthinc = True
         End If
@@ -39,13 +39,13 @@ Partial Public Class ZalverixJsonForm
 
         ' Only the first EXE_PTI row is read. Its txt1 value is reported as pass-through
         ' income and added to TotalExemptInc.
-        rsAgri.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EXE_PTI'", con, 3, 3)
+        rsAgri.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EXE_PTI'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsAgri.RecordCount > 0 Then
             Exetaxrate = Val(rsAgri.Fields("txt1").Value & "")
         End If
         rsAgri.Close()
 
-        rsAgri.Open("select * from ret_misc where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rsAgri.Open("select * from ret_misc where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         ' The section is written when a ret_misc row exists, when DTAA rows exist, or from
         ' 2024 on. GlYear's first four characters are read as the year, and a non-numeric
@@ -110,7 +110,7 @@ Partial Public Class ZalverixJsonForm
             rsAgriDIS.Close()
 
             If givtaxreliefOthinc Then
-                rsAgriDIS.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DTAA_IE'", con, 3, 3)
+                rsAgriDIS.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DTAA_IE'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
                 If rsAgriDIS.RecordCount > 0 Then
                     rsAgriDIS.MoveFirst()
@@ -171,7 +171,7 @@ Partial Public Class ZalverixJsonForm
 
                     ' Only the first matching EXEMSPE row is written, since there is no loop.
                     ' Its amount is the one taken off Fig_5504 for the remainder entry.
-                    rsAgriDIS.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EXEMSPE' and (txt1='10(10D)' or txt1='10(11)' or txt1='10(12)' or txt1='10(12C)' or txt1='10(13)' or txt1='10(16)' or txt1='10(17)' or txt1='10(18)' or txt1='10(19)' or txt1='10(26)')", con, 3, 3)
+                    rsAgriDIS.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EXEMSPE' and (txt1='10(10D)' or txt1='10(11)' or txt1='10(12)' or txt1='10(12C)' or txt1='10(13)' or txt1='10(16)' or txt1='10(17)' or txt1='10(18)' or txt1='10(19)' or txt1='10(26)')", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If rsAgriDIS.RecordCount > 0 Then
                         WriteJSON("{")
                         WriteJSON("" & """NatureDesc" & """" & ":" & """" & rsAgriDIS.Fields("txt1").Value & "" & """" & ",")

@@ -48,7 +48,7 @@ Partial Public Class ZalverixJsonForm
         ' Cursor type 3 and lock type 3 are adOpenStatic and adLockOptimistic. With a client-side
         ' static cursor, RecordCount holds the real count that the > 0 test relies on. Only the
         ' first row of each type is read.
-        rs.Open(SchSICmd("select * from efile where code = ? and  type  = 'SP_STCG1'"), , 3, 3)
+        rs.Open(SchSICmd("select * from efile where code = ? and  type  = 'SP_STCG1'"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             ' Appending "" turns a Null field into an empty string, so Val returns 0. Val also
@@ -57,28 +57,28 @@ Partial Public Class ZalverixJsonForm
             STCG15TxAmt = Val(rs.Fields("txt2").Value & "")
         End If
         rs.Close()
-        rs.Open(SchSICmd("select * from efile where code = ? and  type  = 'SP_STCG2'"), , 3, 3)
+        rs.Open(SchSICmd("select * from efile where code = ? and  type  = 'SP_STCG2'"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             STCG30Amt = Val(rs.Fields("txt1").Value & "")
             STCG30TxAmt = Val(rs.Fields("txt2").Value & "")
         End If
         rs.Close()
-        rs.Open(SchSICmd("select * from efile where code = ? and  type  = 'SP_LTCG1'"), , 3, 3)
+        rs.Open(SchSICmd("select * from efile where code = ? and  type  = 'SP_LTCG1'"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             LTCG20Amt = Val(rs.Fields("txt1").Value & "")
             LTCG20TxAmt = Val(rs.Fields("txt2").Value & "")
         End If
         rs.Close()
-        rs.Open(SchSICmd("select * from efile where code = ? and  type  = 'SP_LTCG2'"), , 3, 3)
+        rs.Open(SchSICmd("select * from efile where code = ? and  type  = 'SP_LTCG2'"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             LTCG12_5Amt = Val(rs.Fields("txt1").Value & "")
             LTCG12_5TxAmt = Val(rs.Fields("txt2").Value & "")
         End If
         rs.Close()
-        rs.Open(SchSICmd("select * from efile where code = ? and  type  = 'SP_LTCG3'"), , 3, 3)
+        rs.Open(SchSICmd("select * from efile where code = ? and  type  = 'SP_LTCG3'"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             LTCG10Amt = Val(rs.Fields("txt1").Value & "")
@@ -92,14 +92,14 @@ Partial Public Class ZalverixJsonForm
             LTCG12_5TxAmt = LTCG12_5TxAmt + LTCG10TxAmt
             LTCG10TxAmt = 0
         End If
-        rs.Open(SchSICmd("select * from efile where code = ? and  type  = 'DIV17'"), , 3, 3)
+        rs.Open(SchSICmd("select * from efile where code = ? and  type  = 'DIV17'"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             DivIncm = Val(rs.Fields("txt1").Value & "")
             DivIncmTx = Val(rs.Fields("txt2").Value & "")
         End If
         rs.Close()
-        rs.Open(SchSICmd("select * from efile where code = ? and type = 'SIBBJ'"), , 3, 3)
+        rs.Open(SchSICmd("select * from efile where code = ? and type = 'SIBBJ'"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             InvLTCGTot = Val(rs.Fields("txt5").Value & "")
@@ -107,7 +107,7 @@ Partial Public Class ZalverixJsonForm
         rs.Close()
         Dim IncuLTCG As Double = 0
         Dim OIncuLTCG As Double = 0
-        rs.Open(SchSICmd("select * from efile where code = ? and  type  = 'PF111'"), , 3, 3)
+        rs.Open(SchSICmd("select * from efile where code = ? and  type  = 'PF111'"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             IncuLTCG = Val(rs.Fields("num1").Value & "")
@@ -123,7 +123,7 @@ Partial Public Class ZalverixJsonForm
         Dim CurLossadj As Double = 0
         Dim ASTCG15 As Double = 0
 
-        rs.Open(SchSICmd("select * from efile where code = ? and type = 'APTIINC'"), , 3, 3)
+        rs.Open(SchSICmd("select * from efile where code = ? and type = 'APTIINC'"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             LTCGLoss = Val(rs.Fields("num1").Value & "")
@@ -139,7 +139,7 @@ Partial Public Class ZalverixJsonForm
         rs.Close()
         WriteJSON("""ScheduleSI"":")
         WriteJSON("{")
-        rs.Open(SchSICmd("select * from ret_misc where code = ?"), , 3, 3)
+        rs.Open(SchSICmd("select * from ret_misc where code = ?"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         WriteJSON("""SplCodeRateTax"":")
         WriteJSON("[")
         If rs.RecordCount > 0 Then
@@ -269,7 +269,7 @@ L39:
                     ' When an SIBBJ row exists it replaces the 5BBJ placeholder. Its code goes into
                     ' the JSON as stored, its rate and income as read by Val, and its tax is cut with
                     ' Int, which rounds down (1234.9 gives 1234, -0.5 gives -1).
-                    rs1.Open(SchSICmd("select * from efile where code = ? and type = 'SIBBJ'"), , 3, 3)
+                    rs1.Open(SchSICmd("select * from efile where code = ? and type = 'SIBBJ'"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If rs1.RecordCount > 0 Then
                         WriteJSON(PrevSplRateText & "{")
                         WriteJSON("""SecCode"":""" & rs1.Fields("txt2").Value & "" & """" & ",")

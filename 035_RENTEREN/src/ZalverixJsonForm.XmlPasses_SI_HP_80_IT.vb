@@ -62,8 +62,8 @@ a1:
         Dim MsgStr As String
         Dim MsgStrFlg As Integer
         Dim rs As New ADODB.Recordset
-        ' A client-side cursor (3) makes RecordCount below give the real count.
-        rs.CursorLocation = 3
+        ' A client-side cursor makes RecordCount below give the real count.
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         _sourceStream = New System.IO.FileStream(ClientPath, IO.FileMode.Open)
         Dim fs1 As New System.IO.FileStream(ClientPath & "_Dup", IO.FileMode.Append)
         Dim sw As New System.IO.StreamWriter(fs1)
@@ -97,7 +97,7 @@ a1:
                 If InStr(MsgStr, "</ReturnFileSec>", CompareMethod.Text) Then
                     ' Quotes in Glcode are doubled to keep the value inside the SQL literal. Only
                     ' the first matching record is used.
-                    rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, 3, 3)
+                    rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DATE9'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If rs.RecordCount > 0 Then
                         ' Appending "" turns a null field into an empty string, so each element is
                         ' still written.

@@ -139,13 +139,13 @@ Partial Public Class ZalverixJsonForm
         Dim schf114 As Double = 0
         Dim schf115 As Double = 0
 
-        ' A client-side cursor (3) makes RecordCount return the real row count that the test below
+        ' A client-side cursor makes RecordCount return the real row count that the test below
         ' relies on.
-        rs4.CursorLocation = 3
+        rs4.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Only this client's Sch_AL rows are read. Glcode is trimmed and its quotes are doubled so
-        ' it stays inside the SQL literal. The mode arguments 3, 3 are a static cursor with
+        ' it stays inside the SQL literal. The mode arguments are a static cursor with
         ' optimistic locking.
-        rs4.Open("select * from ret_taxauditnew where code = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type='Sch_AL'" + " order by slno", con, 3, 3)
+        rs4.Open("select * from ret_taxauditnew where code = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type='Sch_AL'" + " order by slno", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs4.RecordCount > 0 Then
             rs4.MoveFirst()
             While (rs4.EOF <> True)
@@ -427,7 +427,7 @@ Partial Public Class ZalverixJsonForm
 
                 'Schedule AL assets
 
-                rs4.Open("select * from ret_taxauditnew where code  = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type='Sch_AL' and slno = " & imtype, con, 3, 3)
+                rs4.Open("select * from ret_taxauditnew where code  = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type='Sch_AL' and slno = " & imtype, con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 ' The slot's row is fetched again for its description and address. If it is gone,
                 ' nothing is written for the slot and its amount is dropped. If several rows share
                 ' the slno, the text comes from the first row, while the amount came from the last
@@ -587,7 +587,7 @@ Partial Public Class ZalverixJsonForm
 
                 ' This works like the immovable loop. A slot whose row cannot be re-fetched is
                 ' skipped, together with its investment figure.
-                rs4.Open("select * from ret_taxauditnew where code  = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type='Sch_AL' and slno = " & imtype, con, 3, 3)
+                rs4.Open("select * from ret_taxauditnew where code  = '" + Replace(Trim(Glcode), "'", "''") + "' and d_type='Sch_AL' and slno = " & imtype, con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs4.RecordCount > 0 Then
                     sw1.WriteLine("<InterestHeldInaAsset>")
                     sw1.WriteLine("<NameOfFirm>" & rs4.Fields("descr2").Value & "</NameOfFirm>")
@@ -1159,10 +1159,10 @@ L2:
         Dim sw As New StreamWriter(fs2)
         Dim CheckWord As String = ""
         Dim rs As New Recordset
-        rs.CursorLocation = 3
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim ExpPresent As Boolean = False
         ' Stored rows are written whole in txt1 order; no template lines are read.
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SCH.D' order by val(txt1)", con, 3, 3)
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'SCH.D' order by val(txt1)", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
             Do While Not rs.EOF
@@ -1298,9 +1298,9 @@ L2:
         Dim rs As New ADODB.Recordset
         Dim rs1 As New ADODB.Recordset
         Dim rsMV As New ADODB.Recordset
-        rs.CursorLocation = 3
-        rs1.CursorLocation = 3
-        rsMV.CursorLocation = 3
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rs1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rsMV.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim str As String
         Dim str1 As String
         Dim CreditOnReceipt As Double = 0
@@ -1310,7 +1310,7 @@ L2:
             str = sr.ReadLine
             If InStr(str, "<NoBooksOfAccPL>") Then
                 ' Doubling single quotes keeps a quote in Glcode inside the SQL string literal.
-                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44AD' ORDER BY SLNO", con, 3, 3)
+                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44AD' ORDER BY SLNO", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     rs.MoveFirst()
                     While Not rs.EOF
@@ -1332,7 +1332,7 @@ L2:
 
                 ' Only the first F4S row is read. It holds both the 44AD figures here and the
                 ' 44ADA figures below.
-                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, 3, 3)
+                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
 
                     str1 = "<PersumptiveInc44AD>"
@@ -1371,7 +1371,7 @@ L2:
                 End If
                 rs.Close()
 
-                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44ADA' ORDER BY SLNO", con, 3, 3)
+                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44ADA' ORDER BY SLNO", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     rs.MoveFirst()
                     While Not rs.EOF
@@ -1391,7 +1391,7 @@ L2:
                 End If
                 rs.Close()
 
-                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, 3, 3)
+                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='F4S'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     ' Kept for the 44AE totals. It stays 0 when there is no F4S row.
                     CreditOnReceipt = Val(rs.Fields("fig_10").Value & "")
@@ -1409,7 +1409,7 @@ L2:
                 End If
                 rs.Close()
 
-                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44AE' ORDER BY SLNO", con, 3, 3)
+                rs.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_2='44AE' ORDER BY SLNO", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     rs.MoveFirst()
                     While Not rs.EOF
@@ -1431,7 +1431,7 @@ L2:
 
                 Dim TotMonths As Double = 0
                 Dim GoodsCarrige As Double = 0
-                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='VEHTN'", con, 3, 3)
+                rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND TYPE='VEHTN'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     rs.MoveFirst()
                     While Not rs.EOF
@@ -1579,8 +1579,8 @@ L2:
 
         Dim rst As New ADODB.Recordset
         ' A client-side cursor gives an exact RecordCount, which the check below relies on.
-        rst.CursorLocation = 3
-        rst.Open("select * from ret_Dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='80IA'", con, 3, 3)
+        rst.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rst.Open("select * from ret_Dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='80IA'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         Dim income As Double
         ' With no 80IA row the whole Schedule80_IA element is omitted; only the first row's
         ' figures are used.

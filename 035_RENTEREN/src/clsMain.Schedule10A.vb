@@ -40,14 +40,14 @@ Partial Public Class clsMain
         Dim drDeductSEZ As DataRow
         Dim total As Double
         Dim rsdep As New ADODB.Recordset
-        ' Client-side cursor (3) makes RecordCount return the real row count, which every If below
+        ' Client-side cursor makes RecordCount return the real row count, which every If below
         ' depends on, and lets MoveFirst rewind for a second pass.
-        rsdep.CursorLocation = 3
+        rsdep.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim rs1 As New ADODB.Recordset
-        rs1.CursorLocation = 3
+        rs1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Doubling single quotes keeps a quote in Glcode inside the SQL literal. The last two
-        ' arguments open a static cursor (3) with optimistic locking (3).
-        rsdep.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10A' order by grp", con, 3, 3)
+        ' arguments open a static cursor with optimistic locking.
+        rsdep.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10A' order by grp", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' With no 10A records at all, no Schedule10A row is written and the five category queries
         ' are never run, so rs1 stays unopened.
         If rsdep.RecordCount > 0 Then
@@ -72,7 +72,7 @@ Partial Public Class clsMain
 
             ' grp must match the stored text character for character, or the category is silently
             ' left out.
-            rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10A' and grp='Units located in Software Technology Park' order by grp", con, 3, 3)
+            rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10A' and grp='Units located in Software Technology Park' order by grp", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
                 ' Reset so this subtotal holds only this category and not the schedule-wide sum
                 ' above.
@@ -112,7 +112,7 @@ Partial Public Class clsMain
             ' open, so this Close must stay outside the If and run after every Open.
             rs1.Close()
 
-            rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10A' and grp='Units in Electronic Hadrware Technology Park' order by grp", con, 3, 3)
+            rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10A' and grp='Units in Electronic Hadrware Technology Park' order by grp", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
                 total = 0
                 rs1.MoveFirst()
@@ -144,7 +144,7 @@ Partial Public Class clsMain
             End If
             rs1.Close()
 
-            rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10A' and grp='Units located in Free Trade Zone' order by grp", con, 3, 3)
+            rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10A' and grp='Units located in Free Trade Zone' order by grp", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
                 total = 0
                 rs1.MoveFirst()
@@ -174,7 +174,7 @@ Partial Public Class clsMain
             End If
             rs1.Close()
 
-            rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10A' and grp='Units located in Export Processing Zone' order by grp", con, 3, 3)
+            rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10A' and grp='Units located in Export Processing Zone' order by grp", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
                 total = 0
                 rs1.MoveFirst()
@@ -204,7 +204,7 @@ Partial Public Class clsMain
             End If
             rs1.Close()
 
-            rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10A' and grp='Units located in Special Economic Zone' order by grp", con, 3, 3)
+            rs1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10A' and grp='Units located in Special Economic Zone' order by grp", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
                 total = 0
                 rs1.MoveFirst()
@@ -260,8 +260,8 @@ Partial Public Class clsMain
         Dim drDeductSEZ As DataRow
         Dim total As Double
         Dim rsdep As New ADODB.Recordset
-        rsdep.CursorLocation = 3
-        rsdep.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10AA' and grp='Units located in Software Technology Park' order by grp", con, 3, 3)
+        rsdep.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rsdep.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10AA' and grp='Units located in Software Technology Park' order by grp", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If rsdep.RecordCount > 0 Then
             rsdep.MoveFirst()
@@ -323,8 +323,8 @@ Partial Public Class clsMain
         ' accumulate.
         Dim total As Double
         Dim rsdep As New ADODB.Recordset
-        rsdep.CursorLocation = 3
-        rsdep.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10B' and grp='Units located in 100 % Export Oriented Units' order by grp", con, 3, 3)
+        rsdep.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rsdep.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='10B' and grp='Units located in 100 % Export Oriented Units' order by grp", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If rsdep.RecordCount > 0 Then
             rsdep.MoveFirst()
@@ -388,11 +388,11 @@ Partial Public Class clsMain
         Dim drDeductHandWoodArt As DataRow
 
         Dim rsdep As New ADODB.Recordset
-        rsdep.CursorLocation = 3
+        rsdep.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' The line continuation only splits the SQL text. The leading space in the second part
         ' keeps the closing quote of the code literal apart from "and".
         rsdep.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' " & _
-                            " and d_type='10BA' and grp='Exports of handmade wooden articles' order by grp", con, 3, 3)
+                            " and d_type='10BA' and grp='Exports of handmade wooden articles' order by grp", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         Dim total As Double
         ' With no matching records, none of the three linked tables gets a row for 10BA.
         If rsdep.RecordCount > 0 Then

@@ -42,13 +42,13 @@ Partial Public Class clsMain
         Dim donAmtOtherMode As Double = 0
 
         Dim [oR] As New ADODB.Recordset
-        ' A client-side cursor (3) with a static open (3, 3) makes RecordCount a real count. It
+        ' A client-side cursor with a static open makes RecordCount a real count. It
         ' also allows the MoveFirst rewinds used for the second pass over each category.
-        [oR].CursorLocation = 3
+        [oR].CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim oR1 As New ADODB.Recordset
-        oR1.CursorLocation = 3
+        oR1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Quotes in the client code are doubled so the code stays one SQL string literal.
-        [oR].Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GA' OR d_type='80GB' OR d_type='80GC' OR d_type='80GD') and fig_1 <>'0'", con, 3, 3)
+        [oR].Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GA' OR d_type='80GB' OR d_type='80GC' OR d_type='80GD') and fig_1 <>'0'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' The schedule row and every category row depend on this check. A category with no rows of
         ' its own gets no category row and no donee rows, but the schedule total still covers the
         ' other categories.
@@ -84,7 +84,7 @@ Partial Public Class clsMain
             dr_schedule80G(ITRNO & "_Id") = Val("1")
             dt_schedule80G.Rows.Add(dr_schedule80G)
 
-            oR1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GA') and fig_1 <> '0'", con, 3, 3)
+            oR1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GA') and fig_1 <> '0'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If oR1.RecordCount > 0 Then
                 ' The accumulators are shared with the schedule totals above and with each later
                 ' category. They must be reset before each category is summed, or the totals would
@@ -168,7 +168,7 @@ Partial Public Class clsMain
             ' closed even when the category returned no rows.
             oR1.Close()
 
-            oR1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GB') and fig_1 <> '0'", con, 3, 3)
+            oR1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GB') and fig_1 <> '0'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If oR1.RecordCount > 0 Then
                 donAmt80G = 0
                 donEligibleAmt80G = 0
@@ -231,7 +231,7 @@ Partial Public Class clsMain
             End If
             oR1.Close()
 
-            oR1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GC') and fig_1 <> '0'", con, 3, 3)
+            oR1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GC') and fig_1 <> '0'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If oR1.RecordCount > 0 Then
                 donAmt80G = 0
                 donEligibleAmt80G = 0
@@ -294,7 +294,7 @@ Partial Public Class clsMain
             End If
             oR1.Close()
 
-            oR1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GD') and fig_1 <> '0'", con, 3, 3)
+            oR1.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type='80GD') and fig_1 <> '0'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If oR1.RecordCount > 0 Then
                 donAmt80G = 0
                 donEligibleAmt80G = 0

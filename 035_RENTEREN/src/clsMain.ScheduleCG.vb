@@ -63,10 +63,10 @@ Partial Public Class clsMain
 
         Dim rs As New ADODB.Recordset
         rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
-        ' Doubling single quotes keeps a code containing an apostrophe inside the SQL literal. The
-        ' 3, 3 arguments open a static cursor with optimistic locking, which together with the
+        ' Doubling single quotes keeps a code containing an apostrophe inside the SQL literal.
+        ' The Open arguments ask for a static cursor with optimistic locking, which together with the
         ' client cursor gives a real RecordCount.
-        rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' When several rows match the code, only the first is read.
         If rs.RecordCount > 0 Then
             rs.MoveFirst()

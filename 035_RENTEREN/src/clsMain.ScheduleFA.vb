@@ -11,16 +11,16 @@ Partial Public Class clsMain
         Dim dtt_FA As New DataTable
         Dim dtr_FA As DataRow
 
-        ' 3 is adUseClient. A client-side cursor gives a real RecordCount, and every "RecordCount
+        ' A client-side cursor gives a real RecordCount, and every "RecordCount
         ' > 0" test below depends on that. A server-side forward-only cursor would report -1.
-        rs.CursorLocation = 3
+        rs.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
 
         dtt_FA = das.Tables("ScheduleFA")
 
         ' This checks whether any FA1 to FA8 entry exists for the client. If none does, the jump
         ' skips everything, so neither the ScheduleFA parent row nor any child row is added.
-        rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type = 'FA1' or d_type = 'FA2' or d_type = 'FA3' or d_type = 'FA4' or d_type = 'FA5' or d_type = 'FA6' or d_type = 'FA7' or d_type = 'FA8')", con, 3, 3)
+        rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (d_type = 'FA1' or d_type = 'FA2' or d_type = 'FA3' or d_type = 'FA4' or d_type = 'FA5' or d_type = 'FA6' or d_type = 'FA7' or d_type = 'FA8')", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount = 0 Then rs.Close() : GoTo skipFA
 
 
@@ -66,7 +66,7 @@ Partial Public Class clsMain
 
         ' Each entry type is read with its own query. The same ret_taxes columns mean different
         ' things depending on d_type.
-        rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA1'", con, 3, 3)
+        rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
 
@@ -141,7 +141,7 @@ Partial Public Class clsMain
 
         rs.Close()
 
-        rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA2'", con, 3, 3)
+        rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA2'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
 
@@ -209,7 +209,7 @@ Partial Public Class clsMain
 
         rs.Close()
 
-        rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA3'", con, 3, 3)
+        rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
 
@@ -261,7 +261,7 @@ Partial Public Class clsMain
 
         ' FA8 entries fill DtlsForeignEquityDebtInterest through dt7. No field here is gated by
         ' year, and ZipCode is written for every year.
-        rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA8'", con, 3, 3)
+        rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA8'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
 
@@ -294,7 +294,7 @@ Partial Public Class clsMain
 
         rs.Close()
 
-        rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA4'", con, 3, 3)
+        rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA4'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
 
@@ -342,7 +342,7 @@ Partial Public Class clsMain
 
         rs.Close()
 
-        rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA5'", con, 3, 3)
+        rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA5'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
 
@@ -393,7 +393,7 @@ Partial Public Class clsMain
 
         ' Trust entries are read only from 2013. Before that the FA6 rows are not queried at all.
         If Val(Mid(GlYear, 1, 4)) >= 2013 Then
-            rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA6'", con, 3, 3)
+            rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA6'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.RecordCount > 0 Then
                 rs.MoveFirst()
 
@@ -505,7 +505,7 @@ Partial Public Class clsMain
             dt = das.Tables("DetailsOfOthSourcesIncOutsideIndia")
             Dim dr As DataRow
 
-            rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA7'", con, 3, 3)
+            rs.Open("select * from ret_taxes where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'FA7'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.RecordCount > 0 Then
                 rs.MoveFirst()
 

@@ -21,9 +21,9 @@ Partial Public Class ZALVERIX5Form
         tot = 0
         Dim RSMIN As New ADODB.Recordset
         ' Doubling each single quote keeps a code that contains an apostrophe inside the SQL
-        ' string literal. Cursor type 3 is static, which gives a real RecordCount instead of -1.
-        RSMIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATT'", con, 3, 3)
-        edurec.Open("select * from zalverix_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        ' string literal. A static cursor gives a real RecordCount instead of -1.
+        RSMIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATT'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        edurec.Open("select * from zalverix_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         stwrite.WriteLine(" <TaxPayableOnDeemedTI>")
         If edurec.RecordCount > 0 Then
@@ -79,11 +79,11 @@ Partial Public Class ZALVERIX5Form
         Dim stRead As StreamReader = New StreamReader(_sourceStream)
         Dim str As String
         Dim RS11 As New ADODB.Recordset
-        RS11.CursorLocation = 3
+        RS11.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim tottdspro, tottdspr As Double
         tottdspro = 0
         tottdspr = 0
-        RS11.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        RS11.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         stwrite.WriteLine("  <ZALVERIXScheduleAMT>")
         If RS11.RecordCount > 0 Then
             stwrite.WriteLine("    <TotalIncItem11>" & Val(RS11.Fields("fig_3").Value & "") & "</TotalIncItem11>")
@@ -132,11 +132,11 @@ Partial Public Class ZALVERIX5Form
         Dim stRead As StreamReader = New StreamReader(_sourceStream)
         Dim str As String
         Dim RS11 As New ADODB.Recordset
-        RS11.CursorLocation = 3
+        RS11.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim tottdspro, tottdspr As Double
         tottdspro = 0
         tottdspr = 0
-        RS11.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        RS11.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         stwrite.WriteLine("  <ScheduleAMT>")
         If RS11.RecordCount > 0 Then
             ' From 2020 the same fig_3 figure is written under the TotalIncItem13 tag instead of
@@ -194,12 +194,12 @@ Partial Public Class ZALVERIX5Form
         Try
         Dim str As String
         Dim RS10, rs11 As New ADODB.Recordset
-        RS10.CursorLocation = 3
-        rs11.CursorLocation = 3
+        RS10.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rs11.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         Dim tot1, tot2, tot3, tot4, tot5 As Double
 
-        RS10.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
-        rs11.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATC' order by num1 ASC", con, 3, 3)
+        RS10.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        rs11.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATC' order by num1 ASC", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         tot1 = 0
         tot2 = 0

@@ -46,14 +46,14 @@ Partial Public Class ZALVERIX5Form
             ' SUM always returns exactly one row, even when nothing matches. In that case the
             ' value is Null, `& ""` turns it into an empty string, and Val gives 0. The amount
             ' therefore falls back to 0 rather than failing.
-            rs1.Open("select sum(num3) as [TTT] from efile where code = '" & CodeSql & "' and type = 'L_2015_DEEM'", mdMain.con, 3, 3)
+            rs1.Open("select sum(num3) as [TTT] from efile where code = '" & CodeSql & "' and type = 'L_2015_DEEM'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
                 rs1.MoveLast()
                 AMT_DEEM_LTCG = Val(rs1.Fields("ttt").Value & "")
             End If
             rs1.Close()
 
-            rs1.Open("select sum(num3) as [TTT] from efile where code = '" & CodeSql & "' and type = 'S_2015_DEEM'", mdMain.con, 3, 3)
+            rs1.Open("select sum(num3) as [TTT] from efile where code = '" & CodeSql & "' and type = 'S_2015_DEEM'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
                 rs1.MoveLast()
                 AMT_DEEM_STCG = Val(rs1.Fields("ttt").Value & "")
@@ -62,7 +62,7 @@ Partial Public Class ZALVERIX5Form
         End If
         sw1.WriteLine("<ScheduleCG>")
         sw1.WriteLine("<ShortTermCapGain>")
-        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'Cap2014_1'", mdMain.con, 3, 3)
+        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'Cap2014_1'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             sw1.WriteLine("<SaleofLandBuild>")
             sw1.WriteLine("<FullConsideration>" & Val(rs.Fields("num1").Value & "") & "</FullConsideration>")
@@ -95,7 +95,7 @@ Partial Public Class ZALVERIX5Form
         sw1.WriteLine("</SlumpSaleInStcg>")
         ' The equity-with-STT detail is split over two rows, NCAP1 and NCAP2. The second half and
         ' the gain that feeds STcg15 come from NCAP2.
-        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'NCAP1'", mdMain.con, 3, 3)
+        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'NCAP1'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             sw1.WriteLine("<EquityMFonSTT>")
             sw1.WriteLine("<MFSectionCode>1A</MFSectionCode>")
@@ -106,7 +106,7 @@ Partial Public Class ZALVERIX5Form
             sw1.WriteLine("<ImproveCost>" & Val(rs.Fields("txt3").Value & "") & "</ImproveCost>")
             sw1.WriteLine("<ExpOnTrans>" & Val(rs.Fields("num1").Value & "") & "</ExpOnTrans>")
             rs.Close()
-            rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'NCAP2'", mdMain.con, 3, 3)
+            rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'NCAP2'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             sw1.WriteLine("<TotalDedn>" & Val(rs.Fields("txt1").Value & "") & "</TotalDedn>")
             sw1.WriteLine("</DeductSec48>")
             sw1.WriteLine("<BalanceCG>" & Val(rs.Fields("txt2").Value & "") & "</BalanceCG>")
@@ -144,12 +144,12 @@ Partial Public Class ZALVERIX5Form
         sw1.WriteLine("<LossSec94of7Or94of8>0</LossSec94of7Or94of8>")
         sw1.WriteLine("<CapgainonAssets>0</CapgainonAssets>")
         sw1.WriteLine("</NRISecur115AD>")
-        rs.Open("select * from ret_cgain where code = '" & CodeSql & "'", mdMain.con, 3, 3)
+        rs.Open("select * from ret_cgain where code = '" & CodeSql & "'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         sw1.WriteLine("<SaleOnOtherAssets>")
         ' From 2018 the SHR_OTH row supplies the unquoted-share fields, or zeros when it is
         ' missing.
         If Val(Mid(mdMain.GlYear, 1, 4)) >= 2018 Then
-            rs1.Open("select * from efile  where code  = '" & CodeSql & "' and  type  = 'SHR_OTH'", mdMain.con, 3, 3)
+            rs1.Open("select * from efile  where code  = '" & CodeSql & "' and  type  = 'SHR_OTH'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
                 sw1.WriteLine("<FullValueConsdRecvUnqshr>" & Val(rs1.Fields("txt1").Value & "") & "</FullValueConsdRecvUnqshr>")
                 sw1.WriteLine("<FairMrktValueUnqshr>" & Val(rs1.Fields("txt1").Value & "") & "</FairMrktValueUnqshr>")
@@ -216,10 +216,10 @@ Partial Public Class ZALVERIX5Form
         Else
             ' This first query only decides the Y/N flag. The rows are then read again in two
             ' groups: section 54B rows go to the Const block, and all other rows go to the loop.
-            rs1.Open("select * from efile where code = '" & CodeSql & "' and type = 'S_2015_DEEM' order by num1", mdMain.con, 3, 3)
+            rs1.Open("select * from efile where code = '" & CodeSql & "' and type = 'S_2015_DEEM' order by num1", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
                 rs1.Close()
-                rs1.Open("select * from efile where txt2<>'54B' and code = '" & CodeSql & "' and type = 'S_2015_DEEM' order by num1", mdMain.con, 3, 3)
+                rs1.Open("select * from efile where txt2<>'54B' and code = '" & CodeSql & "' and type = 'S_2015_DEEM' order by num1", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then rs1.MoveFirst()
                 sw1.WriteLine("<UnutilizedStcgFlag>Y</UnutilizedStcgFlag>")
                 sw1.WriteLine("<UnutilizedCg>")
@@ -239,7 +239,7 @@ Partial Public Class ZALVERIX5Form
 
                 ' Only one UnutilizedCgPrvYrDtlsConst block is written here, taken from the first
                 ' 54B row in num1 order.
-                rs1.Open("select * from efile where txt2='54B' and code = '" & CodeSql & "' and type = 'S_2015_DEEM' order by num1", mdMain.con, 3, 3)
+                rs1.Open("select * from efile where txt2='54B' and code = '" & CodeSql & "' and type = 'S_2015_DEEM' order by num1", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then
                     rs1.MoveFirst()
                     sw1.WriteLine("<UnutilizedCgConst>")
@@ -287,7 +287,7 @@ Partial Public Class ZALVERIX5Form
 
 
         sw1.WriteLine("<LongTermCapGain>")
-        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'Cap2014_2'", mdMain.con, 3, 3)
+        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'Cap2014_2'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             sw1.WriteLine("<SaleofLandBuild>")
             sw1.WriteLine("<FullConsideration>" & Val(rs.Fields("num1").Value & "") & "</FullConsideration>")
@@ -313,7 +313,7 @@ Partial Public Class ZALVERIX5Form
         rs.Close()
         ' The slump-sale gain comes from date1 and is written out, but it is not added to any rate
         ' bucket.
-        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'CG_2014_B'", mdMain.con, 3, 3)
+        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'CG_2014_B'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             sw1.WriteLine("<SlumpSaleInLtcg>")
             sw1.WriteLine("<FullConsideration>" & Val(rs.Fields("txt17").Value & "") & "</FullConsideration>")
@@ -336,7 +336,7 @@ Partial Public Class ZALVERIX5Form
             sw1.WriteLine("</SlumpSaleInLtcg>")
         End If
         rs.Close()
-        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'Cap2014_3'", mdMain.con, 3, 3)
+        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'Cap2014_3'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             sw1.WriteLine("<SaleofBondsDebntr>")
             sw1.WriteLine("<FullConsideration>" & Val(rs.Fields("num1").Value & "") & "</FullConsideration>")
@@ -357,7 +357,7 @@ Partial Public Class ZALVERIX5Form
         End If
         rs.Close()
         ' The Proviso 112 gain is the only figure fed into the 10% long-term bucket.
-        rs.Open("select * from ret_cgain where code = '" & CodeSql & "'", mdMain.con, 3, 3)
+        rs.Open("select * from ret_cgain where code = '" & CodeSql & "'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If rs.RecordCount > 0 Then
             sw1.WriteLine("<Proviso112Applicable>")
@@ -398,11 +398,11 @@ Partial Public Class ZALVERIX5Form
         ' This recordset is left open past the If block. The deemed long-term figures and the
         ' TotalLTCG and IncChargeableHeadCapGain values below read from it, and it is closed only
         ' at the end of the long-term section.
-        rs.Open("select * from ret_cgain where code = '" & CodeSql & "'", mdMain.con, 3, 3)
+        rs.Open("select * from ret_cgain where code = '" & CodeSql & "'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             sw1.WriteLine("<SaleofAssetNA>")
             If Val(Mid(mdMain.GlYear, 1, 4)) >= 2018 Then
-                rs1.Open("select * from efile  where code  = '" & CodeSql & "' and  type  = 'SHR_OTH'", mdMain.con, 3, 3)
+                rs1.Open("select * from efile  where code  = '" & CodeSql & "' and  type  = 'SHR_OTH'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then
                     sw1.WriteLine("<FullValueConsdRecvUnqshr>" & Val(rs1.Fields("txt3").Value & "") & "</FullValueConsdRecvUnqshr>")
                     sw1.WriteLine("<FairMrktValueUnqshr>" & Val(rs1.Fields("txt3").Value & "") & "</FairMrktValueUnqshr>")
@@ -446,10 +446,10 @@ Partial Public Class ZALVERIX5Form
             sw1.WriteLine("<ExemptionGrandTotal>" & Val(rs.Fields("fig_3385").Value & "") & "</ExemptionGrandTotal>")
             sw1.WriteLine("</ExemptionOrDednUs54>")
         Else
-            rs1.Open("select * from efile where code = '" & CodeSql & "' and type = 'L_2015_DEEM' order by num1", mdMain.con, 3, 3)
+            rs1.Open("select * from efile where code = '" & CodeSql & "' and type = 'L_2015_DEEM' order by num1", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs1.RecordCount > 0 Then
                 rs1.Close()
-                rs1.Open("select * from efile where txt2<>'54B' and code = '" & CodeSql & "' and type = 'L_2015_DEEM' order by num1", mdMain.con, 3, 3)
+                rs1.Open("select * from efile where txt2<>'54B' and code = '" & CodeSql & "' and type = 'L_2015_DEEM' order by num1", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then rs1.MoveFirst()
                 sw1.WriteLine("<UnutilizedLtcgFlag>Y</UnutilizedLtcgFlag>")
                 sw1.WriteLine("<UnutilizedCg>")
@@ -466,7 +466,7 @@ Partial Public Class ZALVERIX5Form
                 sw1.WriteLine("</UnutilizedCg>")
                 rs1.Close()
 
-                rs1.Open("select * from efile where txt2='54B' and code = '" & CodeSql & "' and type = 'L_2015_DEEM' order by num1", mdMain.con, 3, 3)
+                rs1.Open("select * from efile where txt2='54B' and code = '" & CodeSql & "' and type = 'L_2015_DEEM' order by num1", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs1.RecordCount > 0 Then
                     rs1.MoveFirst()
                     sw1.WriteLine("<UnutilizedCgConst>")
@@ -508,7 +508,7 @@ Partial Public Class ZALVERIX5Form
         ' ordered by txt1 and only 54EC is accepted; any other section code shows a message and
         ' End stops the application.
         If Val(Mid(mdMain.GlYear, 1, 4)) < 2018 Then
-            rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'Cap2014_4'", mdMain.con, 3, 3)
+            rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'Cap2014_4'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
             If rs.RecordCount > 0 Then
                 rs.MoveFirst()
@@ -528,7 +528,7 @@ Partial Public Class ZALVERIX5Form
             End If
             rs.Close()
         Else
-            rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'Cap2014_4' order by txt1", mdMain.con, 3, 3)
+            rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'Cap2014_4' order by txt1", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
             If rs.RecordCount > 0 Then
                 rs.MoveFirst()
@@ -585,7 +585,7 @@ Partial Public Class ZALVERIX5Form
         sw1.WriteLine("<CurrYearIncome>" & IIf(STcg15 > 0, STcg15, 0) & "</CurrYearIncome>")
         sw1.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
 
-        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'BCap2014_1'", mdMain.con, 3, 3)
+        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'BCap2014_1'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If rs.RecordCount > 0 Then
             sw1.WriteLine("<StclSetoffAppRate>" & rs.Fields("num3").Value & "</StclSetoffAppRate>")
@@ -618,7 +618,7 @@ Partial Public Class ZALVERIX5Form
         sw1.WriteLine("<TypeOfCapGain>STCG_PER_APP_RATE</TypeOfCapGain>")
         sw1.WriteLine("<CurrYearIncome>" & IIf(STcgapprateT > 0, STcgapprateT, 0) & "</CurrYearIncome>")
 
-        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'BCap2014_3'", mdMain.con, 3, 3)
+        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'BCap2014_3'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             sw1.WriteLine("<StclSetoff15Per>" & rs.Fields("num1").Value & "</StclSetoff15Per>")
             ' BCap2014_3 num1 is written as a 15% loss set off against applicable-rate gain, so it
@@ -642,7 +642,7 @@ Partial Public Class ZALVERIX5Form
         sw1.WriteLine("<TypeOfCapGain>LTCG_PER_10</TypeOfCapGain>")
         sw1.WriteLine("<CurrYearIncome>" & IIf(LTcg10 > 0, LTcg10, 0) & "</CurrYearIncome>")
 
-        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'BCap2014_4'", mdMain.con, 3, 3)
+        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'BCap2014_4'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If rs.RecordCount > 0 Then
             sw1.WriteLine("<StclSetoff15Per>" & rs.Fields("num1").Value & "</StclSetoff15Per>")
@@ -673,7 +673,7 @@ Partial Public Class ZALVERIX5Form
         sw1.WriteLine("<TypeOfCapGain>LTCG_PER_20</TypeOfCapGain>")
         sw1.WriteLine("<CurrYearIncome>" & IIf(LTcg20 > 0, LTcg20, 0) & "</CurrYearIncome>")
 
-        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'BCap2014_5'", mdMain.con, 3, 3)
+        rs.Open("select * from efile where code = '" & CodeSql & "' and type = 'BCap2014_5'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If rs.RecordCount > 0 Then
             sw1.WriteLine("<StclSetoff15Per>" & rs.Fields("num1").Value & "</StclSetoff15Per>")
@@ -724,7 +724,7 @@ Partial Public Class ZALVERIX5Form
         sw1.WriteLine("</CurrYrLosses>")
 
         ' ret_cgain is read once more for the accrual-by-period section.
-        rs.Open("select * from ret_cgain where code = '" & CodeSql & "'", mdMain.con, 3, 3)
+        rs.Open("select * from ret_cgain where code = '" & CodeSql & "'", mdMain.con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         sw1.WriteLine("<AccruOrRecOfCG>")
         sw1.WriteLine("<ShortTermUnder15Per>")
         sw1.WriteLine("<DateRange>")

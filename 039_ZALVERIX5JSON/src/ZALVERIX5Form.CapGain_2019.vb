@@ -26,10 +26,10 @@ Partial Public Class ZALVERIX5Form
         Dim lta_req_4 As Double = 0.0
 
         Dim rs_CAPGAIN As New ADODB.Recordset
-        ' A client-side cursor (3) makes RecordCount return the real row count. All the
-        ' "RecordCount > 0" tests below depend on that. The Open arguments 3, 3 are a static
+        ' A client-side cursor makes RecordCount return the real row count. All the
+        ' "RecordCount > 0" tests below depend on that. The Open arguments are a static
         ' cursor with optimistic locking.
-        rs_CAPGAIN.CursorLocation = 3
+        rs_CAPGAIN.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' GDT5 to GDT9 take num1 to num5 of the single PTIINC row. If there is no row they all
         ' stay 0. GDT6 and GDT7 are short-term pass-through amounts (15% and applicable rate), and
         ' GDT8 and GDT9 are long-term ones (section 112A and 20%).
@@ -42,7 +42,7 @@ Partial Public Class ZALVERIX5Form
         ' Single quotes in the client code are doubled so that a code containing an apostrophe
         ' stays inside the SQL literal. Every query in this routine builds its filter the same
         ' way.
-        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'PTIINC'", con, 3, 3)
+        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'PTIINC'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_CAPGAIN.RecordCount > 0 Then
             rs_CAPGAIN.MoveFirst()
             GDT5 = Val(rs_CAPGAIN.Fields("num1").Value & "")
@@ -54,7 +54,7 @@ Partial Public Class ZALVERIX5Form
         rs_CAPGAIN.Close()
 
         Dim rs_ As New ADODB.Recordset
-        rs_.CursorLocation = 3
+        rs_.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         ' Append mode creates the file when it is missing and otherwise writes after what is
         ' already there. ScheduleCG therefore follows whatever earlier steps put into the same
@@ -67,13 +67,13 @@ Partial Public Class ZALVERIX5Form
         If Val(Mid(GlYear, 1, 4)) >= 2015 Then
             ' A sum query always returns exactly one row, so the RecordCount test always passes.
             ' With no matching rows the sum is Null, and Val of Null & "" yields 0.
-            rs_.Open("select sum(num3) as [TTT] from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM'", con, 3, 3)
+            rs_.Open("select sum(num3) as [TTT] from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_.RecordCount > 0 Then
                 rs_.MoveLast()
                 lta_req_2 = Val(rs_.Fields("ttt").Value & "")
             End If
             rs_.Close()
-            rs_.Open("select sum(num3) as [TTT] from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM'", con, 3, 3)
+            rs_.Open("select sum(num3) as [TTT] from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_.RecordCount > 0 Then
                 rs_.MoveLast()
                 Immov_date_1Y = Val(rs_.Fields("ttt").Value & "")
@@ -84,7 +84,7 @@ Partial Public Class ZALVERIX5Form
 
         sss_Dup.WriteLine("<ShortTermCapGain>")
 
-        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_1'", con, 3, 3)
+        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_CAPGAIN.RecordCount > 0 Then
             sss_Dup.WriteLine("<SaleofLandBuild>")
             sss_Dup.WriteLine("<SaleofLandBuildDtls>")
@@ -111,7 +111,7 @@ Partial Public Class ZALVERIX5Form
             ' Buyer rows for short-term land or building sales are the CAP_H_B rows marked 'S'.
             ' PANofBuyer is left out when txt2 is blank, and the other values go out as stored,
             ' without Val.
-            rs_.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CAP_H_B' and new1 = 'S'", con, 3, 3)
+            rs_.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CAP_H_B' and new1 = 'S'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_.RecordCount > 0 Then
                 sss_Dup.WriteLine("<TrnsfImmblPrprty>")
                 Do While Not rs_.EOF
@@ -146,7 +146,7 @@ Partial Public Class ZALVERIX5Form
         ' Equity fund details are split over two rows: NCAP1 holds consideration and costs, and
         ' NCAP2 holds total deduction, balance, loss and gain. The NCAP2 recordset is read in
         ' place of NCAP1, and the Close below then closes whichever of the two is open.
-        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'NCAP1'", con, 3, 3)
+        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'NCAP1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_CAPGAIN.RecordCount > 0 Then
 
             sss_Dup.WriteLine("<EquityMFonSTT>")
@@ -160,7 +160,7 @@ Partial Public Class ZALVERIX5Form
 
             rs_CAPGAIN.Close()
 
-            rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'NCAP2'", con, 3, 3)
+            rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'NCAP2'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             sss_Dup.WriteLine("<TotalDedn>" & Val(rs_CAPGAIN.Fields("txt1").Value & "") & "</TotalDedn>")
             sss_Dup.WriteLine("</DeductSec48>")
             sss_Dup.WriteLine("<BalanceCG>" & Val(rs_CAPGAIN.Fields("txt2").Value & "") & "</BalanceCG>")
@@ -202,13 +202,13 @@ Partial Public Class ZALVERIX5Form
         ' This ret_cgain recordset stays open through the short-term deemed-gain part and is
         ' closed only after TotalSTCG. Fields are read from the current row without checking
         ' RecordCount.
-        rs_CAPGAIN.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rs_CAPGAIN.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         '*********************************************************************************************************
         sss_Dup.WriteLine("<SaleOnOtherAssets>")
         ' From 2018, values for shares from SHR_OTH are used when such a row exists, and zeros
         ' otherwise. The element order matches the NRI block above.
         If Val(Mid(GlYear, 1, 4)) >= 2018 Then
-            rs_.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SHR_OTH'", con, 3, 3)
+            rs_.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SHR_OTH'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_.RecordCount > 0 Then
                 sss_Dup.WriteLine("<FullValueConsdRecvUnqshr>" & Val(rs_.Fields("txt1").Value & "") & "</FullValueConsdRecvUnqshr>")
                 sss_Dup.WriteLine("<FairMrktValueUnqshr>" & Val(rs_.Fields("txt1").Value & "") & "</FairMrktValueUnqshr>")
@@ -287,10 +287,10 @@ Partial Public Class ZALVERIX5Form
             ' This query only tests whether any deemed short-term rows exist. The rows are then
             ' re-read in two groups: every non-54B row goes to UnutilizedCg, and 54B rows go to
             ' UnutilizedCgConst.
-            rs_.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
+            rs_.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_.RecordCount > 0 Then
                 rs_.Close()
-                rs_.Open("select * from efile where txt2<>'54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
+                rs_.Open("select * from efile where txt2<>'54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 sss_Dup.WriteLine("<UnutilizedStcgFlag>Y</UnutilizedStcgFlag>")
                 If rs_.RecordCount > 0 Then
                 rs_.MoveFirst()
@@ -311,7 +311,7 @@ Partial Public Class ZALVERIX5Form
                 rs_.Close()
                 ' Only the first 54B row is written. Any further 54B rows for the client are left
                 ' out of UnutilizedCgConst.
-                rs_.Open("select * from efile where txt2='54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM' order by num1", con, 3, 3)
+                rs_.Open("select * from efile where txt2='54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'S_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs_.RecordCount > 0 Then
                     rs_.MoveFirst()
                     sss_Dup.WriteLine("<UnutilizedCgConst>")
@@ -385,7 +385,7 @@ Partial Public Class ZALVERIX5Form
         sss_Dup.WriteLine("</ShortTermCapGain>")
 
         sss_Dup.WriteLine("<LongTermCapGain>")
-        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_2'", con, 3, 3)
+        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_2'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_CAPGAIN.RecordCount > 0 Then
             sss_Dup.WriteLine("<SaleofLandBuild>")
             sss_Dup.WriteLine("<SaleofLandBuildDtls>")
@@ -411,7 +411,7 @@ Partial Public Class ZALVERIX5Form
             ' Buyer rows for long-term land or building sales are the CAP_H_B rows marked 'L'.
             ' Short-term ones use 'S'. PANofBuyer is left out when txt2 is blank, and the other
             ' values go out as stored, without Val.
-            rs_.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CAP_H_B' and new1 = 'L'", con, 3, 3)
+            rs_.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CAP_H_B' and new1 = 'L'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_.RecordCount > 0 Then
                 sss_Dup.WriteLine("<TrnsfImmblPrprty>")
                 Do While Not rs_.EOF
@@ -438,7 +438,7 @@ Partial Public Class ZALVERIX5Form
 
         ' The slump-sale element is written whether or not a CG_2014_B row exists. From 2020 the
         ' exemption wrapper is replaced by a single DeductionUnderSec54 value.
-        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CG_2014_B'", con, 3, 3)
+        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CG_2014_B'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_CAPGAIN.RecordCount > 0 Then
             sss_Dup.WriteLine("<SlumpSaleInLtcg>")
             sss_Dup.WriteLine("<FullConsideration>" & Val(rs_CAPGAIN.Fields("txt17").Value & "") & "</FullConsideration>")
@@ -474,7 +474,7 @@ Partial Public Class ZALVERIX5Form
         End If
         rs_CAPGAIN.Close()
 
-        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_3'", con, 3, 3)
+        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_CAPGAIN.RecordCount > 0 Then
             sss_Dup.WriteLine("<SaleofBondsDebntr>")
             sss_Dup.WriteLine("<FullConsideration>" & Val(rs_CAPGAIN.Fields("num1").Value & "") & "</FullConsideration>")
@@ -499,7 +499,7 @@ Partial Public Class ZALVERIX5Form
 
         ' The proviso-112 block always carries section code 22. Its gain goes only into lta_req_1
         ' and never into lta_req_4.
-        rs_.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'OLDCAP1'", con, 3, 3)
+        rs_.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'OLDCAP1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_.RecordCount > 0 Then
             sss_Dup.WriteLine("<Proviso112Applicable>")
             sss_Dup.WriteLine("<Proviso112SectionCode>22</Proviso112SectionCode>")
@@ -540,7 +540,7 @@ Partial Public Class ZALVERIX5Form
         End If
         rs_.Close()
 
-        rs_CAPGAIN.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rs_CAPGAIN.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_CAPGAIN.RecordCount > 0 Then
             sss_Dup.WriteLine("<SaleOfEquityShareUs112A>")
             ' From 2020 only CapgainonAssets is written for the section 112A sale. Everything from
@@ -550,7 +550,7 @@ Partial Public Class ZALVERIX5Form
                 sss_Dup.WriteLine("<FullConsideration>" & Val(rs_CAPGAIN.Fields("fig_3355").Value & "") & "</FullConsideration>")
                 sss_Dup.WriteLine("<DeductSec48Sec112A>")
                 sss_Dup.WriteLine("<CostOfAquisitionWoInd>" & Val(rs_CAPGAIN.Fields("fig_bi").Value & "") & "</CostOfAquisitionWoInd>")
-                rs_.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type = 'N_2019_Sha'", con, 3, 3)
+                rs_.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type = 'N_2019_Sha'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs_.RecordCount > 0 Then
                     rs_.MoveFirst()
                     sss_Dup.WriteLine("<AquisitCost>" & Val(rs_.Fields("txt1").Value & "") & "</AquisitCost>")
@@ -626,11 +626,11 @@ Partial Public Class ZALVERIX5Form
 
         ' This ret_cgain recordset is read again after its branch ends. The deemed long-term part,
         ' TotalLTCG and IncChargeableHeadCapGain all use it, and it is closed only after that.
-        rs_CAPGAIN.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rs_CAPGAIN.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_CAPGAIN.RecordCount > 0 Then
             sss_Dup.WriteLine("<SaleofAssetNA>")
             If Val(Mid(GlYear, 1, 4)) >= 2018 Then
-                rs_.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SHR_OTH'", con, 3, 3)
+                rs_.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SHR_OTH'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs_.RecordCount > 0 Then
                     sss_Dup.WriteLine("<FullValueConsdRecvUnqshr>" & Val(rs_.Fields("txt3").Value & "") & "</FullValueConsdRecvUnqshr>")
                     sss_Dup.WriteLine("<FairMrktValueUnqshr>" & Val(rs_.Fields("txt3").Value & "") & "</FairMrktValueUnqshr>")
@@ -679,12 +679,12 @@ Partial Public Class ZALVERIX5Form
         Else
             ' Here the non-54B block is written only when such rows exist. As on the short-term
             ' side, only the first 54B row reaches UnutilizedCgConst.
-            rs_.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM' order by num1", con, 3, 3)
+            rs_.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_.RecordCount > 0 Then
                 rs_.Close()
                 sss_Dup.WriteLine("<UnutilizedLtcgFlag>Y</UnutilizedLtcgFlag>")
 
-                rs_.Open("select * from efile where txt2<>'54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM' order by num1", con, 3, 3)
+                rs_.Open("select * from efile where txt2<>'54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs_.RecordCount > 0 Then
                     rs_.MoveFirst()
                     sss_Dup.WriteLine("<UnutilizedCg>")
@@ -702,7 +702,7 @@ Partial Public Class ZALVERIX5Form
                 End If
                 rs_.Close()
 
-                rs_.Open("select * from efile where txt2='54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM' order by num1", con, 3, 3)
+                rs_.Open("select * from efile where txt2='54B' and code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs_.RecordCount > 0 Then
                     rs_.MoveFirst()
                     sss_Dup.WriteLine("<UnutilizedCgConst>")
@@ -759,7 +759,7 @@ Partial Public Class ZALVERIX5Form
         ' Before 2018 every Cap2014_4 row becomes one generic DeducClaimDtls. From 2018 the rows
         ' are sorted by section code and written under section-specific elements.
         If Val(Mid(GlYear, 1, 4)) < 2018 Then
-            rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_4'", con, 3, 3)
+            rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_4'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_CAPGAIN.RecordCount > 0 Then
                 rs_CAPGAIN.MoveFirst()
                 Do Until rs_CAPGAIN.EOF
@@ -780,7 +780,7 @@ Partial Public Class ZALVERIX5Form
             rs_CAPGAIN.Close()
         Else
             Dim crec As String = ""
-            rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_4' order by txt1", con, 3, 3)
+            rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'Cap2014_4' order by txt1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs_CAPGAIN.RecordCount > 0 Then
                 rs_CAPGAIN.MoveFirst()
                 Do Until rs_CAPGAIN.EOF
@@ -864,7 +864,7 @@ Partial Public Class ZALVERIX5Form
         sss_Dup.WriteLine("<TypeOfCapGain>" & "STCG_PER_15" & "</TypeOfCapGain>")
         sss_Dup.WriteLine("<CurrYearIncome>" & IIf(stcg_15 > 0, stcg_15, 0) & "</CurrYearIncome>")
         sss_Dup.WriteLine("<StclSetoff30Per>0</StclSetoff30Per>")
-        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_1'", con, 3, 3)
+        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_CAPGAIN.RecordCount > 0 Then
             sss_Dup.WriteLine("<StclSetoffAppRate>" & rs_CAPGAIN.Fields("num3").Value & "</StclSetoffAppRate>")
             stclsetoffappr = stclsetoffappr + Val(rs_CAPGAIN.Fields("num3").Value & "")
@@ -896,7 +896,7 @@ Partial Public Class ZALVERIX5Form
         sss_Dup.WriteLine("<CurrYearIncome>" & IIf(lta_req_3 > 0, lta_req_3, 0) & "</CurrYearIncome>")
 
         ' BCap2014_3 num1 is the 15% short-term loss set off against the applicable-rate gain.
-        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_3'", con, 3, 3)
+        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_CAPGAIN.RecordCount > 0 Then
             sss_Dup.WriteLine("<StclSetoff15Per>" & rs_CAPGAIN.Fields("num1").Value & "</StclSetoff15Per>")
             stclsetoff15 = stclsetoff15 + Val(rs_CAPGAIN.Fields("num1").Value & "")
@@ -929,7 +929,7 @@ Partial Public Class ZALVERIX5Form
         ' The 10% row's income includes the proviso-112 gain lta_req_1 on top of any positive
         ' ltcg_10.
         sss_Dup.WriteLine("<CurrYearIncome>" & IIf(ltcg_10 > 0, ltcg_10, 0) + lta_req_1 & "</CurrYearIncome>")
-        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_4'", con, 3, 3)
+        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_4'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_CAPGAIN.RecordCount > 0 Then
             sss_Dup.WriteLine("<StclSetoff15Per>" & rs_CAPGAIN.Fields("num1").Value & "</StclSetoff15Per>")
             sss_Dup.WriteLine("<StclSetoff30Per>" & rs_CAPGAIN.Fields("num2").Value & "</StclSetoff30Per>")
@@ -964,7 +964,7 @@ Partial Public Class ZALVERIX5Form
         sss_Dup.WriteLine("<InLtcg20Per>")
         sss_Dup.WriteLine("<TypeOfCapGain>" & "LTCG_PER_20" & "</TypeOfCapGain>")
         sss_Dup.WriteLine("<CurrYearIncome>" & IIf(lta_req_4 > 0, lta_req_4, 0) & "</CurrYearIncome>")
-        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_5'", con, 3, 3)
+        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BCap2014_5'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_CAPGAIN.RecordCount > 0 Then
             sss_Dup.WriteLine("<StclSetoff15Per>" & rs_CAPGAIN.Fields("num1").Value & "</StclSetoff15Per>")
             sss_Dup.WriteLine("<StclSetoff30Per>" & rs_CAPGAIN.Fields("num2").Value & "</StclSetoff30Per>")
@@ -1039,7 +1039,7 @@ Partial Public Class ZALVERIX5Form
         ' The date-wise figures come from ret_cgain. The Upto15Of6 column exists only from 2017
         ' and is forced to 0 unless positive, while the other columns are written as the stored
         ' text without Val.
-        rs_CAPGAIN.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rs_CAPGAIN.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         sss_Dup.WriteLine("<AccruOrRecOfCG>")
         sss_Dup.WriteLine("<ShortTermUnder15Per>")
@@ -1121,7 +1121,7 @@ Partial Public Class ZALVERIX5Form
 
         ' Each LTCG112A row holds ready-made markup that is written as stored, after ScheduleCG
         ' has closed. Sorting by the numeric value of num1 keeps "10" after "9".
-        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "'  and type='LTCG112A' order by val(num1)", con, 3, 3)
+        rs_CAPGAIN.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "'  and type='LTCG112A' order by val(num1)", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_CAPGAIN.RecordCount > 0 Then
             rs_CAPGAIN.MoveFirst()
             Do Until rs_CAPGAIN.EOF

@@ -36,20 +36,20 @@ Partial Public Class ZALVERIX5Form
                 If TempType = "BAL" Then
                     ' The two 3s are adOpenStatic and adLockOptimistic. Ordering by pslno matters
                     ' because the open and close tags depend on row sequence.
-                    .Open(TaxAuditCommand("select * from ret_taxauditnew where (d_type = 'BS_5' and code = ? and pslno <173) order by pslno"), , 3, 3)
+                    .Open(TaxAuditCommand("select * from ret_taxauditnew where (d_type = 'BS_5' and code = ? and pslno <173) order by pslno"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 ElseIf TempType = "PL" Then
-                    .Open(TaxAuditCommand("select * from ret_taxauditnew where (d_type = 'PL_5' and code = ? and pslno <273) order by pslno"), , 3, 3)
+                    .Open(TaxAuditCommand("select * from ret_taxauditnew where (d_type = 'PL_5' and code = ? and pslno <273) order by pslno"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 ElseIf TempType = "OI" Then
                     ' Other-information rows without a tag name are excluded in every year.
-                    .Open(TaxAuditCommand("select * from ret_taxauditnew where (d_type = 'OI_5' and code = ? and (xmlhead <>'')) order by pslno"), , 3, 3)
+                    .Open(TaxAuditCommand("select * from ret_taxauditnew where (d_type = 'OI_5' and code = ? and (xmlhead <>'')) order by pslno"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 End If
             Else
                 If TempType = "BAL" Then
-                    .Open(TaxAuditCommand("select * from ret_taxauditnew where (d_type = 'BS_5' and code = ?) order by pslno"), , 3, 3)
+                    .Open(TaxAuditCommand("select * from ret_taxauditnew where (d_type = 'BS_5' and code = ?) order by pslno"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 ElseIf TempType = "PL" Then
-                    .Open(TaxAuditCommand("select * from ret_taxauditnew where (d_type = 'PL_5' and code = ?) order by pslno"), , 3, 3)
+                    .Open(TaxAuditCommand("select * from ret_taxauditnew where (d_type = 'PL_5' and code = ?) order by pslno"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 ElseIf TempType = "OI" Then
-                    .Open(TaxAuditCommand("select * from ret_taxauditnew where (d_type = 'OI_5' and code = ? and (xmlhead <>'')) order by pslno"), , 3, 3)
+                    .Open(TaxAuditCommand("select * from ret_taxauditnew where (d_type = 'OI_5' and code = ? and (xmlhead <>'')) order by pslno"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 End If
             End If
             If .RecordCount > 0 Then
@@ -159,7 +159,7 @@ Partial Public Class ZALVERIX5Form
                         Dim TempRec1 As New ADODB.Recordset
                         ' The first two OI_5 rows by slno are read separately. The first gives
                         ' MethodOfAcct and the second gives ChangeInAcctMethFlg.
-                        TempRec1.Open(TaxAuditCommand("select * from ret_taxauditnew where code = ? and d_type = 'OI_5' and slno < 3 order by slno"), , 3, 3)
+                        TempRec1.Open(TaxAuditCommand("select * from ret_taxauditnew where code = ? and d_type = 'OI_5' and slno < 3 order by slno"), , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                         Try
                         With TempRec1
                             If .RecordCount > 0 Then

@@ -7,8 +7,8 @@ Partial Public Class ZALVERIX5Form
         Dim rs As New ADODB.Recordset
         ' Glcode is trimmed and its single quotes are doubled so it stays inside the SQL literal;
         ' for example, A'B becomes A''B. The type key is "EX_" plus TempNO, so 3 selects EX_3.
-        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EX_" & CStr(TempNO) & "'", con, 3, 3)
-        ' With a static cursor (3), RecordCount is an actual count rather than -1. With no rows,
+        rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'EX_" & CStr(TempNO) & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
+        ' With a static cursor, RecordCount is an actual count rather than -1. With no rows,
         ' nothing is written for this exemption.
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
@@ -33,10 +33,10 @@ Partial Public Class ZALVERIX5Form
         Dim TempName As String = ""
         '----------------------------------------------------------------------------------------------------------sch.CYLA------------------------------------------------------------------------------------
         Dim rs_curloss As New ADODB.Recordset
-        rs_curloss.CursorLocation = 3
+        rs_curloss.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         ' Only the first matching row is read. A client with no ret_curloss row gets no IncCYLA
         ' blocks, though the SpeculativeInc and SpecifiedInc tags below are still written.
-        rs_curloss.Open("select * from ret_curloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rs_curloss.Open("select * from ret_curloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If Not rs_curloss.EOF Then
         sw16.WriteLine("<IncCYLA>")
@@ -74,9 +74,9 @@ Partial Public Class ZALVERIX5Form
         Dim sr11 As New StreamReader(_sourceStream)
         '----------------------------------------------------------------------------------------------------------------------
         Dim RS_ret_dep As New ADODB.Recordset
-        ' A client-side cursor (3) gives a usable RecordCount for the check below.
-        RS_ret_dep.CursorLocation = 3
-        RS_ret_dep.Open("select * from ret_Dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='80IA'", con, 3, 3)
+        ' A client-side cursor gives a usable RecordCount for the check below.
+        RS_ret_dep.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        RS_ret_dep.Open("select * from ret_Dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='80IA'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' Only the first ret_Dep1 row of type 80IA is used. If there is none, no Schedule80_IA
         ' element is written at all.
         If RS_ret_dep.RecordCount > 0 Then
@@ -133,8 +133,8 @@ Partial Public Class ZALVERIX5Form
         Dim sr11 As New StreamReader(_sourceStream)
         '----------------------------------------------------------------------------------------------------------------------
         Dim RS_ret_dep As New ADODB.Recordset
-        RS_ret_dep.CursorLocation = 3
-        RS_ret_dep.Open("select * from ret_Dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='80IB'", con, 3, 3)
+        RS_ret_dep.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        RS_ret_dep.Open("select * from ret_Dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type='80IB'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' If there is no 80IB row, the whole Schedule80_IB element is left out.
         If RS_ret_dep.RecordCount > 0 Then
             sw11.WriteLine("<Schedule80_IB>")

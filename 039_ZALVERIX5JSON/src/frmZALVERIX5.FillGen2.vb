@@ -7,16 +7,16 @@ Partial Public Class frmZALVERIX5
         Dim rsAudDeta As New ADODB.Recordset
         ' A client-side cursor gives a true RecordCount, which every emptiness test below relies
         ' on.
-        rsAudDeta.CursorLocation = 3
+        rsAudDeta.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         Dim rsPartnerMemberInfo As New ADODB.Recordset
-        rsPartnerMemberInfo.CursorLocation = 3
+        rsPartnerMemberInfo.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         Dim rsFigCount As New ADODB.Recordset
-        rsFigCount.CursorLocation = 3
+        rsFigCount.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         Dim rsMainBusiness As New ADODB.Recordset
-        rsMainBusiness.CursorLocation = 3
+        rsMainBusiness.CursorLocation = ADODB.CursorLocationEnum.adUseClient
 
         Dim tAudFlg As String
         Dim CardinalBII As String
@@ -27,7 +27,7 @@ Partial Public Class frmZALVERIX5
         WriteJSON("{")
 
         ' Single quotes in Glcode are doubled so the value stays inside one SQL string literal.
-        rsAudDeta.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rsAudDeta.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsAudDeta.RecordCount > 0 Then
             ' A Q_44AA of 1 gives "Y". Any other value, a blank, or a missing ret_1 row gives "N".
             WriteJSON("""LiableSec44AAflg"":""" & IIf(Val(rsAudDeta.Fields("Q_44AA").Value & "") = 1, "Y", "N") & """" & ",")
@@ -43,7 +43,7 @@ Partial Public Class frmZALVERIX5
 
         tAudOthFlg = "Y"
 
-        rsAudDeta.Open("select * from ret_PGBP where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rsAudDeta.Open("select * from ret_PGBP where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If rsAudDeta.RecordCount > 0 Then
             ' Compares the sum of FIG_2535, FIG_2536 and FIG_2537 with FIG_A37. If they agree,
@@ -52,7 +52,7 @@ Partial Public Class frmZALVERIX5
             If (Val(rsAudDeta.Fields("FIG_2535").Value & "") + Val(rsAudDeta.Fields("FIG_2536").Value & "") + Val(rsAudDeta.Fields("FIG_2537").Value & "")) <> Val(rsAudDeta.Fields("FIG_A37").Value & "") Then
                 tAudFlg = "N"
                 rsAudDeta.Close()
-                rsAudDeta.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type = 'R44AB_2020'", con, 3, 3)
+                rsAudDeta.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type = 'R44AB_2020'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rsAudDeta.RecordCount > 0 Then
                     ' txt1 is copied exactly as stored, so any value can reach TotalSalesExcOneCr.
                     ' The two payment flags are replaced only when txt1 is exactly "Y", and a
@@ -85,13 +85,13 @@ Partial Public Class frmZALVERIX5
 
         ' This ret_1 row stays open through AuditInfo. Q_44AB_A, A_NAME and the auditor fields
         ' below are all read from it.
-        rsAudDeta.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rsAudDeta.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         WriteJSON("""LiableSec44ABflg"":""" & IIf(Val(rsAudDeta.Fields("Q_44AB_A").Value & "") = 1, "Y", "N") & """" & ",")
 
         ' The first four characters of GlYear are taken as the year. The 44AB condition block is
         ' written only from 2024 and only when 44AB applies.
         If Val(Mid(GlYear, 1, 4)) >= 2024 And Val(rsAudDeta.Fields("Q_44AB_A").Value & "") = 1 Then
-            rsFigCount.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'R_TA'", con, 3, 3)
+            rsFigCount.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'R_TA'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsFigCount.RecordCount > 0 Then
                 ' Num1 to Num3 are compared with the text "True" and Num4 to Num7 with "1". Each
                 ' true flag writes its own Cndnfor44AB member. BiiDetails is written whenever the
@@ -170,7 +170,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""AuditInfo"":")
             WriteJSON("{")
 
-            rsFigCount.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_Furn'", con, 3, 3)
+            rsFigCount.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_Furn'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsFigCount.RecordCount > 0 Then
 
                 ' txt1 is written as stored, without the date reordering used for the 92E and
@@ -181,7 +181,7 @@ Partial Public Class frmZALVERIX5
             rsFigCount.Close()
 
             If Val(Mid(GlYear, 1, 4)) >= 2024 Then
-                rsFigCount.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'TA_ACK'", con, 3, 3)
+                rsFigCount.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'TA_ACK'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rsFigCount.RecordCount > 0 Then
                     If (rsFigCount.Fields("num1").Value & "") <> "" Then
                         ' AckNum44AB goes out unquoted as a JSON number, while UDIN is quoted.
@@ -217,7 +217,7 @@ Partial Public Class frmZALVERIX5
         End If
         rsAudDeta.Close()
 
-        rsAudDeta.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (type = 'D_92E')", con, 3, 3)
+        rsAudDeta.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (type = 'D_92E')", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If rsAudDeta.RecordCount > 0 Then
             WriteJSON("""LiableSec92Eflg"":""Y"",")
@@ -240,7 +240,7 @@ Partial Public Class frmZALVERIX5
         ' D_M6 rows naming one of the four acts are left out here and go to AuditReportDetails
         ' below, so each D_M6 row with a non-null txt1 lands in exactly one list. A null txt1
         ' matches neither query.
-        rsAudDeta.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (type = 'D_MAT' or (type = 'D_M6' and (txt1 <> 'LLP Act' and txt1 <> 'MPT Act' and txt1 <> 'MCS Act' and txt1 <> 'Others')))", con, 3, 3)
+        rsAudDeta.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and (type = 'D_MAT' or (type = 'D_M6' and (txt1 <> 'LLP Act' and txt1 <> 'MPT Act' and txt1 <> 'MCS Act' and txt1 <> 'Others')))", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If rsAudDeta.RecordCount > 0 Then
             WriteJSON("""AccountAuditFlag"":""Y"",")
@@ -286,7 +286,7 @@ Partial Public Class frmZALVERIX5
         rsAudDeta.Close()
 
         ' When no such rows exist, the AuditReportDetails key is left out entirely.
-        rsAudDeta.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_M6' and (txt1 = 'LLP Act' or txt1 = 'MPT Act' or txt1 = 'MCS Act' or txt1 = 'Others')", con, 3, 3)
+        rsAudDeta.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'D_M6' and (txt1 = 'LLP Act' or txt1 = 'MPT Act' or txt1 = 'MCS Act' or txt1 = 'Others')", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If rsAudDeta.RecordCount > 0 Then
             WriteJSON("""AuditReportDetails"":")
@@ -328,7 +328,7 @@ Partial Public Class frmZALVERIX5
         End If
         rsAudDeta.Close()
 
-        rsPartnerMemberInfo.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='PART' ORDER BY SLNO", con, 3, 3)
+        rsPartnerMemberInfo.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='PART' ORDER BY SLNO", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsPartnerMemberInfo.RecordCount > 0 Then
             ' Comes from fig_2 of the first partner row by SLNO only. With no partner rows the
             ' value is "N".
@@ -376,7 +376,7 @@ Partial Public Class frmZALVERIX5
                     ' tt adds up fig_1 across every partner with fig_10 = 'f', not just the
                     ' current one. Every partner object therefore repeats the same
                     ' PercentageOfShareForeignComp and flag.
-                    rsFigCount.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='PART' and fig_10 = 'f'", con, 3, 3)
+                    rsFigCount.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='PART' and fig_10 = 'f'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If rsFigCount.RecordCount > 0 Then
                         rsFigCount.MoveFirst()
                         Do While rsFigCount.EOF = False
@@ -399,7 +399,7 @@ Partial Public Class frmZALVERIX5
 
                     ' fig_9 is read from whichever PART row comes first in this unordered query,
                     ' not from the current partner.
-                    rsFigCount.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='PART'", con, 3, 3)
+                    rsFigCount.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='PART'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     If rsFigCount.RecordCount > 0 Then
                         rsFigCount.MoveFirst()
                         If (rsFigCount.Fields("fig_9").Value & "") = "1" Then
@@ -452,7 +452,7 @@ Partial Public Class frmZALVERIX5
 
         ' Rows with no code in fig_1 are skipped. The leading comma separates this block from the
         ' partner array.
-        rsMainBusiness.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_1 <>'' ORDER BY SLNO", con, 3, 3)
+        rsMainBusiness.Open("select * from ret_DEP1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' AND D_TYPE='NAT' and fig_1 <>'' ORDER BY SLNO", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsMainBusiness.RecordCount > 0 Then
             WriteJSON("," & """NatOfBus"":")
             WriteJSON("{")

@@ -29,8 +29,8 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""BFLAEditFlag"":""Y""")
         End If
         ' Doubling single quotes keeps the client code inside the SQL string literal. The options
-        ' 3, 3 open a static cursor with optimistic locking.
-        rs.Open("select * from ret_prevloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        ' open a static cursor with optimistic locking.
+        rs.Open("select * from ret_prevloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' Only the first row is read. With no row, the object holds at most the edit flag.
         If rs.RecordCount > 0 Then
             rs.MoveFirst()
@@ -93,7 +93,7 @@ Partial Public Class frmZALVERIX5
             ' Each rate bucket is picked by num6: A for 15 percent, A1 for 20, C for the
             ' applicable rate, D for 10, D1 for 12.5 and E for 20 percent long-term. Without a
             ' matching row the bucket is written as zeros.
-            rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'A'", con, 3, 3)
+            rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'A'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             WriteJSON("""IncOfCurYrUndHeadFromCYLA"":" & RowFieldVal(rs1, "num1") & ",")
             WriteJSON("""BFlossPrevYrUndSameHeadSetoff"":" & RowFieldVal(rs1, "num2") & ",")
             WriteJSON("""BFUnabsorbedDeprSetoff"":" & RowFieldVal(rs1, "num3") & ",")
@@ -113,7 +113,7 @@ Partial Public Class frmZALVERIX5
                 WriteJSON("""IncBFLA"":")
                 WriteJSON("{")
 
-                rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'A1'", con, 3, 3)
+                rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'A1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 WriteJSON("""IncOfCurYrUndHeadFromCYLA"":" & RowFieldVal(rs1, "num1") & ",")
                 WriteJSON("""BFlossPrevYrUndSameHeadSetoff"":" & RowFieldVal(rs1, "num2") & ",")
                 WriteJSON("""BFUnabsorbedDeprSetoff"":" & RowFieldVal(rs1, "num3") & ",")
@@ -142,7 +142,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("{")
             WriteJSON("""IncBFLA"":")
             WriteJSON("{")
-            rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'C'", con, 3, 3)
+            rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'C'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             WriteJSON("""IncOfCurYrUndHeadFromCYLA"":" & RowFieldVal(rs1, "num1") & ",")
             WriteJSON("""BFlossPrevYrUndSameHeadSetoff"":" & RowFieldVal(rs1, "num2") & ",")
             WriteJSON("""BFUnabsorbedDeprSetoff"":" & RowFieldVal(rs1, "num3") & ",")
@@ -169,7 +169,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("{")
             WriteJSON("""IncBFLA"":")
             WriteJSON("{")
-            rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'D'", con, 3, 3)
+            rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'D'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             WriteJSON("""IncOfCurYrUndHeadFromCYLA"":" & RowFieldVal(rs1, "num1") & ",")
             WriteJSON("""BFlossPrevYrUndSameHeadSetoff"":" & RowFieldVal(rs1, "num2") & ",")
             WriteJSON("""BFUnabsorbedDeprSetoff"":" & RowFieldVal(rs1, "num3") & ",")
@@ -184,7 +184,7 @@ Partial Public Class frmZALVERIX5
                 WriteJSON("{")
                 WriteJSON("""IncBFLA"":")
                 WriteJSON("{")
-                rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'D1'", con, 3, 3)
+                rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'D1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 WriteJSON("""IncOfCurYrUndHeadFromCYLA"":" & RowFieldVal(rs1, "num1") & ",")
                 WriteJSON("""BFlossPrevYrUndSameHeadSetoff"":" & RowFieldVal(rs1, "num2") & ",")
                 WriteJSON("""BFUnabsorbedDeprSetoff"":" & RowFieldVal(rs1, "num3") & ",")
@@ -199,7 +199,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("{")
             WriteJSON("""IncBFLA"":")
             WriteJSON("{")
-            rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'E'", con, 3, 3)
+            rs1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'BFLA_1' and num6 = 'E'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             WriteJSON("""IncOfCurYrUndHeadFromCYLA"":" & RowFieldVal(rs1, "num1") & ",")
             WriteJSON("""BFlossPrevYrUndSameHeadSetoff"":" & RowFieldVal(rs1, "num2") & ",")
             WriteJSON("""BFUnabsorbedDeprSetoff"":" & RowFieldVal(rs1, "num3") & ",")

@@ -20,7 +20,7 @@ Partial Public Class frmZALVERIX5
 
         ' Doubling single quotes keeps a client code that contains an apostrophe inside the SQL
         ' string literal. Trim makes codes with stray spaces still match.
-        rs.Open("select * from ret_cfloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3, -1)
+        rs.Open("select * from ret_cfloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic, -1)
         ' Column suffixes select the year. They are read in the order 0, 7, 6, 5, 4, 3, 2, 1 for
         ' the year entries, then tot, SET, 8 and cf for the summaries. Every year entry ends in
         ' "},". That is valid only because the summary objects below are always written after

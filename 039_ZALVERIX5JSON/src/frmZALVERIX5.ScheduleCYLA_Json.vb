@@ -9,17 +9,17 @@ Partial Public Class frmZALVERIX5
     Private Sub SchCYLAJSON()
         Dim rsData As New ADODB.Recordset
         Dim rsData1 As New ADODB.Recordset
-        ' A client-side cursor (3) gives a real RecordCount for the check below; a server cursor
+        ' A client-side cursor gives a real RecordCount for the check below; a server cursor
         ' can report -1.
-        rsData.CursorLocation = 3
-        rsData1.CursorLocation = 3
+        rsData.CursorLocation = ADODB.CursorLocationEnum.adUseClient
+        rsData1.CursorLocation = ADODB.CursorLocationEnum.adUseClient
         WriteJSON("""ScheduleCYLA"":")
         WriteJSON("{")
         ' The first four characters of GlYear decide the year, so "2024-25" gives 2024. The edit
         ' flag is written only from 2024 on.
         If Val(Mid(GlYear, 1, 4)) >= 2024 Then WriteJSON("""CYLAEditFlag"":""" & "Y" & """")
         ' Single quotes in Glcode are doubled so the code stays inside the SQL string.
-        rsData.Open("select * from ret_curloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rsData.Open("select * from ret_curloss where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' With no ret_curloss row, every section is skipped and only the braces and any edit flag
         ' are written.
         If rsData.RecordCount > 0 Then
@@ -82,7 +82,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("{")
             ' The num6 code picks the rate bucket, and num1 to num5 map in order to the five
             ' columns. A missing row or a Null field reads as 0.
-            rsData1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'A'", con, 3, 3)
+            rsData1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'A'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             WriteJSON("""IncOfCurYrUnderThatHead"":" & RowFieldVal(rsData1, "num1") & ",")
             WriteJSON("""HPlossCurYrSetoff"":" & RowFieldVal(rsData1, "num2") & ",")
             WriteJSON("""BusLossSetoff"":" & RowFieldVal(rsData1, "num3") & ",")
@@ -99,7 +99,7 @@ Partial Public Class frmZALVERIX5
                 WriteJSON("{")
                 WriteJSON("""IncCYLA"":")
                 WriteJSON("{")
-                rsData1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'A1'", con, 3, 3)
+                rsData1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'A1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 WriteJSON("""IncOfCurYrUnderThatHead"":" & RowFieldVal(rsData1, "num1") & ",")
                 WriteJSON("""HPlossCurYrSetoff"":" & RowFieldVal(rsData1, "num2") & ",")
                 WriteJSON("""BusLossSetoff"":" & RowFieldVal(rsData1, "num3") & ",")
@@ -129,7 +129,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("{")
             WriteJSON("""IncCYLA"":")
             WriteJSON("{")
-            rsData1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'C'", con, 3, 3)
+            rsData1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'C'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             WriteJSON("""IncOfCurYrUnderThatHead"":" & RowFieldVal(rsData1, "num1") & ",")
             WriteJSON("""HPlossCurYrSetoff"":" & RowFieldVal(rsData1, "num2") & ",")
             WriteJSON("""BusLossSetoff"":" & RowFieldVal(rsData1, "num3") & ",")
@@ -155,7 +155,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("{")
             WriteJSON("""IncCYLA"":")
             WriteJSON("{")
-            rsData1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'D'", con, 3, 3)
+            rsData1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'D'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             WriteJSON("""IncOfCurYrUnderThatHead"":" & RowFieldVal(rsData1, "num1") & ",")
             WriteJSON("""HPlossCurYrSetoff"":" & RowFieldVal(rsData1, "num2") & ",")
             WriteJSON("""BusLossSetoff"":" & RowFieldVal(rsData1, "num3") & ",")
@@ -171,7 +171,7 @@ Partial Public Class frmZALVERIX5
                 WriteJSON("{")
                 WriteJSON("""IncCYLA"":")
                 WriteJSON("{")
-                rsData1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'D1'", con, 3, 3)
+                rsData1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'D1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 WriteJSON("""IncOfCurYrUnderThatHead"":" & RowFieldVal(rsData1, "num1") & ",")
                 WriteJSON("""HPlossCurYrSetoff"":" & RowFieldVal(rsData1, "num2") & ",")
                 WriteJSON("""BusLossSetoff"":" & RowFieldVal(rsData1, "num3") & ",")
@@ -185,7 +185,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("{")
             WriteJSON("""IncCYLA"":")
             WriteJSON("{")
-            rsData1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'E'", con, 3, 3)
+            rsData1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'CYLA_1' and num6 = 'E'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             WriteJSON("""IncOfCurYrUnderThatHead"":" & RowFieldVal(rsData1, "num1") & ",")
             WriteJSON("""HPlossCurYrSetoff"":" & RowFieldVal(rsData1, "num2") & ",")
             WriteJSON("""BusLossSetoff"":" & RowFieldVal(rsData1, "num3") & ",")

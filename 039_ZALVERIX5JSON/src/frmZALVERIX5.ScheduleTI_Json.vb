@@ -24,7 +24,7 @@ Partial Public Class frmZALVERIX5
         ' and the zalverix_1 columns are used instead.
         If Val(Mid(GlYear, 1, 4)) >= 2025 Then
             ' Quotes in the code are doubled so the value stays inside the SQL string literal.
-            rsxml.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_STCG1'", con, 3, 3)
+            rsxml.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_STCG1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsxml.RecordCount > 0 Then
                 rsxml.MoveFirst()
                 ' Only the first matching row is read. Appending "" turns a Null field into an
@@ -33,7 +33,7 @@ Partial Public Class frmZALVERIX5
                 s_cg_30_tot = Val(rsxml.Fields("txt2").Value & "")
             End If
             rsxml.Close()
-            rsxml.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_STCG2'", con, 3, 3)
+            rsxml.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_STCG2'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsxml.RecordCount > 0 Then
                 rsxml.MoveFirst()
                 s_cg_35 = Val(rsxml.Fields("txt1").Value & "") + Val(rsxml.Fields("txt3").Value & "")
@@ -41,7 +41,7 @@ Partial Public Class frmZALVERIX5
             End If
             rsxml.Close()
 
-            rsxml.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_LTCG1'", con, 3, 3)
+            rsxml.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_LTCG1'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsxml.RecordCount > 0 Then
                 rsxml.MoveFirst()
                 l_cg_10 = Val(rsxml.Fields("txt4").Value & "")
@@ -49,14 +49,14 @@ Partial Public Class frmZALVERIX5
             End If
             rsxml.Close()
 
-            rsxml.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_LTCG2'", con, 3, 3)
+            rsxml.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_LTCG2'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsxml.RecordCount > 0 Then
                 rsxml.MoveFirst()
                 l_cg_12_5 = Val(rsxml.Fields("txt1").Value & "") + Val(rsxml.Fields("txt3").Value & "")
                 l_124_add_cg_125_tot = Val(rsxml.Fields("txt2").Value & "")
             End If
             rsxml.Close()
-            rsxml.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_LTCG3'", con, 3, 3)
+            rsxml.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SP_LTCG3'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rsxml.RecordCount > 0 Then
                 rsxml.MoveFirst()
                 l_124_add_cg_25_tot = Val(rsxml.Fields("txt1").Value & "") + Val(rsxml.Fields("txt4").Value & "")
@@ -64,7 +64,7 @@ Partial Public Class frmZALVERIX5
             End If
             rsxml.Close()
         End If
-        rsxml.Open("select * from zalverix_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+        rsxml.Open("select * from zalverix_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         ' With no zalverix_1 row, the whole PartB-TI object is left out, comma included. Only the first
         ' matching row is used.
         If rsxml.RecordCount > 0 Then
@@ -103,7 +103,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("{")
             ' The long-term split needs an LTCG row in efile. Without one, every long-term figure,
             ' including TotalLongTerm, is written as 0 even if fig_l_cap1 holds a value.
-            rs.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='LTCG'", con, 3, 3)
+            rs.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='LTCG'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.RecordCount > 0 Then
                 If Val(Mid(GlYear, 1, 4)) < 2025 Then
                     WriteJSON("""LongTerm10Per"":" & Val(rs.Fields("num2").Value & "") & ",")
@@ -158,7 +158,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("""GrossTotalIncome"":" & Val(rsxml.Fields("fig_gti").Value & "") + GLVDAC + GLVDAP & ",")
             ' An SITOT total in efile is used ahead of fig_fbt_payable. IncChargeableTaxSplRates
             ' further down always uses fig_fbt_payable.
-            rs.Open("Select txt1 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='SITOT'", con, 3, 3)
+            rs.Open("Select txt1 from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='SITOT'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
             If rs.RecordCount > 0 Then
                 WriteJSON("""IncChargeTaxSplRate111A112"":" & Val(rs.Fields("txt1").Value & "") + GLVDAC + GLVDAP & ",")
             Else
@@ -205,7 +205,7 @@ Partial Public Class frmZALVERIX5
             ' ret_mat row's Fig_7 is not positive. If there is no ret_mat row, fig_fbt_tax_paid is
             ' still written. This is the last member, so it has no trailing comma.
             If (GLSTATUS = 4 Or GLSTATUS = 6 Or GLSTATUS = 7 Or GLSTATUS = 8) And Val(Mid(GlYear, 1, 4)) >= 2024 Then
-                rs.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, 3, 3)
+                rs.Open("select * from ret_mat where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rs.RecordCount > 0 Then
                     If Val(rs.Fields("Fig_7").Value & "") > 0 Then
                         WriteJSON("""DeemedTotIncSec115JC"":" & Val(rsxml.Fields("fig_fbt_tax_paid").Value & "") & "")
