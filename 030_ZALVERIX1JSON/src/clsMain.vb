@@ -328,7 +328,7 @@ Public Class clsMain
             ' The country code comes from the efile COUN row for 2013 onward, except 2018.
             If Val(Mid(GlYear, 1, 4)) >= 2013 And Val(Mid(GlYear, 1, 4)) <> 2018 Then
                 ' rsTemp2 may still be open, because it is closed above only when a row was found.
-                If rsTemp2.State = 1 Then rsTemp2.Close()
+                If rsTemp2.State = ADODB.ObjectStateEnum.adStateOpen Then rsTemp2.Close()
                 rsTemp2.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='COUN'", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
                 If rsTemp2.RecordCount > 0 Then
                     NRowAddr("CountryCode") = rsTemp2.Fields("txt3").Value

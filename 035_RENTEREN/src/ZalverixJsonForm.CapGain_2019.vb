@@ -1135,8 +1135,8 @@ Partial Public Class ZalverixJsonForm
         Fin.WriteLine("</AccruOrRecOfCG>")
 
         Fin.WriteLine("</ScheduleCGFor23>")
-        ' State 1 is adStateOpen; the check avoids closing a set that is already closed.
-        If Rs.State = 1 Then Rs.Close()
+        ' The check avoids closing a set that is already closed.
+        If Rs.State = ADODB.ObjectStateEnum.adStateOpen Then Rs.Close()
 
         ' txtmem holds complete lines that are copied as they stand, in numeric num1 order. They
         ' are written after the closing ScheduleCGFor23 tag, so they sit outside the schedule.

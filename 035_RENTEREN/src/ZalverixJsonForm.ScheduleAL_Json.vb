@@ -1765,7 +1765,7 @@ Partial Public Class ZalverixJsonForm
                 End If
                 ' 1 is adStateOpen. rsAL must be closed before the next pass opens it again,
                 ' because ADO refuses Open on an open recordset.
-                If rsAL.State = 1 Then rsAL.Close()
+                If rsAL.State = ADODB.ObjectStateEnum.adStateOpen Then rsAL.Close()
 
             End While
 
@@ -1814,12 +1814,12 @@ Partial Public Class ZalverixJsonForm
             WriteJSON("},")
 
         End If
-        ' Close runs only on an open recordset (State 1 is adStateOpen), because ADO raises an
+        ' Close runs only on an open recordset, because ADO raises an
         ' error on Close of a closed one.
         rsAL3 = Nothing
-        If rsAL2.State = 1 Then rsAL2.Close()
+        If rsAL2.State = ADODB.ObjectStateEnum.adStateOpen Then rsAL2.Close()
         rsAL2 = Nothing
-        If rsAL.State = 1 Then rsAL.Close()
+        If rsAL.State = ADODB.ObjectStateEnum.adStateOpen Then rsAL.Close()
         rsAL = Nothing
     End Sub
 

@@ -164,7 +164,7 @@ Partial Public Class clsMain
             rowA("StateCode") = GetStateCode(db11.Fields("add6").Value & "")
             If Val(Mid(GlYear, 1, 4)) >= 2013 Then
                 ' Opening a recordset that is already open raises an error, so it is closed first.
-                If db12.State = 1 Then db12.Close()
+                If db12.State = ADODB.ObjectStateEnum.adStateOpen Then db12.Close()
                 db12.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='COUN'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
                 If db12.RecordCount > 0 Then
                     rowA("CountryCode") = db12.Fields("txt3").Value

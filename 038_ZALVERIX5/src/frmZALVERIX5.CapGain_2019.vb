@@ -1238,7 +1238,7 @@ Partial Public Class frmZALVERIX5
 
         ' A State of 1 means the recordset is open. It is closed here before being reopened for
         ' LTCG112A.
-        If rs.State = 1 Then
+        If rs.State = ADODB.ObjectStateEnum.adStateOpen Then
             rs.Close()
         End If
 

@@ -1115,9 +1115,9 @@ Partial Public Class ZALVERIX5Form
         sss_Dup.WriteLine("</AccruOrRecOfCG>")
         sss_Dup.WriteLine("</ScheduleCG>")
 
-        ' State 1 means open. The ret_cgain recordset from the accrual section is still open here
+        ' The ret_cgain recordset from the accrual section is still open here
         ' and must be closed before the object is reopened.
-        If rs_CAPGAIN.State = 1 Then rs_CAPGAIN.Close()
+        If rs_CAPGAIN.State = ADODB.ObjectStateEnum.adStateOpen Then rs_CAPGAIN.Close()
 
         ' Each LTCG112A row holds ready-made markup that is written as stored, after ScheduleCG
         ' has closed. Sorting by the numeric value of num1 keeps "10" after "9".

@@ -135,9 +135,9 @@ Partial Public Class frmZALVERIX5
             ' Set only when manufacturing rows exist.
             GLManu = True
         End If
-        ' State 1 means open. The recordset is still open here when the manufacturing query
+        ' The recordset is still open here when the manufacturing query
         ' returned no rows.
-        If rsCmd.State = 1 Then rsCmd.Close()
+        If rsCmd.State = ADODB.ObjectStateEnum.adStateOpen Then rsCmd.Close()
 
         ' The trailing comma assumes another key follows this section.
         WriteJSON("},")

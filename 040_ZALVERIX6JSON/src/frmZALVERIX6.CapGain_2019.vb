@@ -1036,10 +1036,10 @@ Partial Public Class frmZALVERIX6
         writer.WriteLine("</LongTermUnderDTAARate>")
         writer.WriteLine("</AccruOrRecOfCG>")
         writer.WriteLine("</ScheduleCG>")
-        ' State 1 means open; at this point RC1 is still open on the ret_cgain row read for the
+        ' At this point RC1 is still open on the ret_cgain row read for the
         ' quarterly figures.
-        If RC1.State = 1 AndAlso RC1.EditMode = ADODB.EditModeEnum.adEditAdd Then RC1.CancelUpdate()
-        If RC1.State = 1 Then RC1.Close()
+        If RC1.State = ADODB.ObjectStateEnum.adStateOpen AndAlso RC1.EditMode = ADODB.EditModeEnum.adEditAdd Then RC1.CancelUpdate()
+        If RC1.State = ADODB.ObjectStateEnum.adStateOpen Then RC1.Close()
         ' Each LTCG112A row's txtmem is a ready-made line, written verbatim after the schedule has
         ' closed, so it must already be complete tagged text. val(num1) sorts the rows by number,
         ' so 10 comes after 9.

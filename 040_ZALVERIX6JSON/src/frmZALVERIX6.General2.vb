@@ -317,7 +317,7 @@ Partial Public Class frmZALVERIX6
                         BusOrg.Open("select * from ret_dep1 where code = '" & Replace(Trim(Glcode), "'", "''") & "' and d_type = 'AMG4'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
                     End If
                     ' 1 is adStateOpen.
-                    If BusOrg.State = 1 Then
+                    If BusOrg.State = ADODB.ObjectStateEnum.adStateOpen Then
                         If BusOrg.RecordCount > 0 Then
                             BusOrg.MoveFirst()
                             Do While Not BusOrg.EOF

@@ -136,8 +136,7 @@ Partial Public Class frmZALVERIX6
             GLManu = True
         End If
         ' When the manufacturing block is skipped, the recordset opened for it is still open here.
-        ' State 1 is adStateOpen.
-        If rs.State = 1 Then rs.Close()
+        If rs.State = ADODB.ObjectStateEnum.adStateOpen Then rs.Close()
         ' The trailing comma means the caller must write another key after PARTA_QD.
         WriteJSON("},")
     End Sub

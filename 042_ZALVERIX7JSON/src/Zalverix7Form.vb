@@ -109,7 +109,7 @@ Partial Public Class Zalverix7Form
             End
         End If
 
-        If RS1.State = 1 Then RS1.Close()
+        If RS1.State = ADODB.ObjectStateEnum.adStateOpen Then RS1.Close()
         ' CountryCode is omitted when the client has no COUN efile row.
         RS1.Open("Select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type='COUN'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RS1.RecordCount > 0 Then
@@ -800,7 +800,7 @@ Partial Public Class Zalverix7Form
 
         WriteJSON("""ScheduleIT"":")
         WriteJSON("{")
-        If RSa.State = 1 Then RSa.Close()
+        If RSa.State = ADODB.ObjectStateEnum.adStateOpen Then RSa.Close()
         ' Tax payments are taken from ADVTAX and SELFTAX rows with a BSR code, in srno order.
         ' TAXPay_2015 is added to here and not reset in this method, so TotalTaxPayments includes
         ' whatever the variable held on entry.
@@ -955,7 +955,7 @@ Partial Public Class Zalverix7Form
         End If
         RSa.Close()
 
-        If RSa.State = 1 Then RSa.Close()
+        If RSa.State = ADODB.ObjectStateEnum.adStateOpen Then RSa.Close()
 
         WriteJSON("""ScheduleTCS"":")
         WriteJSON("{")
@@ -1045,7 +1045,7 @@ Partial Public Class Zalverix7Form
         WriteJSON("{")
 
         ' RSa may still be open from the TCS query, so it is closed before reuse.
-        If RSa.State = 1 Then RSa.Close()
+        If RSa.State = ADODB.ObjectStateEnum.adStateOpen Then RSa.Close()
         RSa.Open("select * from ret_1 where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If RSa.RecordCount > 0 Then
             RSa.MoveFirst()
