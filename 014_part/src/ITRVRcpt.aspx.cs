@@ -224,7 +224,7 @@ public partial class ITRVRcpt : System.Web.UI.Page
             sReqUrl = "https://incometaxindiaefiling.gov.in/e-Filing/MyAccount/ViewMyDetails.html?ID=" + sPostbackURLView.Trim() + "&ackNumber="+sAckNo;
             response = ObjM.GetWebResponse(sReqUrl, sReferer, "GET", "text/html,application/xhtml+xml,application/xml;q=0.9,*/*;q=0.8", ccCookie);
             //Get File Name
-            String aFileNamePDF = response.Headers["Content-Disposition"].Replace("attachment;filename=", "");
+            String aFileNamePDF = Path.GetFileName(response.Headers["Content-Disposition"].Replace("attachment;filename=", ""));
 
             //Create dir if not exist
             string strDirPath = aTPath.Trim();

@@ -249,7 +249,7 @@ public partial class ITaxGet26AS : System.Web.UI.Page
                     sReqUrl = "https://services.tdscpc.gov.in/serv/TDS26ASServlet?reqtype=GetTaxPayer&assessYear=" + aAssYr.Trim() + "&viewType=Text";
                     response = ObjM.GetWebResponse(sReqUrl, sReferer, "GET", "text/html,application/xhtml+xml,application/xml;q=0.9,*/*;q=0.8", ccCookie);
                     //Get File Name
-                    String aFileNameZip = response.Headers["Content-Disposition"].Replace("attachment; filename=", "");
+                    String aFileNameZip = Path.GetFileName(response.Headers["Content-Disposition"].Replace("attachment; filename=", ""));
 
 
                     string strDirPath = aTPath.Trim();
