@@ -329,9 +329,8 @@ namespace ZALVERIX_4
 
                 DataRow R36 = ds36.NewRow();
 
-                // These ids reuse 940 and 936, the same values Schedule10A_Details writes to
-                // DeductSEZ and DedUs10Detail. If both methods run on one DataSet, rows in those
-                // tables will share id values.
+                // DeductSEZ 9401 and DedUs10Detail 9367 are this schedule's own ids, apart from the
+                // 940 and 936 that Schedule10A_Details writes, so both can fill one DataSet.
                 R36["Schedule10AA_Id"] = Conversion.Val("941");
                 R36[mdMain.ITRNO + "_Id"] = Conversion.Val("1");
 
@@ -339,15 +338,15 @@ namespace ZALVERIX_4
 
                 DataRow R28 = ds28.NewRow();
 
-                R28["DeductSEZ_Id"] = Conversion.Val("940");
+                R28["DeductSEZ_Id"] = Conversion.Val("9401");
                 R28["Schedule10AA_Id"] = Conversion.Val("941");
                 ds28.Rows.Add(R28);
 
                 DataRow R29 = ds29.NewRow();
 
                 R29["TotalDedUs10Sub"] = Conversion.Val(tot);
-                R29["DedUs10Detail_Id"] = Conversion.Val("936");
-                R29["DeductSEZ_Id"] = Conversion.Val("940");
+                R29["DedUs10Detail_Id"] = Conversion.Val("9367");
+                R29["DeductSEZ_Id"] = Conversion.Val("9401");
                 ds29.Rows.Add(R29);
 
                 rsdums10a1.MoveFirst();
@@ -355,7 +354,7 @@ namespace ZALVERIX_4
                 {
                     DataRow R12 = ds12.NewRow();
                     R12["DedFromUndertaking"] = Conversion.Val(rsdums10a1.Fields["fig_1"].Value + "");
-                    R12["DedUs10Detail_Id"] = Conversion.Val("936");
+                    R12["DedUs10Detail_Id"] = Conversion.Val("9367");
                     ds12.Rows.Add(R12);
 
                 rsdums10a1.MoveNext();
