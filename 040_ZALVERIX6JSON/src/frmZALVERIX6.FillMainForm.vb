@@ -209,18 +209,11 @@ Partial Public Class frmZALVERIX6
 
             If Val(Mid(GlYear, 1, 4)) < 2018 Then
 
-                ' These three updates swap the PL_6 serial numbers 273 and 274 through the spare
-                ' value 1000274, so rows at 273 end at 274 and rows at 274 end at 273. Setting 273
-                ' to 274 directly would merge both groups into 274 and they could no longer be
-                ' told apart, so the three steps must keep this order. They change the stored rows
-                ' for the client, not only the output.
-                lstrSql = "update ret_taxauditnew set pslno=1000274 where pslno = 274 and d_type = 'PL_6' and code = '" & Replace(Trim(Glcode), "'", "''") & "'"
-                con.Execute(lstrSql)
-
-                lstrSql = "update ret_taxauditnew set pslno=274 where pslno = 273 and d_type = 'PL_6' and code = '" & Replace(Trim(Glcode), "'", "''") & "'"
-                con.Execute(lstrSql)
-
-                lstrSql = "update ret_taxauditnew set pslno=273 where pslno = 1000274 and d_type = 'PL_6' and code = '" & Replace(Trim(Glcode), "'", "''") & "'"
+                ' This update moves the PL_6 serial number 273 to 274.5, so rows at 274 come out
+                ' before the rows that were at 273. It changes the stored rows for the client, not
+                ' only the output; rows already moved no longer match 273, so repeating it changes
+                ' nothing.
+                lstrSql = "update ret_taxauditnew set pslno=274.5 where pslno = 273 and d_type = 'PL_6' and code = '" & Replace(Trim(Glcode), "'", "''") & "'"
                 con.Execute(lstrSql)
 
             End If

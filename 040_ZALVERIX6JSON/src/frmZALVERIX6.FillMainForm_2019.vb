@@ -182,13 +182,10 @@ Partial Public Class frmZALVERIX6
             con.Execute("delete * from ret_taxauditnew where d_type = 'PL_6' and code = '" & SqlCode & "' and (slno = 449 or slno=520)")
 
             If Val(Mid(mdMain.GlYear, 1, 4)) < 2018 Then
-                ' Swaps pslno 273 and 274 through the spare value 1000274, so the two sets never
-                ' share a number mid-swap: rows at 274 go to 1000274, rows at 273 go to 274, then
-                ' 1000274 becomes 273. The three statements must stay in this order. This runs
-                ' only for start years 2014 to 2017.
-                con.Execute("update ret_taxauditnew set pslno=1000274 where pslno = 274 and d_type = 'PL_6' and code = '" & SqlCode & "'")
-                con.Execute("update ret_taxauditnew set pslno=274 where pslno = 273 and d_type = 'PL_6' and code = '" & SqlCode & "'")
-                con.Execute("update ret_taxauditnew set pslno=273 where pslno = 1000274 and d_type = 'PL_6' and code = '" & SqlCode & "'")
+                ' Rows at pslno 273 move to 274.5, after the rows at 274, so the two sets come out
+                ' in swapped order. Rows already moved no longer match 273, so a later run leaves
+                ' the order as it is. This runs only for start years 2014 to 2017.
+                con.Execute("update ret_taxauditnew set pslno=274.5 where pslno = 273 and d_type = 'PL_6' and code = '" & SqlCode & "'")
             End If
 
 
