@@ -105,8 +105,9 @@ Partial Public Class frmZALVERIX6
                 rs.Close()
             End If
             If TT.RecordCount > 0 Then
-                ' OthersInc is written only when Fig_5504 plus Fig_5502 is positive.
-                If Val(TT.Fields("Fig_5504").Value & "") + Val(TT.Fields("Fig_5502").Value & "") > 0 Then
+                ' OthersInc is written only when Fig_5504 plus Fig_5502 (plus the DTAA total before
+                ' 2023) is positive.
+                If Val(TT.Fields("Fig_5504").Value & "") + Val(TT.Fields("Fig_5502").Value & "") + IIf(Val(Mid(GlYear, 1, 4)) < 2023, TotAmtIncDTAA, 0) > 0 Then
                     WriteJSON(Chr(34) & "OthersInc" & Chr(34) + ":")
                     WriteJSON("{")
                     WriteJSON(Chr(34) & "OthersIncDtls" & Chr(34) + ":")
@@ -149,7 +150,7 @@ Partial Public Class frmZALVERIX6
                         GrosAgriRecp = True
                     End If
                     '//Other Exempt income Demerger
-                    If Val(TT.Fields("Fig_5502").Value & "") > 0 And Val(Mid(GlYear, 1, 4)) < 2024 Then
+                    If Val(TT.Fields("Fig_5502").Value & "") + IIf(Val(Mid(GlYear, 1, 4)) < 2023, TotAmtIncDTAA, 0) > 0 And Val(Mid(GlYear, 1, 4)) < 2024 Then
                         If GrosAgriRecp Then
                             WriteJSON(",")
                         End If
@@ -159,7 +160,8 @@ Partial Public Class frmZALVERIX6
                         Else
                             WriteJSON(Chr(34) & "NatureExempt" & Chr(34) & ":" & Chr(34) & "OTH" & Chr(34) & ",")
                         End If
-                        ' Example for 2022: Fig_5502 = 10000 and a DTAA total of 5000 give 15000.
+                        ' Example for 2022: Fig_5502 = 10000 and a DTAA total of 5000 give 15000;
+                        ' with Fig_5502 = 0 the entry holds the DTAA total alone.
                         WriteJSON(Chr(34) & "OthAmount" & Chr(34) & ":" & (Val(TT.Fields("Fig_5502").Value & "") + IIf(Val(Mid(GlYear, 1, 4)) < 2023, TotAmtIncDTAA, 0) & ""))
                         WriteJSON("}")
                     End If

@@ -158,6 +158,16 @@ Public Class ZALVERIX6JSONTests
     End Sub
 
     <Fact>
+    Public Sub WritesTheAy2022DtaaIncomeAmongTheExemptIncomeDetailsWithoutDemergerIncome()
+        Dim text = ""
+        Dim ei = Generate("Z6D2022-23", text).Element("ScheduleEI")
+        ' Before AY 2023-24 the DTAA total is an OTH entry of the details, even with Fig_5502 and Fig_5504 empty.
+        Dim oth = ei.Element("OthersInc").Element("OthersIncDtls").Elements().Single()
+        Assert.Equal("OTH", oth.Element("NatureExempt").Value)
+        Assert.Equal("5000", oth.Element("OthAmount").Value)
+    End Sub
+
+    <Fact>
     Public Sub WritesTheAy2024Gen2WithAnEmpty44abFlagNatureOneWithoutSubsidiariesAndAddressesWithoutPin()
         Dim text = ""
         Dim gen2 = Generate("Z6P2024-25", text).Element("PartA_GEN2For6")
