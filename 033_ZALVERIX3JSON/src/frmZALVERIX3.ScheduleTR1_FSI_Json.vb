@@ -30,9 +30,8 @@ Partial Public Class frmZALVERIX3
 
             Do While Not Rst11.EOF
                 WriteJSON("{")
-                ' A row with zero relief still writes "{" and "}" and so becomes an empty object
-                ' in the array. Its tax paid and relief are still added to the totals below.
-                If Val(Rst11("last_amt").Value & "") <> 0 Then
+                ' A row with zero relief is written too (TaxReliefOutsideIndia 0), so the array
+                ' holds every row whose tax paid and relief the totals below add.
                     WriteJSON(q + "CountryName" + q & ":" & q & "" & Rst11("name_bank").Value & "" & q & "" & ",")
                     ' The first four characters of Glyear are read as the year. From 2022 the
                     ' country code goes through Val, so leading zeros are dropped and a
@@ -58,7 +57,6 @@ Partial Public Class frmZALVERIX3
                         End If
                     End If
 
-                End If
                 GLTax = GLTax + Val(Rst11("rate_intt").Value & "")
                 TotalRel = TotalRel + Val(Rst11("last_amt").Value & "")
 

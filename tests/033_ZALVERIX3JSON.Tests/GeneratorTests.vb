@@ -278,6 +278,22 @@ Public Class GeneratorTests
         End Try
     End Sub
 
+    ' A foreign tax row (REB90) with tax paid abroad but no relief claimed (last_amt 0) beside one with relief.
+    <Fact>
+    Public Sub AForeignTaxRowWithoutReliefIsWrittenWithItsFields()
+        Sql("insert into ret_taxes (code, d_type, srno, name_bank, add_bank1, add_bank2, state, rate_intt, last_amt) values ('Z3032024-25', 'REB90', 1, 'Singapore', '65', 'SG1234', '1', '5000', '0'), ('Z3032024-25', 'REB90', 2, 'Japan', '81', 'JP5678', '1', '3000', '3000');")
+        Try
+            Dim json = Run("Z3032024-25", "ZALVERIX-2")
+            Using r = JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(json), New Xml.XmlDictionaryReaderQuotas())
+                Dim tr1 = XDocument.Load(r).Root.Element("ZALVERIX").Element("ZALVERIX2").Element("ScheduleTR1")
+                Assert.Equal({"Singapore:5000:0", "Japan:3000:3000"}, tr1.Element("ScheduleTR").Elements().Select(Function(e) e.Element("CountryName")?.Value & ":" & e.Element("TaxPaidOutsideIndia")?.Value & ":" & e.Element("TaxReliefOutsideIndia")?.Value))
+                Assert.Equal("8000", tr1.Element("TotalTaxPaidOutsideIndia").Value)
+            End Using
+        Finally
+            Sql("delete from ret_taxes where code = 'Z3032024-25' and d_type = 'REB90';")
+        End Try
+    End Sub
+
     ' Z3042025-26 (AY 2025-26) has no bond sale, an improvement with cost and index left empty, a short-term
     ' gain at the applicable rate (30000) with no brought-forward loss set off, and a set-off row left empty.
     <Fact>
