@@ -162,6 +162,7 @@ Partial Public Class ZalverixJsonForm
                     If ab1 = False Then
                         Writer.WriteLine("<BadDebtAmtDtlsTotal>" & Rs4.Fields("txt1").Value & "" & "</BadDebtAmtDtlsTotal>")
                     End If
+                    ab1 = True
                     ' This total is written whenever the N_2020 row exists, just ahead of the
                     ' <OthersAmtLt1Lakh> line.
                     Writer.WriteLine("<OthersPANNotAvlblDtlTotal>" & Rs4.Fields("txt2").Value & "" & "</OthersPANNotAvlblDtlTotal>")

@@ -244,8 +244,8 @@ Partial Public Class frmZALVERIX5
 				If cnt11.RecordCount > 0 Then
 					cnt11.MoveFirst()
 					' RetDuplicate makes sure <BadDebtAmtDtlsTotal> is written at most once. It
-					' goes before <OthersPANNotAvlblDtl> when that line appears, otherwise before
-					' <OthersAmtLt1Lakh>.
+					' goes before whichever of <OthersPANNotAvlblDtl> or <OthersAmtLt1Lakh> comes
+					' first.
 					If RetDuplicate = False Then
 						sFile1.WriteLine("<BadDebtAmtDtlsTotal>" & cnt11.Fields("txt1").Value & "" & "</BadDebtAmtDtlsTotal>")
 					End If
@@ -260,6 +260,7 @@ Partial Public Class frmZALVERIX5
 					If RetDuplicate = False Then
 						sFile1.WriteLine("<BadDebtAmtDtlsTotal>" & cnt11.Fields("txt1").Value & "" & "</BadDebtAmtDtlsTotal>")
 					End If
+					RetDuplicate = True
 					sFile1.WriteLine("<OthersPANNotAvlblDtlTotal>" & cnt11.Fields("txt2").Value & "" & "</OthersPANNotAvlblDtlTotal>")
 				End If
 				cnt11.Close()
