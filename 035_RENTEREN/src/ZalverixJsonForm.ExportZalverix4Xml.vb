@@ -341,7 +341,7 @@ Partial Public Class ZalverixJsonForm
                             SW1.WriteLine(EmptyScheduleHead)
                             tempm = ""
                         ElseIf ScheduleHead = True Then
-                            UnScheduleHead = False
+                            ScheduleHead = False
                             SW1.WriteLine(Space(SPACE_CNT) & "  " & "</ExciseCustomsVAT>")
                             SW1.WriteLine(EmptyScheduleHead)
                             tempm = ""
