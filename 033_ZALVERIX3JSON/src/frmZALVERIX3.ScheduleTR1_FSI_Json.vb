@@ -30,8 +30,9 @@ Partial Public Class frmZALVERIX3
 
             Do While Not Rst11.EOF
                 WriteJSON("{")
-                ' A row with zero relief is written too (TaxReliefOutsideIndia 0), so the array
-                ' holds every row whose tax paid and relief the totals below add.
+                ' A row is written when it has tax paid abroad, as the query asks, also with zero
+                ' relief (TaxReliefOutsideIndia 0), so the array holds every row the totals add.
+                If Val(Rst11("rate_intt").Value & "") <> 0 Then
                     WriteJSON(q + "CountryName" + q & ":" & q & "" & Rst11("name_bank").Value & "" & q & "" & ",")
                     ' The first four characters of Glyear are read as the year. From 2022 the
                     ' country code goes through Val, so leading zeros are dropped and a
@@ -57,6 +58,7 @@ Partial Public Class frmZALVERIX3
                         End If
                     End If
 
+                End If
                 GLTax = GLTax + Val(Rst11("rate_intt").Value & "")
                 TotalRel = TotalRel + Val(Rst11("last_amt").Value & "")
 

@@ -90,6 +90,7 @@ Partial Public Class frmZALVERIX5
             WriteJSON("[")
             Do While rs_dep.EOF = False
                 WriteJSON("{")
+                If Val(rs_dep!rate_intt & "") <> 0 Then
                     WriteJSON("""CountryName"":""" & JsonText(rs_dep!name_bank & "") & """" & ",")
                     ' GlYear's first four characters give the year, e.g. "2023-24" gives 2023;
                     ' from 2022 the key name changes.
@@ -114,8 +115,9 @@ Partial Public Class frmZALVERIX5
                         End If
                     End If
 
-                ' Rows with zero relief are written too (TaxReliefOutsideIndia 0), so the totals
-                ' count only rows the array holds.
+                End If
+                ' A row is written when it has tax paid abroad, as the query asks, also with zero
+                ' relief (TaxReliefOutsideIndia 0), so the totals count only rows the array holds.
                 taxPaidOutsideIndia += Val(rs_dep!rate_intt & "")
                 taxReliefOutsideIndia += Val(rs_dep!last_amt & "")
                 ' This uses the same test as the section choice, so the DTAA and NotDTAA totals
