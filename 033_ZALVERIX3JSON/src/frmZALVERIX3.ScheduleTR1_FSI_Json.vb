@@ -30,9 +30,9 @@ Partial Public Class frmZALVERIX3
 
             Do While Not Rst11.EOF
                 WriteJSON("{")
-                ' A row with zero relief still writes "{" and "}" and so becomes an empty object
-                ' in the array. Its tax paid and relief are still added to the totals below.
-                If Val(Rst11("last_amt").Value & "") <> 0 Then
+                ' A row is written when it has tax paid abroad, as the query asks, also with zero
+                ' relief (TaxReliefOutsideIndia 0), so the array holds every row the totals add.
+                If Val(Rst11("rate_intt").Value & "") <> 0 Then
                     WriteJSON(q + "CountryName" + q & ":" & q & "" & Rst11("name_bank").Value & "" & q & "" & ",")
                     ' The first four characters of Glyear are read as the year. From 2022 the
                     ' country code goes through Val, so leading zeros are dropped and a
