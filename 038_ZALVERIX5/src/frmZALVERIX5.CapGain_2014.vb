@@ -173,44 +173,44 @@ Partial Public Class frmZALVERIX5
         ' The deemed short-term amount is moved out of this block. For example, fig_607 = 500000
         ' and shrTransfer = 20000 writes 480000. BalanceCG and CapgainonAssets below are reduced
         ' by the same amount.
-        oWrite.WriteLine("<FullConsideration>" & Val(rs.Fields("fig_607").Value & "") - shrTransfer & "</FullConsideration>")
+        oWrite.WriteLine("<FullConsideration>" & RowFieldVal(rs, "fig_607") - shrTransfer & "</FullConsideration>")
         oWrite.WriteLine("<DeductSec48>")
-        oWrite.WriteLine("<AquisitCost>" & Val(rs.Fields("fig_609").Value & "") & "</AquisitCost>")
-        oWrite.WriteLine("<ImproveCost>" & Val(rs.Fields("fig_610").Value & "") & "</ImproveCost>")
-        oWrite.WriteLine("<ExpOnTrans>" & Val(rs.Fields("fig_611").Value & "") & "</ExpOnTrans>")
-        oWrite.WriteLine("<TotalDedn>" & Val(rs.Fields("fig_biv").Value & "") & "</TotalDedn>")
+        oWrite.WriteLine("<AquisitCost>" & RowFieldVal(rs, "fig_609") & "</AquisitCost>")
+        oWrite.WriteLine("<ImproveCost>" & RowFieldVal(rs, "fig_610") & "</ImproveCost>")
+        oWrite.WriteLine("<ExpOnTrans>" & RowFieldVal(rs, "fig_611") & "</ExpOnTrans>")
+        oWrite.WriteLine("<TotalDedn>" & RowFieldVal(rs, "fig_biv") & "</TotalDedn>")
         oWrite.WriteLine("</DeductSec48>")
-        oWrite.WriteLine("<BalanceCG>" & Val(rs.Fields("fig_616").Value & "") - shrTransfer & "</BalanceCG>")
-        oWrite.WriteLine("<LossSec94of7Or94of8>" & Val(rs.Fields("fig_947").Value & "") & "</LossSec94of7Or94of8>")
+        oWrite.WriteLine("<BalanceCG>" & RowFieldVal(rs, "fig_616") - shrTransfer & "</BalanceCG>")
+        oWrite.WriteLine("<LossSec94of7Or94of8>" & RowFieldVal(rs, "fig_947") & "</LossSec94of7Or94of8>")
         ' DeemedSTCGDeprAsset is written inside SaleOnOtherAssets from 2016. For earlier years it
         ' is written after the deemed section, so each year gets it in exactly one place.
         If Val(Mid(GlYear, 1, 4)) >= 2016 Then
-            oWrite.WriteLine("<DeemedSTCGDeprAsset>" & Val(rs.Fields("fig_643").Value & "") & "</DeemedSTCGDeprAsset>")
+            oWrite.WriteLine("<DeemedSTCGDeprAsset>" & RowFieldVal(rs, "fig_643") & "</DeemedSTCGDeprAsset>")
         End If
         oWrite.WriteLine("<ExemptionOrDednUs54>")
         FillExDet(6, oWrite)
-        oWrite.WriteLine("<ExemptionGrandTotal>" & Val(rs.Fields("fig_3250").Value & "") & "</ExemptionGrandTotal>")
+        oWrite.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(rs, "fig_3250") & "</ExemptionGrandTotal>")
         oWrite.WriteLine("</ExemptionOrDednUs54>")
         ' From 2019 the written gain also includes fig_643. For example, fig_2f = 80000,
         ' shrTransfer = 10000 and fig_643 = 5000 writes 75000.
         If Val(Mid(GlYear, 1, 4)) < 2019 Then
-            oWrite.WriteLine("<CapgainonAssets>" & Val(rs.Fields("fig_2f").Value & "") - shrTransfer & "</CapgainonAssets>")
+            oWrite.WriteLine("<CapgainonAssets>" & RowFieldVal(rs, "fig_2f") - shrTransfer & "</CapgainonAssets>")
         Else
-            oWrite.WriteLine("<CapgainonAssets>" & Val(rs.Fields("fig_2f").Value & "") - shrTransfer + Val(rs.Fields("fig_643").Value & "") & "</CapgainonAssets>")
+            oWrite.WriteLine("<CapgainonAssets>" & RowFieldVal(rs, "fig_2f") - shrTransfer + RowFieldVal(rs, "fig_643") & "</CapgainonAssets>")
         End If
 
         oWrite.WriteLine("</SaleOnOtherAssets>")
 
         ' The bucket takes fig_2f as stored, not the figure written above. So shrTransfer is not
         ' subtracted here, and fig_643 is added separately at the lines below for every year.
-        STCG_Sp_Old = STCG_Sp_Old + Val(rs.Fields("fig_2f").Value & "")
+        STCG_Sp_Old = STCG_Sp_Old + RowFieldVal(rs, "fig_2f")
         ' Before 2015 only a zero fig_3255 is written. A non-zero value shows a message and End
         ' stops the whole application at once.
         If Val(Mid(GlYear, 1, 4)) < 2015 Then
-            If Val(rs.Fields("fig_3255").Value & "") = 0 Then
+            If RowFieldVal(rs, "fig_3255") = 0 Then
                 oWrite.WriteLine("<AmtDeemedCGSec54Dtls>")
                 oWrite.WriteLine("<ExemptionOrDednUs54>")
-                oWrite.WriteLine("<ExemptionGrandTotal>" & Val(rs.Fields("fig_3255").Value & "") & "</ExemptionGrandTotal>")
+                oWrite.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(rs, "fig_3255") & "</ExemptionGrandTotal>")
                 oWrite.WriteLine("</ExemptionOrDednUs54>")
                 oWrite.WriteLine("</AmtDeemedCGSec54Dtls>")
             Else
@@ -264,11 +264,11 @@ Partial Public Class frmZALVERIX5
             ' In the Y branch this closes the 54B query; in the N branch it closes the first
             ' query. rs_newF must be closed before its next Open.
             rs_newF.Close()
-            If Val(rs.Fields("fig_3255").Value & "") <> 0 Then oWrite.WriteLine("<AmtDeemedStcg>" & Val(rs.Fields("fig_3255").Value & "") & "</AmtDeemedStcg>")
+            If RowFieldVal(rs, "fig_3255") <> 0 Then oWrite.WriteLine("<AmtDeemedStcg>" & RowFieldVal(rs, "fig_3255") & "</AmtDeemedStcg>")
             ' TotalAmtDeemedStcg is always written and includes shrTransfer. This balances the
             ' subtraction made in SaleOnOtherAssets. For example, fig_3255 = 0 and shrTransfer =
             ' 15000 omits AmtDeemedStcg and writes a total of 15000.
-            oWrite.WriteLine("<TotalAmtDeemedStcg>" & Val(rs.Fields("fig_3255").Value & "") + shrTransfer & "</TotalAmtDeemedStcg>")
+            oWrite.WriteLine("<TotalAmtDeemedStcg>" & RowFieldVal(rs, "fig_3255") + shrTransfer & "</TotalAmtDeemedStcg>")
             If Val(Mid(GlYear, 1, 4)) >= 2018 Then
                 oWrite.WriteLine("<TotalAmtNotTaxUsDTAAStcg>0</TotalAmtNotTaxUsDTAAStcg>")
             End If
@@ -277,14 +277,14 @@ Partial Public Class frmZALVERIX5
 
         ' fig_3255 joins the applicable-rate bucket in every year, including when it was written
         ' as zero.
-        STCG_Sp_Old = STCG_Sp_Old + Val(rs.Fields("fig_3255").Value & "")
+        STCG_Sp_Old = STCG_Sp_Old + RowFieldVal(rs, "fig_3255")
         ' This is the pre-2016 position of DeemedSTCGDeprAsset. The amount is added to the
         ' applicable-rate bucket in every year, whichever place the tag went to.
-        If Val(Mid(GlYear, 1, 4)) < 2016 Then oWrite.WriteLine("<DeemedSTCGDeprAsset>" & Val(rs.Fields("fig_643").Value & "") & "</DeemedSTCGDeprAsset>")
-        STCG_Sp_Old = STCG_Sp_Old + Val(rs.Fields("fig_643").Value & "")
+        If Val(Mid(GlYear, 1, 4)) < 2016 Then oWrite.WriteLine("<DeemedSTCGDeprAsset>" & RowFieldVal(rs, "fig_643") & "</DeemedSTCGDeprAsset>")
+        STCG_Sp_Old = STCG_Sp_Old + RowFieldVal(rs, "fig_643")
 
         ' TotalSTCG is taken as stored in fig_3260, not rebuilt from the parts written above.
-        oWrite.WriteLine("<TotalSTCG>" & Val(rs.Fields("fig_3260").Value & "") & "</TotalSTCG>")
+        oWrite.WriteLine("<TotalSTCG>" & RowFieldVal(rs, "fig_3260") & "</TotalSTCG>")
         rs.Close()
 
         oWrite.WriteLine("</ShortTermCapGain>")
@@ -443,7 +443,7 @@ Partial Public Class frmZALVERIX5
         ' details follow, in the same pattern as the short-term side.
         If Val(Mid(GlYear, 1, 4)) < 2015 Then
             oWrite.WriteLine("<ExemptionOrDednUs54>")
-            oWrite.WriteLine("<ExemptionGrandTotal>" & Val(rs.Fields("fig_3385").Value & "") & "</ExemptionGrandTotal>")
+            oWrite.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(rs, "fig_3385") & "</ExemptionGrandTotal>")
             oWrite.WriteLine("</ExemptionOrDednUs54>")
         Else
             rs_newF.Open("select * from efile where code = '" & codeSql & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -484,11 +484,11 @@ Partial Public Class frmZALVERIX5
                 oWrite.WriteLine("<UnutilizedLtcgFlag>N</UnutilizedLtcgFlag>")
             End If
             rs_newF.Close()
-            If Val(rs.Fields("fig_3385").Value & "") <> 0 Then oWrite.WriteLine("<AmtDeemedLtcg>" & Val(rs.Fields("fig_3385").Value & "") & "</AmtDeemedLtcg>")
+            If RowFieldVal(rs, "fig_3385") <> 0 Then oWrite.WriteLine("<AmtDeemedLtcg>" & RowFieldVal(rs, "fig_3385") & "</AmtDeemedLtcg>")
 
             ' The total includes lonTransfer, balancing the subtraction in SaleofAssetNA.
             ' AmtDeemedLtcg is omitted when fig_3385 is zero.
-            oWrite.WriteLine("<TotalAmtDeemedLtcg>" & Val(rs.Fields("fig_3385").Value & "") + lonTransfer & "</TotalAmtDeemedLtcg>")
+            oWrite.WriteLine("<TotalAmtDeemedLtcg>" & RowFieldVal(rs, "fig_3385") + lonTransfer & "</TotalAmtDeemedLtcg>")
             If Val(Mid(GlYear, 1, 4)) >= 2018 Then
                 oWrite.WriteLine("<TotalAmtNotTaxUsDTAALtcg>0</TotalAmtNotTaxUsDTAALtcg>")
             End If
@@ -497,10 +497,10 @@ Partial Public Class frmZALVERIX5
         End If
 
         ' fig_3385 is added to the 20% bucket for every year.
-        LTCG_20_Old = LTCG_20_Old + Val(rs.Fields("fig_3385").Value & "")
-        oWrite.WriteLine("<TotalLTCG>" & Val(rs.Fields("fig_3390").Value & "") & "</TotalLTCG>")
+        LTCG_20_Old = LTCG_20_Old + RowFieldVal(rs, "fig_3385")
+        oWrite.WriteLine("<TotalLTCG>" & RowFieldVal(rs, "fig_3390") & "</TotalLTCG>")
         oWrite.WriteLine("</LongTermCapGain>")
-        oWrite.WriteLine("<IncChargeableHeadCapGain>" & Val(rs.Fields("fig_3400").Value & "") & "</IncChargeableHeadCapGain>")
+        oWrite.WriteLine("<IncChargeableHeadCapGain>" & RowFieldVal(rs, "fig_3400") & "</IncChargeableHeadCapGain>")
         rs.Close()
 
         Dim STR_DedTot As Double = 0
@@ -705,14 +705,14 @@ Partial Public Class frmZALVERIX5
         oWrite.WriteLine("<ShortTermUnder15Per>")
         oWrite.WriteLine("<DateRange>")
         ' Upto15Of6 exists only from 2017, and a value that is not positive is written as 0. The
-        ' other quarters are written raw, and Null.ToString gives an empty element.
+        ' other quarters are written as their value, 0 for a Null field or when there is no row.
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            oWrite.WriteLine("<Upto15Of6>" & IIf(Val(rs.Fields("Fig_s1_5").Value.ToString & "") > 0, rs.Fields("Fig_s1_5").Value.ToString, 0) & "</Upto15Of6> ")
+            oWrite.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(rs, "Fig_s1_5") > 0, RowFieldVal(rs, "Fig_s1_5"), 0) & "</Upto15Of6> ")
         End If
-        oWrite.WriteLine("<Upto15Of9>" & rs.Fields("Fig_s1_1").Value.ToString & "</Upto15Of9> ")
-        oWrite.WriteLine("<Up16Of9To15Of12>" & rs.Fields("Fig_s1_2").Value.ToString & "</Up16Of9To15Of12> ")
-        oWrite.WriteLine("<Up16Of12To15Of3>" & rs.Fields("Fig_s1_3").Value.ToString & "</Up16Of12To15Of3> ")
-        oWrite.WriteLine("<Up16Of3To31Of3>" & rs.Fields("Fig_s1_4").Value.ToString & "</Up16Of3To31Of3> ")
+        oWrite.WriteLine("<Upto15Of9>" & RowFieldVal(rs, "Fig_s1_1") & "</Upto15Of9> ")
+        oWrite.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs, "Fig_s1_2") & "</Up16Of9To15Of12> ")
+        oWrite.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs, "Fig_s1_3") & "</Up16Of12To15Of3> ")
+        oWrite.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs, "Fig_s1_4") & "</Up16Of3To31Of3> ")
         oWrite.WriteLine("</DateRange>")
         oWrite.WriteLine("</ShortTermUnder15Per>")
         ' The leading and trailing spaces fall between elements, not inside their values.
@@ -730,35 +730,35 @@ Partial Public Class frmZALVERIX5
         oWrite.WriteLine(" <ShortTermUnderAppRate>")
         oWrite.WriteLine(" <DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            oWrite.WriteLine("<Upto15Of6>" & IIf(Val(rs.Fields("Fig_s1_c").Value.ToString & "") > 0, rs.Fields("Fig_s1_c").Value.ToString, 0) & "</Upto15Of6> ")
+            oWrite.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(rs, "Fig_s1_c") > 0, RowFieldVal(rs, "Fig_s1_c"), 0) & "</Upto15Of6> ")
         End If
-        oWrite.WriteLine("<Upto15Of9>" & rs.Fields("Fig_s1").Value.ToString & "</Upto15Of9> ")
-        oWrite.WriteLine("<Up16Of9To15Of12>" & rs.Fields("Fig_s2").Value.ToString & "</Up16Of9To15Of12> ")
-        oWrite.WriteLine("<Up16Of12To15Of3>" & rs.Fields("Fig_s3").Value.ToString & "</Up16Of12To15Of3> ")
-        oWrite.WriteLine("<Up16Of3To31Of3>" & rs.Fields("Fig_s4").Value.ToString & " </Up16Of3To31Of3> ")
+        oWrite.WriteLine("<Upto15Of9>" & RowFieldVal(rs, "Fig_s1") & "</Upto15Of9> ")
+        oWrite.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs, "Fig_s2") & "</Up16Of9To15Of12> ")
+        oWrite.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs, "Fig_s3") & "</Up16Of12To15Of3> ")
+        oWrite.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs, "Fig_s4") & " </Up16Of3To31Of3> ")
         oWrite.WriteLine("</DateRange>")
         oWrite.WriteLine("</ShortTermUnderAppRate>")
         oWrite.WriteLine(" <LongTermUnder10Per>")
         oWrite.WriteLine(" <DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            oWrite.WriteLine("<Upto15Of6>" & IIf(Val(rs.Fields("Fig_l1_5").Value.ToString & "") > 0, rs.Fields("Fig_l1_5").Value.ToString, 0) & "</Upto15Of6> ")
+            oWrite.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(rs, "Fig_l1_5") > 0, RowFieldVal(rs, "Fig_l1_5"), 0) & "</Upto15Of6> ")
         End If
-        oWrite.WriteLine("<Upto15Of9>" & rs.Fields("Fig_l1_1").Value.ToString & "</Upto15Of9> ")
-        oWrite.WriteLine("<Up16Of9To15Of12>" & rs.Fields("Fig_l1_2").Value.ToString & "</Up16Of9To15Of12> ")
-        oWrite.WriteLine("<Up16Of12To15Of3>" & rs.Fields("Fig_l1_3").Value.ToString & "</Up16Of12To15Of3> ")
-        oWrite.WriteLine("<Up16Of3To31Of3>" & rs.Fields("Fig_l1_4").Value.ToString & "</Up16Of3To31Of3> ")
+        oWrite.WriteLine("<Upto15Of9>" & RowFieldVal(rs, "Fig_l1_1") & "</Upto15Of9> ")
+        oWrite.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs, "Fig_l1_2") & "</Up16Of9To15Of12> ")
+        oWrite.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs, "Fig_l1_3") & "</Up16Of12To15Of3> ")
+        oWrite.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs, "Fig_l1_4") & "</Up16Of3To31Of3> ")
         oWrite.WriteLine("</DateRange>")
 
         oWrite.WriteLine("</LongTermUnder10Per>")
         oWrite.WriteLine(" <LongTermUnder20Per>")
         oWrite.WriteLine(" <DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            oWrite.WriteLine("<Upto15Of6>" & IIf(Val(rs.Fields("Fig_l1_c").Value.ToString & "") > 0, rs.Fields("Fig_l1_c").Value.ToString, 0) & "</Upto15Of6> ")
+            oWrite.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(rs, "Fig_l1_c") > 0, RowFieldVal(rs, "Fig_l1_c"), 0) & "</Upto15Of6> ")
         End If
-        oWrite.WriteLine("<Upto15Of9>" & rs.Fields("Fig_l1").Value.ToString & "</Upto15Of9> ")
-        oWrite.WriteLine("<Up16Of9To15Of12>" & rs.Fields("Fig_l2").Value.ToString & "</Up16Of9To15Of12> ")
-        oWrite.WriteLine("<Up16Of12To15Of3>" & rs.Fields("Fig_l3").Value.ToString & "</Up16Of12To15Of3> ")
-        oWrite.WriteLine("<Up16Of3To31Of3>" & rs.Fields("Fig_l4").Value.ToString & "</Up16Of3To31Of3> ")
+        oWrite.WriteLine("<Upto15Of9>" & RowFieldVal(rs, "Fig_l1") & "</Upto15Of9> ")
+        oWrite.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs, "Fig_l2") & "</Up16Of9To15Of12> ")
+        oWrite.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs, "Fig_l3") & "</Up16Of12To15Of3> ")
+        oWrite.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs, "Fig_l4") & "</Up16Of3To31Of3> ")
         oWrite.WriteLine("</DateRange>")
         oWrite.WriteLine("</LongTermUnder20Per>")
         oWrite.WriteLine("</AccruOrRecOfCG>")

@@ -213,9 +213,7 @@ Partial Public Class frmZALVERIX5
         SW.WriteLine("<CapgainonAssets>0</CapgainonAssets>")
         SW.WriteLine("</NRISecur115AD>")
 
-        ' This ret_cgain recordset is read without a RecordCount check, so the client must have a
-        ' ret_cgain row. Every fig_ field below comes from the first row, and with no row the
-        ' first Fields read fails.
+        ' Every fig_ field below comes from the first ret_cgain row; with no row RowFieldVal gives 0.
         rs.Open("select * from ret_cgain where code = '" & codeSql & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         SW.WriteLine("<SaleOnOtherAssets>")
         If Val(Mid(GlYear, 1, 4)) >= 2018 Then
@@ -243,40 +241,40 @@ Partial Public Class frmZALVERIX5
         ' The deemed STCG and the pass-through amount are taken out of the other-assets figures
         ' and reported separately, in TotalAmtDeemedStcg and PassThrIncNatureSTCGAppRate. For
         ' example, fig_607 = 500000, deemdStcg = 20000 and ln10UsDTAAn = 30000 give 450000.
-        SW.WriteLine("<FullConsideration>" & Val(rs.Fields("fig_607").Value & "") - deemdStcg - ln10UsDTAAn & "</FullConsideration>")
+        SW.WriteLine("<FullConsideration>" & RowFieldVal(rs, "fig_607") - deemdStcg - ln10UsDTAAn & "</FullConsideration>")
         SW.WriteLine("<DeductSec48>")
-        SW.WriteLine("<AquisitCost>" & Val(rs.Fields("fig_609").Value & "") & "</AquisitCost>")
-        SW.WriteLine("<ImproveCost>" & Val(rs.Fields("fig_610").Value & "") & "</ImproveCost>")
-        SW.WriteLine("<ExpOnTrans>" & Val(rs.Fields("fig_611").Value & "") & "</ExpOnTrans>")
-        SW.WriteLine("<TotalDedn>" & Val(rs.Fields("fig_biv").Value & "") & "</TotalDedn>")
+        SW.WriteLine("<AquisitCost>" & RowFieldVal(rs, "fig_609") & "</AquisitCost>")
+        SW.WriteLine("<ImproveCost>" & RowFieldVal(rs, "fig_610") & "</ImproveCost>")
+        SW.WriteLine("<ExpOnTrans>" & RowFieldVal(rs, "fig_611") & "</ExpOnTrans>")
+        SW.WriteLine("<TotalDedn>" & RowFieldVal(rs, "fig_biv") & "</TotalDedn>")
         SW.WriteLine("</DeductSec48>")
-        SW.WriteLine("<BalanceCG>" & Val(rs.Fields("fig_616").Value & "") - deemdStcg - ln10UsDTAAn & "</BalanceCG>")
-        SW.WriteLine("<LossSec94of7Or94of8>" & Val(rs.Fields("fig_947").Value & "") & "</LossSec94of7Or94of8>")
+        SW.WriteLine("<BalanceCG>" & RowFieldVal(rs, "fig_616") - deemdStcg - ln10UsDTAAn & "</BalanceCG>")
+        SW.WriteLine("<LossSec94of7Or94of8>" & RowFieldVal(rs, "fig_947") & "</LossSec94of7Or94of8>")
 
         If Val(Mid(GlYear, 1, 4)) >= 2016 Then
-            SW.WriteLine("<DeemedSTCGDeprAsset>" & Val(rs.Fields("fig_643").Value & "") & "</DeemedSTCGDeprAsset>")
+            SW.WriteLine("<DeemedSTCGDeprAsset>" & RowFieldVal(rs, "fig_643") & "</DeemedSTCGDeprAsset>")
         End If
 
         SW.WriteLine("<ExemptionOrDednUs54>")
         FillExDet(6, SW)
-        SW.WriteLine("<ExemptionGrandTotal>" & Val(rs.Fields("fig_3250").Value & "") & "</ExemptionGrandTotal>")
+        SW.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(rs, "fig_3250") & "</ExemptionGrandTotal>")
         SW.WriteLine("</ExemptionOrDednUs54>")
         If Val(Mid(GlYear, 1, 4)) < 2018 Then
-            SW.WriteLine("<CapgainonAssets>" & Val(rs.Fields("fig_2f").Value & "") - deemdStcg - ln10UsDTAAn & "</CapgainonAssets>")
+            SW.WriteLine("<CapgainonAssets>" & RowFieldVal(rs, "fig_2f") - deemdStcg - ln10UsDTAAn & "</CapgainonAssets>")
         Else
-            SW.WriteLine("<CapgainonAssets>" & Val(rs.Fields("fig_2f").Value & "") - deemdStcg - ln10UsDTAAn + Val(rs.Fields("fig_643").Value & "") & "</CapgainonAssets>")
+            SW.WriteLine("<CapgainonAssets>" & RowFieldVal(rs, "fig_2f") - deemdStcg - ln10UsDTAAn + RowFieldVal(rs, "fig_643") & "</CapgainonAssets>")
         End If
         SW.WriteLine("</SaleOnOtherAssets>")
 
         ' StLoss carries the short-term gain at the applicable rate. It is fig_2f as stored,
         ' before deemdStcg and ln10UsDTAAn are subtracted, plus fig_3255 and fig_643 below. A
         ' negative total means a loss.
-        StLoss = StLoss + Val(rs.Fields("fig_2f").Value & "")
+        StLoss = StLoss + RowFieldVal(rs, "fig_2f")
         If Val(Mid(GlYear, 1, 4)) < 2015 Then
-            If Val(rs.Fields("fig_3255").Value & "") = 0 Then
+            If RowFieldVal(rs, "fig_3255") = 0 Then
                 SW.WriteLine("<AmtDeemedCGSec54Dtls>")
                 SW.WriteLine("<ExemptionOrDednUs54>")
-                SW.WriteLine("<ExemptionGrandTotal>" & Val(rs.Fields("fig_3255").Value & "") & "</ExemptionGrandTotal>")
+                SW.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(rs, "fig_3255") & "</ExemptionGrandTotal>")
                 SW.WriteLine("</ExemptionOrDednUs54>")
                 SW.WriteLine("</AmtDeemedCGSec54Dtls>")
             Else
@@ -336,11 +334,11 @@ Partial Public Class frmZALVERIX5
             ' This closes whichever recordset is open at this point: the '54B' query, or the first
             ' S_2015_DEEM query when it found no rows.
             rs1.Close()
-            If Not Val(rs.Fields("fig_3255").Value & "") = 0 Then
-                SW.WriteLine("<AmtDeemedStcg>" & Val(rs.Fields("fig_3255").Value & "") & "</AmtDeemedStcg>")
+            If Not RowFieldVal(rs, "fig_3255") = 0 Then
+                SW.WriteLine("<AmtDeemedStcg>" & RowFieldVal(rs, "fig_3255") & "</AmtDeemedStcg>")
             End If
 
-            SW.WriteLine("<TotalAmtDeemedStcg>" & Val(rs.Fields("fig_3255").Value & "") + deemdStcg & "</TotalAmtDeemedStcg>")
+            SW.WriteLine("<TotalAmtDeemedStcg>" & RowFieldVal(rs, "fig_3255") + deemdStcg & "</TotalAmtDeemedStcg>")
             ' The 30% part is always 0, so the total equals the 15% part plus the applicable-rate
             ' part. For example, ln20n = 8000 and ln10UsDTAAn = 2000 give 10000.
             SW.WriteLine("<PassThrIncNatureSTCG>" & ln20n + ln10UsDTAAn & "</PassThrIncNatureSTCG>")
@@ -354,11 +352,11 @@ Partial Public Class frmZALVERIX5
 
             ' A nonzero fig_3255 stops the application, but only after AmtDeemedStcg,
             ' TotalAmtDeemedStcg and the pass-through lines above have already been written.
-            If Val(rs.Fields("fig_3255").Value & "") = 0 Then
+            If RowFieldVal(rs, "fig_3255") = 0 Then
                 If Val(Mid(GlYear, 1, 4)) < 2018 Then
                     SW.WriteLine("<AmtDeemedCGSec54Dtls>")
                     SW.WriteLine("<ExemptionOrDednUs54>")
-                    SW.WriteLine("<ExemptionGrandTotal>" & Val(rs.Fields("fig_3255").Value & "") & "</ExemptionGrandTotal>")
+                    SW.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(rs, "fig_3255") & "</ExemptionGrandTotal>")
                     SW.WriteLine("</ExemptionOrDednUs54>")
                     SW.WriteLine("</AmtDeemedCGSec54Dtls>")
                 End If
@@ -369,16 +367,16 @@ Partial Public Class frmZALVERIX5
 
         End If
 
-        StLoss = StLoss + Val(rs.Fields("fig_3255").Value & "")
+        StLoss = StLoss + RowFieldVal(rs, "fig_3255")
         If Val(Mid(GlYear, 1, 4)) < 2016 Then
-            SW.WriteLine("<DeemedStcgOnAssets>" & Val(rs.Fields("fig_643").Value & "") & "</DeemedStcgOnAssets>")
+            SW.WriteLine("<DeemedStcgOnAssets>" & RowFieldVal(rs, "fig_643") & "</DeemedStcgOnAssets>")
         End If
         ' fig_643 is added to StLoss in every year, whichever element it was written to.
-        StLoss = StLoss + Val(rs.Fields("fig_643").Value & "")
+        StLoss = StLoss + RowFieldVal(rs, "fig_643")
 
         ' TotalSTCG is copied from fig_3260, not summed from the elements above. The stored total
         ' and the parts must agree in the source data.
-        SW.WriteLine("<TotalSTCG>" & Val(rs.Fields("fig_3260").Value & "") & "</TotalSTCG>")
+        SW.WriteLine("<TotalSTCG>" & RowFieldVal(rs, "fig_3260") & "</TotalSTCG>")
 
         rs.Close()
 
@@ -709,7 +707,7 @@ Partial Public Class frmZALVERIX5
 
         If Val(Mid(GlYear, 1, 4)) < 2015 Then
             SW.WriteLine("<ExemptionOrDednUs54>")
-            SW.WriteLine("<ExemptionGrandTotal>" & Val(rs.Fields("fig_3385").Value & "") & "</ExemptionGrandTotal>")
+            SW.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(rs, "fig_3385") & "</ExemptionGrandTotal>")
             SW.WriteLine("</ExemptionOrDednUs54>")
         Else
 
@@ -761,10 +759,10 @@ Partial Public Class frmZALVERIX5
             End If
             rs1.Close()
 
-            If Not Val(rs.Fields("fig_3385").Value & "") = 0 Then
-                SW.WriteLine("<AmtDeemedLtcg>" & Val(rs.Fields("fig_3385").Value & "") & "</AmtDeemedLtcg>")
+            If Not RowFieldVal(rs, "fig_3385") = 0 Then
+                SW.WriteLine("<AmtDeemedLtcg>" & RowFieldVal(rs, "fig_3385") & "</AmtDeemedLtcg>")
             End If
-            SW.WriteLine("<TotalAmtDeemedLtcg>" & Val(rs.Fields("fig_3385").Value & "") + deemdLtcg & "</TotalAmtDeemedLtcg>")
+            SW.WriteLine("<TotalAmtDeemedLtcg>" & RowFieldVal(rs, "fig_3385") + deemdLtcg & "</TotalAmtDeemedLtcg>")
             ' The 10% part is always 0. From 2020 the 112A part, ln20UsDTAAApp2n, is listed as
             ' well.
             SW.WriteLine("<PassThrIncNatureLTCG>" & ln20UsDTAAApp2n + ln20UsDTAA2n & "</PassThrIncNatureLTCG>")
@@ -782,15 +780,15 @@ Partial Public Class frmZALVERIX5
 
         ln10 = ln10 + ln20UsDTAAApp2n
         StLn10 = StLn10 + ln20n
-        ln20 = ln20 + Val(rs.Fields("fig_3385").Value & "")
+        ln20 = ln20 + RowFieldVal(rs, "fig_3385")
 
         ' The total is the stored figure plus the gain from OLDCAP1. For example, fig_3390 =
         ' 200000 and ln10Sec112 = 50000 give 250000.
-        SW.WriteLine("<TotalLTCG>" & Val(rs.Fields("fig_3390").Value & "") + ln10Sec112 & "</TotalLTCG>")
+        SW.WriteLine("<TotalLTCG>" & RowFieldVal(rs, "fig_3390") + ln10Sec112 & "</TotalLTCG>")
 
         SW.WriteLine("</LongTermCapGain>")
 
-        SW.WriteLine("<IncChargeableHeadCapGain>" & Val(rs.Fields("fig_3400").Value & "") + ln10Sec112 & "</IncChargeableHeadCapGain>")
+        SW.WriteLine("<IncChargeableHeadCapGain>" & RowFieldVal(rs, "fig_3400") + ln10Sec112 & "</IncChargeableHeadCapGain>")
 
         rs.Close()
         exmpTotalSum = 0
@@ -1155,15 +1153,15 @@ Partial Public Class frmZALVERIX5
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
             ' The period ending 15 June is written only from 2017, and a value that is not
             ' positive is written as 0.
-            SW.WriteLine("<Upto15Of6>" & IIf(Val(rs.Fields("Fig_s1_5").Value.ToString & "" & "") > 0, rs.Fields("Fig_s1_5").Value.ToString & "", 0) & "</Upto15Of6> ")
+            SW.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(rs, "Fig_s1_5") > 0, RowFieldVal(rs, "Fig_s1_5"), 0) & "</Upto15Of6> ")
         End If
 
-        ' The other periods are written as stored, negatives included. Through ToString, a Null
-        ' field gives an empty element.
-        SW.WriteLine("<Upto15Of9>" & rs.Fields("Fig_s1_1").Value.ToString & "" & "</Upto15Of9> ")
-        SW.WriteLine("<Up16Of9To15Of12>" & rs.Fields("Fig_s1_2").Value.ToString & "" & "</Up16Of9To15Of12> ")
-        SW.WriteLine("<Up16Of12To15Of3>" & rs.Fields("Fig_s1_3").Value.ToString & "" & "</Up16Of12To15Of3> ")
-        SW.WriteLine("<Up16Of3To31Of3>" & rs.Fields("Fig_s1_4").Value.ToString & "" & "</Up16Of3To31Of3> ")
+        ' The other periods are written as their value, negatives included; a Null field or no
+        ' row gives 0.
+        SW.WriteLine("<Upto15Of9>" & RowFieldVal(rs, "Fig_s1_1") & "</Upto15Of9> ")
+        SW.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs, "Fig_s1_2") & "</Up16Of9To15Of12> ")
+        SW.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs, "Fig_s1_3") & "</Up16Of12To15Of3> ")
+        SW.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs, "Fig_s1_4") & "</Up16Of3To31Of3> ")
         SW.WriteLine("</DateRange>")
         SW.WriteLine("</ShortTermUnder15Per>")
         SW.WriteLine(" <ShortTermUnder30Per>")
@@ -1180,13 +1178,13 @@ Partial Public Class frmZALVERIX5
         SW.WriteLine(" <ShortTermUnderAppRate>")
         SW.WriteLine(" <DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            SW.WriteLine("<Upto15Of6>" & IIf(Val(rs.Fields("Fig_s1_c").Value.ToString & "" & "") > 0, rs.Fields("Fig_s1_c").Value.ToString & "", 0) & "</Upto15Of6> ")
+            SW.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(rs, "Fig_s1_c") > 0, RowFieldVal(rs, "Fig_s1_c"), 0) & "</Upto15Of6> ")
         End If
 
-        SW.WriteLine("<Upto15Of9>" & rs.Fields("Fig_s1").Value.ToString & "" & "</Upto15Of9> ")
-        SW.WriteLine("<Up16Of9To15Of12>" & rs.Fields("Fig_s2").Value.ToString & "" & "</Up16Of9To15Of12> ")
-        SW.WriteLine("<Up16Of12To15Of3>" & rs.Fields("Fig_s3").Value.ToString & "" & "</Up16Of12To15Of3> ")
-        SW.WriteLine("<Up16Of3To31Of3>" & rs.Fields("Fig_s4").Value.ToString & "" & " </Up16Of3To31Of3> ")
+        SW.WriteLine("<Upto15Of9>" & RowFieldVal(rs, "Fig_s1") & "</Upto15Of9> ")
+        SW.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs, "Fig_s2") & "</Up16Of9To15Of12> ")
+        SW.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs, "Fig_s3") & "</Up16Of12To15Of3> ")
+        SW.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs, "Fig_s4") & " </Up16Of3To31Of3> ")
         SW.WriteLine("</DateRange>")
         SW.WriteLine("</ShortTermUnderAppRate>")
         SW.WriteLine("<ShortTermUnderDTAARate>")
@@ -1202,25 +1200,25 @@ Partial Public Class frmZALVERIX5
         SW.WriteLine(" <LongTermUnder10Per>")
         SW.WriteLine(" <DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            SW.WriteLine("<Upto15Of6>" & IIf(Val(rs.Fields("Fig_l1_5").Value.ToString & "" & "") > 0, rs.Fields("Fig_l1_5").Value.ToString & "", 0) & "</Upto15Of6> ")
+            SW.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(rs, "Fig_l1_5") > 0, RowFieldVal(rs, "Fig_l1_5"), 0) & "</Upto15Of6> ")
         End If
 
-        SW.WriteLine("<Upto15Of9>" & rs.Fields("Fig_l1_1").Value.ToString & "" & "</Upto15Of9> ")
-        SW.WriteLine("<Up16Of9To15Of12>" & rs.Fields("Fig_l1_2").Value.ToString & "" & "</Up16Of9To15Of12> ")
-        SW.WriteLine("<Up16Of12To15Of3>" & rs.Fields("Fig_l1_3").Value.ToString & "" & "</Up16Of12To15Of3> ")
-        SW.WriteLine("<Up16Of3To31Of3>" & rs.Fields("Fig_l1_4").Value.ToString & "" & "</Up16Of3To31Of3> ")
+        SW.WriteLine("<Upto15Of9>" & RowFieldVal(rs, "Fig_l1_1") & "</Upto15Of9> ")
+        SW.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs, "Fig_l1_2") & "</Up16Of9To15Of12> ")
+        SW.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs, "Fig_l1_3") & "</Up16Of12To15Of3> ")
+        SW.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs, "Fig_l1_4") & "</Up16Of3To31Of3> ")
         SW.WriteLine("</DateRange>")
         SW.WriteLine("</LongTermUnder10Per>")
         SW.WriteLine(" <LongTermUnder20Per>")
         SW.WriteLine(" <DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            SW.WriteLine("<Upto15Of6>" & IIf(Val(rs.Fields("Fig_l1_c").Value.ToString & "" & "") > 0, rs.Fields("Fig_l1_c").Value.ToString & "", 0) & "</Upto15Of6> ")
+            SW.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(rs, "Fig_l1_c") > 0, RowFieldVal(rs, "Fig_l1_c"), 0) & "</Upto15Of6> ")
         End If
 
-        SW.WriteLine("<Upto15Of9>" & rs.Fields("Fig_l1").Value.ToString & "" & "</Upto15Of9> ")
-        SW.WriteLine("<Up16Of9To15Of12>" & rs.Fields("Fig_l2").Value.ToString & "" & "</Up16Of9To15Of12> ")
-        SW.WriteLine("<Up16Of12To15Of3>" & rs.Fields("Fig_l3").Value.ToString & "" & "</Up16Of12To15Of3> ")
-        SW.WriteLine("<Up16Of3To31Of3>" & rs.Fields("Fig_l4").Value.ToString & "" & "</Up16Of3To31Of3> ")
+        SW.WriteLine("<Upto15Of9>" & RowFieldVal(rs, "Fig_l1") & "</Upto15Of9> ")
+        SW.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs, "Fig_l2") & "</Up16Of9To15Of12> ")
+        SW.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs, "Fig_l3") & "</Up16Of12To15Of3> ")
+        SW.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs, "Fig_l4") & "</Up16Of3To31Of3> ")
         SW.WriteLine("</DateRange>")
         SW.WriteLine("</LongTermUnder20Per>")
 

@@ -125,16 +125,15 @@ Partial Public Class frmZALVERIX5
         _jsonWriter.WriteLine("""LossSec94of7Or94of8"":0,")
         _jsonWriter.WriteLine("""CapgainonAssets"":0")
         WriteJSON("},")
-        ' Fields are read without a RecordCount test, so this block needs a ret_cgain row for the
-        ' client.
+        ' Read through RowFieldVal: without a ret_cgain row for the client the figures are 0.
         rsG.Open("select * from ret_cgain where code = '" + Replace(Trim(Glcode), "'", "''") + "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         _jsonWriter.WriteLine("""SaleOnOtherAssets"":") : WriteJSON("{")
         _jsonWriter.WriteLine("""DeductSec48"":") : WriteJSON("{")
         If Val(Mid(GlYear, 1, 4)) >= 2022 Then _jsonWriter.WriteLine("""Reduction48iii"":0,")
-        _jsonWriter.WriteLine("""AquisitCost"":" & Val(rsG.Fields("fig_609").Value & "") & ",")
-        _jsonWriter.WriteLine("""ImproveCost"":" & Val(rsG.Fields("fig_610").Value & "") & ",")
-        _jsonWriter.WriteLine("""ExpOnTrans"":" & Val(rsG.Fields("fig_611").Value & "") & ",")
-        _jsonWriter.WriteLine("""TotalDedn"":" & Val(rsG.Fields("fig_biv").Value & ""))
+        _jsonWriter.WriteLine("""AquisitCost"":" & RowFieldVal(rsG, "fig_609") & ",")
+        _jsonWriter.WriteLine("""ImproveCost"":" & RowFieldVal(rsG, "fig_610") & ",")
+        _jsonWriter.WriteLine("""ExpOnTrans"":" & RowFieldVal(rsG, "fig_611") & ",")
+        _jsonWriter.WriteLine("""TotalDedn"":" & RowFieldVal(rsG, "fig_biv"))
         WriteJSON("},")
         rsJ.Open("select * from efile  where code  = '" + Replace(Trim(Glcode), "'", "''") + "' and  type  = 'SHR_OTH'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsJ.RecordCount > 0 Then
@@ -154,19 +153,19 @@ Partial Public Class frmZALVERIX5
         ' In VB arithmetic binds tighter than &, so the subtraction is done before the text is
         ' joined. Example: fig_607 500000, deemed STCG 20000 and dbn3 10000 give 470000. BalanceCG
         ' and CapgainonAssets take off the same two amounts and must stay in step with this line.
-        _jsonWriter.WriteLine("""FullConsideration"":" & Val(rsG.Fields("fig_607").Value & "") - totAmtDeuDeemedStcg - dbn3 & ",")
-        _jsonWriter.WriteLine("""BalanceCG"":" & Val(rsG.Fields("fig_616").Value & "") - totAmtDeuDeemedStcg - dbn3 & ",")
-        _jsonWriter.WriteLine("""LossSec94of7Or94of8"":" & Val(rsG.Fields("fig_947").Value & "") & ",")
-        _jsonWriter.WriteLine("""DeemedSTCGDeprAsset"":" & Val(rsG.Fields("fig_643").Value & "") & ",")
+        _jsonWriter.WriteLine("""FullConsideration"":" & RowFieldVal(rsG, "fig_607") - totAmtDeuDeemedStcg - dbn3 & ",")
+        _jsonWriter.WriteLine("""BalanceCG"":" & RowFieldVal(rsG, "fig_616") - totAmtDeuDeemedStcg - dbn3 & ",")
+        _jsonWriter.WriteLine("""LossSec94of7Or94of8"":" & RowFieldVal(rsG, "fig_947") & ",")
+        _jsonWriter.WriteLine("""DeemedSTCGDeprAsset"":" & RowFieldVal(rsG, "fig_643") & ",")
         If Val(Mid(GlYear, 1, 4)) >= 2021 Then
             _jsonWriter.WriteLine("""ExemptionOrDednUs54"":") : WriteJSON("{") : _jsonWriter.WriteLine("""ExemptionGrandTotal"":0") : WriteJSON("},")
         End If
-        _jsonWriter.WriteLine("""CapgainonAssets"":" & Val(rsG.Fields("fig_2f").Value & "") + Val(rsG.Fields("fig_643").Value & "") - totAmtDeuDeemedStcg - dbn3 & "")
+        _jsonWriter.WriteLine("""CapgainonAssets"":" & RowFieldVal(rsG, "fig_2f") + RowFieldVal(rsG, "fig_643") - totAmtDeuDeemedStcg - dbn3 & "")
         WriteJSON("},")
         ' Adds the stored fig_2f as it is. The deemed STCG and dbn3 amounts taken off in
         ' CapgainonAssets are not taken off here.
-        TempIncChrgbleNatCG = TempIncChrgbleNatCG + Val(rsG.Fields("fig_2f").Value & "")
-        _jsonWriter.WriteLine("""TotalAmtDeemedStcg"":" & Val(rsG.Fields("fig_3255").Value & "") + totAmtDeuDeemedStcg & ",")
+        TempIncChrgbleNatCG = TempIncChrgbleNatCG + RowFieldVal(rsG, "fig_2f")
+        _jsonWriter.WriteLine("""TotalAmtDeemedStcg"":" & RowFieldVal(rsG, "fig_3255") + totAmtDeuDeemedStcg & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureSTCG"":" & dbn2 + dbn3 & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureSTCG15Per"":" & dbn2 & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureSTCG30Per"":0,")
@@ -175,7 +174,7 @@ Partial Public Class frmZALVERIX5
         _jsonWriter.WriteLine("""TotalAmtTaxUsDTAAStcg"":0,")
         ' TotalSTCG is the stored fig_3260, not a sum of the members above. The running total also
         ' picks up fig_643 and fig_3255 here.
-        _jsonWriter.WriteLine("""TotalSTCG"":" & Val(rsG.Fields("fig_3260").Value & "")) : TempIncChrgbleNatCG = TempIncChrgbleNatCG + Val(rsG.Fields("fig_643").Value & "") + Val(rsG.Fields("fig_3255").Value & "")
+        _jsonWriter.WriteLine("""TotalSTCG"":" & RowFieldVal(rsG, "fig_3260")) : TempIncChrgbleNatCG = TempIncChrgbleNatCG + RowFieldVal(rsG, "fig_643") + RowFieldVal(rsG, "fig_3255")
         rsG.Close()
         WriteJSON("},")
 
@@ -266,10 +265,10 @@ Partial Public Class frmZALVERIX5
         _jsonWriter.WriteLine("""SaleofAssetNA"":") : WriteJSON("{")
         _jsonWriter.WriteLine("""DeductSec48"":") : WriteJSON("{")
         If Val(Mid(GlYear, 1, 4)) >= 2022 Then _jsonWriter.WriteLine("""Reduction48iii"":0,")
-        _jsonWriter.WriteLine("""AquisitCost"":" & Val(rsG.Fields("fig_659").Value & "") & ",")
-        _jsonWriter.WriteLine("""ImproveCost"":" & Val(rsG.Fields("fig_660").Value & "") & ",")
-        _jsonWriter.WriteLine("""ExpOnTrans"":" & Val(rsG.Fields("fig_661").Value & "") & ",")
-        _jsonWriter.WriteLine("""TotalDedn"":" & Val(rsG.Fields("fig_2biv").Value & ""))
+        _jsonWriter.WriteLine("""AquisitCost"":" & RowFieldVal(rsG, "fig_659") & ",")
+        _jsonWriter.WriteLine("""ImproveCost"":" & RowFieldVal(rsG, "fig_660") & ",")
+        _jsonWriter.WriteLine("""ExpOnTrans"":" & RowFieldVal(rsG, "fig_661") & ",")
+        _jsonWriter.WriteLine("""TotalDedn"":" & RowFieldVal(rsG, "fig_2biv"))
         WriteJSON("},")
         rsJ.Open("select * from efile  where code  = '" + Replace(Trim(Glcode), "'", "''") + "' and  type  = 'SHR_OTH'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rsJ.RecordCount > 0 Then
@@ -288,13 +287,13 @@ Partial Public Class frmZALVERIX5
         rsJ.Close()
         ' Same pattern as the short-term side. The deemed LTCG sum and dbn5 are taken off
         ' FullConsideration, BalanceCG and CapgainonAssets alike.
-        _jsonWriter.WriteLine("""FullConsideration"":" & Val(rsG.Fields("fig_657").Value & "") - totAmtDeuDeemedLtcg - dbn5 & ",")
-        _jsonWriter.WriteLine("""BalanceCG"":" & Val(rsG.Fields("fig_666").Value & "") - totAmtDeuDeemedLtcg - dbn5 & ",")
+        _jsonWriter.WriteLine("""FullConsideration"":" & RowFieldVal(rsG, "fig_657") - totAmtDeuDeemedLtcg - dbn5 & ",")
+        _jsonWriter.WriteLine("""BalanceCG"":" & RowFieldVal(rsG, "fig_666") - totAmtDeuDeemedLtcg - dbn5 & ",")
         ' Whatever this call writes lands between BalanceCG and CapgainonAssets, so it has to
         ' leave the object ready for one more member.
         FillExDetJSON(5)
-        _jsonWriter.WriteLine("""CapgainonAssets"":" & Val(rsG.Fields("fig_2e").Value & "") - totAmtDeuDeemedLtcg - dbn5)
-        TempIncChrgbleLtcg = TempIncChrgbleLtcg + Val(rsG.Fields("fig_2e").Value & "")
+        _jsonWriter.WriteLine("""CapgainonAssets"":" & RowFieldVal(rsG, "fig_2e") - totAmtDeuDeemedLtcg - dbn5)
+        TempIncChrgbleLtcg = TempIncChrgbleLtcg + RowFieldVal(rsG, "fig_2e")
         WriteJSON("},")
         Dim TempComm As String = ""
         rsJ.Open("select * from efile where code = '" + Replace(Trim(Glcode), "'", "''") + "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -326,8 +325,8 @@ Partial Public Class frmZALVERIX5
         rsJ.Close()
         ' AmtDeemedLtcg is written only when positive. Its trailing comma means TotalAmtDeemedLtcg
         ' follows either way.
-        If Val(rsG.Fields("fig_3385").Value & "") > 0 Then _jsonWriter.WriteLine("""AmtDeemedLtcg"":" & Val(rsG.Fields("fig_3385").Value & "") & ",")
-        _jsonWriter.WriteLine("""TotalAmtDeemedLtcg"":" & Val(rsG.Fields("fig_3385").Value & "") + totAmtDeuDeemedLtcg & ",")
+        If RowFieldVal(rsG, "fig_3385") > 0 Then _jsonWriter.WriteLine("""AmtDeemedLtcg"":" & RowFieldVal(rsG, "fig_3385") & ",")
+        _jsonWriter.WriteLine("""TotalAmtDeemedLtcg"":" & RowFieldVal(rsG, "fig_3385") + totAmtDeuDeemedLtcg & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureLTCG"":" & dbn4 + dbn5 & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureLTCGUs112A"":" & dbn4 & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureLTCG20Per"":" & dbn5 & ",")
@@ -335,11 +334,11 @@ Partial Public Class frmZALVERIX5
         _jsonWriter.WriteLine("""TotalAmtTaxUsDTAALtcg"":0,")
         TempIncChrgbleLtcg111A = TempIncChrgbleLtcg111A + dbn4
         TempIncChrgUSTcg = TempIncChrgUSTcg + dbn2
-        TempIncChrgbleLtcg = TempIncChrgbleLtcg + Val(rsG.Fields("fig_3385").Value & "")
+        TempIncChrgbleLtcg = TempIncChrgbleLtcg + RowFieldVal(rsG, "fig_3385")
         ' TotalLTCG is the stored fig_3390 plus the OLDCAP1 gain, not a sum of the members above.
-        _jsonWriter.WriteLine("""TotalLTCG"":" & Val(rsG.Fields("fig_3390").Value & "") + TempIncExmpt112)
+        _jsonWriter.WriteLine("""TotalLTCG"":" & RowFieldVal(rsG, "fig_3390") + TempIncExmpt112)
         ' TempIncChrgble4 feeds SumOfCGIncm and IncChargeableHeadCapGain at the end.
-        TempIncChrgble4 = Val(rsG.Fields("fig_3400").Value & "") + TempIncExmpt112
+        TempIncChrgble4 = RowFieldVal(rsG, "fig_3400") + TempIncExmpt112
         rsG.Close()
         WriteJSON("},")
 
@@ -599,13 +598,13 @@ Partial Public Class frmZALVERIX5
         _jsonWriter.WriteLine("""AccruOrRecOfCG"":") : WriteJSON("{")
         _jsonWriter.WriteLine("""ShortTermUnder15Per"":") : WriteJSON("{")
         _jsonWriter.WriteLine("""DateRange"":") : WriteJSON("{")
-        ' Only the first period is floored at 0. The other periods are written from the field text
-        ' as stored.
-        _jsonWriter.WriteLine("""Upto15Of6"":" & IIf(Val(rsG.Fields("Fig_s1_5").Value.ToString() & "") > 0, rsG.Fields("Fig_s1_5").Value.ToString, 0) & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & rsG.Fields("Fig_s1_1").Value.ToString & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & rsG.Fields("Fig_s1_2").Value.ToString & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & rsG.Fields("Fig_s1_3").Value.ToString & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & rsG.Fields("Fig_s1_4").Value.ToString)
+        ' Only the first period is floored at 0. The other periods are written as their value (0 for
+        ' a Null field or when there is no row).
+        _jsonWriter.WriteLine("""Upto15Of6"":" & IIf(RowFieldVal(rsG, "Fig_s1_5") > 0, RowFieldVal(rsG, "Fig_s1_5"), 0) & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rsG, "Fig_s1_1") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rsG, "Fig_s1_2") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rsG, "Fig_s1_3") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rsG, "Fig_s1_4"))
         WriteJSON("}")
         WriteJSON("},")
 
@@ -621,11 +620,11 @@ Partial Public Class frmZALVERIX5
         WriteJSON("},")
         _jsonWriter.WriteLine("""ShortTermUnderAppRate"":") : WriteJSON("{")
         _jsonWriter.WriteLine("""DateRange"":") : WriteJSON("{")
-        _jsonWriter.WriteLine("""Upto15Of6"":" & IIf(Val(rsG.Fields("Fig_s1_c").Value.ToString() & "") > 0, rsG.Fields("Fig_s1_c").Value.ToString, 0) & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & rsG.Fields("Fig_s1").Value.ToString & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & rsG.Fields("Fig_s2").Value.ToString & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & rsG.Fields("Fig_s3").Value.ToString & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & rsG.Fields("Fig_s4").Value.ToString)
+        _jsonWriter.WriteLine("""Upto15Of6"":" & IIf(RowFieldVal(rsG, "Fig_s1_c") > 0, RowFieldVal(rsG, "Fig_s1_c"), 0) & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rsG, "Fig_s1") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rsG, "Fig_s2") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rsG, "Fig_s3") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rsG, "Fig_s4"))
         WriteJSON("}")
         WriteJSON("},")
         _jsonWriter.WriteLine("""ShortTermUnderDTAARate"":") : WriteJSON("{")
@@ -639,20 +638,20 @@ Partial Public Class frmZALVERIX5
         WriteJSON("},")
         _jsonWriter.WriteLine("""LongTermUnder10Per"":") : WriteJSON("{")
         _jsonWriter.WriteLine("""DateRange"":") : WriteJSON("{")
-        _jsonWriter.WriteLine("""Upto15Of6"":" & IIf(Val(rsG.Fields("Fig_l1_5").Value.ToString() & "") > 0, rsG.Fields("Fig_l1_5").Value.ToString, 0) & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & rsG.Fields("Fig_l1_1").Value.ToString() & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & rsG.Fields("Fig_l1_2").Value.ToString & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & rsG.Fields("Fig_l1_3").Value.ToString & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & rsG.Fields("Fig_l1_4").Value.ToString)
+        _jsonWriter.WriteLine("""Upto15Of6"":" & IIf(RowFieldVal(rsG, "Fig_l1_5") > 0, RowFieldVal(rsG, "Fig_l1_5"), 0) & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rsG, "Fig_l1_1") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rsG, "Fig_l1_2") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rsG, "Fig_l1_3") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rsG, "Fig_l1_4"))
         WriteJSON("}")
         WriteJSON("},")
         _jsonWriter.WriteLine("""LongTermUnder20Per"":") : WriteJSON("{")
         _jsonWriter.WriteLine("""DateRange"":") : WriteJSON("{")
-        _jsonWriter.WriteLine("""Upto15Of6"":" & IIf(Val(rsG.Fields("Fig_l1_c").Value.ToString() & "") > 0, rsG.Fields("Fig_l1_c").Value.ToString, 0) & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & rsG.Fields("Fig_l1").Value.ToString() & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & rsG.Fields("Fig_l2").Value.ToString & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & rsG.Fields("Fig_l3").Value.ToString & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & rsG.Fields("Fig_l4").Value.ToString)
+        _jsonWriter.WriteLine("""Upto15Of6"":" & IIf(RowFieldVal(rsG, "Fig_l1_c") > 0, RowFieldVal(rsG, "Fig_l1_c"), 0) & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rsG, "Fig_l1") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rsG, "Fig_l2") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rsG, "Fig_l3") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rsG, "Fig_l4"))
         WriteJSON("}")
         WriteJSON("},")
         _jsonWriter.WriteLine("""LongTermUnderDTAARate"":") : WriteJSON("{")

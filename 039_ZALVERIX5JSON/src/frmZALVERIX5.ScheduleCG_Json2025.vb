@@ -229,18 +229,17 @@ Partial Public Class frmZALVERIX5
         WriteJSON("},")
 
 
-        ' Reads the first ret_cgain row without checking RecordCount, so a row must exist for the
-        ' client. Reading Fields on an empty recordset raises an ADO error.
+        ' Reads the first ret_cgain row through RowFieldVal, so without a row the figures are 0.
         rsCg.Open("select * from ret_cgain where code = '" & codeSql & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         _jsonWriter.WriteLine("""SaleOnOtherAssets"":")
         WriteJSON("{")
         _jsonWriter.WriteLine("""DeductSec48"":")
         WriteJSON("{")
         If Val(Mid(GlYear, 1, 4)) >= 2022 Then _jsonWriter.WriteLine("""Reduction48iii"":0,")
-        _jsonWriter.WriteLine("""AquisitCost"":" & Val(rsCg.Fields("fig_609").Value & "") & ",")
-        _jsonWriter.WriteLine("""ImproveCost"":" & Val(rsCg.Fields("fig_610").Value & "") & ",")
-        _jsonWriter.WriteLine("""ExpOnTrans"":" & Val(rsCg.Fields("fig_611").Value & "") & ",")
-        _jsonWriter.WriteLine("""TotalDedn"":" & Val(rsCg.Fields("fig_biv").Value & ""))
+        _jsonWriter.WriteLine("""AquisitCost"":" & RowFieldVal(rsCg, "fig_609") & ",")
+        _jsonWriter.WriteLine("""ImproveCost"":" & RowFieldVal(rsCg, "fig_610") & ",")
+        _jsonWriter.WriteLine("""ExpOnTrans"":" & RowFieldVal(rsCg, "fig_611") & ",")
+        _jsonWriter.WriteLine("""TotalDedn"":" & RowFieldVal(rsCg, "fig_biv"))
         WriteJSON("},")
         rs.Open("select * from efile  where code  = '" & codeSql & "' and  type  = 'SHR_OTH'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
@@ -262,10 +261,10 @@ Partial Public Class frmZALVERIX5
         ' 500000, TotSTCG 20000 and PassThrStcgApp 30000, CapgainonAssets is 450000. FinSTCGApp
         ' gets 450000 here and the 30000 back with the pass-through amounts, so it ends with
         ' 480000.
-        _jsonWriter.WriteLine("""FullConsideration"":" & Val(rsCg.Fields("fig_607").Value & "") - TotSTCG - PassThrStcgApp & ",")
-        _jsonWriter.WriteLine("""BalanceCG"":" & Val(rsCg.Fields("fig_616").Value & "") - TotSTCG - PassThrStcgApp & ",")
-        _jsonWriter.WriteLine("""LossSec94of7Or94of8"":" & Val(rsCg.Fields("fig_947").Value & "") & ",")
-        _jsonWriter.WriteLine("""DeemedSTCGDeprAsset"":" & Val(rsCg.Fields("fig_643").Value & "") & ",")
+        _jsonWriter.WriteLine("""FullConsideration"":" & RowFieldVal(rsCg, "fig_607") - TotSTCG - PassThrStcgApp & ",")
+        _jsonWriter.WriteLine("""BalanceCG"":" & RowFieldVal(rsCg, "fig_616") - TotSTCG - PassThrStcgApp & ",")
+        _jsonWriter.WriteLine("""LossSec94of7Or94of8"":" & RowFieldVal(rsCg, "fig_947") & ",")
+        _jsonWriter.WriteLine("""DeemedSTCGDeprAsset"":" & RowFieldVal(rsCg, "fig_643") & ",")
         ' From 2021 an empty 54 exemption object with a zero grand total is written.
         If Val(Mid(GlYear, 1, 4)) >= 2021 Then
             _jsonWriter.WriteLine("""ExemptionOrDednUs54"":")
@@ -273,15 +272,15 @@ Partial Public Class frmZALVERIX5
             _jsonWriter.WriteLine("""ExemptionGrandTotal"":0")
             WriteJSON("},")
         End If
-        _jsonWriter.WriteLine("""CapgainonAssets"":" & Val(rsCg.Fields("fig_2f").Value & "") - TotSTCG - PassThrStcgApp)
+        _jsonWriter.WriteLine("""CapgainonAssets"":" & RowFieldVal(rsCg, "fig_2f") - TotSTCG - PassThrStcgApp)
         WriteJSON("},")
-        FinSTCGApp = FinSTCGApp + Val(rsCg.Fields("fig_2f").Value & "") - TotSTCG - PassThrStcgApp
-        TotSTCG112 = TotSTCG112 + Val(rsCg.Fields("fig_2f").Value & "")
+        FinSTCGApp = FinSTCGApp + RowFieldVal(rsCg, "fig_2f") - TotSTCG - PassThrStcgApp
+        TotSTCG112 = TotSTCG112 + RowFieldVal(rsCg, "fig_2f")
 
 
         ' Deemed STCG taken out of the other-assets block is added back here. For example,
         ' fig_3255 10000 and TotSTCG 20000 give 30000.
-        _jsonWriter.WriteLine("""TotalAmtDeemedStcg"":" & Val(rsCg.Fields("fig_3255").Value & "") + TotSTCG & ",")
+        _jsonWriter.WriteLine("""TotalAmtDeemedStcg"":" & RowFieldVal(rsCg, "fig_3255") + TotSTCG & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureSTCG"":" & PassThrStcg15 + PassThrStcg20 + PassThrStcgApp & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureSTCG15Per"":" & PassThrStcg15 & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureSTCG20Per"":" & PassThrStcg20 & ",")
@@ -293,8 +292,8 @@ Partial Public Class frmZALVERIX5
         _jsonWriter.WriteLine("""TotalAmtNotTaxUsDTAAStcg"":0,")
         _jsonWriter.WriteLine("""TotalAmtTaxUsDTAAStcg"":0,")
         ' TotalSTCG is the stored fig_3260 as it is, not a sum of the parts written above.
-        _jsonWriter.WriteLine("""TotalSTCG"":" & Val(rsCg.Fields("fig_3260").Value & "") & "")
-        TotSTCG112 = TotSTCG112 + Val(rsCg.Fields("fig_3255").Value & "")
+        _jsonWriter.WriteLine("""TotalSTCG"":" & RowFieldVal(rsCg, "fig_3260") & "")
+        TotSTCG112 = TotSTCG112 + RowFieldVal(rsCg, "fig_3255")
         rsCg.Close()
         WriteJSON("},")
         _jsonWriter.WriteLine("""LongTermCapGain"":")
@@ -534,8 +533,8 @@ Partial Public Class frmZALVERIX5
         _jsonWriter.WriteLine("""CapgainonAssetsTransferAE"":0")
         WriteJSON("},")
 
-        ' The third ret_cgain read. It stays open until the LTCG totals are written, and a row
-        ' must exist.
+        ' The third ret_cgain read. It stays open until the LTCG totals are written (0 through
+        ' RowFieldVal when there is no row).
         rsCg.Open("select * from ret_cgain where code = '" & codeSql & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         _jsonWriter.WriteLine("""SaleofAssetNADtls"":")
         WriteJSON("{")
@@ -599,11 +598,11 @@ Partial Public Class frmZALVERIX5
             WriteJSON("},")
         End If
         rs.Close()
-        _jsonWriter.WriteLine("""TotalCapgainonAssets"":" & Val(rsCg.Fields("fig_2e").Value & "") & "")
+        _jsonWriter.WriteLine("""TotalCapgainonAssets"":" & RowFieldVal(rsCg, "fig_2e") & "")
         WriteJSON("},")
-        Net54F = Net54F + Val(rsCg.Fields("fig_2d").Value & "")
+        Net54F = Net54F + RowFieldVal(rsCg, "fig_2d")
 
-        NatureLTCG = NatureLTCG + Val(rsCg.Fields("fig_2e").Value & "")
+        NatureLTCG = NatureLTCG + RowFieldVal(rsCg, "fig_2e")
         Dim ShoAQueryStr As String
 
         ShoAQueryStr = ""
@@ -648,7 +647,7 @@ Partial Public Class frmZALVERIX5
 
 
         ' AmtDeemedLtcg is written only when it is positive.
-        If Val(rsCg.Fields("fig_3385").Value & "") > 0 Then _jsonWriter.WriteLine("""AmtDeemedLtcg"":" & Val(rsCg.Fields("fig_3385").Value & "") & ",")
+        If RowFieldVal(rsCg, "fig_3385") > 0 Then _jsonWriter.WriteLine("""AmtDeemedLtcg"":" & RowFieldVal(rsCg, "fig_3385") & ",")
         rs.Open("select * from efile where code = '" & codeSql & "' and type = 'DEEMEDLTCGBE'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         ' Without a DEEMEDLTCGBE row, deemed LTCG is not added to any rate bucket.
         If rs.RecordCount > 0 Then
@@ -658,14 +657,14 @@ Partial Public Class frmZALVERIX5
             ' Example: fig_3385 80000, txt1 30000 and TotLTCG 20000 give AE 50000 and total AE
             ' 70000, with a TotalAmtDeemedLtcg of 100000. FinLTCG20 gains 30000 and FinLTCG12
             ' gains 70000.
-            _jsonWriter.WriteLine("""AmtDeemedLtcgTransferAE"":" & Val(rsCg.Fields("fig_3385").Value & "") - Val(rs.Fields("txt1").Value & "") & ",")
+            _jsonWriter.WriteLine("""AmtDeemedLtcgTransferAE"":" & RowFieldVal(rsCg, "fig_3385") - Val(rs.Fields("txt1").Value & "") & ",")
             _jsonWriter.WriteLine("""TotalAmtDeemedLtcgTransferBE"":" & Val(rs.Fields("txt1").Value & "") & ",")
-            _jsonWriter.WriteLine("""TotalAmtDeemedLtcgTransferAE"":" & Val(rsCg.Fields("fig_3385").Value & "") + TotLTCG - Val(rs.Fields("txt1").Value & "") & ",")
+            _jsonWriter.WriteLine("""TotalAmtDeemedLtcgTransferAE"":" & RowFieldVal(rsCg, "fig_3385") + TotLTCG - Val(rs.Fields("txt1").Value & "") & ",")
             FinLTCG20 = FinLTCG20 + Val(rs.Fields("txt1").Value & "")
-            FinLTCG12 = FinLTCG12 + Val(rsCg.Fields("fig_3385").Value & "") + TotLTCG - Val(rs.Fields("txt1").Value & "")
+            FinLTCG12 = FinLTCG12 + RowFieldVal(rsCg, "fig_3385") + TotLTCG - Val(rs.Fields("txt1").Value & "")
         End If
         rs.Close()
-        _jsonWriter.WriteLine("""TotalAmtDeemedLtcg"":" & Val(rsCg.Fields("fig_3385").Value & "") + TotLTCG & ",")
+        _jsonWriter.WriteLine("""TotalAmtDeemedLtcg"":" & RowFieldVal(rsCg, "fig_3385") + TotLTCG & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureLTCG"":" & PassThrLtcg112A + PassThrLtcg20 & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureLTCGUs112A"":" & PassThrLtcg112A & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureLTCG20Per"":" & PassThrLtcg20 & ",")
@@ -679,11 +678,11 @@ Partial Public Class frmZALVERIX5
         FinLTCG20 = FinLTCG20 + PassThrLtcg20
         Tot112L = Tot112L + PassThrLtcg112A
         Tot112 = Tot112 + PassThrStcg15 + PassThrStcg20
-        NatureLTCG = NatureLTCG + Val(rsCg.Fields("fig_3385").Value & "")
+        NatureLTCG = NatureLTCG + RowFieldVal(rsCg, "fig_3385")
         ' TotalLTCG and TotCGIncome both add ProvisoCapGain on top of the stored fig_3390 and
         ' fig_3400.
-        _jsonWriter.WriteLine("""TotalLTCG"":" & Val(rsCg.Fields("fig_3390").Value & "") + ProvisoCapGain)
-        TotCGIncome = Val(rsCg.Fields("fig_3400").Value & "") + ProvisoCapGain
+        _jsonWriter.WriteLine("""TotalLTCG"":" & RowFieldVal(rsCg, "fig_3390") + ProvisoCapGain)
+        TotCGIncome = RowFieldVal(rsCg, "fig_3400") + ProvisoCapGain
         rsCg.Close()
         WriteJSON("},")
 
@@ -1142,15 +1141,14 @@ Partial Public Class frmZALVERIX5
         WriteJSON("{")
         _jsonWriter.WriteLine("""DateRange"":")
         WriteJSON("{")
-        ' DateCGS1 is read without a RecordCount check, so a row must exist. A NULL field's
-        ' ToString is empty and Val makes it 0.
+        ' The DateCG rows are read through RowFieldVal: a NULL field or a missing row gives 0.
         rs.Open("select * from efile where code = '" & codeSql & "' and type = 'DateCGS1'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
-        _jsonWriter.WriteLine("""Upto15Of6"":" & Val((rs.Fields("Txt1").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & Val((rs.Fields("Txt2").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & Val((rs.Fields("Txt3").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & Val((rs.Fields("Txt4").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & Val((rs.Fields("Txt5").Value.ToString) & ""))
+        _jsonWriter.WriteLine("""Upto15Of6"":" & RowFieldVal(rs, "Txt1") & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rs, "Txt2") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs, "Txt3") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs, "Txt4") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs, "Txt5"))
         rs.Close()
         WriteJSON("}")
         WriteJSON("},")
@@ -1161,11 +1159,11 @@ Partial Public Class frmZALVERIX5
         WriteJSON("{")
 
         rs.Open("select * from efile where code = '" & codeSql & "' and type = 'DateCGS2'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-        _jsonWriter.WriteLine("""Upto15Of6"":" & Val((rs.Fields("Txt1").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & Val((rs.Fields("Txt2").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & Val((rs.Fields("Txt3").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & Val((rs.Fields("Txt4").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & Val((rs.Fields("Txt5").Value.ToString) & ""))
+        _jsonWriter.WriteLine("""Upto15Of6"":" & RowFieldVal(rs, "Txt1") & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rs, "Txt2") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs, "Txt3") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs, "Txt4") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs, "Txt5"))
         rs.Close()
         WriteJSON("}")
         WriteJSON("},")
@@ -1187,12 +1185,12 @@ Partial Public Class frmZALVERIX5
         _jsonWriter.WriteLine("""DateRange"":")
         WriteJSON("{")
         ' The first period takes Fig_s1_c only when it is positive. The other periods are written
-        ' as text, not passed through Val.
-        _jsonWriter.WriteLine("""Upto15Of6"":" & IIf(Val(rsCg.Fields("Fig_s1_c").Value.ToString & "") > 0, ((rsCg.Fields("Fig_s1_c").Value.ToString)), 0) & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & ((rsCg.Fields("Fig_s1").Value.ToString)) & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & ((rsCg.Fields("Fig_s2").Value.ToString)) & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & ((rsCg.Fields("Fig_s3").Value.ToString)) & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & ((rsCg.Fields("Fig_s4").Value.ToString)))
+        ' as their value (0 for a NULL field or when there is no row).
+        _jsonWriter.WriteLine("""Upto15Of6"":" & IIf(RowFieldVal(rsCg, "Fig_s1_c") > 0, RowFieldVal(rsCg, "Fig_s1_c"), 0) & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rsCg, "Fig_s1") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rsCg, "Fig_s2") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rsCg, "Fig_s3") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rsCg, "Fig_s4"))
         WriteJSON("}")
         WriteJSON("},")
 
@@ -1213,11 +1211,11 @@ Partial Public Class frmZALVERIX5
         _jsonWriter.WriteLine("""DateRange"":")
         WriteJSON("{")
         rs.Open("select * from efile where code = '" & codeSql & "' and type = 'DateCGL1'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-        _jsonWriter.WriteLine("""Upto15Of6"":" & Val((rs.Fields("Txt1").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & Val((rs.Fields("Txt2").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & Val((rs.Fields("Txt3").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & Val((rs.Fields("Txt4").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & Val((rs.Fields("Txt5").Value.ToString) & ""))
+        _jsonWriter.WriteLine("""Upto15Of6"":" & RowFieldVal(rs, "Txt1") & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rs, "Txt2") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs, "Txt3") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs, "Txt4") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs, "Txt5"))
         rs.Close()
         WriteJSON("}")
         WriteJSON("},")
@@ -1228,11 +1226,11 @@ Partial Public Class frmZALVERIX5
         WriteJSON("{")
 
         rs.Open("select * from efile where code = '" & codeSql & "' and type = 'DateCGL2'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-        _jsonWriter.WriteLine("""Upto15Of6"":" & Val((rs.Fields("Txt1").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & Val((rs.Fields("Txt2").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & Val((rs.Fields("Txt3").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & Val((rs.Fields("Txt4").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & Val((rs.Fields("Txt5").Value.ToString) & ""))
+        _jsonWriter.WriteLine("""Upto15Of6"":" & RowFieldVal(rs, "Txt1") & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rs, "Txt2") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs, "Txt3") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs, "Txt4") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs, "Txt5"))
         rs.Close()
         WriteJSON("}")
         WriteJSON("},")
@@ -1243,11 +1241,11 @@ Partial Public Class frmZALVERIX5
         _jsonWriter.WriteLine("""DateRange"":")
         WriteJSON("{")
         rs.Open("select * from efile where code = '" & codeSql & "' and type = 'DateCGL3'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-        _jsonWriter.WriteLine("""Upto15Of6"":" & Val((rs.Fields("Txt1").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & Val((rs.Fields("Txt2").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & Val((rs.Fields("Txt3").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & Val((rs.Fields("Txt4").Value.ToString) & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & Val((rs.Fields("Txt5").Value.ToString) & ""))
+        _jsonWriter.WriteLine("""Upto15Of6"":" & RowFieldVal(rs, "Txt1") & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rs, "Txt2") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs, "Txt3") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs, "Txt4") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs, "Txt5"))
         rs.Close()
         WriteJSON("}")
         WriteJSON("},")

@@ -101,6 +101,14 @@ Public Class ZALVERIX5Tests
         Next
     End Sub
 
+    ' Z5G2016-17 has no ret_cgain row: ScheduleCG is written with zero figures.
+    <Fact>
+    Public Sub GeneratesTheAy2016ReturnWithoutACapitalGainRow()
+        Dim cg = Block(Generated("Z5G2016-17", "AAFZG5007G"), "ScheduleCG")
+        Assert.Contains("<ZALVERIXForm:TotalSTCG>0</ZALVERIXForm:TotalSTCG>", cg)
+        Assert.Contains("<ZALVERIXForm:IncChargeableHeadCapGain>0</ZALVERIXForm:IncChargeableHeadCapGain>", cg)
+    End Sub
+
     <Fact>
     Public Sub GeneratesTheAy2019ReturnWithABusinessScheduleAndNoSalaryInterestSplit()
         Dim t = Generated("Z5D2019-20", "AAFZD5004D")

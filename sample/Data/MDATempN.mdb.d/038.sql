@@ -231,3 +231,13 @@ INSERT INTO ret_taxes (code, d_type, srno, name_bank, add_bank1, add_bank2, circ
 UPDATE ret_cgain SET fig_607 = '100000', fig_616 = '30000', fig_2f = '30000', fig_3260 = '30000', fig_657 = '200000', fig_666 = '45000', fig_2e = '45000', fig_3390 = '45000' WHERE code = 'Z5E2021-22';
 -- Z5HD2019-20: a long-term gain taxed at 10% under section 112 (ScheduleSI).
 UPDATE ret_misc SET sec_1 = '112', rate_1 = '10', amtin_1 = '50000', amttax_1 = '5000' WHERE code = 'Z5HD2019-20';
+-- Z5G2016-17 (XML, AY 2016-17): Z5B2016-17's firm with no capital gain at all (no ret_cgain row).
+CREATE TEMP TABLE z5g AS SELECT * FROM ret_1 WHERE code = 'Z5B2016-17';
+UPDATE z5g SET code = 'Z5G2016-17', pan = 'AAFZG5007G', ass_name = 'Gulmohar Traders';
+INSERT INTO ret_1 SELECT * FROM z5g; DROP TABLE z5g;
+CREATE TEMP TABLE z5g AS SELECT * FROM zalverix_1 WHERE code = 'Z5B2016-17';
+UPDATE z5g SET code = 'Z5G2016-17'; INSERT INTO zalverix_1 SELECT * FROM z5g; DROP TABLE z5g;
+INSERT INTO ret_taxauditnew (code, d_type, slno, pslno, xmlhead, fig, headbreak, figure)
+ SELECT 'Z5G2016-17', d_type, slno, pslno, xmlhead, fig, headbreak, figure FROM ret_taxauditnew WHERE code = 'Z5B2016-17';
+INSERT INTO efile (code, type, pass) VALUES ('Z5G2016-17', 'USER', 'z5g-pass');
+INSERT INTO ret_misc (code) VALUES ('Z5G2016-17');
