@@ -132,10 +132,10 @@ Partial Public Class frmZALVERIX6
         WriteJSON("{")
         Jsw.WriteLine("""DeductSec48"":")
         WriteJSON("{")
-        Jsw.WriteLine("""AquisitCost"":" & Val(rs11.Fields("fig_609").Value & "") & ",")
-        Jsw.WriteLine("""ImproveCost"":" & Val(rs11.Fields("fig_610").Value & "") & ",")
-        Jsw.WriteLine("""ExpOnTrans"":" & Val(rs11.Fields("fig_611").Value & "") & ",")
-        Jsw.WriteLine("""TotalDedn"":" & Val(rs11.Fields("fig_biv").Value & ""))
+        Jsw.WriteLine("""AquisitCost"":" & RowFieldVal(rs11, "fig_609") & ",")
+        Jsw.WriteLine("""ImproveCost"":" & RowFieldVal(rs11, "fig_610") & ",")
+        Jsw.WriteLine("""ExpOnTrans"":" & RowFieldVal(rs11, "fig_611") & ",")
+        Jsw.WriteLine("""TotalDedn"":" & RowFieldVal(rs11, "fig_biv"))
         WriteJSON("},")
         ' The same SHR_OTH row serves both sections. The short-term section reads txt1 and txt2,
         ' and the long-term section reads txt3 and txt4. The first three unquoted-share fields all
@@ -159,10 +159,10 @@ Partial Public Class frmZALVERIX6
         ' lines further down. For example, fig_607 = 100000, numa4 = 5000 and num3 = 2000 give
         ' 93000. BalanceCG and CapgainonAssets subtract the same two amounts, so they stay
         ' consistent with this figure.
-        Jsw.WriteLine("""FullConsideration"":" & Val(rs11.Fields("fig_607").Value & "") - numa4 - num3 & ",")
-        Jsw.WriteLine("""BalanceCG"":" & Val(rs11.Fields("fig_616").Value & "") - numa4 - num3 & ",")
-        Jsw.WriteLine("""LossSec94of7Or94of8"":" & Val(rs11.Fields("fig_947").Value & "") & ",")
-        Jsw.WriteLine("""DeemedSTCGDeprAsset"":" & Val(rs11.Fields("fig_643").Value & "") & ",")
+        Jsw.WriteLine("""FullConsideration"":" & RowFieldVal(rs11, "fig_607") - numa4 - num3 & ",")
+        Jsw.WriteLine("""BalanceCG"":" & RowFieldVal(rs11, "fig_616") - numa4 - num3 & ",")
+        Jsw.WriteLine("""LossSec94of7Or94of8"":" & RowFieldVal(rs11, "fig_947") & ",")
+        Jsw.WriteLine("""DeemedSTCGDeprAsset"":" & RowFieldVal(rs11, "fig_643") & ",")
         If Val(Mid(GlYear, 1, 4)) >= 2021 Then
             Jsw.WriteLine("""ExemptionOrDednUs54"":")
             WriteJSON("{")
@@ -171,12 +171,12 @@ Partial Public Class frmZALVERIX6
         End If
         ' The gain written here is fig_2f plus the deemed depreciation gain fig_643, less numa4
         ' and num3. For example, 50000 + 8000 - 5000 - 2000 gives 51000.
-        Jsw.WriteLine("""CapgainonAssets"":" & Val(rs11.Fields("fig_2f").Value & "") + Val(rs11.Fields("fig_643").Value & "") - numa4 - num3)
+        Jsw.WriteLine("""CapgainonAssets"":" & RowFieldVal(rs11, "fig_2f") + RowFieldVal(rs11, "fig_643") - numa4 - num3)
         WriteJSON("},")
         ' sstcg takes fig_2f without subtracting numa4 or num3, unlike the CapgainonAssets value
         ' written just above. fig_643 and fig_3255 are added to it after TotalSTCG is written.
-        sstcg = sstcg + Val(rs11.Fields("fig_2f").Value & "")
-        Jsw.WriteLine("""TotalAmtDeemedStcg"":" & Val(rs11.Fields("fig_3255").Value & "") + numa4 & ",")
+        sstcg = sstcg + RowFieldVal(rs11, "fig_2f")
+        Jsw.WriteLine("""TotalAmtDeemedStcg"":" & RowFieldVal(rs11, "fig_3255") + numa4 & ",")
         Jsw.WriteLine("""PassThrIncNatureSTCG"":" & num2 + num3 & ",")
         Jsw.WriteLine("""PassThrIncNatureSTCG15Per"":" & num2 & ",")
         Jsw.WriteLine("""PassThrIncNatureSTCG30Per"":0,")
@@ -185,8 +185,8 @@ Partial Public Class frmZALVERIX6
         Jsw.WriteLine("""TotalAmtTaxUsDTAAStcg"":0,")
         ' TotalSTCG is the stored fig_3260 as it is. It is not rebuilt from the lines above, so a
         ' change to those lines does not change this total.
-        Jsw.WriteLine("""TotalSTCG"":" & Val(rs11.Fields("fig_3260").Value & "") & "")
-        sstcg = sstcg + Val(rs11.Fields("fig_643").Value & "") + Val(rs11.Fields("fig_3255").Value & "")
+        Jsw.WriteLine("""TotalSTCG"":" & RowFieldVal(rs11, "fig_3260") & "")
+        sstcg = sstcg + RowFieldVal(rs11, "fig_643") + RowFieldVal(rs11, "fig_3255")
         rs11.Close()
         WriteJSON("},")
         Jsw.WriteLine("""LongTermCapGain"":")
@@ -299,10 +299,10 @@ Partial Public Class frmZALVERIX6
         WriteJSON("{")
         Jsw.WriteLine("""DeductSec48"":")
         WriteJSON("{")
-        Jsw.WriteLine("""AquisitCost"":" & Val(rs11.Fields("fig_659").Value & "") & ",")
-        Jsw.WriteLine("""ImproveCost"":" & Val(rs11.Fields("fig_660").Value & "") & ",")
-        Jsw.WriteLine("""ExpOnTrans"":" & Val(rs11.Fields("fig_661").Value & "") & ",")
-        Jsw.WriteLine("""TotalDedn"":" & Val(rs11.Fields("fig_2biv").Value & ""))
+        Jsw.WriteLine("""AquisitCost"":" & RowFieldVal(rs11, "fig_659") & ",")
+        Jsw.WriteLine("""ImproveCost"":" & RowFieldVal(rs11, "fig_660") & ",")
+        Jsw.WriteLine("""ExpOnTrans"":" & RowFieldVal(rs11, "fig_661") & ",")
+        Jsw.WriteLine("""TotalDedn"":" & RowFieldVal(rs11, "fig_2biv"))
         WriteJSON("},")
 
         rsStcg1.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SHR_OTH'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
@@ -322,13 +322,13 @@ Partial Public Class frmZALVERIX6
         ' and the 20% pass-through LTCG (num5) are removed from the stored figures, because
         ' TotalAmtDeemedLtcg and PassThrIncNatureLTCG20Per report them separately. For example,
         ' fig_657 = 400000, numa3 = 10000 and num5 = 5000 give 385000.
-        Jsw.WriteLine("""FullConsideration"":" & Val(rs11.Fields("fig_657").Value & "") - numa3 - num5 & ",")
-        Jsw.WriteLine("""BalanceCG"":" & Val(rs11.Fields("fig_666").Value & "") - numa3 - num5 & ",")
+        Jsw.WriteLine("""FullConsideration"":" & RowFieldVal(rs11, "fig_657") - numa3 - num5 & ",")
+        Jsw.WriteLine("""BalanceCG"":" & RowFieldVal(rs11, "fig_666") - numa3 - num5 & ",")
         ' This call writes between BalanceCG and CapgainonAssets, so whatever it writes has to
         ' leave the object ready for one more key.
         Call FillExDetJSON(5)
-        Jsw.WriteLine("""CapgainonAssets"":" & Val(rs11.Fields("fig_2e").Value & "") - numa3 - num5 & "")
-        tltcg = tltcg + Val(rs11.Fields("fig_2e").Value & "")
+        Jsw.WriteLine("""CapgainonAssets"":" & RowFieldVal(rs11, "fig_2e") - numa3 - num5 & "")
+        tltcg = tltcg + RowFieldVal(rs11, "fig_2e")
         WriteJSON("},")
         Dim myvar2 As String = ""
 
@@ -370,8 +370,8 @@ Partial Public Class frmZALVERIX6
 
         ' AmtDeemedLtcg is written only when it is positive. TotalAmtDeemedLtcg is always written
         ' and also includes the long-term deemed sum numa3.
-        If Val(rs11.Fields("fig_3385").Value & "") > 0 Then Jsw.WriteLine("""AmtDeemedLtcg"":" & Val(rs11.Fields("fig_3385").Value & "") & ",")
-        Jsw.WriteLine("""TotalAmtDeemedLtcg"":" & Val(rs11.Fields("fig_3385").Value & "") + numa3 & ",")
+        If RowFieldVal(rs11, "fig_3385") > 0 Then Jsw.WriteLine("""AmtDeemedLtcg"":" & RowFieldVal(rs11, "fig_3385") & ",")
+        Jsw.WriteLine("""TotalAmtDeemedLtcg"":" & RowFieldVal(rs11, "fig_3385") + numa3 & ",")
         Jsw.WriteLine("""PassThrIncNatureLTCG"":" & num4 + num5 & ",")
         Jsw.WriteLine("""PassThrIncNatureLTCGUs112A"":" & num4 & ",")
         Jsw.WriteLine("""PassThrIncNatureLTCG20Per"":" & num5 & ",")
@@ -382,11 +382,11 @@ Partial Public Class frmZALVERIX6
         ' deemed LTCG joins the 20% bucket.
         quoteDObj = quoteDObj + num4
         pas3 = pas3 + num2
-        tltcg = tltcg + Val(rs11.Fields("fig_3385").Value & "")
+        tltcg = tltcg + RowFieldVal(rs11, "fig_3385")
         ' Both the written TotalLTCG and the closing total ret_cgain add pas1 on top of the stored
         ' figures.
-        Jsw.WriteLine("""TotalLTCG"":" & Val(rs11.Fields("fig_3390").Value & "") + pas1 & "")
-        ret_cgain = Val(rs11.Fields("fig_3400").Value & "") + pas1
+        Jsw.WriteLine("""TotalLTCG"":" & RowFieldVal(rs11, "fig_3390") + pas1 & "")
+        ret_cgain = RowFieldVal(rs11, "fig_3400") + pas1
         rs11.Close()
         WriteJSON("},")
         Dim tdeductcalimAmount As Double = 0
@@ -719,12 +719,13 @@ Partial Public Class frmZALVERIX6
         WriteJSON("{")
         Jsw.WriteLine("""DateRange"":")
         WriteJSON("{")
-        ' Only the first accrual period is floored at 0. The later periods are written as stored.
-        Jsw.WriteLine("""Upto15Of6"":" & IIf(Val(rs11.Fields("Fig_s1_5").Value.ToString & "") > 0, rs11.Fields("Fig_s1_5").Value.ToString, 0) & ",")
-        Jsw.WriteLine("""Up16Of6To15Of9"":" & rs11.Fields("Fig_s1_1").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & rs11.Fields("Fig_s1_2").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & rs11.Fields("Fig_s1_3").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & rs11.Fields("Fig_s1_4").Value.ToString & "")
+        ' Only the first accrual period is floored at 0. The later periods are written as their value
+        ' (0 for a Null field or when there is no ret_cgain row).
+        Jsw.WriteLine("""Upto15Of6"":" & IIf(RowFieldVal(rs11, "Fig_s1_5") > 0, RowFieldVal(rs11, "Fig_s1_5"), 0) & ",")
+        Jsw.WriteLine("""Up16Of6To15Of9"":" & RowFieldVal(rs11, "Fig_s1_1") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs11, "Fig_s1_2") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs11, "Fig_s1_3") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs11, "Fig_s1_4") & "")
         WriteJSON("}")
         WriteJSON("},")
         Jsw.WriteLine("""ShortTermUnder30Per"":")
@@ -742,11 +743,11 @@ Partial Public Class frmZALVERIX6
         WriteJSON("{")
         Jsw.WriteLine("""DateRange"":")
         WriteJSON("{")
-        Jsw.WriteLine("""Upto15Of6"":" & IIf(Val(rs11.Fields("Fig_s1_c").Value.ToString & "") > 0, rs11.Fields("Fig_s1_c").Value.ToString, 0) & ",")
-        Jsw.WriteLine("""Up16Of6To15Of9"":" & rs11.Fields("Fig_s1").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & rs11.Fields("Fig_s2").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & rs11.Fields("Fig_s3").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & rs11.Fields("Fig_s4").Value.ToString & "")
+        Jsw.WriteLine("""Upto15Of6"":" & IIf(RowFieldVal(rs11, "Fig_s1_c") > 0, RowFieldVal(rs11, "Fig_s1_c"), 0) & ",")
+        Jsw.WriteLine("""Up16Of6To15Of9"":" & RowFieldVal(rs11, "Fig_s1") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs11, "Fig_s2") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs11, "Fig_s3") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs11, "Fig_s4") & "")
         WriteJSON("}")
         WriteJSON("},")
         Jsw.WriteLine("""ShortTermUnderDTAARate"":")
@@ -764,22 +765,22 @@ Partial Public Class frmZALVERIX6
         WriteJSON("{")
         Jsw.WriteLine("""DateRange"":")
         WriteJSON("{")
-        Jsw.WriteLine("""Upto15Of6"":" & IIf(Val(rs11.Fields("Fig_l1_5").Value.ToString & "") > 0, rs11.Fields("Fig_l1_5").Value.ToString, 0) & ",")
-        Jsw.WriteLine("""Up16Of6To15Of9"":" & rs11.Fields("Fig_l1_1").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & rs11.Fields("Fig_l1_2").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & rs11.Fields("Fig_l1_3").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & rs11.Fields("Fig_l1_4").Value.ToString & "")
+        Jsw.WriteLine("""Upto15Of6"":" & IIf(RowFieldVal(rs11, "Fig_l1_5") > 0, RowFieldVal(rs11, "Fig_l1_5"), 0) & ",")
+        Jsw.WriteLine("""Up16Of6To15Of9"":" & RowFieldVal(rs11, "Fig_l1_1") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs11, "Fig_l1_2") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs11, "Fig_l1_3") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs11, "Fig_l1_4") & "")
         WriteJSON("}")
         WriteJSON("},")
         Jsw.WriteLine("""LongTermUnder20Per"":")
         WriteJSON("{")
         Jsw.WriteLine("""DateRange"":")
         WriteJSON("{")
-        Jsw.WriteLine("""Upto15Of6"":" & IIf(Val(rs11.Fields("Fig_l1_c").Value.ToString & "") > 0, rs11.Fields("Fig_l1_c").Value.ToString, 0) & ",")
-        Jsw.WriteLine("""Up16Of6To15Of9"":" & rs11.Fields("Fig_l1").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & rs11.Fields("Fig_l2").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & rs11.Fields("Fig_l3").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & rs11.Fields("Fig_l4").Value.ToString & "")
+        Jsw.WriteLine("""Upto15Of6"":" & IIf(RowFieldVal(rs11, "Fig_l1_c") > 0, RowFieldVal(rs11, "Fig_l1_c"), 0) & ",")
+        Jsw.WriteLine("""Up16Of6To15Of9"":" & RowFieldVal(rs11, "Fig_l1") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs11, "Fig_l2") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs11, "Fig_l3") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs11, "Fig_l4") & "")
         WriteJSON("}")
         WriteJSON("},")
         Jsw.WriteLine("""LongTermUnderDTAARate"":")

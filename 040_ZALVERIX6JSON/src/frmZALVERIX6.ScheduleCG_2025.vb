@@ -198,17 +198,17 @@ Partial Public Class frmZALVERIX6
         Jsw.WriteLine("""CapgainonAssets"":0")
         WriteJSON("},")
 
-        ' Fields are read from this row without checking for one, so a ret_cgain row must exist
-        ' for the client. Reading a field with no current row raises an error.
+        ' Fields are read from this row through RowFieldVal, so without a ret_cgain row for the
+        ' client the figures are 0.
         rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, adOpenStatic, adLockOptimistic)
         Jsw.WriteLine("""SaleOnOtherAssets"":")
         WriteJSON("{")
         Jsw.WriteLine("""DeductSec48"":")
         WriteJSON("{")
-        Jsw.WriteLine("""AquisitCost"":" & Val(rs.Fields("fig_609").Value & "") & ",")
-        Jsw.WriteLine("""ImproveCost"":" & Val(rs.Fields("fig_610").Value & "") & ",")
-        Jsw.WriteLine("""ExpOnTrans"":" & Val(rs.Fields("fig_611").Value & "") & ",")
-        Jsw.WriteLine("""TotalDedn"":" & Val(rs.Fields("fig_biv").Value & "") & "")
+        Jsw.WriteLine("""AquisitCost"":" & RowFieldVal(rs, "fig_609") & ",")
+        Jsw.WriteLine("""ImproveCost"":" & RowFieldVal(rs, "fig_610") & ",")
+        Jsw.WriteLine("""ExpOnTrans"":" & RowFieldVal(rs, "fig_611") & ",")
+        Jsw.WriteLine("""TotalDedn"":" & RowFieldVal(rs, "fig_biv") & "")
         WriteJSON("},")
 
         rs45.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SHR_OTH'", con, adOpenStatic, adLockOptimistic)
@@ -230,10 +230,10 @@ Partial Public Class frmZALVERIX6
         ' taken out of consideration, balance and gain here. Both are reported in their own fields
         ' (TotalAmtDeemedStcg and PassThrIncNatureSTCGAppRate). Example: fig_607 = 1000000, STCG__
         ' = 50000, ValOLDSTCGAPP = 20000 gives 930000.
-        Jsw.WriteLine("""FullConsideration"":" & Val(rs.Fields("fig_607").Value & "") - STCG__ - ValOLDSTCGAPP & ",")
-        Jsw.WriteLine("""BalanceCG"":" & Val(rs.Fields("fig_616").Value & "") - STCG__ - ValOLDSTCGAPP & ",")
-        Jsw.WriteLine("""LossSec94of7Or94of8"":" & Val(rs.Fields("fig_947").Value & "") & ",")
-        Jsw.WriteLine("""DeemedSTCGDeprAsset"":" & Val(rs.Fields("fig_643").Value & "") & ",")
+        Jsw.WriteLine("""FullConsideration"":" & RowFieldVal(rs, "fig_607") - STCG__ - ValOLDSTCGAPP & ",")
+        Jsw.WriteLine("""BalanceCG"":" & RowFieldVal(rs, "fig_616") - STCG__ - ValOLDSTCGAPP & ",")
+        Jsw.WriteLine("""LossSec94of7Or94of8"":" & RowFieldVal(rs, "fig_947") & ",")
+        Jsw.WriteLine("""DeemedSTCGDeprAsset"":" & RowFieldVal(rs, "fig_643") & ",")
         ' Val gives 0 for a year that is not numeric, which leaves this block out.
         If Val(Mid(GlYear, 1, 4)) >= 2021 Then
             Jsw.WriteLine("""ExemptionOrDednUs54"":")
@@ -244,11 +244,11 @@ Partial Public Class frmZALVERIX6
 
         ' The same net gain is added to STCGDTA below. If this expression changes, that line must
         ' change with it.
-        Jsw.WriteLine("""CapgainonAssets"":" & Val(rs.Fields("fig_2f").Value & "") + Val(rs.Fields("fig_643").Value & "") - STCG__ - ValOLDSTCGAPP & "")
+        Jsw.WriteLine("""CapgainonAssets"":" & RowFieldVal(rs, "fig_2f") + RowFieldVal(rs, "fig_643") - STCG__ - ValOLDSTCGAPP & "")
         WriteJSON("},")
-        STCGDTA = STCGDTA + Val(rs.Fields("fig_643").Value & "") + Val(rs.Fields("fig_2f").Value & "") - STCG__ - ValOLDSTCGAPP
-        Totcap = Totcap + Val(rs.Fields("fig_2f").Value & "")
-        Jsw.WriteLine("""TotalAmtDeemedStcg"":" & Val(rs.Fields("fig_3255").Value & "") + STCG__ & ",")
+        STCGDTA = STCGDTA + RowFieldVal(rs, "fig_643") + RowFieldVal(rs, "fig_2f") - STCG__ - ValOLDSTCGAPP
+        Totcap = Totcap + RowFieldVal(rs, "fig_2f")
+        Jsw.WriteLine("""TotalAmtDeemedStcg"":" & RowFieldVal(rs, "fig_3255") + STCG__ & ",")
         ' The pass-through STCG total is the sum of the three rate parts written below. The 30%
         ' part is always 0.
         Jsw.WriteLine("""PassThrIncNatureSTCG"":" & ValOLDSTCG2 + ValOLDSTCG3 + ValOLDSTCGAPP & ",")
@@ -265,8 +265,8 @@ Partial Public Class frmZALVERIX6
         Jsw.WriteLine("""TotalAmtNotTaxUsDTAAStcg"":0,")
         Jsw.WriteLine("""TotalAmtTaxUsDTAAStcg"":0,")
         ' TotalSTCG is taken straight from fig_3260, not summed from the sections above.
-        Jsw.WriteLine("""TotalSTCG"":" & Val(rs.Fields("fig_3260").Value & "") & "")
-        Totcap = Totcap + Val(rs.Fields("fig_643").Value & "") + Val(rs.Fields("fig_3255").Value & "")
+        Jsw.WriteLine("""TotalSTCG"":" & RowFieldVal(rs, "fig_3260") & "")
+        Totcap = Totcap + RowFieldVal(rs, "fig_643") + RowFieldVal(rs, "fig_3255")
         rs.Close()
         WriteJSON("},")
         Jsw.WriteLine("""LongTermCapGain"":")
@@ -578,10 +578,10 @@ Partial Public Class frmZALVERIX6
         End If
         rs45.Close()
         ' fig_2e is written here and added to LTCGTOT, while fig_2d joins the 54F pool.
-        Jsw.WriteLine("""TotalCapgainonAssets"":" & Val(rs.Fields("fig_2e").Value & "") & "")
+        Jsw.WriteLine("""TotalCapgainonAssets"":" & RowFieldVal(rs, "fig_2e") & "")
         WriteJSON("},")
-        Net54F = Net54F + Val(rs.Fields("fig_2d").Value & "")
-        LTCGTOT = LTCGTOT + Val(rs.Fields("fig_2e").Value & "")
+        Net54F = Net54F + RowFieldVal(rs, "fig_2d")
+        LTCGTOT = LTCGTOT + RowFieldVal(rs, "fig_2e")
         Dim FLAG1545 As String
         FLAG1545 = ""
         ' The first open only tests whether any rows exist. It is closed and the same query is
@@ -628,22 +628,22 @@ Partial Public Class frmZALVERIX6
         End If
         rs45.Close()
         ' AmtDeemedLtcg is written only when it is positive.
-        If Val(rs.Fields("fig_3385").Value & "") > 0 Then Jsw.WriteLine("""AmtDeemedLtcg"":" & Val(rs.Fields("fig_3385").Value & "") & ",")
+        If RowFieldVal(rs, "fig_3385") > 0 Then Jsw.WriteLine("""AmtDeemedLtcg"":" & RowFieldVal(rs, "fig_3385") & ",")
         ' The deemed LTCG is split: txt1 is the part before, and fig_3385 less txt1 is the part
         ' after. Only the "after" total adds CY45. Example: fig_3385 = 80000, CY45 = 20000, txt1 =
         ' 30000 gives AE 50000, TotalAE 70000 and TotalAmtDeemedLtcg 100000.
         rs45.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DEEMEDLTCGBE'", con, adOpenStatic, adLockOptimistic)
         If rs45.RecordCount > 0 Then
             Jsw.WriteLine("""AmtDeemedLtcgTransferBE"":" & Val(rs45.Fields("txt1").Value & "") & ",")
-            Jsw.WriteLine("""AmtDeemedLtcgTransferAE"":" & Val(rs.Fields("fig_3385").Value & "") - Val(rs45.Fields("txt1").Value & "") & ",")
+            Jsw.WriteLine("""AmtDeemedLtcgTransferAE"":" & RowFieldVal(rs, "fig_3385") - Val(rs45.Fields("txt1").Value & "") & ",")
             Jsw.WriteLine("""TotalAmtDeemedLtcgTransferBE"":" & Val(rs45.Fields("txt1").Value & "") & ",")
-            Jsw.WriteLine("""TotalAmtDeemedLtcgTransferAE"":" & Val(rs.Fields("fig_3385").Value & "") + CY45 - Val(rs45.Fields("txt1").Value & "") & ",")
+            Jsw.WriteLine("""TotalAmtDeemedLtcgTransferAE"":" & RowFieldVal(rs, "fig_3385") + CY45 - Val(rs45.Fields("txt1").Value & "") & ",")
             LTCG20 = LTCG20 + Val(rs45.Fields("txt1").Value & "")
-            LTCG12_5 = LTCG12_5 + Val(rs.Fields("fig_3385").Value & "") + CY45 - Val(rs45.Fields("txt1").Value & "")
+            LTCG12_5 = LTCG12_5 + RowFieldVal(rs, "fig_3385") + CY45 - Val(rs45.Fields("txt1").Value & "")
         End If
         rs45.Close()
         ' This is written whether or not a DEEMEDLTCGBE row exists, and it always includes CY45.
-        Jsw.WriteLine("""TotalAmtDeemedLtcg"":" & Val(rs.Fields("fig_3385").Value & "") + CY45 & ",")
+        Jsw.WriteLine("""TotalAmtDeemedLtcg"":" & RowFieldVal(rs, "fig_3385") + CY45 & ",")
         Jsw.WriteLine("""PassThrIncNatureLTCG"":" & ValOLDLTCG1 + ValOLDLTCG2 & ",")
         Jsw.WriteLine("""PassThrIncNatureLTCGUs112A"":" & ValOLDLTCG1 & ",")
         Jsw.WriteLine("""PassThrIncNatureLTCG20Per"":" & ValOLDLTCG2 & ",")
@@ -659,12 +659,12 @@ Partial Public Class frmZALVERIX6
         LTCG112A = LTCG112A + ValOLDLTCG1
 
         STT_ALL = STT_ALL + ValOLDSTCG2 + ValOLDSTCG3
-        LTCGTOT = LTCGTOT + Val(rs.Fields("fig_3385").Value & "")
+        LTCGTOT = LTCGTOT + RowFieldVal(rs, "fig_3385")
         ' TotalLTCG and CY45TO59 come from stored figures plus CY46TO241, not from the buckets
         ' summed above, so they only match those buckets if the stored figures do.
-        Jsw.WriteLine("""TotalLTCG"":" & Val(rs.Fields("fig_3390").Value & "") + CY46TO241 & "")
+        Jsw.WriteLine("""TotalLTCG"":" & RowFieldVal(rs, "fig_3390") + CY46TO241 & "")
         ' CY45TO59 is the chargeable capital-gains figure written at the very end of the method.
-        CY45TO59 = Val(rs.Fields("fig_3400").Value & "") + CY46TO241
+        CY45TO59 = RowFieldVal(rs, "fig_3400") + CY46TO241
         rs.Close()
         WriteJSON("},")
         Dim CLMTAXDED As Double
@@ -1117,15 +1117,14 @@ Partial Public Class frmZALVERIX6
         WriteJSON("{")
         Jsw.WriteLine("""DateRange"":")
         WriteJSON("{")
-        ' The DateCGS1 row must exist, because its fields are read directly. A Null field becomes
-        ' "" through ToString, and Val turns that into 0.
+        ' The DateCG rows are read through RowFieldVal: a Null field or a missing row gives 0.
         rs45.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DateCGS1'", con, adOpenStatic, adLockOptimistic)
 
-        Jsw.WriteLine("""Upto15Of6"":" & Val(rs45.Fields("Txt1").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of6To15Of9"":" & Val(rs45.Fields("Txt2").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & Val(rs45.Fields("Txt3").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & Val(rs45.Fields("Txt4").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & Val(rs45.Fields("Txt5").Value.ToString & ""))
+        Jsw.WriteLine("""Upto15Of6"":" & RowFieldVal(rs45, "Txt1") & ",")
+        Jsw.WriteLine("""Up16Of6To15Of9"":" & RowFieldVal(rs45, "Txt2") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs45, "Txt3") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs45, "Txt4") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs45, "Txt5"))
         rs45.Close()
         WriteJSON("}")
         WriteJSON("},")
@@ -1136,11 +1135,11 @@ Partial Public Class frmZALVERIX6
         rs45.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DateCGS2'", con, adOpenStatic, adLockOptimistic)
 
 
-        Jsw.WriteLine("""Upto15Of6"":" & Val(rs45.Fields("Txt1").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of6To15Of9"":" & Val(rs45.Fields("Txt2").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & Val(rs45.Fields("Txt3").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & Val(rs45.Fields("Txt4").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & Val(rs45.Fields("Txt5").Value.ToString & ""))
+        Jsw.WriteLine("""Upto15Of6"":" & RowFieldVal(rs45, "Txt1") & ",")
+        Jsw.WriteLine("""Up16Of6To15Of9"":" & RowFieldVal(rs45, "Txt2") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs45, "Txt3") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs45, "Txt4") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs45, "Txt5"))
         rs45.Close()
         WriteJSON("}")
         WriteJSON("},")
@@ -1161,13 +1160,13 @@ Partial Public Class frmZALVERIX6
         WriteJSON("{")
         Jsw.WriteLine("""DateRange"":")
         WriteJSON("{")
-        ' Only the first range is clamped at 0. The others are written as stored through ToString,
-        ' so those fields must hold numbers.
-        Jsw.WriteLine("""Upto15Of6"":" & IIf(Val(rs.Fields("Fig_s1_c").Value.ToString & "") > 0, rs.Fields("Fig_s1_c").Value.ToString, 0) & ",")
-        Jsw.WriteLine("""Up16Of6To15Of9"":" & rs.Fields("Fig_s1").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & rs.Fields("Fig_s2").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & rs.Fields("Fig_s3").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & rs.Fields("Fig_s4").Value.ToString)
+        ' Only the first range is clamped at 0. The others are written as their value (0 for a Null
+        ' field or when there is no ret_cgain row).
+        Jsw.WriteLine("""Upto15Of6"":" & IIf(RowFieldVal(rs, "Fig_s1_c") > 0, RowFieldVal(rs, "Fig_s1_c"), 0) & ",")
+        Jsw.WriteLine("""Up16Of6To15Of9"":" & RowFieldVal(rs, "Fig_s1") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs, "Fig_s2") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs, "Fig_s3") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs, "Fig_s4"))
         WriteJSON("}")
         WriteJSON("},")
         Jsw.WriteLine("""ShortTermUnderDTAARate"":")
@@ -1188,11 +1187,11 @@ Partial Public Class frmZALVERIX6
         Jsw.WriteLine("""DateRange"":")
         WriteJSON("{")
         rs45.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DateCGL1'", con, adOpenStatic, adLockOptimistic)
-        Jsw.WriteLine("""Upto15Of6"":" & Val(rs45.Fields("Txt1").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of6To15Of9"":" & Val(rs45.Fields("Txt2").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & Val(rs45.Fields("Txt3").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & Val(rs45.Fields("Txt4").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & Val(rs45.Fields("Txt5").Value.ToString & ""))
+        Jsw.WriteLine("""Upto15Of6"":" & RowFieldVal(rs45, "Txt1") & ",")
+        Jsw.WriteLine("""Up16Of6To15Of9"":" & RowFieldVal(rs45, "Txt2") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs45, "Txt3") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs45, "Txt4") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs45, "Txt5"))
         rs45.Close()
         WriteJSON("}")
         WriteJSON("},")
@@ -1201,11 +1200,11 @@ Partial Public Class frmZALVERIX6
         Jsw.WriteLine("""DateRange"":")
         WriteJSON("{")
         rs45.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DateCGL2'", con, adOpenStatic, adLockOptimistic)
-        Jsw.WriteLine("""Upto15Of6"":" & Val(rs45.Fields("Txt1").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of6To15Of9"":" & Val(rs45.Fields("Txt2").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & Val(rs45.Fields("Txt3").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & Val(rs45.Fields("Txt4").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & Val(rs45.Fields("Txt5").Value.ToString & ""))
+        Jsw.WriteLine("""Upto15Of6"":" & RowFieldVal(rs45, "Txt1") & ",")
+        Jsw.WriteLine("""Up16Of6To15Of9"":" & RowFieldVal(rs45, "Txt2") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs45, "Txt3") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs45, "Txt4") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs45, "Txt5"))
         rs45.Close()
         WriteJSON("}")
         WriteJSON("},")
@@ -1214,11 +1213,11 @@ Partial Public Class frmZALVERIX6
         Jsw.WriteLine("""DateRange"":")
         WriteJSON("{")
         rs45.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DateCGL3'", con, adOpenStatic, adLockOptimistic)
-        Jsw.WriteLine("""Upto15Of6"":" & Val(rs45.Fields("Txt1").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of6To15Of9"":" & Val(rs45.Fields("Txt2").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & Val(rs45.Fields("Txt3").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & Val(rs45.Fields("Txt4").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & Val(rs45.Fields("Txt5").Value.ToString & ""))
+        Jsw.WriteLine("""Upto15Of6"":" & RowFieldVal(rs45, "Txt1") & ",")
+        Jsw.WriteLine("""Up16Of6To15Of9"":" & RowFieldVal(rs45, "Txt2") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs45, "Txt3") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs45, "Txt4") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs45, "Txt5"))
         rs45.Close()
         WriteJSON("}")
         WriteJSON("},")

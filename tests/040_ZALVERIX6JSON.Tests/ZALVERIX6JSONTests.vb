@@ -128,6 +128,18 @@ Public Class ZALVERIX6JSONTests
         Assert.Equal("0", losses.Element("InLtcg20Per").Element("LtclSetOff10Per").Value)
     End Sub
 
+    <Fact>
+    Public Sub WritesZeroCapitalGainsForAClientWithoutACapitalGainRowInBothWriters()
+        ' Z6G has no ret_cgain row (nor DateCG rows): AY 2024-25 goes through SchCGJSON, 2025-26 through SchCGJSON25.
+        For Each code In {"Z6G2024-25", "Z6G2025-26"}
+            Dim text = ""
+            Dim cg = Generate(code, text).Element("ScheduleCG")
+            Assert.Equal("0", cg.Element("ShortTermCapGain").Element("TotalSTCG").Value)
+            Assert.Equal("0", cg.Element("LongTermCapGain").Element("TotalLTCG").Value)
+            Assert.Equal("0", cg.Element("IncChargeableHeadCapGain").Value)
+        Next
+    End Sub
+
     ' The codes of the ScheduleSI list in order, as "code rate income".
     Private Shared Function SplRows(z As XElement) As String()
         Return z.Element("ScheduleSI").Element("SplCodeRateTax").Elements().Select(Function(r) r.Element("SecCode").Value & " " & r.Element("SplRatePercent").Value & " " & r.Element("SplRateInc").Value).ToArray()

@@ -311,3 +311,8 @@ INSERT INTO efile (code, type) VALUES ('Z6D2022-23', 'Cap2014_3');
 INSERT INTO ret_cgain (code,fig_2biv,fig_2d,fig_2e,fig_2f,fig_3255,fig_3260,fig_3385,fig_3390,fig_3400,fig_3d,fig_3e,fig_607,fig_609,fig_610,fig_611,fig_616,fig_643,fig_657,fig_659,fig_660,fig_661,fig_666,fig_947,fig_biv,fig_l1,fig_l1_1,fig_l1_2,fig_l1_3,fig_l1_4,fig_l1_5,fig_l1_c,fig_l2,fig_l3,fig_l4,fig_s1,fig_s1_1,fig_s1_2,fig_s1_3,fig_s1_4,fig_s1_5,fig_s1_c,fig_s2,fig_s3,fig_s4) VALUES ('Z6D2022-23','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0','0');
 INSERT INTO ret_misc (code, fig_5520) VALUES ('Z6D2022-23', '5000');
 INSERT INTO efile (code, type, num1, txt2, txt3, txt4, txt5, txt6) VALUES ('Z6D2022-23', 'DTAA_IE', '5000', 'SINGAPORE', '7', 'BP', 'Y', '65');
+-- Z6G2024-25 and Z6G2025-26 (AAACZ6009P), AY 2024-25 and 2025-26: a company with no capital gain at all (no ret_cgain
+-- row and no capital-gain efile rows).
+INSERT INTO ret_1 (code, assyr, pan, ass_name, add1, add5, add6, pincode, dob, status, r_sec, q_resident, ver_name, ver_place, ver_date, n_company, q_44aa, q_44ab_a) VALUES
+ ('Z6G2024-25', '2024-25', 'AAACZ6009P', 'ZETA NINE SERVICES PVT LTD', '6 CANAL ROAD', 'INDORE', 'MADHYA PRADESH', '452001', '01/04/2016', '2', '11', '1', 'RAHUL JAIN', 'INDORE', '30/10/2024', '4', '0', '0'),
+ ('Z6G2025-26', '2025-26', 'AAACZ6009P', 'ZETA NINE SERVICES PVT LTD', '6 CANAL ROAD', 'INDORE', 'MADHYA PRADESH', '452001', '01/04/2016', '2', '11', '1', 'RAHUL JAIN', 'INDORE', '30/10/2025', '4', '0', '0');
