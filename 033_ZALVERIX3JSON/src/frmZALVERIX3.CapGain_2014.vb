@@ -184,8 +184,8 @@ Partial Public Class frmZALVERIX3
         LogFile.WriteLine("</NRISecur115AD>")
 
 
-        ' Fields of this recordset are read without a count check, so a ret_cgain row must exist
-        ' for the client. Only the first row is used.
+        ' Fields of this recordset are read through RowFieldVal, so without a ret_cgain row they
+        ' are 0. Only the first row is used.
         ADO_Riginal.Open("select * from ret_cgain where code = '" & CodeSql & _
                "'", Connection2, ADODB.CursorTypeEnum.adOpenStatic, _
                ADODB.LockTypeEnum.adLockOptimistic)
@@ -215,24 +215,24 @@ Partial Public Class frmZALVERIX3
         ' 20000 give CapgainonAssets 80000 and TotalAmtDeemedStcg 25000, together 105000 as in
         ' CapGAr. Subtraction binds tighter than &, so the difference is worked out before it is
         ' joined to the tag text.
-        LogFile.WriteLine("<FullConsideration>" & Val(ADO_Riginal.Fields("fig_607").Value & "") - SHRSET & "</FullConsideration>")
+        LogFile.WriteLine("<FullConsideration>" & RowFieldVal(ADO_Riginal, "fig_607") - SHRSET & "</FullConsideration>")
         LogFile.WriteLine("<DeductSec48>")
-        LogFile.WriteLine("<AquisitCost>" & Val(ADO_Riginal.Fields("fig_609").Value & "") & "</AquisitCost>")
-        LogFile.WriteLine("<ImproveCost>" & Val(ADO_Riginal.Fields("fig_610").Value & "") & "</ImproveCost>")
-        LogFile.WriteLine("<ExpOnTrans>" & Val(ADO_Riginal.Fields("fig_611").Value & "") & "</ExpOnTrans>")
-        LogFile.WriteLine("<TotalDedn>" & Val(ADO_Riginal.Fields("fig_biv").Value & "") & "</TotalDedn>")
+        LogFile.WriteLine("<AquisitCost>" & RowFieldVal(ADO_Riginal, "fig_609") & "</AquisitCost>")
+        LogFile.WriteLine("<ImproveCost>" & RowFieldVal(ADO_Riginal, "fig_610") & "</ImproveCost>")
+        LogFile.WriteLine("<ExpOnTrans>" & RowFieldVal(ADO_Riginal, "fig_611") & "</ExpOnTrans>")
+        LogFile.WriteLine("<TotalDedn>" & RowFieldVal(ADO_Riginal, "fig_biv") & "</TotalDedn>")
         LogFile.WriteLine("</DeductSec48>")
-        LogFile.WriteLine("<BalanceCG>" & Val(ADO_Riginal.Fields("fig_616").Value & "") - SHRSET & "</BalanceCG>")
-        LogFile.WriteLine("<LossSec94of7Or94of8>" & Val(ADO_Riginal.Fields("fig_947").Value & "") & "</LossSec94of7Or94of8>")
+        LogFile.WriteLine("<BalanceCG>" & RowFieldVal(ADO_Riginal, "fig_616") - SHRSET & "</BalanceCG>")
+        LogFile.WriteLine("<LossSec94of7Or94of8>" & RowFieldVal(ADO_Riginal, "fig_947") & "</LossSec94of7Or94of8>")
 
-        LogFile.WriteLine("<CapgainonAssets>" & Val(ADO_Riginal.Fields("fig_2f").Value & "") - SHRSET & "</CapgainonAssets>")
+        LogFile.WriteLine("<CapgainonAssets>" & RowFieldVal(ADO_Riginal, "fig_2f") - SHRSET & "</CapgainonAssets>")
 
         LogFile.WriteLine("</SaleOnOtherAssets>")
-        CapGAr = CapGAr + Val(ADO_Riginal.Fields("fig_2f").Value & "")
+        CapGAr = CapGAr + RowFieldVal(ADO_Riginal, "fig_2f")
         '*****************************************************************
 
         If Val(Mid(Glyear, 1, 4)) < 2015 Then
-            LogFile.WriteLine("<AmtDeemedCGSec54>" & Val(ADO_Riginal.Fields("fig_3255").Value & "") & "</AmtDeemedCGSec54>")
+            LogFile.WriteLine("<AmtDeemedCGSec54>" & RowFieldVal(ADO_Riginal, "fig_3255") & "</AmtDeemedCGSec54>")
         Else
 
             ADPP.Open("select * from efile where code = '" & CodeSql & _
@@ -302,10 +302,10 @@ Partial Public Class frmZALVERIX3
             ADPP.Close()
 
             ' AmtDeemedStcg is left out when it is zero, but TotalAmtDeemedStcg is always written.
-            If Val(ADO_Riginal.Fields("fig_3255").Value & "") <> 0 Then
-                LogFile.WriteLine("<AmtDeemedStcg>" & Val(ADO_Riginal.Fields("fig_3255").Value & "") & "</AmtDeemedStcg>")
+            If RowFieldVal(ADO_Riginal, "fig_3255") <> 0 Then
+                LogFile.WriteLine("<AmtDeemedStcg>" & RowFieldVal(ADO_Riginal, "fig_3255") & "</AmtDeemedStcg>")
             End If
-            LogFile.WriteLine("<TotalAmtDeemedStcg>" & Val(ADO_Riginal.Fields("fig_3255").Value & "") + SHRSET & "</TotalAmtDeemedStcg>")
+            LogFile.WriteLine("<TotalAmtDeemedStcg>" & RowFieldVal(ADO_Riginal, "fig_3255") + SHRSET & "</TotalAmtDeemedStcg>")
             If Val(Mid(Glyear, 1, 4)) >= 2018 Then
                 LogFile.WriteLine("<TotalAmtNotTaxUsDTAAStcg>0</TotalAmtNotTaxUsDTAAStcg>")
             End If
@@ -315,11 +315,11 @@ Partial Public Class frmZALVERIX3
 
         ' fig_3255 counts toward CapGAr in every year, including the pre-2015 path that writes it
         ' as AmtDeemedCGSec54.
-        CapGAr = CapGAr + Val(ADO_Riginal.Fields("fig_3255").Value & "")
+        CapGAr = CapGAr + RowFieldVal(ADO_Riginal, "fig_3255")
 
         ' The total comes from the stored fig_3260 and is not recomputed from the sections written
         ' above.
-        LogFile.WriteLine("<TotalSTCG>" & Val(ADO_Riginal.Fields("fig_3260").Value & "") & "</TotalSTCG>")
+        LogFile.WriteLine("<TotalSTCG>" & RowFieldVal(ADO_Riginal, "fig_3260") & "</TotalSTCG>")
 
         ADO_Riginal.Close()
         LogFile.WriteLine("</ShortTermCapGainFor23>")
@@ -496,7 +496,7 @@ Partial Public Class frmZALVERIX3
         '********** 2014
         If Val(Mid(Glyear, 1, 4)) < 2015 Then
             LogFile.WriteLine("<ExemptionOrDednUs54>")
-            LogFile.WriteLine("<ExemptionGrandTotal>" & Val(ADO_Riginal.Fields("fig_3385").Value & "") & "</ExemptionGrandTotal>")
+            LogFile.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(ADO_Riginal, "fig_3385") & "</ExemptionGrandTotal>")
             LogFile.WriteLine("</ExemptionOrDednUs54>")
         Else
             ADPP.Open("select * from efile where code = '" & CodeSql & _
@@ -554,10 +554,10 @@ Partial Public Class frmZALVERIX3
 
             ADPP.Close()
 
-            If Val(ADO_Riginal.Fields("fig_3385").Value & "") <> 0 Then
-                LogFile.WriteLine("<AmtDeemedLtcg>" & Val(ADO_Riginal.Fields("fig_3385").Value & "") & "</AmtDeemedLtcg>")
+            If RowFieldVal(ADO_Riginal, "fig_3385") <> 0 Then
+                LogFile.WriteLine("<AmtDeemedLtcg>" & RowFieldVal(ADO_Riginal, "fig_3385") & "</AmtDeemedLtcg>")
             End If
-            LogFile.WriteLine("<TotalAmtDeemedLtcg>" & Val(ADO_Riginal.Fields("fig_3385").Value & "") + TMAMT & "</TotalAmtDeemedLtcg>")
+            LogFile.WriteLine("<TotalAmtDeemedLtcg>" & RowFieldVal(ADO_Riginal, "fig_3385") + TMAMT & "</TotalAmtDeemedLtcg>")
 
             If Val(Mid(Glyear, 1, 4)) >= 2018 Then
                 LogFile.WriteLine("<TotalAmtNotTaxUsDTAALtcg>0</TotalAmtNotTaxUsDTAALtcg>")
@@ -566,15 +566,15 @@ Partial Public Class frmZALVERIX3
         End If
 
         ' fig_3385 counts toward CapG20s in every year.
-        CapG20s = CapG20s + Val(ADO_Riginal.Fields("fig_3385").Value & "")
+        CapG20s = CapG20s + RowFieldVal(ADO_Riginal, "fig_3385")
 
-        LogFile.WriteLine("<TotalLTCG>" & Val(ADO_Riginal.Fields("fig_3390").Value & "") & "</TotalLTCG>")
+        LogFile.WriteLine("<TotalLTCG>" & RowFieldVal(ADO_Riginal, "fig_3390") & "</TotalLTCG>")
 
         LogFile.WriteLine("</LongTermCapGain23>")
 
         ' The schedule total comes from fig_3400. It sits after LongTermCapGain23 closes but still
         ' inside ScheduleCGFor23.
-        LogFile.WriteLine("<TotScheduleCGFor23>" & Val(ADO_Riginal.Fields("fig_3400").Value & "") & "</TotScheduleCGFor23>")
+        LogFile.WriteLine("<TotScheduleCGFor23>" & RowFieldVal(ADO_Riginal, "fig_3400") & "</TotScheduleCGFor23>")
 
         ADO_Riginal.Close()
 
@@ -879,13 +879,13 @@ Partial Public Class frmZALVERIX3
         LogFile.WriteLine("<ShortTermUnder15Per>")
         LogFile.WriteLine("<DateRange>")
         ' From 2017 an extra Upto15Of6 range is written first, and only a positive stored amount
-        ' is kept there. The other amounts are written with ToString, so a Null field gives an
-        ' empty tag.
-        If Val(Mid(Glyear, 1, 4)) >= 2017 Then LogFile.WriteLine("<Upto15Of6>" & IIf(Val(ADO_Riginal.Fields("Fig_s1_5").Value.ToString & "") > 0, ADO_Riginal.Fields("Fig_s1_5").Value.ToString, 0) & "</Upto15Of6> ")
-        LogFile.WriteLine("<Upto15Of9>" & ADO_Riginal.Fields("Fig_s1_1").Value.ToString & "</Upto15Of9> ")
-        LogFile.WriteLine("<Up16Of9To15Of12>" & ADO_Riginal.Fields("Fig_s1_2").Value.ToString & "</Up16Of9To15Of12> ")
-        LogFile.WriteLine("<Up16Of12To15Of3>" & ADO_Riginal.Fields("Fig_s1_3").Value.ToString & "</Up16Of12To15Of3> ")
-        LogFile.WriteLine("<Up16Of3To31Of3>" & ADO_Riginal.Fields("Fig_s1_4").Value.ToString & "</Up16Of3To31Of3> ")
+        ' is kept there. The other amounts are written as stored, 0 for a Null field or when there
+        ' is no row.
+        If Val(Mid(Glyear, 1, 4)) >= 2017 Then LogFile.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(ADO_Riginal, "Fig_s1_5") > 0, RowFieldVal(ADO_Riginal, "Fig_s1_5"), 0) & "</Upto15Of6> ")
+        LogFile.WriteLine("<Upto15Of9>" & RowFieldVal(ADO_Riginal, "Fig_s1_1") & "</Upto15Of9> ")
+        LogFile.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(ADO_Riginal, "Fig_s1_2") & "</Up16Of9To15Of12> ")
+        LogFile.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(ADO_Riginal, "Fig_s1_3") & "</Up16Of12To15Of3> ")
+        LogFile.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(ADO_Riginal, "Fig_s1_4") & "</Up16Of3To31Of3> ")
         LogFile.WriteLine("</DateRange>")
         LogFile.WriteLine("</ShortTermUnder15Per>")
         '******
@@ -902,32 +902,32 @@ Partial Public Class frmZALVERIX3
         '*******
         LogFile.WriteLine("<ShortTermUnderAppRate>")
         LogFile.WriteLine("<DateRange>")
-        If Val(Mid(Glyear, 1, 4)) >= 2017 Then LogFile.WriteLine("<Upto15Of6>" & IIf(Val(ADO_Riginal.Fields("Fig_s1_c").Value.ToString & "") > 0, ADO_Riginal.Fields("Fig_s1_c").Value.ToString, 0) & "</Upto15Of6> ")
-        LogFile.WriteLine("<Upto15Of9>" & ADO_Riginal.Fields("Fig_s1").Value.ToString & "</Upto15Of9> ")
-        LogFile.WriteLine("<Up16Of9To15Of12>" & ADO_Riginal.Fields("Fig_s2").Value.ToString & "</Up16Of9To15Of12> ")
-        LogFile.WriteLine("<Up16Of12To15Of3>" & ADO_Riginal.Fields("Fig_s3").Value.ToString & "</Up16Of12To15Of3> ")
-        LogFile.WriteLine("<Up16Of3To31Of3>" & ADO_Riginal.Fields("Fig_s4").Value.ToString & "</Up16Of3To31Of3> ")
+        If Val(Mid(Glyear, 1, 4)) >= 2017 Then LogFile.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(ADO_Riginal, "Fig_s1_c") > 0, RowFieldVal(ADO_Riginal, "Fig_s1_c"), 0) & "</Upto15Of6> ")
+        LogFile.WriteLine("<Upto15Of9>" & RowFieldVal(ADO_Riginal, "Fig_s1") & "</Upto15Of9> ")
+        LogFile.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(ADO_Riginal, "Fig_s2") & "</Up16Of9To15Of12> ")
+        LogFile.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(ADO_Riginal, "Fig_s3") & "</Up16Of12To15Of3> ")
+        LogFile.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(ADO_Riginal, "Fig_s4") & "</Up16Of3To31Of3> ")
         LogFile.WriteLine("</DateRange>")
         LogFile.WriteLine("</ShortTermUnderAppRate>")
 
         '*******
         LogFile.WriteLine("<LongTermUnder10Per>")
         LogFile.WriteLine("<DateRange>")
-        If Val(Mid(Glyear, 1, 4)) >= 2017 Then LogFile.WriteLine("<Upto15Of6>" & IIf(Val(ADO_Riginal.Fields("Fig_l1_5").Value.ToString & "") > 0, ADO_Riginal.Fields("Fig_l1_5").Value.ToString, 0) & "</Upto15Of6> ")
-        LogFile.WriteLine("<Upto15Of9>" & ADO_Riginal.Fields("Fig_l1_1").Value.ToString & "</Upto15Of9> ")
-        LogFile.WriteLine("<Up16Of9To15Of12>" & ADO_Riginal.Fields("Fig_l1_2").Value.ToString & "</Up16Of9To15Of12> ")
-        LogFile.WriteLine("<Up16Of12To15Of3>" & ADO_Riginal.Fields("Fig_l1_3").Value.ToString & "</Up16Of12To15Of3> ")
-        LogFile.WriteLine("<Up16Of3To31Of3>" & ADO_Riginal.Fields("Fig_l1_4").Value.ToString & "</Up16Of3To31Of3> ")
+        If Val(Mid(Glyear, 1, 4)) >= 2017 Then LogFile.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(ADO_Riginal, "Fig_l1_5") > 0, RowFieldVal(ADO_Riginal, "Fig_l1_5"), 0) & "</Upto15Of6> ")
+        LogFile.WriteLine("<Upto15Of9>" & RowFieldVal(ADO_Riginal, "Fig_l1_1") & "</Upto15Of9> ")
+        LogFile.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(ADO_Riginal, "Fig_l1_2") & "</Up16Of9To15Of12> ")
+        LogFile.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(ADO_Riginal, "Fig_l1_3") & "</Up16Of12To15Of3> ")
+        LogFile.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(ADO_Riginal, "Fig_l1_4") & "</Up16Of3To31Of3> ")
         LogFile.WriteLine("</DateRange>")
         LogFile.WriteLine("</LongTermUnder10Per>")
         '******
         LogFile.WriteLine("<LongTermUnder20Per>")
         LogFile.WriteLine("<DateRange>")
-        If Val(Mid(Glyear, 1, 4)) >= 2017 Then LogFile.WriteLine("<Upto15Of6>" & IIf(Val(ADO_Riginal.Fields("Fig_l1_c").Value.ToString & "") > 0, ADO_Riginal.Fields("Fig_l1_c").Value.ToString, 0) & "</Upto15Of6> ")
-        LogFile.WriteLine("<Upto15Of9>" & ADO_Riginal.Fields("Fig_l1").Value.ToString & "</Upto15Of9> ")
-        LogFile.WriteLine("<Up16Of9To15Of12>" & ADO_Riginal.Fields("Fig_l2").Value.ToString & "</Up16Of9To15Of12> ")
-        LogFile.WriteLine("<Up16Of12To15Of3>" & ADO_Riginal.Fields("Fig_l3").Value.ToString & "</Up16Of12To15Of3> ")
-        LogFile.WriteLine("<Up16Of3To31Of3>" & ADO_Riginal.Fields("Fig_l4").Value.ToString & "</Up16Of3To31Of3> ")
+        If Val(Mid(Glyear, 1, 4)) >= 2017 Then LogFile.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(ADO_Riginal, "Fig_l1_c") > 0, RowFieldVal(ADO_Riginal, "Fig_l1_c"), 0) & "</Upto15Of6> ")
+        LogFile.WriteLine("<Upto15Of9>" & RowFieldVal(ADO_Riginal, "Fig_l1") & "</Upto15Of9> ")
+        LogFile.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(ADO_Riginal, "Fig_l2") & "</Up16Of9To15Of12> ")
+        LogFile.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(ADO_Riginal, "Fig_l3") & "</Up16Of12To15Of3> ")
+        LogFile.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(ADO_Riginal, "Fig_l4") & "</Up16Of3To31Of3> ")
         LogFile.WriteLine("</DateRange>")
         LogFile.WriteLine("</LongTermUnder20Per>")
         LogFile.WriteLine("</AccruOrRecOfCG>")

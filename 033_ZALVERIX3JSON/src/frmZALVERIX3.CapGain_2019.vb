@@ -181,8 +181,7 @@ Partial Public Class frmZALVERIX3
         SW.WriteLine("<LossSec94of7Or94of8>0</LossSec94of7Or94of8>")
         SW.WriteLine("<CapgainonAssets>0</CapgainonAssets>")
         SW.WriteLine("</NRISecur115AD>")
-        ' A ret_cgain row for the client is expected here, since its fields are read without a
-        ' RecordCount check.
+        ' The ret_cgain fields are read through RowFieldVal, so without a row they are 0.
         Rs1.Open(CodeCommand("select * from ret_cgain where code = ?"), , adOpenStatic, adLockOptimistic)
         SW.WriteLine("<SaleOnOtherAssets>")
         If Val(Mid(Glyear, 1, 4)) >= 2018 Then
@@ -205,22 +204,22 @@ Partial Public Class frmZALVERIX3
         ' gain alike, so the three tags stay consistent. Both amounts are reported again further
         ' on, Ttt_2015_s under TotalAmtDeemedStcg and LTCGForSet under
         ' PassThrIncNatureSTCGAppRate. For example, 500000 - 20000 - 30000 = 450000.
-        SW.WriteLine("<FullConsideration>" & Val(Rs1.Fields("fig_607").Value & "") - Ttt_2015_s - LTCGForSet & "</FullConsideration>")
+        SW.WriteLine("<FullConsideration>" & RowFieldVal(Rs1, "fig_607") - Ttt_2015_s - LTCGForSet & "</FullConsideration>")
         SW.WriteLine("<DeductSec48>")
-        SW.WriteLine("<AquisitCost>" & Val(Rs1.Fields("fig_609").Value & "") & "</AquisitCost>")
-        SW.WriteLine("<ImproveCost>" & Val(Rs1.Fields("fig_610").Value & "") & "</ImproveCost>")
-        SW.WriteLine("<ExpOnTrans>" & Val(Rs1.Fields("fig_611").Value & "") & "</ExpOnTrans>")
-        SW.WriteLine("<TotalDedn>" & Val(Rs1.Fields("fig_biv").Value & "") & "</TotalDedn>")
+        SW.WriteLine("<AquisitCost>" & RowFieldVal(Rs1, "fig_609") & "</AquisitCost>")
+        SW.WriteLine("<ImproveCost>" & RowFieldVal(Rs1, "fig_610") & "</ImproveCost>")
+        SW.WriteLine("<ExpOnTrans>" & RowFieldVal(Rs1, "fig_611") & "</ExpOnTrans>")
+        SW.WriteLine("<TotalDedn>" & RowFieldVal(Rs1, "fig_biv") & "</TotalDedn>")
         SW.WriteLine("</DeductSec48>")
-        SW.WriteLine("<BalanceCG>" & Val(Rs1.Fields("fig_616").Value & "") - Ttt_2015_s - LTCGForSet & "</BalanceCG>")
-        SW.WriteLine("<LossSec94of7Or94of8>" & Val(Rs1.Fields("fig_947").Value & "") & "</LossSec94of7Or94of8>")
-        SW.WriteLine("<CapgainonAssets>" & Val(Rs1.Fields("fig_2f").Value & "") - Ttt_2015_s - LTCGForSet & "</CapgainonAssets>")
+        SW.WriteLine("<BalanceCG>" & RowFieldVal(Rs1, "fig_616") - Ttt_2015_s - LTCGForSet & "</BalanceCG>")
+        SW.WriteLine("<LossSec94of7Or94of8>" & RowFieldVal(Rs1, "fig_947") & "</LossSec94of7Or94of8>")
+        SW.WriteLine("<CapgainonAssets>" & RowFieldVal(Rs1, "fig_2f") - Ttt_2015_s - LTCGForSet & "</CapgainonAssets>")
         SW.WriteLine("</SaleOnOtherAssets>")
         ' Stt_3 takes fig_2f as stored, without the two deductions applied to the CapgainonAssets
         ' tag above.
-        Stt_3 = Stt_3 + Val(Rs1.Fields("fig_2f").Value & "")
+        Stt_3 = Stt_3 + RowFieldVal(Rs1, "fig_2f")
         If Val(Mid(Glyear, 1, 4)) < 2015 Then
-            SW.WriteLine("<AmtDeemedCGSec54>" & Val(Rs1.Fields("fig_3255").Value & "") & "</AmtDeemedCGSec54>")
+            SW.WriteLine("<AmtDeemedCGSec54>" & RowFieldVal(Rs1, "fig_3255") & "</AmtDeemedCGSec54>")
         Else
             '2015 new
             Rs2.Open(CodeCommand("select * from efile where code = ? and type = 'S_2015_DEEM' order by num1"), , adOpenStatic, adLockOptimistic)
@@ -269,10 +268,10 @@ Partial Public Class frmZALVERIX3
             ' AmtDeemedStcg is left out when it is zero, but the total is always written. For
             ' example, fig_3255 of 10000 plus Ttt_2015_s of 20000 gives a TotalAmtDeemedStcg of
             ' 30000.
-            If Val(Rs1.Fields("fig_3255").Value & "") <> 0 Then
-                SW.WriteLine("<AmtDeemedStcg>" & Val(Rs1.Fields("fig_3255").Value & "") & "</AmtDeemedStcg>")
+            If RowFieldVal(Rs1, "fig_3255") <> 0 Then
+                SW.WriteLine("<AmtDeemedStcg>" & RowFieldVal(Rs1, "fig_3255") & "</AmtDeemedStcg>")
             End If
-            SW.WriteLine("<TotalAmtDeemedStcg>" & Val(Rs1.Fields("fig_3255").Value & "") + Ttt_2015_s & "</TotalAmtDeemedStcg>")
+            SW.WriteLine("<TotalAmtDeemedStcg>" & RowFieldVal(Rs1, "fig_3255") + Ttt_2015_s & "</TotalAmtDeemedStcg>")
 
             ' The total is the sum of the two lines below: STCGForSet goes under 15% and
             ' LTCGForSet under the applicable rate. For example, 5000 + 3000 = 8000.
@@ -287,8 +286,8 @@ Partial Public Class frmZALVERIX3
         End If
         ' fig_3255 joins the applicable-rate short-term bucket in every year, including before
         ' 2015 when it is written as AmtDeemedCGSec54.
-        Stt_3 = Stt_3 + Val(Rs1.Fields("fig_3255").Value & "")
-        SW.WriteLine("<TotalSTCG>" & Val(Rs1.Fields("fig_3260").Value & "") & "</TotalSTCG>")
+        Stt_3 = Stt_3 + RowFieldVal(Rs1, "fig_3255")
+        SW.WriteLine("<TotalSTCG>" & RowFieldVal(Rs1, "fig_3260") & "</TotalSTCG>")
         Rs1.Close()
         SW.WriteLine("</ShortTermCapGainFor23>")
 
@@ -492,9 +491,8 @@ Partial Public Class frmZALVERIX3
         SW.WriteLine("<BalOtherthanSpecAsset>0</BalOtherthanSpecAsset>")
         SW.WriteLine("</NRISaleofForeignAsset>")
         ' This ret_cgain recordset stays open past the End If until the close after
-        ' TotScheduleCGFor23, because fig_3385, fig_3390 and fig_3400 are read from it there. A
-        ' ret_cgain row for the client is expected; the fields below are read without a
-        ' RecordCount check.
+        ' TotScheduleCGFor23, because fig_3385, fig_3390 and fig_3400 are read from it there
+        ' (through RowFieldVal, 0 when the client has no ret_cgain row).
         Rs1.Open(CodeCommand("select * from ret_cgain where code = ?"), , adOpenStatic, adLockOptimistic)
         If Rs1.RecordCount > 0 Then
             SW.WriteLine("<SaleofAssetNA>")
@@ -544,7 +542,7 @@ Partial Public Class frmZALVERIX3
         '2015 new
         If Val(Mid(Glyear, 1, 4)) < 2015 Then
             SW.WriteLine("<ExemptionOrDednUs54>")
-            SW.WriteLine("<ExemptionGrandTotal>" & Val(Rs1.Fields("fig_3385").Value & "") & "</ExemptionGrandTotal>")
+            SW.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(Rs1, "fig_3385") & "</ExemptionGrandTotal>")
             SW.WriteLine("</ExemptionOrDednUs54>")
         Else
             '2015 new
@@ -585,10 +583,10 @@ Partial Public Class frmZALVERIX3
             End If
             Rs2.Close()
 
-            If Val(Rs1.Fields("fig_3385").Value & "") <> 0 Then
-                SW.WriteLine("<AmtDeemedLtcg>" & Val(Rs1.Fields("fig_3385").Value & "") & "</AmtDeemedLtcg>")
+            If RowFieldVal(Rs1, "fig_3385") <> 0 Then
+                SW.WriteLine("<AmtDeemedLtcg>" & RowFieldVal(Rs1, "fig_3385") & "</AmtDeemedLtcg>")
             End If
-            SW.WriteLine("<TotalAmtDeemedLtcg>" & Val(Rs1.Fields("fig_3385").Value & "") + Ttt_2015 & "</TotalAmtDeemedLtcg>")
+            SW.WriteLine("<TotalAmtDeemedLtcg>" & RowFieldVal(Rs1, "fig_3385") + Ttt_2015 & "</TotalAmtDeemedLtcg>")
 
             ' m2_7 is reported on its own under 112A only from 2020, and m2_8 under 20%. For
             ' example, 7000 + 8000 = 15000.
@@ -606,12 +604,12 @@ Partial Public Class frmZALVERIX3
         ' written. Ltt_1 gets m2_7, Stt_1 gets STCGForSet, and Ltt_2 gets fig_3385.
         Ltt_1 = Ltt_1 + m2_7
         Stt_1 = Stt_1 + STCGForSet
-        Ltt_2 = Ltt_2 + Val(Rs1.Fields("fig_3385").Value & "")
+        Ltt_2 = Ltt_2 + RowFieldVal(Rs1, "fig_3385")
         ' For example, a fig_3390 of 200000 plus a proviso gain of 300000 gives 500000.
-        SW.WriteLine("<TotalLTCG>" & Val(Rs1.Fields("fig_3390").Value & "") + LtCgAmount1 & "</TotalLTCG>")
+        SW.WriteLine("<TotalLTCG>" & RowFieldVal(Rs1, "fig_3390") + LtCgAmount1 & "</TotalLTCG>")
 
         SW.WriteLine("</LongTermCapGain23>")
-        SW.WriteLine("<TotScheduleCGFor23>" & Val(Rs1.Fields("fig_3400").Value & "") + LtCgAmount1 & "</TotScheduleCGFor23>")
+        SW.WriteLine("<TotScheduleCGFor23>" & RowFieldVal(Rs1, "fig_3400") + LtCgAmount1 & "</TotScheduleCGFor23>")
         Rs1.Close()
 
         Dim TotAmt As Double = 0
@@ -899,14 +897,14 @@ Partial Public Class frmZALVERIX3
         SW.WriteLine("<ShortTermUnder15Per>")
         SW.WriteLine("<DateRange>")
         ' Upto15Of6 exists only from 2017, and a blank or negative value is written as 0. The
-        ' other columns are written as stored; a Null field gives an empty tag.
+        ' other columns are written as stored, 0 for a Null field or when there is no row.
         If Val(Mid(Glyear, 1, 4)) >= 2017 Then
-            SW.WriteLine("<Upto15Of6>" & IIf(Val(Rs1.Fields("Fig_s1_5").Value.ToString & "") > 0, Rs1.Fields("Fig_s1_5").Value.ToString, 0) & "</Upto15Of6> ")
+            SW.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(Rs1, "Fig_s1_5") > 0, RowFieldVal(Rs1, "Fig_s1_5"), 0) & "</Upto15Of6> ")
         End If
-        SW.WriteLine("<Upto15Of9>" & Rs1.Fields("Fig_s1_1").Value.ToString & "" & "</Upto15Of9> ")
-        SW.WriteLine("<Up16Of9To15Of12>" & Rs1.Fields("Fig_s1_2").Value.ToString & "" & "</Up16Of9To15Of12> ")
-        SW.WriteLine("<Up16Of12To15Of3>" & Rs1.Fields("Fig_s1_3").Value.ToString & "" & "</Up16Of12To15Of3> ")
-        SW.WriteLine("<Up16Of3To31Of3>" & Rs1.Fields("Fig_s1_4").Value.ToString & "" & "</Up16Of3To31Of3> ")
+        SW.WriteLine("<Upto15Of9>" & RowFieldVal(Rs1, "Fig_s1_1") & "</Upto15Of9> ")
+        SW.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(Rs1, "Fig_s1_2") & "</Up16Of9To15Of12> ")
+        SW.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(Rs1, "Fig_s1_3") & "</Up16Of12To15Of3> ")
+        SW.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(Rs1, "Fig_s1_4") & "</Up16Of3To31Of3> ")
         SW.WriteLine("</DateRange>")
         SW.WriteLine("</ShortTermUnder15Per>")
         SW.WriteLine(" <ShortTermUnder30Per>")
@@ -923,12 +921,12 @@ Partial Public Class frmZALVERIX3
         SW.WriteLine(" <ShortTermUnderAppRate>")
         SW.WriteLine(" <DateRange>")
         If Val(Mid(Glyear, 1, 4)) >= 2017 Then
-            SW.WriteLine("<Upto15Of6>" & IIf(Val(Rs1.Fields("Fig_s1_c").Value.ToString & "") > 0, Rs1.Fields("Fig_s1_c").Value.ToString, 0) & "</Upto15Of6> ")
+            SW.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(Rs1, "Fig_s1_c") > 0, RowFieldVal(Rs1, "Fig_s1_c"), 0) & "</Upto15Of6> ")
         End If
-        SW.WriteLine("<Upto15Of9>" & Rs1.Fields("Fig_s1").Value.ToString & "" & "</Upto15Of9> ")
-        SW.WriteLine("<Up16Of9To15Of12>" & Rs1.Fields("Fig_s2").Value.ToString & "" & "</Up16Of9To15Of12> ")
-        SW.WriteLine("<Up16Of12To15Of3>" & Rs1.Fields("Fig_s3").Value.ToString & "" & "</Up16Of12To15Of3> ")
-        SW.WriteLine("<Up16Of3To31Of3>" & Rs1.Fields("Fig_s4").Value.ToString & "" & "</Up16Of3To31Of3> ")
+        SW.WriteLine("<Upto15Of9>" & RowFieldVal(Rs1, "Fig_s1") & "</Upto15Of9> ")
+        SW.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(Rs1, "Fig_s2") & "</Up16Of9To15Of12> ")
+        SW.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(Rs1, "Fig_s3") & "</Up16Of12To15Of3> ")
+        SW.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(Rs1, "Fig_s4") & "</Up16Of3To31Of3> ")
         SW.WriteLine("</DateRange>")
         SW.WriteLine("</ShortTermUnderAppRate>")
         SW.WriteLine("<ShortTermUnderDTAARate>")
@@ -943,23 +941,23 @@ Partial Public Class frmZALVERIX3
         SW.WriteLine(" <LongTermUnder10Per>")
         SW.WriteLine(" <DateRange>")
         If Val(Mid(Glyear, 1, 4)) >= 2017 Then
-            SW.WriteLine("<Upto15Of6>" & IIf(Val(Rs1.Fields("Fig_l1_5").Value.ToString & "") > 0, Rs1.Fields("Fig_l1_5").Value.ToString, 0) & "</Upto15Of6> ")
+            SW.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(Rs1, "Fig_l1_5") > 0, RowFieldVal(Rs1, "Fig_l1_5"), 0) & "</Upto15Of6> ")
         End If
-        SW.WriteLine("<Upto15Of9>" & Rs1.Fields("Fig_l1_1").Value.ToString & "" & "</Upto15Of9> ")
-        SW.WriteLine("<Up16Of9To15Of12>" & Rs1.Fields("Fig_l1_2").Value.ToString & "" & "</Up16Of9To15Of12> ")
-        SW.WriteLine("<Up16Of12To15Of3>" & Rs1.Fields("Fig_l1_3").Value.ToString & "" & "</Up16Of12To15Of3> ")
-        SW.WriteLine("<Up16Of3To31Of3>" & Rs1.Fields("Fig_l1_4").Value.ToString & "" & "</Up16Of3To31Of3> ")
+        SW.WriteLine("<Upto15Of9>" & RowFieldVal(Rs1, "Fig_l1_1") & "</Upto15Of9> ")
+        SW.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(Rs1, "Fig_l1_2") & "</Up16Of9To15Of12> ")
+        SW.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(Rs1, "Fig_l1_3") & "</Up16Of12To15Of3> ")
+        SW.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(Rs1, "Fig_l1_4") & "</Up16Of3To31Of3> ")
         SW.WriteLine("</DateRange>")
         SW.WriteLine("</LongTermUnder10Per>")
         SW.WriteLine(" <LongTermUnder20Per>")
         SW.WriteLine(" <DateRange>")
         If Val(Mid(Glyear, 1, 4)) >= 2017 Then
-            SW.WriteLine("<Upto15Of6>" & IIf(Val(Rs1.Fields("Fig_l1_c").Value.ToString & "") > 0, Rs1.Fields("Fig_l1_c").Value.ToString, 0) & "</Upto15Of6> ")
+            SW.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(Rs1, "Fig_l1_c") > 0, RowFieldVal(Rs1, "Fig_l1_c"), 0) & "</Upto15Of6> ")
         End If
-        SW.WriteLine("<Upto15Of9>" & Rs1.Fields("Fig_l1").Value.ToString & "" & "</Upto15Of9> ")
-        SW.WriteLine("<Up16Of9To15Of12>" & Rs1.Fields("Fig_l2").Value.ToString & "" & "</Up16Of9To15Of12> ")
-        SW.WriteLine("<Up16Of12To15Of3>" & Rs1.Fields("Fig_l3").Value.ToString & "" & "</Up16Of12To15Of3> ")
-        SW.WriteLine("<Up16Of3To31Of3>" & Rs1.Fields("Fig_l4").Value.ToString & "" & "</Up16Of3To31Of3> ")
+        SW.WriteLine("<Upto15Of9>" & RowFieldVal(Rs1, "Fig_l1") & "</Upto15Of9> ")
+        SW.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(Rs1, "Fig_l2") & "</Up16Of9To15Of12> ")
+        SW.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(Rs1, "Fig_l3") & "</Up16Of12To15Of3> ")
+        SW.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(Rs1, "Fig_l4") & "</Up16Of3To31Of3> ")
         SW.WriteLine("</DateRange>")
         SW.WriteLine("</LongTermUnder20Per>")
         SW.WriteLine("<LongTermUnderDTAARate>")

@@ -325,10 +325,10 @@ Partial Public Class frmZALVERIX3
         WriteJSON("{")
         Jsw.WriteLine("""DeductSec48"":")
         WriteJSON("{")
-        Jsw.WriteLine("""AquisitCost""" & ":" & Val(RecLand.Fields("fig_659").Value & "") & ",")
-        Jsw.WriteLine("""ImproveCost""" & ":" & Val(RecLand.Fields("fig_660").Value & "") & ",")
-        Jsw.WriteLine("""ExpOnTrans""" & ":" & Val(RecLand.Fields("fig_661").Value & "") & ",")
-        Jsw.WriteLine("""TotalDedn""" & ":" & Val(RecLand.Fields("fig_2biv").Value & ""))
+        Jsw.WriteLine("""AquisitCost""" & ":" & RowFieldVal(RecLand, "fig_659") & ",")
+        Jsw.WriteLine("""ImproveCost""" & ":" & RowFieldVal(RecLand, "fig_660") & ",")
+        Jsw.WriteLine("""ExpOnTrans""" & ":" & RowFieldVal(RecLand, "fig_661") & ",")
+        Jsw.WriteLine("""TotalDedn""" & ":" & RowFieldVal(RecLand, "fig_2biv"))
         WriteJSON("},")
 
         RecLand1.Open("select * from efile  where code  = '" & CodeSql & "' and  type  = 'SHR_OTH'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
@@ -350,13 +350,13 @@ Partial Public Class frmZALVERIX3
 
 
         ' This mirrors the short-term block, using SLESS and NUM5 in place of LLESS and NUM3.
-        Jsw.WriteLine("""FullConsideration""" & ":" & Val(RecLand.Fields("fig_657").Value & "") - SLESS - NUM5 & ",")
-        Jsw.WriteLine("""BalanceCG""" & ":" & Val(RecLand.Fields("fig_666").Value & "") - SLESS - NUM5 & ",")
-        Jsw.WriteLine("""DeductionUs54F""" & ":" & Val(RecLand.Fields("fig_2d").Value & "") & ",")
-        Net54F = Net54F + Val(RecLand.Fields("fig_2d").Value & "")
-        Jsw.WriteLine("""CapgainonAssets""" & ":" & Val(RecLand.Fields("fig_2e").Value & "") - SLESS - NUM5)
+        Jsw.WriteLine("""FullConsideration""" & ":" & RowFieldVal(RecLand, "fig_657") - SLESS - NUM5 & ",")
+        Jsw.WriteLine("""BalanceCG""" & ":" & RowFieldVal(RecLand, "fig_666") - SLESS - NUM5 & ",")
+        Jsw.WriteLine("""DeductionUs54F""" & ":" & RowFieldVal(RecLand, "fig_2d") & ",")
+        Net54F = Net54F + RowFieldVal(RecLand, "fig_2d")
+        Jsw.WriteLine("""CapgainonAssets""" & ":" & RowFieldVal(RecLand, "fig_2e") - SLESS - NUM5)
         ' GLTCG takes fig_2e as stored, not the reduced figure written just above.
-        GLTCG = GLTCG + Val(RecLand.Fields("fig_2e").Value & "")
+        GLTCG = GLTCG + RowFieldVal(RecLand, "fig_2e")
         WriteJSON("},")
 
         ' OJN puts a comma before every element except the first.
@@ -411,11 +411,11 @@ Partial Public Class frmZALVERIX3
 
         ' AmtDeemedLtcg is written only when positive, but TotalAmtDeemedLtcg is always written
         ' and adds SLESS back.
-        If Val(RecLand.Fields("fig_3385").Value & "") > 0 Then
-            Jsw.WriteLine("""AmtDeemedLtcg""" & ":" & Val(RecLand.Fields("fig_3385").Value & "") & ",")
+        If RowFieldVal(RecLand, "fig_3385") > 0 Then
+            Jsw.WriteLine("""AmtDeemedLtcg""" & ":" & RowFieldVal(RecLand, "fig_3385") & ",")
         End If
 
-        Jsw.WriteLine("""TotalAmtDeemedLtcg""" & ":" & Val(RecLand.Fields("fig_3385").Value & "") + SLESS & ",")
+        Jsw.WriteLine("""TotalAmtDeemedLtcg""" & ":" & RowFieldVal(RecLand, "fig_3385") + SLESS & ",")
 
         Jsw.WriteLine("""PassThrIncNatureLTCG""" & ":" & NUM4 + NUM5 & ",")
         Jsw.WriteLine("""PassThrIncNatureLTCGUs112A""" & ":" & NUM4 & ",")
@@ -426,12 +426,12 @@ Partial Public Class frmZALVERIX3
         ' totals.
         GLTAG = GLTAG + NUM4
         GSTCG15 = GSTCG15 + NUM2
-        GLTCG = GLTCG + Val(RecLand.Fields("fig_3385").Value & "")
+        GLTCG = GLTCG + RowFieldVal(RecLand, "fig_3385")
         ' This is the stored total plus the proviso-112 gain. It is not rebuilt from the blocks
         ' above.
-        Jsw.WriteLine("""TotalLTCG""" & ":" & Val(RecLand.Fields("fig_3390").Value & "") + GLTCG112)
+        Jsw.WriteLine("""TotalLTCG""" & ":" & RowFieldVal(RecLand, "fig_3390") + GLTCG112)
         ' GNLTCG feeds SumOfCGIncm and the schedule total at the end.
-        GNLTCG = Val(RecLand.Fields("fig_3400").Value & "") + GLTCG112
+        GNLTCG = RowFieldVal(RecLand, "fig_3400") + GLTCG112
 
         RecLand.Close()
         WriteJSON("},")
@@ -823,7 +823,7 @@ Partial Public Class frmZALVERIX3
         RecLand.Open("select * from ret_cgain where code = '" & CodeSql & "'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
         ' The quarterly amounts come from the same ret_cgain row. Only Upto15Of6 is floored at 0,
-        ' and the other fields are written as stored.
+        ' and the other fields are written as stored (0 for a Null field or when there is no row).
         Jsw.WriteLine("""AccruOrRecOfCG""" & ":")
         WriteJSON("{")
 
@@ -831,11 +831,11 @@ Partial Public Class frmZALVERIX3
         WriteJSON("{")
         Jsw.WriteLine("""DateRange""" & ":")
         WriteJSON("{")
-        Jsw.WriteLine("""Upto15Of6""" & ":" & IIf(Val(RecLand.Fields("Fig_s1_5").Value.ToString & "") > 0, RecLand.Fields("Fig_s1_5").Value.ToString, 0) & ",")
-        Jsw.WriteLine("""Upto15Of9""" & ":" & RecLand.Fields("Fig_s1_1").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12""" & ":" & RecLand.Fields("Fig_s1_2").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3""" & ":" & RecLand.Fields("Fig_s1_3").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3""" & ":" & RecLand.Fields("Fig_s1_4").Value.ToString & "")
+        Jsw.WriteLine("""Upto15Of6""" & ":" & IIf(RowFieldVal(RecLand, "Fig_s1_5") > 0, RowFieldVal(RecLand, "Fig_s1_5"), 0) & ",")
+        Jsw.WriteLine("""Upto15Of9""" & ":" & RowFieldVal(RecLand, "Fig_s1_1") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12""" & ":" & RowFieldVal(RecLand, "Fig_s1_2") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3""" & ":" & RowFieldVal(RecLand, "Fig_s1_3") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3""" & ":" & RowFieldVal(RecLand, "Fig_s1_4") & "")
         WriteJSON("}")
 
         WriteJSON("},")
@@ -856,11 +856,11 @@ Partial Public Class frmZALVERIX3
         WriteJSON("{")
         Jsw.WriteLine("""DateRange""" & ":")
         WriteJSON("{")
-        Jsw.WriteLine("""Upto15Of6""" & ":" & IIf(Val(RecLand.Fields("Fig_s1_c").Value.ToString & "") > 0, RecLand.Fields("Fig_s1_c").Value.ToString, 0) & ",")
-        Jsw.WriteLine("""Upto15Of9""" & ":" & RecLand.Fields("Fig_s1").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12""" & ":" & RecLand.Fields("Fig_s2").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3""" & ":" & RecLand.Fields("Fig_s3").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3""" & ":" & RecLand.Fields("Fig_s4").Value.ToString & "")
+        Jsw.WriteLine("""Upto15Of6""" & ":" & IIf(RowFieldVal(RecLand, "Fig_s1_c") > 0, RowFieldVal(RecLand, "Fig_s1_c"), 0) & ",")
+        Jsw.WriteLine("""Upto15Of9""" & ":" & RowFieldVal(RecLand, "Fig_s1") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12""" & ":" & RowFieldVal(RecLand, "Fig_s2") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3""" & ":" & RowFieldVal(RecLand, "Fig_s3") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3""" & ":" & RowFieldVal(RecLand, "Fig_s4") & "")
         WriteJSON("}")
         WriteJSON("},")
         Jsw.WriteLine("""ShortTermUnderDTAARate""" & ":")
@@ -879,11 +879,11 @@ Partial Public Class frmZALVERIX3
         WriteJSON("{")
         Jsw.WriteLine("""DateRange""" & ":")
         WriteJSON("{")
-        Jsw.WriteLine("""Upto15Of6""" & ":" & IIf(Val(RecLand.Fields("Fig_l1_5").Value.ToString & "") > 0, RecLand.Fields("Fig_l1_5").Value.ToString, 0) & ",")
-        Jsw.WriteLine("""Upto15Of9""" & ":" & RecLand.Fields("Fig_l1_1").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12""" & ":" & RecLand.Fields("Fig_l1_2").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3""" & ":" & RecLand.Fields("Fig_l1_3").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3""" & ":" & RecLand.Fields("Fig_l1_4").Value.ToString & "")
+        Jsw.WriteLine("""Upto15Of6""" & ":" & IIf(RowFieldVal(RecLand, "Fig_l1_5") > 0, RowFieldVal(RecLand, "Fig_l1_5"), 0) & ",")
+        Jsw.WriteLine("""Upto15Of9""" & ":" & RowFieldVal(RecLand, "Fig_l1_1") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12""" & ":" & RowFieldVal(RecLand, "Fig_l1_2") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3""" & ":" & RowFieldVal(RecLand, "Fig_l1_3") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3""" & ":" & RowFieldVal(RecLand, "Fig_l1_4") & "")
 
         WriteJSON("}")
         WriteJSON("},")
@@ -892,11 +892,11 @@ Partial Public Class frmZALVERIX3
         WriteJSON("{")
         Jsw.WriteLine("""DateRange""" & ":")
         WriteJSON("{")
-        Jsw.WriteLine("""Upto15Of6""" & ":" & IIf(Val(RecLand.Fields("Fig_l1_c").Value.ToString & "") > 0, RecLand.Fields("Fig_l1_c").Value.ToString, 0) & ",")
-        Jsw.WriteLine("""Upto15Of9""" & ":" & RecLand.Fields("Fig_l1").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12""" & ":" & RecLand.Fields("Fig_l2").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3""" & ":" & RecLand.Fields("Fig_l3").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3""" & ":" & RecLand.Fields("Fig_l4").Value.ToString & "")
+        Jsw.WriteLine("""Upto15Of6""" & ":" & IIf(RowFieldVal(RecLand, "Fig_l1_c") > 0, RowFieldVal(RecLand, "Fig_l1_c"), 0) & ",")
+        Jsw.WriteLine("""Upto15Of9""" & ":" & RowFieldVal(RecLand, "Fig_l1") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12""" & ":" & RowFieldVal(RecLand, "Fig_l2") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3""" & ":" & RowFieldVal(RecLand, "Fig_l3") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3""" & ":" & RowFieldVal(RecLand, "Fig_l4") & "")
         WriteJSON("}")
         WriteJSON("},")
 

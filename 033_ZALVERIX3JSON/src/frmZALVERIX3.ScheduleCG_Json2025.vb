@@ -221,10 +221,10 @@ Partial Public Class frmZALVERIX3
         WriteJSON("{")
         Jsw.WriteLine("""DeductSec48"":")
         WriteJSON("{")
-        Jsw.WriteLine("""AquisitCost"":" & Val(Dbstcgltcg("fig_609").Value & "") & ",")
-        Jsw.WriteLine("""ImproveCost"":" & Val(Dbstcgltcg("fig_610").Value & "") & ",")
-        Jsw.WriteLine("""ExpOnTrans"":" & Val(Dbstcgltcg("fig_611").Value & "") & ",")
-        Jsw.WriteLine("""TotalDedn"":" & Val(Dbstcgltcg("fig_biv").Value & ""))
+        Jsw.WriteLine("""AquisitCost"":" & RowFieldVal(Dbstcgltcg, "fig_609") & ",")
+        Jsw.WriteLine("""ImproveCost"":" & RowFieldVal(Dbstcgltcg, "fig_610") & ",")
+        Jsw.WriteLine("""ExpOnTrans"":" & RowFieldVal(Dbstcgltcg, "fig_611") & ",")
+        Jsw.WriteLine("""TotalDedn"":" & RowFieldVal(Dbstcgltcg, "fig_biv"))
         WriteJSON("},")
 
         rs.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SHR_OTH'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
@@ -247,17 +247,17 @@ Partial Public Class frmZALVERIX3
         ' amount are taken off the stored figures. Example: fig_607 100000, deemed 10000,
         ' pass-through 5000 gives 85000. The deemed part is added back into TotalAmtDeemedStcg
         ' further on.
-        Jsw.WriteLine("""FullConsideration"":" & Val(Dbstcgltcg("fig_607").Value & "") - ProThrStcgUs115AD - Tmp_TA11_3 & ",")
-        Jsw.WriteLine("""BalanceCG"":" & Val(Dbstcgltcg("fig_616").Value & "") - ProThrStcgUs115AD - Tmp_TA11_3 & ",")
-        Jsw.WriteLine("""LossSec94of7Or94of8"":" & Val(Dbstcgltcg("fig_947").Value & "") & ",")
-        Jsw.WriteLine("""CapgainonAssets"":" & Val(Dbstcgltcg("fig_2f").Value & "") - ProThrStcgUs115AD - Tmp_TA11_3 & "")
+        Jsw.WriteLine("""FullConsideration"":" & RowFieldVal(Dbstcgltcg, "fig_607") - ProThrStcgUs115AD - Tmp_TA11_3 & ",")
+        Jsw.WriteLine("""BalanceCG"":" & RowFieldVal(Dbstcgltcg, "fig_616") - ProThrStcgUs115AD - Tmp_TA11_3 & ",")
+        Jsw.WriteLine("""LossSec94of7Or94of8"":" & RowFieldVal(Dbstcgltcg, "fig_947") & ",")
+        Jsw.WriteLine("""CapgainonAssets"":" & RowFieldVal(Dbstcgltcg, "fig_2f") - ProThrStcgUs115AD - Tmp_TA11_3 & "")
         WriteJSON("},")
         ' StcgAppRate receives the reduced figure, and Tmp_TA11_3 is added back a few lines down.
         ' Example: fig_2f 90000, deemed 10000, pass-through 5000 gives +75000 now and +5000 later,
         ' for a net of +80000. NetStcgGain receives the unreduced 90000.
-        StcgAppRate = StcgAppRate + Val(Dbstcgltcg("fig_2f").Value & "") - ProThrStcgUs115AD - Tmp_TA11_3
-        NetStcgGain = NetStcgGain + Val(Dbstcgltcg("fig_2f").Value & "")
-        Jsw.WriteLine("""TotalAmtDeemedStcg"":" & Val(Dbstcgltcg("fig_3255").Value & "") + ProThrStcgUs115AD & ",")
+        StcgAppRate = StcgAppRate + RowFieldVal(Dbstcgltcg, "fig_2f") - ProThrStcgUs115AD - Tmp_TA11_3
+        NetStcgGain = NetStcgGain + RowFieldVal(Dbstcgltcg, "fig_2f")
+        Jsw.WriteLine("""TotalAmtDeemedStcg"":" & RowFieldVal(Dbstcgltcg, "fig_3255") + ProThrStcgUs115AD & ",")
         ' The STCG pass-through total is 15% + 20% + applicable rate. The 30% part is always 0.
         Jsw.WriteLine("""PassThrIncNatureSTCG"":" & Tmp_TA11_2 + Tmp_TA11_6 + Tmp_TA11_3 & ",")
         Jsw.WriteLine("""PassThrIncNatureSTCG15Per"":" & Tmp_TA11_2 & ",")
@@ -271,8 +271,8 @@ Partial Public Class frmZALVERIX3
         Jsw.WriteLine("""TotalAmtTaxUsDTAAStcg"":" & 0 & ",")
         ' TotalSTCG comes directly from the stored fig_3260. It is not summed from the parts
         ' written above.
-        Jsw.WriteLine("""TotalSTCG"":" & Val(Dbstcgltcg("fig_3260").Value & "") & "")
-        NetStcgGain = NetStcgGain + Val(Dbstcgltcg("fig_3255").Value & "")
+        Jsw.WriteLine("""TotalSTCG"":" & RowFieldVal(Dbstcgltcg, "fig_3260") & "")
+        NetStcgGain = NetStcgGain + RowFieldVal(Dbstcgltcg, "fig_3255")
         Dbstcgltcg.Close()
         WriteJSON("},")
 
@@ -581,10 +581,10 @@ Partial Public Class frmZALVERIX3
         rs.Close()
         ' The total comes from the stored fig_2e. It is not summed from the B and A rows above.
         ' fig_2d adds to the 54F cap.
-        Jsw.WriteLine("""TotalCapgainonAssets"":" & Val(Dbstcgltcg("fig_2e").Value & "") & "")
+        Jsw.WriteLine("""TotalCapgainonAssets"":" & RowFieldVal(Dbstcgltcg, "fig_2e") & "")
         WriteJSON("},")
-        Net54F = Net54F + Val(Dbstcgltcg("fig_2d").Value & "")
-        NetLtcgGain = NetLtcgGain + Val(Dbstcgltcg("fig_2e").Value & "")
+        Net54F = Net54F + RowFieldVal(Dbstcgltcg, "fig_2d")
+        NetLtcgGain = NetLtcgGain + RowFieldVal(Dbstcgltcg, "fig_2e")
 
 
         'Unutilized LOSSES
@@ -630,8 +630,8 @@ Partial Public Class frmZALVERIX3
         End If
         rs.Close()
         ' AmtDeemedLtcg is left out unless fig_3385 is positive.
-        If Val(Dbstcgltcg("fig_3385").Value & "") > 0 Then
-            Jsw.WriteLine("""AmtDeemedLtcg"":" & Val(Dbstcgltcg("fig_3385").Value & "") & ",")
+        If RowFieldVal(Dbstcgltcg, "fig_3385") > 0 Then
+            Jsw.WriteLine("""AmtDeemedLtcg"":" & RowFieldVal(Dbstcgltcg, "fig_3385") & ",")
         End If
         rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DEEMEDLTCGBE'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
@@ -640,15 +640,15 @@ Partial Public Class frmZALVERIX3
             ' L_2015_DEEM sum. Example: fig_3385 80000, txt1 30000, deemed 20000 gives TransferAE
             ' 50000, TotalTransferAE 70000, and TotalAmtDeemedLtcg 100000. Without a DEEMEDLTCGBE
             ' row, none of these amounts reach a rate bucket.
-            Jsw.WriteLine("""AmtDeemedLtcgTransferAE"":" & Val(Dbstcgltcg("fig_3385").Value & "") - Val(rs("txt1").Value & "") & ",")
+            Jsw.WriteLine("""AmtDeemedLtcgTransferAE"":" & RowFieldVal(Dbstcgltcg, "fig_3385") - Val(rs("txt1").Value & "") & ",")
             Jsw.WriteLine("""TotalAmtDeemedLtcgTransferBE"":" & Val(rs("txt1").Value & "") & ",")
-            Jsw.WriteLine("""TotalAmtDeemedLtcgTransferAE"":" & Val(Dbstcgltcg("fig_3385").Value & "") + DeemedLtcg - Val(rs("txt1").Value & "") & ",")
+            Jsw.WriteLine("""TotalAmtDeemedLtcgTransferAE"":" & RowFieldVal(Dbstcgltcg, "fig_3385") + DeemedLtcg - Val(rs("txt1").Value & "") & ",")
             LTCG20 = LTCG20 + Val(rs("txt1").Value & "")
-            LTCG12_5 = LTCG12_5 + Val(Dbstcgltcg("fig_3385").Value & "") + DeemedLtcg - Val(rs("txt1").Value & "")
+            LTCG12_5 = LTCG12_5 + RowFieldVal(Dbstcgltcg, "fig_3385") + DeemedLtcg - Val(rs("txt1").Value & "")
         End If
         rs.Close()
 
-        Jsw.WriteLine("""TotalAmtDeemedLtcg"":" & Val(Dbstcgltcg("fig_3385").Value & "") + DeemedLtcg & ",")
+        Jsw.WriteLine("""TotalAmtDeemedLtcg"":" & RowFieldVal(Dbstcgltcg, "fig_3385") + DeemedLtcg & ",")
         ' The LTCG pass-through total covers 112A, 20%, 112A at 12.5% and 12.5%. The 10% part is
         ' always 0.
         Jsw.WriteLine("""PassThrIncNatureLTCG"":" & Tmp_TA11_4 + Tmp_TA11_5 + Tmp_TA11_7 + Tmp_TA11_8 & ",")
@@ -664,11 +664,11 @@ Partial Public Class frmZALVERIX3
         LTCG20 = LTCG20 + Tmp_TA11_5
         LtcgAppRate = LtcgAppRate + Tmp_TA11_4
         TotCapGainSTT = TotCapGainSTT + Tmp_TA11_2 + Tmp_TA11_6
-        NetLtcgGain = NetLtcgGain + Val(Dbstcgltcg("fig_3385").Value & "")
+        NetLtcgGain = NetLtcgGain + RowFieldVal(Dbstcgltcg, "fig_3385")
         ' Proviso112Amt is added to both TotalLTCG and SumOfCGIncm because the stored figures are
         ' used as they are.
-        Jsw.WriteLine("""TotalLTCG"":" & Val(Dbstcgltcg("fig_3390").Value & "") + Proviso112Amt & "")
-        SumOfCGIncm = Val(Dbstcgltcg("fig_3400").Value & "") + Proviso112Amt
+        Jsw.WriteLine("""TotalLTCG"":" & RowFieldVal(Dbstcgltcg, "fig_3390") + Proviso112Amt & "")
+        SumOfCGIncm = RowFieldVal(Dbstcgltcg, "fig_3400") + Proviso112Amt
         Dbstcgltcg.Close()
         WriteJSON("},")
 
@@ -1182,14 +1182,14 @@ Partial Public Class frmZALVERIX3
 
         Jsw.WriteLine("""DateRange"":")
         WriteJSON("{")
-        ' This expects a DateCGS1 row. A Null field gives an empty ToString and so 0. The L1 to L3
-        ' rows below follow the same rule.
+        ' The DateCG rows are read through RowFieldVal: a Null field or a missing row gives 0. The
+        ' L1 to L3 rows below follow the same rule.
         rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DateCGS1'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-        Jsw.WriteLine("""Upto15Of6"":" & Val(rs("Txt1").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Upto15Of9"":" & Val(rs("Txt2").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & Val(rs("Txt3").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & Val(rs("Txt4").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & Val(rs("Txt5").Value.ToString & ""))
+        Jsw.WriteLine("""Upto15Of6"":" & RowFieldVal(rs, "Txt1") & ",")
+        Jsw.WriteLine("""Upto15Of9"":" & RowFieldVal(rs, "Txt2") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs, "Txt3") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs, "Txt4") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs, "Txt5"))
         rs.Close()
         WriteJSON("}")
         WriteJSON("},")
@@ -1200,11 +1200,11 @@ Partial Public Class frmZALVERIX3
         Jsw.WriteLine("""DateRange"":")
         WriteJSON("{")
         rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DateCGS2'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-        Jsw.WriteLine("""Upto15Of6"":" & Val(rs("Txt1").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Upto15Of9"":" & Val(rs("Txt2").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & Val(rs("Txt3").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & Val(rs("Txt4").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & Val(rs("Txt5").Value.ToString & ""))
+        Jsw.WriteLine("""Upto15Of6"":" & RowFieldVal(rs, "Txt1") & ",")
+        Jsw.WriteLine("""Upto15Of9"":" & RowFieldVal(rs, "Txt2") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs, "Txt3") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs, "Txt4") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs, "Txt5"))
         rs.Close()
         WriteJSON("}")
         WriteJSON("},")
@@ -1226,12 +1226,12 @@ Partial Public Class frmZALVERIX3
         Jsw.WriteLine("""DateRange"":")
         WriteJSON("{")
         ' The applicable-rate period figures come from ret_cgain. Only the first is limited to 0
-        ' or more, and the other four are written as stored.
-        Jsw.WriteLine("""Upto15Of6"":" & IIf((Val(Dbstcgltcg("Fig_s1_c").Value.ToString & "")) > 0, (Dbstcgltcg("Fig_s1_c").Value.ToString), 0) & ",")
-        Jsw.WriteLine("""Upto15Of9"":" & Dbstcgltcg("Fig_s1").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & Dbstcgltcg("Fig_s2").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & Dbstcgltcg("Fig_s3").Value.ToString & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & Dbstcgltcg("Fig_s4").Value.ToString & "")
+        ' or more, and the other four are written as stored (0 for a Null field or without a row).
+        Jsw.WriteLine("""Upto15Of6"":" & IIf(RowFieldVal(Dbstcgltcg, "Fig_s1_c") > 0, RowFieldVal(Dbstcgltcg, "Fig_s1_c"), 0) & ",")
+        Jsw.WriteLine("""Upto15Of9"":" & RowFieldVal(Dbstcgltcg, "Fig_s1") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(Dbstcgltcg, "Fig_s2") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(Dbstcgltcg, "Fig_s3") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(Dbstcgltcg, "Fig_s4") & "")
         WriteJSON("}")
         WriteJSON("},")
 
@@ -1253,11 +1253,11 @@ Partial Public Class frmZALVERIX3
         Jsw.WriteLine("""DateRange"":")
         WriteJSON("{")
         rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DateCGL1'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-        Jsw.WriteLine("""Upto15Of6"":" & Val(rs("Txt1").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Upto15Of9"":" & Val(rs("Txt2").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & Val(rs("Txt3").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & Val(rs("Txt4").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & Val(rs("Txt5").Value.ToString & ""))
+        Jsw.WriteLine("""Upto15Of6"":" & RowFieldVal(rs, "Txt1") & ",")
+        Jsw.WriteLine("""Upto15Of9"":" & RowFieldVal(rs, "Txt2") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs, "Txt3") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs, "Txt4") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs, "Txt5"))
         rs.Close()
         WriteJSON("}")
         WriteJSON("},")
@@ -1268,11 +1268,11 @@ Partial Public Class frmZALVERIX3
         Jsw.WriteLine("""DateRange"":")
         WriteJSON("{")
         rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DateCGL2'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-        Jsw.WriteLine("""Upto15Of6"":" & Val(rs("Txt1").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Upto15Of9"":" & Val(rs("Txt2").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & Val(rs("Txt3").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & Val(rs("Txt4").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & Val(rs("Txt5").Value.ToString & ""))
+        Jsw.WriteLine("""Upto15Of6"":" & RowFieldVal(rs, "Txt1") & ",")
+        Jsw.WriteLine("""Upto15Of9"":" & RowFieldVal(rs, "Txt2") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs, "Txt3") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs, "Txt4") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs, "Txt5"))
         rs.Close()
         WriteJSON("}")
         WriteJSON("},")
@@ -1283,11 +1283,11 @@ Partial Public Class frmZALVERIX3
         Jsw.WriteLine("""DateRange"":")
         WriteJSON("{")
         rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DateCGL3'", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-        Jsw.WriteLine("""Upto15Of6"":" & Val(rs("Txt1").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Upto15Of9"":" & Val(rs("Txt2").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of9To15Of12"":" & Val(rs("Txt3").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of12To15Of3"":" & Val(rs("Txt4").Value.ToString & "") & ",")
-        Jsw.WriteLine("""Up16Of3To31Of3"":" & Val(rs("Txt5").Value.ToString & ""))
+        Jsw.WriteLine("""Upto15Of6"":" & RowFieldVal(rs, "Txt1") & ",")
+        Jsw.WriteLine("""Upto15Of9"":" & RowFieldVal(rs, "Txt2") & ",")
+        Jsw.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rs, "Txt3") & ",")
+        Jsw.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rs, "Txt4") & ",")
+        Jsw.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rs, "Txt5"))
         rs.Close()
         WriteJSON("}")
         WriteJSON("},")

@@ -9,7 +9,8 @@ Imports Xunit
 ' xdotool (under Mono every control's X window is named after its text). After Generate the program
 ' shows the upload form Form1, whose WebBrowser has no engine under Mono: the test ends the program there.
 ' Clients of sample/Data/MDATempN.mdb.d/033.sql: Z3012019-20 (CCCPN3301K, ITR-2 XML), Z3022016-17
-' (DDDPV3302L, ITR-3 XML), Z3032024-25 (EEEPR3303M, ITR-2 JSON), Z3042025-26 (FFFPS3304N, ITR-2 JSON).
+' (DDDPV3302L, ITR-3 XML), Z3032024-25 (EEEPR3303M, ITR-2 JSON), Z3042025-26 (FFFPS3304N, ITR-2 JSON), and the
+' same four without capital gains: Z3112019-20, Z3122016-17, Z3132024-25, Z3142025-26.
 Public Class GeneratorTests
     Implements IDisposable
 
@@ -332,5 +333,20 @@ Public Class GeneratorTests
                 "insert into efile (code, type, num1, num2, num3, num4, num5, num6, num7, num8, num9, num10) values ('Z3032024-25', 'BCap2014_3', '0', '0', '0', '0', '0', '0', '0', '0', '0', '0');" &
                 "delete from efile where code = 'Z3012019-20' and type = 'BCap2014_1';")
         End Try
+    End Sub
+
+    ' Z3122016-17 (ITR-3 XML), Z3112019-20 (ITR-2 XML), Z3132024-25 and Z3142025-26 (JSON) have no ret_cgain row:
+    ' each return is written, with a capital gain total of 0.
+    <Fact>
+    Public Sub ReturnsWithoutACapitalGainRowAreWritten()
+        For Each c In {"Z3122016-17", "Z3112019-20"}
+            Dim xml = XDocument.Load(Run(c, If(c = "Z3122016-17", "ZALVERIX-3", "ZALVERIX-2")))
+            Assert.Equal("0", xml.Descendants().Single(Function(e) e.Name.LocalName = "TotScheduleCGFor23").Value)
+        Next
+        For Each c In {"Z3132024-25", "Z3142025-26"}
+            Using r = JsonReaderWriterFactory.CreateJsonReader(File.ReadAllBytes(Run(c, "ZALVERIX-2")), New Xml.XmlDictionaryReaderQuotas())
+                Assert.Equal("0", XDocument.Load(r).Root.Element("ZALVERIX").Element("ZALVERIX2").Element("ScheduleCGFor23").Element("TotScheduleCGFor23").Value)
+            End Using
+        Next
     End Sub
 End Class

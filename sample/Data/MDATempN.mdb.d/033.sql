@@ -1,7 +1,7 @@
 -- 033 ZALVERIX3JSON (ITR-3/ITR-2 generator): the columns its code reads that the base file lacks
 -- (041's CREATE repeated where this file may run first), then four clients: Z3012019-20 (ITR-2 XML),
--- Z3022016-17 (ITR-3 XML), Z3032024-25 and Z3042025-26 (ITR-2 JSON). Figures the code reads are 0, not NULL,
--- save those a client's note calls left empty.
+-- Z3022016-17 (ITR-3 XML), Z3032024-25 and Z3042025-26 (ITR-2 JSON), and at the end the same four without capital
+-- gains (Z311... to Z314...). Figures the code reads are 0, not NULL, save those a client's note calls left empty.
 ALTER TABLE efile ADD COLUMN a1 TEXT;
 ALTER TABLE efile ADD COLUMN a2 TEXT;
 ALTER TABLE efile ADD COLUMN a3 TEXT;
@@ -438,3 +438,14 @@ INSERT INTO efile (code, type) VALUES ('Z3042025-26', 'BCap2014_1'), ('Z3042025-
 INSERT INTO efile (code, type, txt1, num20, num1, txt5, txt4, num4, num11, num7, num8, num10) VALUES ('Z3042025-26', 'Cap2014_2_Multi', 'L', '1', '900000', '10/05/2024', '01/04/2010', '300000', '500000', '500000', '400000', '400000');
 INSERT INTO efile (code, type, num20, txt1, txt3, num1, txtmem, txt4) VALUES ('Z3042025-26', 'CAP_H_B_Multi', '1', 'Kiran Patel', '100', '900000', 'Plot 3, Athwa Lines, Surat', '395007');
 INSERT INTO efile (code, type, num20, txt1, txt2, txt3, txt4) VALUES ('Z3042025-26', 'C_IMP_Multi', '1', '1', '', '01/04/2015', '');
+-- Z3112019-20, Z3122016-17, Z3132024-25 and Z3142025-26: the four clients above with no capital gain at all (no ret_cgain
+-- row and none of the capital-gain efile rows).
+CREATE TEMP TABLE z AS SELECT * FROM ret_1 WHERE code LIKE 'Z30%'; UPDATE z SET code = replace(code, 'Z30', 'Z31'); INSERT INTO ret_1 SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM zalverix_1 WHERE code LIKE 'Z30%'; UPDATE z SET code = replace(code, 'Z30', 'Z31'); INSERT INTO zalverix_1 SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM ret_sal WHERE code LIKE 'Z30%'; UPDATE z SET code = replace(code, 'Z30', 'Z31'); INSERT INTO ret_sal SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM ret_house WHERE code LIKE 'Z30%'; UPDATE z SET code = replace(code, 'Z30', 'Z31'); INSERT INTO ret_house SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM ret_other WHERE code LIKE 'Z30%'; UPDATE z SET code = replace(code, 'Z30', 'Z31'); INSERT INTO ret_other SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM ret_mat WHERE code LIKE 'Z30%'; UPDATE z SET code = replace(code, 'Z30', 'Z31'); INSERT INTO ret_mat SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM ret_air WHERE code LIKE 'Z30%'; UPDATE z SET code = replace(code, 'Z30', 'Z31'); INSERT INTO ret_air SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM ret_misc WHERE code LIKE 'Z30%'; UPDATE z SET code = replace(code, 'Z30', 'Z31'); INSERT INTO ret_misc SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT * FROM efile WHERE code LIKE 'Z30%' AND type IN ('USER', 'TAXS', 'SCHS_2018'); UPDATE z SET code = replace(code, 'Z30', 'Z31'); INSERT INTO efile SELECT * FROM z; DROP TABLE z;
