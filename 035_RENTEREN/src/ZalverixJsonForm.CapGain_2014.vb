@@ -155,8 +155,8 @@ Partial Public Class ZalverixJsonForm
         sw.WriteLine("<LossSec94of7Or94of8>0</LossSec94of7Or94of8>")
         sw.WriteLine("<CapgainonAssets>0</CapgainonAssets>")
         sw.WriteLine("</NRISecur115AD>")
-        ' No RecordCount check is made here. The client must have a ret_cgain row, because the
-        ' fields from fig_607 to fig_3260 are read without one.
+        ' No RecordCount check is made here: the fields from fig_607 to fig_3260 are read through
+        ' RowFieldVal, which gives 0 when the client has no ret_cgain row.
         rs_efile.Open("select * from ret_cgain where code = '" & codeSql & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         sw.WriteLine("<SaleOnOtherAssets>")
         If Val(Mid(GlYear, 1, 4)) >= 2018 Then
@@ -182,39 +182,39 @@ Partial Public Class ZalverixJsonForm
         ' consideration, the balance and the gain written here. It appears instead in
         ' TotalAmtDeemedStcg. For example, fig_607 = 500000 and deem_S_15 = 40000 give
         ' FullConsideration 450000.
-        sw.WriteLine("<FullConsideration>" & (Val(rs_efile.Fields("fig_607").Value & "") - deem_S_15) & "</FullConsideration>")
+        sw.WriteLine("<FullConsideration>" & (RowFieldVal(rs_efile, "fig_607") - deem_S_15) & "</FullConsideration>")
         sw.WriteLine("<DeductSec48>")
-        sw.WriteLine("<AquisitCost>" & Val(rs_efile.Fields("fig_609").Value & "") & "</AquisitCost>")
-        sw.WriteLine("<ImproveCost>" & Val(rs_efile.Fields("fig_610").Value & "") & "</ImproveCost>")
-        sw.WriteLine("<ExpOnTrans>" & Val(rs_efile.Fields("fig_611").Value & "") & "</ExpOnTrans>")
-        sw.WriteLine("<TotalDedn>" & Val(rs_efile.Fields("fig_biv").Value & "") & "</TotalDedn>")
+        sw.WriteLine("<AquisitCost>" & RowFieldVal(rs_efile, "fig_609") & "</AquisitCost>")
+        sw.WriteLine("<ImproveCost>" & RowFieldVal(rs_efile, "fig_610") & "</ImproveCost>")
+        sw.WriteLine("<ExpOnTrans>" & RowFieldVal(rs_efile, "fig_611") & "</ExpOnTrans>")
+        sw.WriteLine("<TotalDedn>" & RowFieldVal(rs_efile, "fig_biv") & "</TotalDedn>")
         sw.WriteLine("</DeductSec48>")
-        sw.WriteLine("<BalanceCG>" & (Val(rs_efile.Fields("fig_616").Value & "") - deem_S_15) & "</BalanceCG>")
-        sw.WriteLine("<LossSec94of7Or94of8>" & Val(rs_efile.Fields("fig_947").Value & "") & "</LossSec94of7Or94of8>")
+        sw.WriteLine("<BalanceCG>" & (RowFieldVal(rs_efile, "fig_616") - deem_S_15) & "</BalanceCG>")
+        sw.WriteLine("<LossSec94of7Or94of8>" & RowFieldVal(rs_efile, "fig_947") & "</LossSec94of7Or94of8>")
         ' From 2016 on, DeemedStcgOnAssets sits inside SaleOnOtherAssets. Before 2016 it is
         ' written after the deemed-gain part. The value is the same in both places, but its
         ' position differs by year.
         If Val(Mid(GlYear, 1, 4)) >= 2016 Then
-            sw.WriteLine("<DeemedStcgOnAssets>" & Val(rs_efile.Fields("fig_643").Value & "") & "</DeemedStcgOnAssets>")
+            sw.WriteLine("<DeemedStcgOnAssets>" & RowFieldVal(rs_efile, "fig_643") & "</DeemedStcgOnAssets>")
         End If
 
         sw.WriteLine("<ExemptionOrDednUs54>")
         Call FillExDet(6, sw)
-        sw.WriteLine("<ExemptionGrandTotal>" & Val(rs_efile.Fields("fig_3250").Value & "") & "</ExemptionGrandTotal>")
+        sw.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(rs_efile, "fig_3250") & "</ExemptionGrandTotal>")
         sw.WriteLine("</ExemptionOrDednUs54>")
-        sw.WriteLine("<CapgainonAssets>" & (Val(rs_efile.Fields("fig_2f").Value & "") - deem_S_15) & "</CapgainonAssets>")
+        sw.WriteLine("<CapgainonAssets>" & (RowFieldVal(rs_efile, "fig_2f") - deem_S_15) & "</CapgainonAssets>")
         sw.WriteLine("</SaleOnOtherAssets>")
         ' setoffstcg takes fig_2f before deem_S_15 is taken off. The set-off tables therefore see
         ' the gain without that reduction.
-        setoffstcg = setoffstcg + Val(rs_efile.Fields("fig_2f").Value & "")
+        setoffstcg = setoffstcg + RowFieldVal(rs_efile, "fig_2f")
         If Val(Mid(GlYear, 1, 4)) < 2015 Then
-            If Val(rs_efile.Fields("fig_3255").Value & "") = 0 Then
+            If RowFieldVal(rs_efile, "fig_3255") = 0 Then
 
                 sw.WriteLine("<AmtDeemedCGSec54Dtls>")
 
                 sw.WriteLine("<ExemptionOrDednUs54>")
 
-                sw.WriteLine("<ExemptionGrandTotal>" & Val(rs_efile.Fields("fig_3255").Value & "") & "</ExemptionGrandTotal>")
+                sw.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(rs_efile, "fig_3255") & "</ExemptionGrandTotal>")
                 sw.WriteLine("</ExemptionOrDednUs54>")
                 sw.WriteLine("</AmtDeemedCGSec54Dtls>")
             Else
@@ -276,28 +276,28 @@ Partial Public Class ZalverixJsonForm
             rs1_efile.Close()
             ' AmtDeemedStcg is left out when it is zero. A non-zero value is written here but then
             ' leads to the program stopping below.
-            If Val(rs_efile.Fields("fig_3255").Value & "") <> 0 Then
-                sw.WriteLine("<AmtDeemedStcg>" & Val(rs_efile.Fields("fig_3255").Value & "") & "</AmtDeemedStcg>")
+            If RowFieldVal(rs_efile, "fig_3255") <> 0 Then
+                sw.WriteLine("<AmtDeemedStcg>" & RowFieldVal(rs_efile, "fig_3255") & "</AmtDeemedStcg>")
             End If
 
 
             ' & binds more loosely than +, so the two amounts are added as numbers before they are
             ' joined into the text. For example, fig_3255 = 0 and deem_S_15 = 40000 give 40000,
             ' not the text "040000".
-            sw.WriteLine("<TotalAmtDeemedStcg>" & Val(rs_efile.Fields("fig_3255").Value & "") + deem_S_15 & "</TotalAmtDeemedStcg>")
+            sw.WriteLine("<TotalAmtDeemedStcg>" & RowFieldVal(rs_efile, "fig_3255") + deem_S_15 & "</TotalAmtDeemedStcg>")
             If Val(Mid(GlYear, 1, 4)) >= 2018 Then
                 sw.WriteLine("<TotalAmtNotTaxUsDTAAStcg>0</TotalAmtNotTaxUsDTAAStcg>")
 
             End If
             sw.WriteLine("<TotalAmtTaxUsDTAAStcg>0</TotalAmtTaxUsDTAAStcg>")
 
-            If Val(rs_efile.Fields("fig_3255").Value & "") = 0 Then
+            If RowFieldVal(rs_efile, "fig_3255") = 0 Then
                 If Val(Mid(GlYear, 1, 4)) < 2018 Then
                     sw.WriteLine("<AmtDeemedCGSec54Dtls>")
 
                     sw.WriteLine("<ExemptionOrDednUs54>")
 
-                    sw.WriteLine("<ExemptionGrandTotal>" & Val(rs_efile.Fields("fig_3255").Value & "") & "</ExemptionGrandTotal>")
+                    sw.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(rs_efile, "fig_3255") & "</ExemptionGrandTotal>")
                     sw.WriteLine("</ExemptionOrDednUs54>")
                     sw.WriteLine("</AmtDeemedCGSec54Dtls>")
                 End If
@@ -313,14 +313,14 @@ Partial Public Class ZalverixJsonForm
         ' By this point fig_3255 is always zero, because every path with a non-zero fig_3255 has
         ' already ended the program. So this adds nothing, and it is kept only so the sum shows
         ' every STCG part.
-        setoffstcg = setoffstcg + Val(rs_efile.Fields("fig_3255").Value & "")
+        setoffstcg = setoffstcg + RowFieldVal(rs_efile, "fig_3255")
         If Val(Mid(GlYear, 1, 4)) < 2016 Then
-            sw.WriteLine("<DeemedStcgOnAssets>" & Val(rs_efile.Fields("fig_643").Value & "") & "</DeemedStcgOnAssets>")
+            sw.WriteLine("<DeemedStcgOnAssets>" & RowFieldVal(rs_efile, "fig_643") & "</DeemedStcgOnAssets>")
         End If
         ' fig_643 goes into the applicable-rate bucket in every year, wherever the element was
         ' written.
-        setoffstcg = setoffstcg + Val(rs_efile.Fields("fig_643").Value & "")
-        sw.WriteLine("<TotalSTCG>" & Val(rs_efile.Fields("fig_3260").Value & "") & "</TotalSTCG>")
+        setoffstcg = setoffstcg + RowFieldVal(rs_efile, "fig_643")
+        sw.WriteLine("<TotalSTCG>" & RowFieldVal(rs_efile, "fig_3260") & "</TotalSTCG>")
         rs_efile.Close()
         sw.WriteLine("</ShortTermCapGainFor23>")
         sw.WriteLine("<LongTermCapGain23>")
@@ -453,8 +453,8 @@ Partial Public Class ZalverixJsonForm
         sw.WriteLine("<BalOtherthanSpecAsset>0</BalOtherthanSpecAsset>")
         sw.WriteLine("</NRISaleofForeignAsset>")
         ' This recordset stays open until the schedule totals are written. The branch below and
-        ' the TotalLTCG and TotScheduleCGFor23 lines read it even when RecordCount is 0, so a
-        ' ret_cgain row is required.
+        ' the TotalLTCG and TotScheduleCGFor23 lines read it even when RecordCount is 0, through
+        ' RowFieldVal, which gives 0 without a ret_cgain row.
         rs_efile.Open("select * from ret_cgain where code = '" & codeSql & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         If rs_efile.RecordCount > 0 Then
             sw.WriteLine("<SaleofAssetNA>")
@@ -499,7 +499,7 @@ Partial Public Class ZalverixJsonForm
         If Val(Mid(GlYear, 1, 4)) < 2015 Then
 
             sw.WriteLine("<ExemptionOrDednUs54>")
-            sw.WriteLine("<ExemptionGrandTotal>" & Val(rs_efile.Fields("fig_3385").Value & "") & "</ExemptionGrandTotal>")
+            sw.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(rs_efile, "fig_3385") & "</ExemptionGrandTotal>")
             sw.WriteLine("</ExemptionOrDednUs54>")
         Else
 
@@ -545,14 +545,14 @@ Partial Public Class ZalverixJsonForm
                 sw.WriteLine("<UnutilizedLtcgFlag>N</UnutilizedLtcgFlag>")
             End If
             rs1_efile.Close()
-            If Val(rs_efile.Fields("fig_3385").Value & "") <> 0 Then
-                sw.WriteLine("<AmtDeemedLtcg>" & Val(rs_efile.Fields("fig_3385").Value & "") & "</AmtDeemedLtcg>")
+            If RowFieldVal(rs_efile, "fig_3385") <> 0 Then
+                sw.WriteLine("<AmtDeemedLtcg>" & RowFieldVal(rs_efile, "fig_3385") & "</AmtDeemedLtcg>")
             End If
 
 
             ' As with the STCG total, + is done before &, so fig_3385 + deem_L_15 is written as
             ' one number.
-            sw.WriteLine("<TotalAmtDeemedLtcg>" & Val(rs_efile.Fields("fig_3385").Value & "") + deem_L_15 & "</TotalAmtDeemedLtcg>")
+            sw.WriteLine("<TotalAmtDeemedLtcg>" & RowFieldVal(rs_efile, "fig_3385") + deem_L_15 & "</TotalAmtDeemedLtcg>")
             If Val(Mid(GlYear, 1, 4)) >= 2018 Then
 
                 sw.WriteLine("<TotalAmtNotTaxUsDTAALtcg>0</TotalAmtNotTaxUsDTAALtcg>")
@@ -561,11 +561,11 @@ Partial Public Class ZalverixJsonForm
         End If
         ' fig_3385 is added to totact in every year. For 2015 onward, a non-zero value does not
         ' stop the program, unlike fig_3255 on the STCG side.
-        totact = totact + Val(rs_efile.Fields("fig_3385").Value & "")
+        totact = totact + RowFieldVal(rs_efile, "fig_3385")
 
-        sw.WriteLine("<TotalLTCG>" & Val(rs_efile.Fields("fig_3390").Value & "") & "</TotalLTCG>")
+        sw.WriteLine("<TotalLTCG>" & RowFieldVal(rs_efile, "fig_3390") & "</TotalLTCG>")
         sw.WriteLine("</LongTermCapGain23>")
-        sw.WriteLine("<TotScheduleCGFor23>" & Val(rs_efile.Fields("fig_3400").Value & "") & "</TotScheduleCGFor23>")
+        sw.WriteLine("<TotScheduleCGFor23>" & RowFieldVal(rs_efile, "fig_3400") & "</TotScheduleCGFor23>")
         rs_efile.Close()
 
         Dim deductedamt As Double = 0
@@ -833,7 +833,7 @@ Partial Public Class ZalverixJsonForm
         sw.WriteLine("</LossRemainSetOff>")
         sw.WriteLine("</CurrYrLosses>")
         ' The quarterly accrual figures come from the client's ret_cgain row. Like the reads
-        ' above, this needs that row to exist.
+        ' above, they are 0 when there is no row.
         rs_efile.Open("select * from ret_cgain where code = '" & codeSql & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         sw.WriteLine("<AccruOrRecOfCG>")
         sw.WriteLine("<ShortTermUnder15Per>")
@@ -841,14 +841,13 @@ Partial Public Class ZalverixJsonForm
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
             ' Upto15Of6 is written only from 2017. A figure that is not positive is written as 0,
             ' and any other value is written as stored.
-            sw.WriteLine("<Upto15Of6>" & IIf(Val(rs_efile.Fields("Fig_s1_5").Value.ToString & "") > 0, rs_efile.Fields("Fig_s1_5").Value.ToString, 0) & "</Upto15Of6> ")
+            sw.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(rs_efile, "Fig_s1_5") > 0, RowFieldVal(rs_efile, "Fig_s1_5"), 0) & "</Upto15Of6> ")
         End If
-        ' DBNull.ToString returns an empty string, so a Null figure here gives an empty element
-        ' rather than 0.
-        sw.WriteLine("<Upto15Of9>" & rs_efile.Fields("Fig_s1_1").Value.ToString & "</Upto15Of9> ")
-        sw.WriteLine("<Up16Of9To15Of12>" & rs_efile.Fields("Fig_s1_2").Value.ToString & "</Up16Of9To15Of12> ")
-        sw.WriteLine("<Up16Of12To15Of3>" & rs_efile.Fields("Fig_s1_3").Value.ToString & "</Up16Of12To15Of3> ")
-        sw.WriteLine("<Up16Of3To31Of3>" & rs_efile.Fields("Fig_s1_4").Value.ToString & "</Up16Of3To31Of3> ")
+        ' A Null figure, or no row, is written as 0.
+        sw.WriteLine("<Upto15Of9>" & RowFieldVal(rs_efile, "Fig_s1_1") & "</Upto15Of9> ")
+        sw.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs_efile, "Fig_s1_2") & "</Up16Of9To15Of12> ")
+        sw.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs_efile, "Fig_s1_3") & "</Up16Of12To15Of3> ")
+        sw.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs_efile, "Fig_s1_4") & "</Up16Of3To31Of3> ")
         sw.WriteLine("</DateRange>")
         sw.WriteLine("</ShortTermUnder15Per>")
         sw.WriteLine(" <ShortTermUnder30Per>")
@@ -866,36 +865,36 @@ Partial Public Class ZalverixJsonForm
         sw.WriteLine(" <ShortTermUnderAppRate>")
         sw.WriteLine(" <DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            sw.WriteLine("<Upto15Of6>" & IIf(Val(rs_efile.Fields("Fig_s1_c").Value.ToString & "") > 0, rs_efile.Fields("Fig_s1_c").Value.ToString, 0) & "</Upto15Of6> ")
+            sw.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(rs_efile, "Fig_s1_c") > 0, RowFieldVal(rs_efile, "Fig_s1_c"), 0) & "</Upto15Of6> ")
         End If
 
-        sw.WriteLine("<Upto15Of9>" & rs_efile.Fields("Fig_s1").Value.ToString & "</Upto15Of9> ")
-        sw.WriteLine("<Up16Of9To15Of12>" & rs_efile.Fields("Fig_s2").Value.ToString & "</Up16Of9To15Of12> ")
-        sw.WriteLine("<Up16Of12To15Of3>" & rs_efile.Fields("Fig_s3").Value.ToString & "</Up16Of12To15Of3> ")
-        sw.WriteLine("<Up16Of3To31Of3>" & rs_efile.Fields("Fig_s4").Value.ToString & " </Up16Of3To31Of3> ")
+        sw.WriteLine("<Upto15Of9>" & RowFieldVal(rs_efile, "Fig_s1") & "</Upto15Of9> ")
+        sw.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs_efile, "Fig_s2") & "</Up16Of9To15Of12> ")
+        sw.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs_efile, "Fig_s3") & "</Up16Of12To15Of3> ")
+        sw.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs_efile, "Fig_s4") & " </Up16Of3To31Of3> ")
         sw.WriteLine("</DateRange>")
         sw.WriteLine("</ShortTermUnderAppRate>")
         sw.WriteLine(" <LongTermUnder10Per>")
         sw.WriteLine(" <DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            sw.WriteLine("<Upto15Of6>" & IIf(Val(rs_efile.Fields("Fig_l1_5").Value.ToString & "") > 0, rs_efile.Fields("Fig_l1_5").Value.ToString, 0) & "</Upto15Of6> ")
+            sw.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(rs_efile, "Fig_l1_5") > 0, RowFieldVal(rs_efile, "Fig_l1_5"), 0) & "</Upto15Of6> ")
         End If
 
-        sw.WriteLine("<Upto15Of9>" & rs_efile.Fields("Fig_l1_1").Value.ToString & "</Upto15Of9> ")
-        sw.WriteLine("<Up16Of9To15Of12>" & rs_efile.Fields("Fig_l1_2").Value.ToString & "</Up16Of9To15Of12> ")
-        sw.WriteLine("<Up16Of12To15Of3>" & rs_efile.Fields("Fig_l1_3").Value.ToString & "</Up16Of12To15Of3> ")
-        sw.WriteLine("<Up16Of3To31Of3>" & rs_efile.Fields("Fig_l1_4").Value.ToString & "</Up16Of3To31Of3> ")
+        sw.WriteLine("<Upto15Of9>" & RowFieldVal(rs_efile, "Fig_l1_1") & "</Upto15Of9> ")
+        sw.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs_efile, "Fig_l1_2") & "</Up16Of9To15Of12> ")
+        sw.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs_efile, "Fig_l1_3") & "</Up16Of12To15Of3> ")
+        sw.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs_efile, "Fig_l1_4") & "</Up16Of3To31Of3> ")
         sw.WriteLine("</DateRange>")
         sw.WriteLine("</LongTermUnder10Per>")
         sw.WriteLine(" <LongTermUnder20Per>")
         sw.WriteLine(" <DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            sw.WriteLine("<Upto15Of6>" & IIf(Val(rs_efile.Fields("Fig_l1_c").Value.ToString & "") > 0, rs_efile.Fields("Fig_l1_c").Value.ToString, 0) & "</Upto15Of6> ")
+            sw.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(rs_efile, "Fig_l1_c") > 0, RowFieldVal(rs_efile, "Fig_l1_c"), 0) & "</Upto15Of6> ")
         End If
-        sw.WriteLine("<Upto15Of9>" & rs_efile.Fields("Fig_l1").Value.ToString & "</Upto15Of9> ")
-        sw.WriteLine("<Up16Of9To15Of12>" & rs_efile.Fields("Fig_l2").Value.ToString & "</Up16Of9To15Of12> ")
-        sw.WriteLine("<Up16Of12To15Of3>" & rs_efile.Fields("Fig_l3").Value.ToString & "</Up16Of12To15Of3> ")
-        sw.WriteLine("<Up16Of3To31Of3>" & rs_efile.Fields("Fig_l4").Value.ToString & "</Up16Of3To31Of3> ")
+        sw.WriteLine("<Upto15Of9>" & RowFieldVal(rs_efile, "Fig_l1") & "</Upto15Of9> ")
+        sw.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs_efile, "Fig_l2") & "</Up16Of9To15Of12> ")
+        sw.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs_efile, "Fig_l3") & "</Up16Of12To15Of3> ")
+        sw.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs_efile, "Fig_l4") & "</Up16Of3To31Of3> ")
         sw.WriteLine("</DateRange>")
         sw.WriteLine("</LongTermUnder20Per>")
         sw.WriteLine("</AccruOrRecOfCG>")

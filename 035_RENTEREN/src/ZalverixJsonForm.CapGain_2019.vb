@@ -192,8 +192,8 @@ Partial Public Class ZalverixJsonForm
         Fin.WriteLine("</NRISecur115AD>")
 
 
-        ' The fields below are read without a RecordCount check, so this block expects the client
-        ' to have a ret_cgain row.
+        ' The fields below are read without a RecordCount check, through RowFieldVal, which gives 0
+        ' when the client has no ret_cgain row.
         Rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         Fin.WriteLine("<SaleOnOtherAssets>")
         If Val(Mid(GlYear, 1, 4)) >= 2018 Then
@@ -220,41 +220,41 @@ Partial Public Class ZalverixJsonForm
         ' from the stored totals because they appear in TotalAmtDeemedStcg and the pass-through
         ' tags instead. Example: fig_607 500000, S_2015_DEEM 50000 and Pti_Stcg_App 20000 give
         ' FullConsideration 430000.
-        Fin.WriteLine("<FullConsideration>" & Val(Rs("fig_607").Value & "") - S_2015_DEEM - Pti_Stcg_App & "</FullConsideration>")
+        Fin.WriteLine("<FullConsideration>" & RowFieldVal(Rs, "fig_607") - S_2015_DEEM - Pti_Stcg_App & "</FullConsideration>")
         Fin.WriteLine("<DeductSec48>")
-        Fin.WriteLine("<AquisitCost>" & Val(Rs("fig_609").Value & "") & "</AquisitCost>")
-        Fin.WriteLine("<ImproveCost>" & Val(Rs("fig_610").Value & "") & "</ImproveCost>")
-        Fin.WriteLine("<ExpOnTrans>" & Val(Rs("fig_611").Value & "") & "</ExpOnTrans>")
-        Fin.WriteLine("<TotalDedn>" & Val(Rs("fig_biv").Value & "") & "</TotalDedn>")
+        Fin.WriteLine("<AquisitCost>" & RowFieldVal(Rs, "fig_609") & "</AquisitCost>")
+        Fin.WriteLine("<ImproveCost>" & RowFieldVal(Rs, "fig_610") & "</ImproveCost>")
+        Fin.WriteLine("<ExpOnTrans>" & RowFieldVal(Rs, "fig_611") & "</ExpOnTrans>")
+        Fin.WriteLine("<TotalDedn>" & RowFieldVal(Rs, "fig_biv") & "</TotalDedn>")
         Fin.WriteLine("</DeductSec48>")
-        Fin.WriteLine("<BalanceCG>" & Val(Rs("fig_616").Value & "") - S_2015_DEEM - Pti_Stcg_App & "</BalanceCG>")
-        Fin.WriteLine("<LossSec94of7Or94of8>" & Val(Rs("fig_947").Value & "") & "</LossSec94of7Or94of8>")
+        Fin.WriteLine("<BalanceCG>" & RowFieldVal(Rs, "fig_616") - S_2015_DEEM - Pti_Stcg_App & "</BalanceCG>")
+        Fin.WriteLine("<LossSec94of7Or94of8>" & RowFieldVal(Rs, "fig_947") & "</LossSec94of7Or94of8>")
         ' From 2016 the deemed gain tag sits inside SaleOnOtherAssets. For earlier years it is
         ' written after the deemed-gain block below, so each year gets it exactly once.
         If Val(Mid(GlYear, 1, 4)) >= 2016 Then
-            Fin.WriteLine("<DeemedStcgOnAssets>" & Val(Rs("fig_643").Value & "") & "</DeemedStcgOnAssets>")
+            Fin.WriteLine("<DeemedStcgOnAssets>" & RowFieldVal(Rs, "fig_643") & "</DeemedStcgOnAssets>")
         End If
         Fin.WriteLine("<ExemptionOrDednUs54>")
         FillExDet(6, Fin)
-        Fin.WriteLine("<ExemptionGrandTotal>" & Val(Rs("fig_3250").Value & "") & "</ExemptionGrandTotal>")
+        Fin.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(Rs, "fig_3250") & "</ExemptionGrandTotal>")
         Fin.WriteLine("</ExemptionOrDednUs54>")
         If Val(Mid(GlYear, 1, 4)) < 2018 Then
-            Fin.WriteLine("<CapgainonAssets>" & Val(Rs("fig_2f").Value & "") - S_2015_DEEM - Pti_Stcg_App & "</CapgainonAssets>")
+            Fin.WriteLine("<CapgainonAssets>" & RowFieldVal(Rs, "fig_2f") - S_2015_DEEM - Pti_Stcg_App & "</CapgainonAssets>")
         Else
             ' From 2018 the deemed gain fig_643 is folded into CapgainonAssets; before that it is
             ' reported only in its own tag.
-            Fin.WriteLine("<CapgainonAssets>" & Val(Rs("fig_2f").Value & "") - S_2015_DEEM - Pti_Stcg_App + Val(Rs("fig_643").Value & "") & "</CapgainonAssets>")
+            Fin.WriteLine("<CapgainonAssets>" & RowFieldVal(Rs, "fig_2f") - S_2015_DEEM - Pti_Stcg_App + RowFieldVal(Rs, "fig_643") & "</CapgainonAssets>")
         End If
         Fin.WriteLine("</SaleOnOtherAssets>")
         ' The bucket takes the stored fig_2f before the deemed and pass-through subtractions.
         ' Later, fig_3255 and fig_643 are added to it as well, so it is not the same figure as the
         ' CapgainonAssets line written above.
-        STcgLSO30 = STcgLSO30 + Val(Rs("fig_2f").Value & "")
+        STcgLSO30 = STcgLSO30 + RowFieldVal(Rs, "fig_2f")
         If Val(Mid(GlYear, 1, 4)) < 2015 Then
-            If (Val(Rs("fig_3255").Value & "") = 0) Then
+            If (RowFieldVal(Rs, "fig_3255") = 0) Then
                 Fin.WriteLine("<AmtDeemedCGSec54Dtls>")
                 Fin.WriteLine("<ExemptionOrDednUs54>")
-                Fin.WriteLine("<ExemptionGrandTotal>" & Val(Rs("fig_3255").Value & "") & "</ExemptionGrandTotal>")
+                Fin.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(Rs, "fig_3255") & "</ExemptionGrandTotal>")
                 Fin.WriteLine("</ExemptionOrDednUs54>")
                 Fin.WriteLine("</AmtDeemedCGSec54Dtls>")
             Else
@@ -314,11 +314,11 @@ Partial Public Class ZalverixJsonForm
             End If
             rtit.Close()
             ' Reads as "fig_3255 is not zero"; AmtDeemedStcg is left out when it is zero.
-            If (Val(Rs("fig_3255").Value & "") = 0) = False Then
-                Fin.WriteLine("<AmtDeemedStcg>" & Val(Rs("fig_3255").Value & "") & "</AmtDeemedStcg>")
+            If (RowFieldVal(Rs, "fig_3255") = 0) = False Then
+                Fin.WriteLine("<AmtDeemedStcg>" & RowFieldVal(Rs, "fig_3255") & "</AmtDeemedStcg>")
             End If
             ' Example: fig_3255 of 0 and S_2015_DEEM of 50000 give 50000.
-            Fin.WriteLine("<TotalAmtDeemedStcg>" & Val(Rs("fig_3255").Value & "") + S_2015_DEEM & "</TotalAmtDeemedStcg>")
+            Fin.WriteLine("<TotalAmtDeemedStcg>" & RowFieldVal(Rs, "fig_3255") + S_2015_DEEM & "</TotalAmtDeemedStcg>")
             ' The total is the 15 percent plus the applicable-rate amount. The 30 percent part is
             ' always written as 0 and is not part of the sum.
             Fin.WriteLine("<PassThrIncNatureSTCG>" & Pti_Stcg_15 + Pti_Stcg_App & "</PassThrIncNatureSTCG>")
@@ -331,11 +331,11 @@ Partial Public Class ZalverixJsonForm
             Fin.WriteLine("<TotalAmtTaxUsDTAAStcg>0</TotalAmtTaxUsDTAAStcg>")
             ' At this point fig_3255 can only be zero or about to end the program. A zero writes
             ' the empty Sec 54 group only for years before 2018.
-            If (Val(Rs("fig_3255").Value & "") = 0) Then
+            If (RowFieldVal(Rs, "fig_3255") = 0) Then
                 If Val(Mid(GlYear, 1, 4)) < 2018 Then
                     Fin.WriteLine("<AmtDeemedCGSec54Dtls>")
                     Fin.WriteLine("<ExemptionOrDednUs54>")
-                    Fin.WriteLine("<ExemptionGrandTotal>" & Val(Rs("fig_3255").Value & "") & "</ExemptionGrandTotal>")
+                    Fin.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(Rs, "fig_3255") & "</ExemptionGrandTotal>")
                     Fin.WriteLine("</ExemptionOrDednUs54>")
                     Fin.WriteLine("</AmtDeemedCGSec54Dtls>")
                 End If
@@ -348,16 +348,16 @@ Partial Public Class ZalverixJsonForm
 
         ' These two additions happen for every year, whichever place DeemedStcgOnAssets was
         ' written in.
-        STcgLSO30 = STcgLSO30 + Val(Rs("fig_3255").Value & "")
+        STcgLSO30 = STcgLSO30 + RowFieldVal(Rs, "fig_3255")
         If Val(Mid(GlYear, 1, 4)) < 2016 Then
-            Fin.WriteLine("<DeemedStcgOnAssets>" & Val(Rs("fig_643").Value & "") & "</DeemedStcgOnAssets>")
+            Fin.WriteLine("<DeemedStcgOnAssets>" & RowFieldVal(Rs, "fig_643") & "</DeemedStcgOnAssets>")
         End If
 
-        STcgLSO30 = STcgLSO30 + Val(Rs("fig_643").Value & "")
+        STcgLSO30 = STcgLSO30 + RowFieldVal(Rs, "fig_643")
 
         ' TotalSTCG comes straight from the stored fig_3260 and is not recomputed from the lines
         ' written above.
-        Fin.WriteLine("<TotalSTCG>" & Val(Rs("fig_3260").Value & "") & "</TotalSTCG>")
+        Fin.WriteLine("<TotalSTCG>" & RowFieldVal(Rs, "fig_3260") & "</TotalSTCG>")
         Rs.Close()
         Fin.WriteLine("</ShortTermCapGainFor23>")
         Fin.WriteLine("<LongTermCapGain23>")
@@ -630,7 +630,8 @@ Partial Public Class ZalverixJsonForm
 
 
         ' Rs stays open on this row past End If. The deemed-LTCG block, the bucket update,
-        ' TotalLTCG and TotScheduleCGFor23 all read it, and it is closed only after those lines.
+        ' TotalLTCG and TotScheduleCGFor23 all read it (0 without a row), and it is closed only
+        ' after those lines.
         Rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
         If Rs.RecordCount > 0 Then
@@ -672,7 +673,7 @@ Partial Public Class ZalverixJsonForm
         ' pass-through tags are written only from 2015.
         If (Val(Mid(GlYear, 1, 4))) < 2015 Then
             Fin.WriteLine("<ExemptionOrDednUs54>")
-            Fin.WriteLine("<ExemptionGrandTotal>" & Val(Rs("fig_3385").Value & "") & "</ExemptionGrandTotal>")
+            Fin.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(Rs, "fig_3385") & "</ExemptionGrandTotal>")
             Fin.WriteLine("</ExemptionOrDednUs54>")
         Else
             rtit.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -720,10 +721,10 @@ Partial Public Class ZalverixJsonForm
                 Fin.WriteLine("<UnutilizedLtcgFlag>N</UnutilizedLtcgFlag>")
             End If
             rtit.Close()
-            If Val(Rs("fig_3385").Value & "") = 0 = False Then
-                Fin.WriteLine("<AmtDeemedLtcg>" & Val(Rs("fig_3385").Value & "") & "</AmtDeemedLtcg>")
+            If RowFieldVal(Rs, "fig_3385") = 0 = False Then
+                Fin.WriteLine("<AmtDeemedLtcg>" & RowFieldVal(Rs, "fig_3385") & "</AmtDeemedLtcg>")
             End If
-            Fin.WriteLine("<TotalAmtDeemedLtcg>" & Val(Rs("fig_3385").Value & "") + L_2015_DEEM & "</TotalAmtDeemedLtcg>")
+            Fin.WriteLine("<TotalAmtDeemedLtcg>" & RowFieldVal(Rs, "fig_3385") + L_2015_DEEM & "</TotalAmtDeemedLtcg>")
             ' The LTCG pass-through total includes the 112A part in every year, but its own tag
             ' appears only from 2020. The 10 percent tag is always 0.
             Fin.WriteLine("<PassThrIncNatureLTCG>" & Pti_Ltcg_112A + Pti_Ltcg_20 & "</PassThrIncNatureLTCG>")
@@ -742,15 +743,15 @@ Partial Public Class ZalverixJsonForm
         ltcg112A = ltcg112A + Pti_Ltcg_112A
         CF_STCG15 = CF_STCG15 + Pti_Stcg_15
         ' fig_3385 goes into the 20 percent bucket for all years, including those before 2015.
-        LtcgLSO20 = LtcgLSO20 + Val(Rs("fig_3385").Value & "")
+        LtcgLSO20 = LtcgLSO20 + RowFieldVal(Rs, "fig_3385")
 
         ' Example: fig_3390 400000 and TPTI 50000 give 450000. The same TPTI is added to the
         ' schedule total in the next tag.
-        Fin.WriteLine("<TotalLTCG>" & Val(Rs("fig_3390").Value & "") + TPTI & "</TotalLTCG>")
+        Fin.WriteLine("<TotalLTCG>" & RowFieldVal(Rs, "fig_3390") + TPTI & "</TotalLTCG>")
 
 
         Fin.WriteLine("</LongTermCapGain23>")
-        Fin.WriteLine("<TotScheduleCGFor23>" & Val(Rs("fig_3400").Value & "") + TPTI & "</TotScheduleCGFor23>")
+        Fin.WriteLine("<TotScheduleCGFor23>" & RowFieldVal(Rs, "fig_3400") + TPTI & "</TotScheduleCGFor23>")
         Rs.Close()
         Dim DDcl As Double = 0
         Fin.WriteLine("<DeducClaimInfo>")
@@ -1052,18 +1053,18 @@ Partial Public Class ZalverixJsonForm
         Fin.WriteLine("</CurrYrLosses>")
         ' The quarter-wise accrual figures come from the same ret_cgain row. From 2017 an extra
         ' first period, Upto15Of6, is written, and only a positive value is kept there, otherwise
-        ' 0. The other periods are written as stored.
+        ' 0. The other periods are written as stored, 0 for a Null field or when there is no row.
         Rs.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
         Fin.WriteLine("<AccruOrRecOfCG>")
         Fin.WriteLine("<ShortTermUnder15Per>")
         Fin.WriteLine("<DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            Fin.WriteLine("<Upto15Of6>" & IIf(Val(Rs("Fig_s1_5").Value.ToString & "") > 0, Rs("Fig_s1_5").Value.ToString, 0) & "</Upto15Of6> ")
+            Fin.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(Rs, "Fig_s1_5") > 0, RowFieldVal(Rs, "Fig_s1_5"), 0) & "</Upto15Of6> ")
         End If
-        Fin.WriteLine("<Upto15Of9>" & Rs("Fig_s1_1").Value.ToString & "</Upto15Of9> ")
-        Fin.WriteLine("<Up16Of9To15Of12>" & Rs("Fig_s1_2").Value.ToString & "</Up16Of9To15Of12> ")
-        Fin.WriteLine("<Up16Of12To15Of3>" & Rs("Fig_s1_3").Value.ToString & "</Up16Of12To15Of3> ")
-        Fin.WriteLine("<Up16Of3To31Of3>" & Rs("Fig_s1_4").Value.ToString & "</Up16Of3To31Of3> ")
+        Fin.WriteLine("<Upto15Of9>" & RowFieldVal(Rs, "Fig_s1_1") & "</Upto15Of9> ")
+        Fin.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(Rs, "Fig_s1_2") & "</Up16Of9To15Of12> ")
+        Fin.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(Rs, "Fig_s1_3") & "</Up16Of12To15Of3> ")
+        Fin.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(Rs, "Fig_s1_4") & "</Up16Of3To31Of3> ")
         Fin.WriteLine("</DateRange>")
         Fin.WriteLine("</ShortTermUnder15Per>")
         Fin.WriteLine(" <ShortTermUnder30Per>")
@@ -1080,12 +1081,12 @@ Partial Public Class ZalverixJsonForm
         Fin.WriteLine(" <ShortTermUnderAppRate>")
         Fin.WriteLine(" <DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            Fin.WriteLine("<Upto15Of6>" & IIf(Val(Rs("Fig_s1_c").Value.ToString & "") > 0, Rs("Fig_s1_c").Value.ToString, 0) & "</Upto15Of6> ")
+            Fin.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(Rs, "Fig_s1_c") > 0, RowFieldVal(Rs, "Fig_s1_c"), 0) & "</Upto15Of6> ")
         End If
-        Fin.WriteLine("<Upto15Of9>" & Rs("Fig_s1").Value.ToString & "</Upto15Of9> ")
-        Fin.WriteLine("<Up16Of9To15Of12>" & Rs("Fig_s2").Value.ToString & "</Up16Of9To15Of12> ")
-        Fin.WriteLine("<Up16Of12To15Of3>" & Rs("Fig_s3").Value.ToString & "</Up16Of12To15Of3> ")
-        Fin.WriteLine("<Up16Of3To31Of3>" & Rs("Fig_s4").Value.ToString & " </Up16Of3To31Of3> ")
+        Fin.WriteLine("<Upto15Of9>" & RowFieldVal(Rs, "Fig_s1") & "</Upto15Of9> ")
+        Fin.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(Rs, "Fig_s2") & "</Up16Of9To15Of12> ")
+        Fin.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(Rs, "Fig_s3") & "</Up16Of12To15Of3> ")
+        Fin.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(Rs, "Fig_s4") & " </Up16Of3To31Of3> ")
         Fin.WriteLine("</DateRange>")
         Fin.WriteLine("</ShortTermUnderAppRate>")
 
@@ -1102,23 +1103,23 @@ Partial Public Class ZalverixJsonForm
         Fin.WriteLine(" <LongTermUnder10Per>")
         Fin.WriteLine(" <DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            Fin.WriteLine("<Upto15Of6>" & IIf(Val(Rs("Fig_l1_5").Value.ToString & "") > 0, Rs("Fig_l1_5").Value.ToString, 0) & "</Upto15Of6> ")
+            Fin.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(Rs, "Fig_l1_5") > 0, RowFieldVal(Rs, "Fig_l1_5"), 0) & "</Upto15Of6> ")
         End If
-        Fin.WriteLine("<Upto15Of9>" & Rs("Fig_l1_1").Value.ToString & "</Upto15Of9> ")
-        Fin.WriteLine("<Up16Of9To15Of12>" & Rs("Fig_l1_2").Value.ToString & "</Up16Of9To15Of12> ")
-        Fin.WriteLine("<Up16Of12To15Of3>" & Rs("Fig_l1_3").Value.ToString & "</Up16Of12To15Of3> ")
-        Fin.WriteLine("<Up16Of3To31Of3>" & Rs("Fig_l1_4").Value.ToString & "</Up16Of3To31Of3> ")
+        Fin.WriteLine("<Upto15Of9>" & RowFieldVal(Rs, "Fig_l1_1") & "</Upto15Of9> ")
+        Fin.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(Rs, "Fig_l1_2") & "</Up16Of9To15Of12> ")
+        Fin.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(Rs, "Fig_l1_3") & "</Up16Of12To15Of3> ")
+        Fin.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(Rs, "Fig_l1_4") & "</Up16Of3To31Of3> ")
         Fin.WriteLine("</DateRange>")
         Fin.WriteLine("</LongTermUnder10Per>")
         Fin.WriteLine(" <LongTermUnder20Per>")
         Fin.WriteLine(" <DateRange>")
         If Val(Mid(GlYear, 1, 4)) >= 2017 Then
-            Fin.WriteLine("<Upto15Of6>" & IIf(Val(Rs("Fig_l1_c").Value.ToString & "") > 0, Rs("Fig_l1_c").Value.ToString, 0) & "</Upto15Of6> ")
+            Fin.WriteLine("<Upto15Of6>" & IIf(RowFieldVal(Rs, "Fig_l1_c") > 0, RowFieldVal(Rs, "Fig_l1_c"), 0) & "</Upto15Of6> ")
         End If
-        Fin.WriteLine("<Upto15Of9>" & Rs("Fig_l1").Value.ToString & "</Upto15Of9> ")
-        Fin.WriteLine("<Up16Of9To15Of12>" & Rs("Fig_l2").Value.ToString & "</Up16Of9To15Of12> ")
-        Fin.WriteLine("<Up16Of12To15Of3>" & Rs("Fig_l3").Value.ToString & "</Up16Of12To15Of3> ")
-        Fin.WriteLine("<Up16Of3To31Of3>" & Rs("Fig_l4").Value.ToString & "</Up16Of3To31Of3> ")
+        Fin.WriteLine("<Upto15Of9>" & RowFieldVal(Rs, "Fig_l1") & "</Upto15Of9> ")
+        Fin.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(Rs, "Fig_l2") & "</Up16Of9To15Of12> ")
+        Fin.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(Rs, "Fig_l3") & "</Up16Of12To15Of3> ")
+        Fin.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(Rs, "Fig_l4") & "</Up16Of3To31Of3> ")
         Fin.WriteLine("</DateRange>")
         Fin.WriteLine("</LongTermUnder20Per>")
 

@@ -246,19 +246,19 @@ Partial Public Class ZalverixJsonForm
         _jsonWriter.WriteLine("""CapgainonAssets"":0")
         WriteJSON("},")
 
-        ' This ret_cgain read has no RecordCount check, so a ret_cgain row must exist for the
-        ' code; reading a field at EOF raises an error. The same applies to the Cap2014_3 read and
-        ' the DateCGS and DateCGL reads further down.
+        ' This ret_cgain read has no RecordCount check: its fields are read through RowFieldVal,
+        ' which gives 0 at EOF, as do the Cap2014_3 read and the DateCGS and DateCGL reads further
+        ' down.
         rsStc.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
         _jsonWriter.WriteLine("""SaleOnOtherAssets"":")
         WriteJSON("{")
         _jsonWriter.WriteLine("""DeductSec48"":")
         WriteJSON("{")
-        _jsonWriter.WriteLine("""AquisitCost"":" & (Val(rsStc.Fields("fig_609").Value & "")) & ",")
-        _jsonWriter.WriteLine("""ImproveCost"":" & (Val(rsStc.Fields("fig_610").Value & "")) & ",")
-        _jsonWriter.WriteLine("""ExpOnTrans"":" & (Val(rsStc.Fields("fig_611").Value & "")) & ",")
-        _jsonWriter.WriteLine("""TotalDedn"":" & (Val(rsStc.Fields("fig_biv").Value & "")))
+        _jsonWriter.WriteLine("""AquisitCost"":" & (RowFieldVal(rsStc, "fig_609")) & ",")
+        _jsonWriter.WriteLine("""ImproveCost"":" & (RowFieldVal(rsStc, "fig_610")) & ",")
+        _jsonWriter.WriteLine("""ExpOnTrans"":" & (RowFieldVal(rsStc, "fig_611")) & ",")
+        _jsonWriter.WriteLine("""TotalDedn"":" & (RowFieldVal(rsStc, "fig_biv")))
         WriteJSON("},")
 
         ' The SHR_OTH txt1 fills the three share-value keys. txt2 less the applicable-rate
@@ -284,10 +284,10 @@ Partial Public Class ZalverixJsonForm
         ' PassThrIncNatureSTCGAppRate. They are therefore taken out of FullConsideration,
         ' BalanceCG and CapgainonAssets here. Example: fig_607 500000, deemed 20000 and
         ' pass-through 30000 give 450000.
-        _jsonWriter.WriteLine("""FullConsideration"":" & (Val(rsStc.Fields("fig_607").Value & "")) - S_2015_DEEM1 - stcgs25Calc3 & ",")
-        _jsonWriter.WriteLine("""BalanceCG"":" & (Val(rsStc.Fields("fig_616").Value & "")) - S_2015_DEEM1 - stcgs25Calc3 & ",")
-        _jsonWriter.WriteLine("""LossSec94of7Or94of8"":" & (Val(rsStc.Fields("fig_947").Value & "")) & ",")
-        _jsonWriter.WriteLine("""DeemedStcgOnAssets"":" & (Val(rsStc.Fields("fig_643").Value & "")) & ",")
+        _jsonWriter.WriteLine("""FullConsideration"":" & (RowFieldVal(rsStc, "fig_607")) - S_2015_DEEM1 - stcgs25Calc3 & ",")
+        _jsonWriter.WriteLine("""BalanceCG"":" & (RowFieldVal(rsStc, "fig_616")) - S_2015_DEEM1 - stcgs25Calc3 & ",")
+        _jsonWriter.WriteLine("""LossSec94of7Or94of8"":" & (RowFieldVal(rsStc, "fig_947")) & ",")
+        _jsonWriter.WriteLine("""DeemedStcgOnAssets"":" & (RowFieldVal(rsStc, "fig_643")) & ",")
         ' The year is the first four characters of GlYear. A value that does not start with digits
         ' reads as 0 and leaves the block out; the same test gates the 2023, 2024 and 2025
         ' branches below.
@@ -299,18 +299,18 @@ Partial Public Class ZalverixJsonForm
 
 
         End If
-        _jsonWriter.WriteLine("""CapgainonAssets"":" & Val(rsStc.Fields("fig_2f").Value & "") + Val(rsStc.Fields("fig_643").Value & "") - S_2015_DEEM1 - stcgs25Calc3)
+        _jsonWriter.WriteLine("""CapgainonAssets"":" & RowFieldVal(rsStc, "fig_2f") + RowFieldVal(rsStc, "fig_643") - S_2015_DEEM1 - stcgs25Calc3)
         WriteJSON("},")
 
         ' stcgcapg is the applicable-rate bucket. stcgs25Calc3 is taken out here and added back
         ' after the pass-through lines, so the bucket carries it once. Example: fig_2f 200000,
         ' fig_643 0, S_2015_DEEM1 10000 and Calc3 30000 add 160000 here. The later step brings
         ' this to 190000 on top of the LandCAP amount.
-        stcgcapg = stcgcapg + Val(rsStc.Fields("fig_2f").Value & "") + Val(rsStc.Fields("fig_643").Value & "") - S_2015_DEEM1 - stcgs25Calc3
-        stcgsaleasset = stcgsaleasset + Val(rsStc.Fields("fig_2f").Value & "")
+        stcgcapg = stcgcapg + RowFieldVal(rsStc, "fig_2f") + RowFieldVal(rsStc, "fig_643") - S_2015_DEEM1 - stcgs25Calc3
+        stcgsaleasset = stcgsaleasset + RowFieldVal(rsStc, "fig_2f")
         ' Deemed STCG is the stored fig_3255 plus the S_2015_DEEM total that was taken out of the
         ' other-asset figures above.
-        _jsonWriter.WriteLine("""TotalAmtDeemedStcg"":" & Val(rsStc.Fields("fig_3255").Value & "") + S_2015_DEEM1 & ",")
+        _jsonWriter.WriteLine("""TotalAmtDeemedStcg"":" & RowFieldVal(rsStc, "fig_3255") + S_2015_DEEM1 & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureSTCG"":" & stcgs25Calc1 + stcgs25Calc2 + stcgs25Calc3 & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureSTCG15Per"":" & stcgs25Calc1 & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureSTCG20Per"":" & stcgs25Calc2 & ",")
@@ -325,8 +325,8 @@ Partial Public Class ZalverixJsonForm
         _jsonWriter.WriteLine("""TotalAmtTaxUsDTAAStcg"":0,")
         ' TotalSTCG is taken straight from fig_3260, not summed from the parts written above, so
         ' changing those parts does not change it.
-        _jsonWriter.WriteLine("""TotalSTCG""" & ":" & (Val(rsStc.Fields("fig_3260").Value & "")) & "")
-        stcgsaleasset = stcgsaleasset + Val(rsStc.Fields("fig_3255").Value & "")
+        _jsonWriter.WriteLine("""TotalSTCG""" & ":" & (RowFieldVal(rsStc, "fig_3260")) & "")
+        stcgsaleasset = stcgsaleasset + RowFieldVal(rsStc, "fig_3255")
         rsStc.Close()
         WriteJSON("},")
         _jsonWriter.WriteLine("""LongTermCapGain23"":")
@@ -689,10 +689,10 @@ Partial Public Class ZalverixJsonForm
 
         ' TotalCapgainonAssets comes from fig_2e and closes SaleofAssetNADtls, which holds only
         ' this key when neither row exists.
-        _jsonWriter.WriteLine("""TotalCapgainonAssets"":" & (Val(rsStc.Fields("fig_2e").Value & "")) & "")
+        _jsonWriter.WriteLine("""TotalCapgainonAssets"":" & (RowFieldVal(rsStc, "fig_2e")) & "")
         WriteJSON("},")
-        Net54F = Net54F + Val(rsStc.Fields("fig_2d").Value & "")
-        stcgsaleassetLT = stcgsaleassetLT + (Val(rsStc.Fields("fig_2e").Value & ""))
+        Net54F = Net54F + RowFieldVal(rsStc, "fig_2d")
+        stcgsaleassetLT = stcgsaleassetLT + (RowFieldVal(rsStc, "fig_2e"))
         Dim loscom As String = ""
 
         ' The first open only tests for rows; the list is then read from a fresh recordset in num1
@@ -733,8 +733,8 @@ Partial Public Class ZalverixJsonForm
         rsStc1.Close()
 
         ' AmtDeemedLtcg appears only when fig_3385 is positive.
-        If Val(rsStc.Fields("fig_3385").Value & "") > 0 Then
-            _jsonWriter.WriteLine("""AmtDeemedLtcg"":" & (Val(rsStc.Fields("fig_3385").Value & "")) & ",")
+        If RowFieldVal(rsStc, "fig_3385") > 0 Then
+            _jsonWriter.WriteLine("""AmtDeemedLtcg"":" & (RowFieldVal(rsStc, "fig_3385")) & ",")
         End If
         rsStc1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DEEMEDLTCGBE'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
 
@@ -745,15 +745,15 @@ Partial Public Class ZalverixJsonForm
             ' after and TotalAmtDeemedLtcg 75000. The before part goes to the 20% bucket and the
             ' after total to the 12.5% bucket. With no row, neither bucket gets the deemed amount.
             _jsonWriter.WriteLine("""AmtDeemedLtcgTransferBE"":" & (Val(rsStc1.Fields("txt1").Value & "")) & ",")
-            _jsonWriter.WriteLine("""AmtDeemedLtcgTransferAE"":" & (Val(rsStc.Fields("fig_3385").Value & "")) - (Val(rsStc1.Fields("txt1").Value & "")) & ",")
+            _jsonWriter.WriteLine("""AmtDeemedLtcgTransferAE"":" & (RowFieldVal(rsStc, "fig_3385")) - (Val(rsStc1.Fields("txt1").Value & "")) & ",")
             _jsonWriter.WriteLine("""TotalAmtDeemedLtcgTransferBE"":" & (Val(rsStc1.Fields("txt1").Value & "")) & ",")
-            _jsonWriter.WriteLine("""TotalAmtDeemedLtcgTransferAE"":" & (Val(rsStc.Fields("fig_3385").Value & "")) + L_2015_DEEM1 - (Val(rsStc1.Fields("txt1").Value & "")) & ",")
+            _jsonWriter.WriteLine("""TotalAmtDeemedLtcgTransferAE"":" & (RowFieldVal(rsStc, "fig_3385")) + L_2015_DEEM1 - (Val(rsStc1.Fields("txt1").Value & "")) & ",")
             stcgstkot22 = stcgstkot22 + (Val(rsStc1.Fields("txt1").Value & ""))
-            stcgstkot22p02 = stcgstkot22p02 + (Val(rsStc.Fields("fig_3385").Value & "")) + L_2015_DEEM1 - (Val(rsStc1.Fields("txt1").Value & ""))
+            stcgstkot22p02 = stcgstkot22p02 + (RowFieldVal(rsStc, "fig_3385")) + L_2015_DEEM1 - (Val(rsStc1.Fields("txt1").Value & ""))
         End If
         rsStc1.Close()
 
-        _jsonWriter.WriteLine("""TotalAmtDeemedLtcg"":" & (Val(rsStc.Fields("fig_3385").Value & "")) + L_2015_DEEM1 & ",")
+        _jsonWriter.WriteLine("""TotalAmtDeemedLtcg"":" & (RowFieldVal(rsStc, "fig_3385")) + L_2015_DEEM1 & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureLTCG"":" & stcgs25Calc4 + stcgs25Calc5 + stcgs25Calc6 + stcgCGonAstP12_5 & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureLTCGUs112A"":" & stcgs25Calc4 & ",")
         _jsonWriter.WriteLine("""PassThrIncNatureLTCG20Per"":" & stcgs25Calc5 & ",")
@@ -772,12 +772,12 @@ Partial Public Class ZalverixJsonForm
         stcgsaleasset112A = stcgsaleasset112A + stcgs25Calc4
         stcglossset = stcglossset + stcgs25Calc1 + stcgs25Calc2
 
-        stcgsaleassetLT = stcgsaleassetLT + Val(rsStc.Fields("fig_3385").Value & "")
+        stcgsaleassetLT = stcgsaleassetLT + RowFieldVal(rsStc, "fig_3385")
         ' TotalLTCG and LTCGTAX10 add the proviso gain stcgstkOT10 to the stored figures.
         ' LTCGTAX10 sets the schedule totals at the end, and both are read here while rsStc is
         ' still open.
-        _jsonWriter.WriteLine("""TotalLTCG"":" & (Val(rsStc.Fields("fig_3390").Value & "")) + stcgstkOT10)
-        LTCGTAX10 = Val(rsStc.Fields("fig_3400").Value & "") + stcgstkOT10
+        _jsonWriter.WriteLine("""TotalLTCG"":" & (RowFieldVal(rsStc, "fig_3390")) + stcgstkOT10)
+        LTCGTAX10 = RowFieldVal(rsStc, "fig_3400") + stcgstkOT10
         rsStc.Close()
         WriteJSON("},")
 
@@ -1317,14 +1317,14 @@ Partial Public Class ZalverixJsonForm
         WriteJSON("{")
         _jsonWriter.WriteLine("""DateRange"":")
         WriteJSON("{")
-        ' DateCGS1 is read without a RecordCount check, so the row must exist. Txt1 to Txt5 fill
+        ' DateCGS1 is read without a RecordCount check (0 without a row). Txt1 to Txt5 fill
         ' the five periods in key order.
         rsStc1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DateCGS1'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-        _jsonWriter.WriteLine("""Upto15Of6"":" & Val(rsStc1.Fields("Txt1").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & Val(rsStc1.Fields("Txt2").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & Val(rsStc1.Fields("Txt3").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & Val(rsStc1.Fields("Txt4").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & Val(rsStc1.Fields("Txt5").Value.ToString & ""))
+        _jsonWriter.WriteLine("""Upto15Of6"":" & RowFieldVal(rsStc1, "Txt1") & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rsStc1, "Txt2") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rsStc1, "Txt3") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rsStc1, "Txt4") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rsStc1, "Txt5"))
         rsStc1.Close()
         WriteJSON("}")
         WriteJSON("},")
@@ -1333,11 +1333,11 @@ Partial Public Class ZalverixJsonForm
         _jsonWriter.WriteLine("""DateRange"":")
         WriteJSON("{")
         rsStc1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DateCGS2'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-        _jsonWriter.WriteLine("""Upto15Of6"":" & Val(rsStc1.Fields("Txt1").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & Val(rsStc1.Fields("Txt2").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & Val(rsStc1.Fields("Txt3").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & Val(rsStc1.Fields("Txt4").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & Val(rsStc1.Fields("Txt5").Value.ToString & ""))
+        _jsonWriter.WriteLine("""Upto15Of6"":" & RowFieldVal(rsStc1, "Txt1") & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rsStc1, "Txt2") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rsStc1, "Txt3") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rsStc1, "Txt4") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rsStc1, "Txt5"))
         rsStc1.Close()
         WriteJSON("}")
         WriteJSON("},")
@@ -1359,12 +1359,12 @@ Partial Public Class ZalverixJsonForm
         _jsonWriter.WriteLine("""DateRange"":")
         WriteJSON("{")
         ' Upto15Of6 is written only when positive, otherwise 0. The other four are written as
-        ' stored, so they must hold numbers.
-        _jsonWriter.WriteLine("""Upto15Of6"":" & IIf((Val(rsStc.Fields("Fig_s1_c").Value.ToString & "") > 0), rsStc.Fields("Fig_s1_c").Value.ToString, 0) & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & rsStc.Fields("Fig_s1").Value.ToString & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & rsStc.Fields("Fig_s2").Value.ToString & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & rsStc.Fields("Fig_s3").Value.ToString & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & rsStc.Fields("Fig_s4").Value.ToString)
+        ' stored (0 for a Null field or when there is no row).
+        _jsonWriter.WriteLine("""Upto15Of6"":" & IIf((RowFieldVal(rsStc, "Fig_s1_c") > 0), RowFieldVal(rsStc, "Fig_s1_c"), 0) & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rsStc, "Fig_s1") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rsStc, "Fig_s2") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rsStc, "Fig_s3") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rsStc, "Fig_s4"))
 
         WriteJSON("}")
         WriteJSON("},")
@@ -1385,11 +1385,11 @@ Partial Public Class ZalverixJsonForm
         _jsonWriter.WriteLine("""DateRange"":")
         WriteJSON("{")
         rsStc1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DateCGL1'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-        _jsonWriter.WriteLine("""Upto15Of6"":" & Val(rsStc1.Fields("Txt1").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & Val(rsStc1.Fields("Txt2").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & Val(rsStc1.Fields("Txt3").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & Val(rsStc1.Fields("Txt4").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & Val(rsStc1.Fields("Txt5").Value.ToString & ""))
+        _jsonWriter.WriteLine("""Upto15Of6"":" & RowFieldVal(rsStc1, "Txt1") & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rsStc1, "Txt2") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rsStc1, "Txt3") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rsStc1, "Txt4") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rsStc1, "Txt5"))
         rsStc1.Close()
         WriteJSON("}")
         WriteJSON("},")
@@ -1398,11 +1398,11 @@ Partial Public Class ZalverixJsonForm
         _jsonWriter.WriteLine("""DateRange"":")
         WriteJSON("{")
         rsStc1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DateCGL2'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-        _jsonWriter.WriteLine("""Upto15Of6"":" & Val(rsStc1.Fields("Txt1").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & Val(rsStc1.Fields("Txt2").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & Val(rsStc1.Fields("Txt3").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & Val(rsStc1.Fields("Txt4").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & Val(rsStc1.Fields("Txt5").Value.ToString & ""))
+        _jsonWriter.WriteLine("""Upto15Of6"":" & RowFieldVal(rsStc1, "Txt1") & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rsStc1, "Txt2") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rsStc1, "Txt3") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rsStc1, "Txt4") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rsStc1, "Txt5"))
         rsStc1.Close()
 
         WriteJSON("}")
@@ -1412,11 +1412,11 @@ Partial Public Class ZalverixJsonForm
         _jsonWriter.WriteLine("""DateRange"":")
         WriteJSON("{")
         rsStc1.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'DateCGL3'", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
-        _jsonWriter.WriteLine("""Upto15Of6"":" & Val(rsStc1.Fields("Txt1").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Upto15Of9"":" & Val(rsStc1.Fields("Txt2").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & Val(rsStc1.Fields("Txt3").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & Val(rsStc1.Fields("Txt4").Value.ToString & "") & ",")
-        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & Val(rsStc1.Fields("Txt5").Value.ToString & ""))
+        _jsonWriter.WriteLine("""Upto15Of6"":" & RowFieldVal(rsStc1, "Txt1") & ",")
+        _jsonWriter.WriteLine("""Upto15Of9"":" & RowFieldVal(rsStc1, "Txt2") & ",")
+        _jsonWriter.WriteLine("""Up16Of9To15Of12"":" & RowFieldVal(rsStc1, "Txt3") & ",")
+        _jsonWriter.WriteLine("""Up16Of12To15Of3"":" & RowFieldVal(rsStc1, "Txt4") & ",")
+        _jsonWriter.WriteLine("""Up16Of3To31Of3"":" & RowFieldVal(rsStc1, "Txt5"))
         rsStc1.Close()
 
         WriteJSON("}")

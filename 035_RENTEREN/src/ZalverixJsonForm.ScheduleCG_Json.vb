@@ -162,8 +162,9 @@ Partial Public Class ZalverixJsonForm
         WriteJSON("},")
 
 
-        ' The fields are read with no count check, so a ret_cgain row must exist for this code.
-        ' The same holds at the later ret_cgain opens before SaleofAssetNA and AccruOrRecOfCG.
+        ' The fields are read with no count check, through RowFieldVal: 0 when this code has no
+        ' ret_cgain row. The same holds at the later ret_cgain opens before SaleofAssetNA and
+        ' AccruOrRecOfCG.
         RS.Open("select * from ret_cgain where code = '" & Replace(Trim(Glcode), "'", "''") & "'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 
 
@@ -173,11 +174,11 @@ Partial Public Class ZalverixJsonForm
         WriteJSON("{")
 
 
-        _jsonWriter.WriteLine(Chr(34) & "AquisitCost" & Chr(34) & ":" & Val(RS.Fields("fig_609").Value & "") & ",") ' add 1.3
-        _jsonWriter.WriteLine(Chr(34) & "ImproveCost" & Chr(34) & ":" & Val(RS.Fields("fig_610").Value & "") & ",")    ' add 1.3
-        _jsonWriter.WriteLine(Chr(34) & "ExpOnTrans" & Chr(34) & ":" & Val(RS.Fields("fig_611").Value & "") & ",")    ' add 1.3
+        _jsonWriter.WriteLine(Chr(34) & "AquisitCost" & Chr(34) & ":" & RowFieldVal(RS, "fig_609") & ",") ' add 1.3
+        _jsonWriter.WriteLine(Chr(34) & "ImproveCost" & Chr(34) & ":" & RowFieldVal(RS, "fig_610") & ",")    ' add 1.3
+        _jsonWriter.WriteLine(Chr(34) & "ExpOnTrans" & Chr(34) & ":" & RowFieldVal(RS, "fig_611") & ",")    ' add 1.3
 
-        _jsonWriter.WriteLine(Chr(34) & "TotalDedn" & Chr(34) & ":" & Val(RS.Fields("fig_biv").Value & ""))
+        _jsonWriter.WriteLine(Chr(34) & "TotalDedn" & Chr(34) & ":" & RowFieldVal(RS, "fig_biv"))
         WriteJSON("},")
 
         rsdeem.Open("select * from efile  where code  = '" & Replace(Trim(Glcode), "'", "''") & "' and  type  = 'SHR_OTH'", con, ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -198,25 +199,25 @@ Partial Public Class ZalverixJsonForm
         ' Slump5 (the deemed short-term total) and Slump3 (the pass-through short-term amount) are
         ' taken out of this asset row. Slump5 is written into TotalAmtDeemedStcg and Slump3 into
         ' PassThrIncNatureSTCGAppRate below, so each amount appears once.
-        _jsonWriter.WriteLine(Chr(34) & "FullConsideration" & Chr(34) & ":" & Val(RS.Fields("fig_607").Value & "") - Slump5 - Slump3 & ",") ' add 1.3
-        _jsonWriter.WriteLine(Chr(34) & "BalanceCG" & Chr(34) & ":" & Val(RS.Fields("fig_616").Value & "") - Slump5 - Slump3 & ",")
+        _jsonWriter.WriteLine(Chr(34) & "FullConsideration" & Chr(34) & ":" & RowFieldVal(RS, "fig_607") - Slump5 - Slump3 & ",") ' add 1.3
+        _jsonWriter.WriteLine(Chr(34) & "BalanceCG" & Chr(34) & ":" & RowFieldVal(RS, "fig_616") - Slump5 - Slump3 & ",")
 
-        _jsonWriter.WriteLine(Chr(34) & "LossSec94of7Or94of8" & Chr(34) & ":" & Val(RS.Fields("fig_947").Value & "") & ",")
-        _jsonWriter.WriteLine(Chr(34) & "DeemedStcgOnAssets" & Chr(34) & ":" & Val(RS.Fields("fig_643").Value & "") & ",")
+        _jsonWriter.WriteLine(Chr(34) & "LossSec94of7Or94of8" & Chr(34) & ":" & RowFieldVal(RS, "fig_947") & ",")
+        _jsonWriter.WriteLine(Chr(34) & "DeemedStcgOnAssets" & Chr(34) & ":" & RowFieldVal(RS, "fig_643") & ",")
         If Val(Mid(GlYear, 1, 4)) >= 2021 Then
             _jsonWriter.WriteLine(Chr(34) & "ExemptionOrDednUs54" & Chr(34) & ":")  ' remove in next zalverix
             WriteJSON("{")
             _jsonWriter.WriteLine(Chr(34) & "ExemptionGrandTotal" & Chr(34) & ":0")
             WriteJSON("},")
         End If
-        _jsonWriter.WriteLine(Chr(34) & "CapgainonAssets" & Chr(34) & ":" & Val(RS.Fields("fig_2f").Value & "") + Val(RS.Fields("fig_643").Value & "") - Slump5 - Slump3)
+        _jsonWriter.WriteLine(Chr(34) & "CapgainonAssets" & Chr(34) & ":" & RowFieldVal(RS, "fig_2f") + RowFieldVal(RS, "fig_643") - Slump5 - Slump3)
         WriteJSON("},")
         ' Adds fig_2f as stored, without the Slump5 and Slump3 subtraction applied to the
         ' CapgainonAssets line above.
-        SummCg3 = SummCg3 + Val(RS.Fields("fig_2f").Value & "")
+        SummCg3 = SummCg3 + RowFieldVal(RS, "fig_2f")
 
 
-        _jsonWriter.WriteLine(Chr(34) & "TotalAmtDeemedStcg" & Chr(34) & ":" & Val(RS.Fields("fig_3255").Value & "") + Slump5 & ",")
+        _jsonWriter.WriteLine(Chr(34) & "TotalAmtDeemedStcg" & Chr(34) & ":" & RowFieldVal(RS, "fig_3255") + Slump5 & ",")
         ' The pass-through short-term total is Slump2 + Slump3, split into 15Per (Slump2) and
         ' AppRate (Slump3).
         _jsonWriter.WriteLine(Chr(34) & "PassThrIncNatureSTCG" & Chr(34) & ":" & Slump2 + Slump3 & ",")
@@ -225,8 +226,8 @@ Partial Public Class ZalverixJsonForm
         _jsonWriter.WriteLine(Chr(34) & "PassThrIncNatureSTCGAppRate" & Chr(34) & ":" & Slump3 & ",")
         _jsonWriter.WriteLine(Chr(34) & "TotalAmtNotTaxUsDTAAStcg" & Chr(34) & ":0,") 'add 1.3
         _jsonWriter.WriteLine(Chr(34) & "TotalAmtTaxUsDTAAStcg" & Chr(34) & ":0,") 'add 1.3
-        _jsonWriter.WriteLine(Chr(34) & "TotalSTCG" & Chr(34) & ":" & Val(RS.Fields("fig_3260").Value & "") & "")
-        SummCg3 = SummCg3 + Val(RS.Fields("fig_643").Value & "") + Val(RS.Fields("fig_3255").Value & "")
+        _jsonWriter.WriteLine(Chr(34) & "TotalSTCG" & Chr(34) & ":" & RowFieldVal(RS, "fig_3260") & "")
+        SummCg3 = SummCg3 + RowFieldVal(RS, "fig_643") + RowFieldVal(RS, "fig_3255")
         RS.Close()
         WriteJSON("},")
 
@@ -396,10 +397,10 @@ Partial Public Class ZalverixJsonForm
         WriteJSON("{")
         _jsonWriter.WriteLine(Chr(34) & "DeductSec48" & Chr(34) & ":")
         WriteJSON("{")
-        _jsonWriter.WriteLine(Chr(34) & "AquisitCost" & Chr(34) & ":" & Val(RS.Fields("fig_659").Value & "") & ",")
-        _jsonWriter.WriteLine(Chr(34) & "ImproveCost" & Chr(34) & ":" & Val(RS.Fields("fig_660").Value & "") & ",")
-        _jsonWriter.WriteLine(Chr(34) & "ExpOnTrans" & Chr(34) & ":" & Val(RS.Fields("fig_661").Value & "") & ",")
-        _jsonWriter.WriteLine(Chr(34) & "TotalDedn" & Chr(34) & ":" & Val(RS.Fields("fig_2biv").Value & ""))
+        _jsonWriter.WriteLine(Chr(34) & "AquisitCost" & Chr(34) & ":" & RowFieldVal(RS, "fig_659") & ",")
+        _jsonWriter.WriteLine(Chr(34) & "ImproveCost" & Chr(34) & ":" & RowFieldVal(RS, "fig_660") & ",")
+        _jsonWriter.WriteLine(Chr(34) & "ExpOnTrans" & Chr(34) & ":" & RowFieldVal(RS, "fig_661") & ",")
+        _jsonWriter.WriteLine(Chr(34) & "TotalDedn" & Chr(34) & ":" & RowFieldVal(RS, "fig_2biv"))
         WriteJSON("},")
 
 
@@ -420,16 +421,16 @@ Partial Public Class ZalverixJsonForm
 
         ' Slump6 and lumpum are taken out for the same reason. They are reported in
         ' TotalAmtDeemedLtcg and PassThrIncNatureLTCG20Per.
-        _jsonWriter.WriteLine(Chr(34) & "FullConsideration" & Chr(34) & ":" & Val(RS.Fields("fig_657").Value & "") - Slump6 - lumpum & ",")
-        _jsonWriter.WriteLine(Chr(34) & "BalanceCG" & Chr(34) & ":" & Val(RS.Fields("fig_666").Value & "") - Slump6 - lumpum & ",") ' add 1.3
+        _jsonWriter.WriteLine(Chr(34) & "FullConsideration" & Chr(34) & ":" & RowFieldVal(RS, "fig_657") - Slump6 - lumpum & ",")
+        _jsonWriter.WriteLine(Chr(34) & "BalanceCG" & Chr(34) & ":" & RowFieldVal(RS, "fig_666") - Slump6 - lumpum & ",") ' add 1.3
 
         ' FillExDetJSON(5) writes between BalanceCG and CapgainonAssets, so its output must leave
         ' the object ready for the next member.
         FillExDetJSON(5)
 
-        _jsonWriter.WriteLine(Chr(34) & "CapgainonAssets" & Chr(34) & ":" & Val(RS.Fields("fig_2e").Value & "") - Slump6 - lumpum)
+        _jsonWriter.WriteLine(Chr(34) & "CapgainonAssets" & Chr(34) & ":" & RowFieldVal(RS, "fig_2e") - Slump6 - lumpum)
 
-        SummCg5 = SummCg5 + Val(RS.Fields("fig_2e").Value & "")
+        SummCg5 = SummCg5 + RowFieldVal(RS, "fig_2e")
 
         WriteJSON("},")
 
@@ -472,11 +473,11 @@ Partial Public Class ZalverixJsonForm
         rsdeem.Close()
 
         ' AmtDeemedLtcg appears only when positive. TotalAmtDeemedLtcg below is always written.
-        If Val(RS.Fields("fig_3385").Value & "") > 0 Then
-            _jsonWriter.WriteLine(Chr(34) & "AmtDeemedLtcg" & Chr(34) & ":" & Val(RS.Fields("fig_3385").Value & "") & ",")
+        If RowFieldVal(RS, "fig_3385") > 0 Then
+            _jsonWriter.WriteLine(Chr(34) & "AmtDeemedLtcg" & Chr(34) & ":" & RowFieldVal(RS, "fig_3385") & ",")
         End If
 
-        _jsonWriter.WriteLine(Chr(34) & "TotalAmtDeemedLtcg" & Chr(34) & ":" & Val(RS.Fields("fig_3385").Value & "") + Slump6 & ",")   ' add 1.3 slump6
+        _jsonWriter.WriteLine(Chr(34) & "TotalAmtDeemedLtcg" & Chr(34) & ":" & RowFieldVal(RS, "fig_3385") + Slump6 & ",")   ' add 1.3 slump6
         ' The pass-through long-term total is Slump4 (Us112A) plus lumpum (20Per).
         _jsonWriter.WriteLine(Chr(34) & "PassThrIncNatureLTCG" & Chr(34) & ":" & Slump4 + lumpum & ",")
         _jsonWriter.WriteLine(Chr(34) & "PassThrIncNatureLTCGUs112A" & Chr(34) & ":" & Slump4 & ",")
@@ -487,11 +488,11 @@ Partial Public Class ZalverixJsonForm
         ' to a bucket here.
         SummCg4 = SummCg4 + Slump4
         SummCg1 = SummCg1 + Slump2
-        SummCg5 = SummCg5 + Val(RS.Fields("fig_3385").Value & "")
+        SummCg5 = SummCg5 + RowFieldVal(RS, "fig_3385")
         ' TotalLTCG and sumall both include sumbal, because the Proviso112 gain is outside
         ' fig_3390 and fig_3400.
-        _jsonWriter.WriteLine(Chr(34) & "TotalLTCG" & Chr(34) & ":" & Val(RS.Fields("fig_3390").Value & "") + sumbal & "")  ' 1.3
-        sumall = Val(RS.Fields("fig_3400").Value & "") + sumbal
+        _jsonWriter.WriteLine(Chr(34) & "TotalLTCG" & Chr(34) & ":" & RowFieldVal(RS, "fig_3390") + sumbal & "")  ' 1.3
+        sumall = RowFieldVal(RS, "fig_3400") + sumbal
         RS.Close()
         WriteJSON("},")
 
@@ -970,12 +971,13 @@ STD1:
         WriteJSON("{")
         _jsonWriter.WriteLine(Chr(34) & "DateRange" & Chr(34) & ":")
         WriteJSON("{")
-        ' Only Upto15Of6 is held at zero or above. The other ranges are written as stored.
-        _jsonWriter.WriteLine(Chr(34) & "Upto15Of6" & Chr(34) & ":" & IIf(Val((RS.Fields("Fig_s1_5").Value).ToString & "") > 0, (RS.Fields("Fig_s1_5").Value).ToString, 0) & ",")  '28
-        _jsonWriter.WriteLine(Chr(34) & "Upto15Of9" & Chr(34) & ":" & (RS.Fields("Fig_s1_1").Value).ToString & ",") '22
-        _jsonWriter.WriteLine(Chr(34) & "Up16Of9To15Of12" & Chr(34) & ":" & (RS.Fields("Fig_s1_2").Value).ToString & ",") '23
-        _jsonWriter.WriteLine(Chr(34) & "Up16Of12To15Of3" & Chr(34) & ":" & (RS.Fields("Fig_s1_3").Value).ToString & ",") '24
-        _jsonWriter.WriteLine(Chr(34) & "Up16Of3To31Of3" & Chr(34) & ":" & (RS.Fields("Fig_s1_4").Value).ToString & "")  '25
+        ' Only Upto15Of6 is held at zero or above. The other ranges are written as stored (0 for a
+        ' Null field or when there is no row).
+        _jsonWriter.WriteLine(Chr(34) & "Upto15Of6" & Chr(34) & ":" & IIf(RowFieldVal(RS, "Fig_s1_5") > 0, RowFieldVal(RS, "Fig_s1_5"), 0) & ",")  '28
+        _jsonWriter.WriteLine(Chr(34) & "Upto15Of9" & Chr(34) & ":" & RowFieldVal(RS, "Fig_s1_1") & ",") '22
+        _jsonWriter.WriteLine(Chr(34) & "Up16Of9To15Of12" & Chr(34) & ":" & RowFieldVal(RS, "Fig_s1_2") & ",") '23
+        _jsonWriter.WriteLine(Chr(34) & "Up16Of12To15Of3" & Chr(34) & ":" & RowFieldVal(RS, "Fig_s1_3") & ",") '24
+        _jsonWriter.WriteLine(Chr(34) & "Up16Of3To31Of3" & Chr(34) & ":" & RowFieldVal(RS, "Fig_s1_4") & "")  '25
         WriteJSON("}")
         WriteJSON("},")
 
@@ -996,11 +998,11 @@ STD1:
         WriteJSON("{")
         _jsonWriter.WriteLine(Chr(34) & "DateRange" & Chr(34) & ":")
         WriteJSON("{")
-        _jsonWriter.WriteLine(Chr(34) & "Upto15Of6" & Chr(34) & ":" & IIf(Val((RS.Fields("Fig_s1_c").Value).ToString & "") > 0, (RS.Fields("Fig_s1_c").Value).ToString, 0) & ",")  '28
-        _jsonWriter.WriteLine(Chr(34) & "Upto15Of9" & Chr(34) & ":" & (RS.Fields("Fig_s1").Value).ToString & ",") '22
-        _jsonWriter.WriteLine(Chr(34) & "Up16Of9To15Of12" & Chr(34) & ":" & (RS.Fields("Fig_s2").Value).ToString & ",") '23
-        _jsonWriter.WriteLine(Chr(34) & "Up16Of12To15Of3" & Chr(34) & ":" & (RS.Fields("Fig_s3").Value).ToString & ",") '24
-        _jsonWriter.WriteLine(Chr(34) & "Up16Of3To31Of3" & Chr(34) & ":" & (RS.Fields("Fig_s4").Value).ToString & "")  '25
+        _jsonWriter.WriteLine(Chr(34) & "Upto15Of6" & Chr(34) & ":" & IIf(RowFieldVal(RS, "Fig_s1_c") > 0, RowFieldVal(RS, "Fig_s1_c"), 0) & ",")  '28
+        _jsonWriter.WriteLine(Chr(34) & "Upto15Of9" & Chr(34) & ":" & RowFieldVal(RS, "Fig_s1") & ",") '22
+        _jsonWriter.WriteLine(Chr(34) & "Up16Of9To15Of12" & Chr(34) & ":" & RowFieldVal(RS, "Fig_s2") & ",") '23
+        _jsonWriter.WriteLine(Chr(34) & "Up16Of12To15Of3" & Chr(34) & ":" & RowFieldVal(RS, "Fig_s3") & ",") '24
+        _jsonWriter.WriteLine(Chr(34) & "Up16Of3To31Of3" & Chr(34) & ":" & RowFieldVal(RS, "Fig_s4") & "")  '25
         WriteJSON("}")
         WriteJSON("},")
 
@@ -1022,11 +1024,11 @@ STD1:
         WriteJSON("{")
         _jsonWriter.WriteLine(Chr(34) & "DateRange" & Chr(34) & ":")
         WriteJSON("{")
-        _jsonWriter.WriteLine(Chr(34) & "Upto15Of6" & Chr(34) & ":" & IIf(Val((RS.Fields("Fig_l1_5").Value).ToString & "") > 0, (RS.Fields("Fig_l1_5").Value).ToString, 0) & ",")  '33
-        _jsonWriter.WriteLine(Chr(34) & "Upto15Of9" & Chr(34) & ":" & (RS.Fields("Fig_l1_1").Value).ToString & ",") '29
-        _jsonWriter.WriteLine(Chr(34) & "Up16Of9To15Of12" & Chr(34) & ":" & (RS.Fields("Fig_l1_2").Value).ToString & ",")  '30
-        _jsonWriter.WriteLine(Chr(34) & "Up16Of12To15Of3" & Chr(34) & ":" & (RS.Fields("Fig_l1_3").Value).ToString & ",")  '31
-        _jsonWriter.WriteLine(Chr(34) & "Up16Of3To31Of3" & Chr(34) & ":" & (RS.Fields("Fig_l1_4").Value).ToString & "")   '32
+        _jsonWriter.WriteLine(Chr(34) & "Upto15Of6" & Chr(34) & ":" & IIf(RowFieldVal(RS, "Fig_l1_5") > 0, RowFieldVal(RS, "Fig_l1_5"), 0) & ",")  '33
+        _jsonWriter.WriteLine(Chr(34) & "Upto15Of9" & Chr(34) & ":" & RowFieldVal(RS, "Fig_l1_1") & ",") '29
+        _jsonWriter.WriteLine(Chr(34) & "Up16Of9To15Of12" & Chr(34) & ":" & RowFieldVal(RS, "Fig_l1_2") & ",")  '30
+        _jsonWriter.WriteLine(Chr(34) & "Up16Of12To15Of3" & Chr(34) & ":" & RowFieldVal(RS, "Fig_l1_3") & ",")  '31
+        _jsonWriter.WriteLine(Chr(34) & "Up16Of3To31Of3" & Chr(34) & ":" & RowFieldVal(RS, "Fig_l1_4") & "")   '32
         WriteJSON("}")
         WriteJSON("},")
 
@@ -1034,11 +1036,11 @@ STD1:
         WriteJSON("{")
         _jsonWriter.WriteLine(Chr(34) & "DateRange" & Chr(34) & ":")
         WriteJSON("{")
-        _jsonWriter.WriteLine(Chr(34) & "Upto15Of6" & Chr(34) & ":" & IIf(Val((RS.Fields("Fig_l1_c").Value).ToString & "") > 0, (RS.Fields("Fig_l1_c").Value).ToString, 0) & ",")  '33
-        _jsonWriter.WriteLine(Chr(34) & "Upto15Of9" & Chr(34) & ":" & (RS.Fields("Fig_l1").Value).ToString & ",") '29
-        _jsonWriter.WriteLine(Chr(34) & "Up16Of9To15Of12" & Chr(34) & ":" & (RS.Fields("Fig_l2").Value).ToString & ",")  '30
-        _jsonWriter.WriteLine(Chr(34) & "Up16Of12To15Of3" & Chr(34) & ":" & (RS.Fields("Fig_l3").Value).ToString & ",")  '31
-        _jsonWriter.WriteLine(Chr(34) & "Up16Of3To31Of3" & Chr(34) & ":" & (RS.Fields("Fig_l4").Value).ToString & "")   '32
+        _jsonWriter.WriteLine(Chr(34) & "Upto15Of6" & Chr(34) & ":" & IIf(RowFieldVal(RS, "Fig_l1_c") > 0, RowFieldVal(RS, "Fig_l1_c"), 0) & ",")  '33
+        _jsonWriter.WriteLine(Chr(34) & "Upto15Of9" & Chr(34) & ":" & RowFieldVal(RS, "Fig_l1") & ",") '29
+        _jsonWriter.WriteLine(Chr(34) & "Up16Of9To15Of12" & Chr(34) & ":" & RowFieldVal(RS, "Fig_l2") & ",")  '30
+        _jsonWriter.WriteLine(Chr(34) & "Up16Of12To15Of3" & Chr(34) & ":" & RowFieldVal(RS, "Fig_l3") & ",")  '31
+        _jsonWriter.WriteLine(Chr(34) & "Up16Of3To31Of3" & Chr(34) & ":" & RowFieldVal(RS, "Fig_l4") & "")   '32
         WriteJSON("}")
         WriteJSON("},")
 

@@ -130,4 +130,18 @@ Public Class RENTERENTests
         Assert.Equal("30000", losses.Element("InStcgAppRate").Element("CurrYrCapGain").Value)
         Assert.Equal("45000", losses.Element("InLtcg20Per").Element("CurrYrCapGain").Value)
     End Sub
+
+    ' R35E2016-17, R35F2018-19, R35G2019-20 (XML), R35H2024-25 and R35I2025-26 (JSON) have no ret_cgain row (nor
+    ' capital-gain or DateCG efile rows): each return is written whole, with a capital gain total of 0.
+    <Fact>
+    Public Sub ReturnsWithoutACapitalGainRowAreWritten()
+        For Each c In {"R35E2016-17", "R35F2018-19", "R35G2019-20"}
+            Assert.Equal("0", XDocument.Parse(Generate(c, ".xml")).Descendants().Single(Function(e) e.Name.LocalName = "TotScheduleCGFor23").Value)
+        Next
+        For Each c In {"R35H2024-25", "R35I2025-26"}
+            Using r = Runtime.Serialization.Json.JsonReaderWriterFactory.CreateJsonReader(Text.Encoding.UTF8.GetBytes(Generate(c, ".json")), New Xml.XmlDictionaryReaderQuotas())
+                Assert.Equal("0", XDocument.Load(r).Root.Element("ITR").Element("ITR3").Element("ScheduleCGFor23").Element("TotScheduleCGFor23").Value)
+            End Using
+        Next
+    End Sub
 End Class

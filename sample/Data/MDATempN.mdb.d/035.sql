@@ -1,5 +1,6 @@
 -- 035 RENTEREN (ITR-4/ITR-3 generator): clients R35A2016-17 (ITR-4), R35B2018-19 and R35C2019-20 (ITR-3 XML; R35C's P&L without GrossReceipt rows),
--- R35D2024-25 (ITR-3 JSON). Columns are those the part reads; every figure of these clients is 0 unless set (Val of NULL throws).
+-- R35D2024-25 (ITR-3 JSON), and at the end the same without capital gains: R35E2016-17, R35F2018-19, R35G2019-20 (XML), R35H2024-25 and
+-- R35I2025-26 (JSON). Columns are those the part reads; every figure of these clients is 0 unless set (Val of NULL throws).
 CREATE TABLE IF NOT EXISTS efile (code TEXT);
 ALTER TABLE efile ADD COLUMN "date1";
 ALTER TABLE efile ADD COLUMN "date3";
@@ -809,3 +810,23 @@ UPDATE zalverix_1 SET fig_pgbp='300000.30',fig_3i='150000.10',fig_3ii='150000.20
 UPDATE ret_cgain SET fig_2f='30000',fig_2e='45000' WHERE code='R35D2024-25';
 -- R35B2018-19: a brought-forward set-off row of the 15% short-term gain whose applicable-rate loss was left empty (CapGain_2014).
 INSERT INTO efile (code,type,num3) VALUES ('R35B2018-19','BCap2014_1',NULL);
+-- R35E2016-17, R35F2018-19, R35G2019-20 (XML), R35H2024-25 and R35I2025-26 (JSON): R35A, R35B, R35C and R35D (R35D also
+-- as AY 2025-26) with no capital gain at all (no ret_cgain row and none of the capital-gain efile rows).
+CREATE TEMP TABLE m (f TEXT, t TEXT); INSERT INTO m VALUES ('R35A2016-17','R35E2016-17'),('R35B2018-19','R35F2018-19'),('R35C2019-20','R35G2019-20'),('R35D2024-25','R35H2024-25'),('R35D2024-25','R35I2025-26');
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_1 x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO ret_1 SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM zalverix_1 x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO zalverix_1 SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_misc x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO ret_misc SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_pgbp x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO ret_pgbp SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_other x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO ret_other SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_cfloss x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO ret_cfloss SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_curloss x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO ret_curloss SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_prevloss x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO ret_prevloss SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_mat x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO ret_mat SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_eret x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO ret_eret SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_sal x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO ret_sal SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_house x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO ret_house SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_taxes x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO ret_taxes SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_dep1 x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO ret_dep1 SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_taxauditnew x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO ret_taxauditnew SELECT * FROM z; DROP TABLE z;
+CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM efile x JOIN m ON substr(x.code, 1, 11) = m.f AND x.type NOT IN ('Cap2014_1', 'CAP_H_B', 'BCap2014_1'); UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO efile SELECT * FROM z; DROP TABLE z;
+DROP TABLE m;
