@@ -134,8 +134,8 @@ Partial Public Class frmZALVERIX2
         Shpw.WriteLine("<CapgainonAssets>0</CapgainonAssets>")
         Shpw.WriteLine("</NRISecur115AD>")
 
-        ' Fields are read without a RecordCount check, so a ret_cgain row must exist for the
-        ' client. Only its first row is used.
+        ' Fields are read through RowFieldVal, so without a ret_cgain row they are 0. Only its
+        ' first row is used.
         rs.Open("select * from ret_cgain where code = '" & SqlCode & "'", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
 
         Shpw.WriteLine("<SaleOnOtherAssets>")
@@ -144,25 +144,25 @@ Partial Public Class frmZALVERIX2
         ' at TotalAmtDeemedStcg, so the written figures still sum to fig_2f plus fig_3255.
         ' Example: fig_2f 50000, fig_3255 5000 and Ldutlnow 10000 give CapgainonAssets 40000 and
         ' TotalAmtDeemedStcg 15000, which is 55000 either way.
-        Shpw.WriteLine("<FullConsideration>" & Val(rs.Fields("fig_607").Value & "") - Ldutlnow & "</FullConsideration>")
+        Shpw.WriteLine("<FullConsideration>" & RowFieldVal(rs, "fig_607") - Ldutlnow & "</FullConsideration>")
         Shpw.WriteLine("<DeductSec48>")
-        Shpw.WriteLine("<AquisitCost>" & Val(rs.Fields("fig_609").Value & "") & "</AquisitCost>")
-        Shpw.WriteLine("<ImproveCost>" & Val(rs.Fields("fig_610").Value & "") & "</ImproveCost>")
-        Shpw.WriteLine("<ExpOnTrans>" & Val(rs.Fields("fig_611").Value & "") & "</ExpOnTrans>")
-        Shpw.WriteLine("<TotalDedn>" & Val(rs.Fields("fig_biv").Value & "") & "</TotalDedn>")
+        Shpw.WriteLine("<AquisitCost>" & RowFieldVal(rs, "fig_609") & "</AquisitCost>")
+        Shpw.WriteLine("<ImproveCost>" & RowFieldVal(rs, "fig_610") & "</ImproveCost>")
+        Shpw.WriteLine("<ExpOnTrans>" & RowFieldVal(rs, "fig_611") & "</ExpOnTrans>")
+        Shpw.WriteLine("<TotalDedn>" & RowFieldVal(rs, "fig_biv") & "</TotalDedn>")
         Shpw.WriteLine("</DeductSec48>")
-        Shpw.WriteLine("<BalanceCG>" & Val(rs.Fields("fig_616").Value & "") - Ldutlnow & "</BalanceCG>")
+        Shpw.WriteLine("<BalanceCG>" & RowFieldVal(rs, "fig_616") - Ldutlnow & "</BalanceCG>")
 
-        Shpw.WriteLine("<LossSec94of7Or94of8>" & Val(rs.Fields("fig_947").Value & "") & "</LossSec94of7Or94of8>")
-        Shpw.WriteLine("<CapgainonAssets>" & Val(rs.Fields("fig_2f").Value & "") - Ldutlnow & "</CapgainonAssets>")
+        Shpw.WriteLine("<LossSec94of7Or94of8>" & RowFieldVal(rs, "fig_947") & "</LossSec94of7Or94of8>")
+        Shpw.WriteLine("<CapgainonAssets>" & RowFieldVal(rs, "fig_2f") - Ldutlnow & "</CapgainonAssets>")
         Shpw.WriteLine("</SaleOnOtherAssets>")
         ' The bucket takes fig_2f before the Ldutlnow offset. Once fig_3255 is added below,
         ' Lcyltcg equals the sum of the two adjusted figures written, so the offset cancels out of
         ' the bucket.
-        Lcyltcg = Lcyltcg + Val(rs.Fields("fig_2f").Value & "")
+        Lcyltcg = Lcyltcg + RowFieldVal(rs, "fig_2f")
 
         If Val(Mid(GlYear, 1, 4)) < 2015 Then
-            Shpw.WriteLine("<AmtDeemedCGSec54>" & Val(rs.Fields("fig_3255").Value & "") & "</AmtDeemedCGSec54>")
+            Shpw.WriteLine("<AmtDeemedCGSec54>" & RowFieldVal(rs, "fig_3255") & "</AmtDeemedCGSec54>")
         Else
             ' This query only tests whether any unused short-term rows exist. That decides between
             ' flag Y with details and flag N.
@@ -214,14 +214,14 @@ Partial Public Class frmZALVERIX2
             rsld.Close()
             ' AmtDeemedStcg appears only when fig_3255 is nonzero, while the total is always
             ' written.
-            If Val(rs.Fields("fig_3255").Value & "") <> 0 Then Shpw.WriteLine("<AmtDeemedStcg>" & Val(rs.Fields("fig_3255").Value & "") & "</AmtDeemedStcg>")
-            Shpw.WriteLine("<TotalAmtDeemedStcg>" & Val(rs.Fields("fig_3255").Value & "") + Ldutlnow & "</TotalAmtDeemedStcg>")
+            If RowFieldVal(rs, "fig_3255") <> 0 Then Shpw.WriteLine("<AmtDeemedStcg>" & RowFieldVal(rs, "fig_3255") & "</AmtDeemedStcg>")
+            Shpw.WriteLine("<TotalAmtDeemedStcg>" & RowFieldVal(rs, "fig_3255") + Ldutlnow & "</TotalAmtDeemedStcg>")
             Shpw.WriteLine("<TotalAmtTaxUsDTAAStcg>" & 0 & "</TotalAmtTaxUsDTAAStcg>")
         End If
-        Lcyltcg = Lcyltcg + Val(rs.Fields("fig_3255").Value & "")
+        Lcyltcg = Lcyltcg + RowFieldVal(rs, "fig_3255")
         ' TotalSTCG is the stored fig_3260, not a sum of the entries above, so the data must keep
         ' the two in agreement.
-        Shpw.WriteLine("<TotalSTCG>" & Val(rs.Fields("fig_3260").Value & "") & "</TotalSTCG>")
+        Shpw.WriteLine("<TotalSTCG>" & RowFieldVal(rs, "fig_3260") & "</TotalSTCG>")
         rs.Close()
         Shpw.WriteLine("</ShortTermCapGainFor23>")
 
@@ -349,7 +349,7 @@ Partial Public Class frmZALVERIX2
 
         If Val(Mid(GlYear, 1, 4)) < 2015 Then
             Shpw.WriteLine("<ExemptionOrDednUs54>")
-            Shpw.WriteLine("<ExemptionGrandTotal>" & Val(rs.Fields("fig_3385").Value & "") & "</ExemptionGrandTotal>")
+            Shpw.WriteLine("<ExemptionGrandTotal>" & RowFieldVal(rs, "fig_3385") & "</ExemptionGrandTotal>")
             Shpw.WriteLine("</ExemptionOrDednUs54>")
         Else
             rsld.Open("select * from efile where code = '" & SqlCode & "' and type = 'L_2015_DEEM' order by num1", con, ADODB.CursorTypeEnum.adOpenDynamic, ADODB.LockTypeEnum.adLockOptimistic)
@@ -389,16 +389,16 @@ Partial Public Class frmZALVERIX2
             End If
             rsld.Close()
 
-            If Val(rs.Fields("fig_3385").Value & "") <> 0 Then Shpw.WriteLine("<AmtDeemedLtcg>" & Val(rs.Fields("fig_3385").Value & "") & "</AmtDeemedLtcg>")
-            Shpw.WriteLine("<TotalAmtDeemedLtcg>" & Val(rs.Fields("fig_3385").Value & "") + Ldutlnus & "</TotalAmtDeemedLtcg>")
+            If RowFieldVal(rs, "fig_3385") <> 0 Then Shpw.WriteLine("<AmtDeemedLtcg>" & RowFieldVal(rs, "fig_3385") & "</AmtDeemedLtcg>")
+            Shpw.WriteLine("<TotalAmtDeemedLtcg>" & RowFieldVal(rs, "fig_3385") + Ldutlnus & "</TotalAmtDeemedLtcg>")
             Shpw.WriteLine("<TotalAmtTaxUsDTAALtcg>" & 0 & "</TotalAmtTaxUsDTAALtcg>")
         End If
 
-        Lcyltcg20 = Lcyltcg20 + Val(rs.Fields("fig_3385").Value & "")
-        Shpw.WriteLine("<TotalLTCG>" & Val(rs.Fields("fig_3390").Value & "") & "</TotalLTCG>")
+        Lcyltcg20 = Lcyltcg20 + RowFieldVal(rs, "fig_3385")
+        Shpw.WriteLine("<TotalLTCG>" & RowFieldVal(rs, "fig_3390") & "</TotalLTCG>")
         Shpw.WriteLine("</LongTermCapGain23>")
 
-        Shpw.WriteLine("<TotScheduleCGFor23>" & Val(rs.Fields("fig_3400").Value & "") & "</TotScheduleCGFor23>")
+        Shpw.WriteLine("<TotScheduleCGFor23>" & RowFieldVal(rs, "fig_3400") & "</TotScheduleCGFor23>")
         rs.Close()
 
         Dim TP As Double
@@ -597,11 +597,11 @@ Partial Public Class frmZALVERIX2
         Shpw.WriteLine("<AccruOrRecOfCG>")
         Shpw.WriteLine("<ShortTermUnder15Per>")
         Shpw.WriteLine("<DateRange>")
-        ' ToString writes the stored value as it is, and a Null field gives an empty element.
-        Shpw.WriteLine("<Upto15Of9>" & rs.Fields("Fig_s1_1").Value.ToString & "</Upto15Of9> ")
-        Shpw.WriteLine("<Up16Of9To15Of12>" & rs.Fields("Fig_s1_2").Value.ToString & "</Up16Of9To15Of12> ")
-        Shpw.WriteLine("<Up16Of12To15Of3>" & rs.Fields("Fig_s1_3").Value.ToString & "</Up16Of12To15Of3> ")
-        Shpw.WriteLine("<Up16Of3To31Of3>" & rs.Fields("Fig_s1_4").Value.ToString & "</Up16Of3To31Of3> ")
+        ' The stored values are written as numbers, 0 for a Null field or when there is no row.
+        Shpw.WriteLine("<Upto15Of9>" & RowFieldVal(rs, "Fig_s1_1") & "</Upto15Of9> ")
+        Shpw.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs, "Fig_s1_2") & "</Up16Of9To15Of12> ")
+        Shpw.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs, "Fig_s1_3") & "</Up16Of12To15Of3> ")
+        Shpw.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs, "Fig_s1_4") & "</Up16Of3To31Of3> ")
         Shpw.WriteLine("</DateRange>")
         Shpw.WriteLine("</ShortTermUnder15Per>")
 
@@ -618,28 +618,28 @@ Partial Public Class frmZALVERIX2
 
         Shpw.WriteLine(" <ShortTermUnderAppRate>")
         Shpw.WriteLine(" <DateRange>")
-        Shpw.WriteLine("<Upto15Of9>" & rs.Fields("Fig_s1").Value.ToString & "</Upto15Of9> ")
-        Shpw.WriteLine("<Up16Of9To15Of12>" & rs.Fields("Fig_s2").Value.ToString & "</Up16Of9To15Of12> ")
-        Shpw.WriteLine("<Up16Of12To15Of3>" & rs.Fields("Fig_s3").Value.ToString & "</Up16Of12To15Of3> ")
-        Shpw.WriteLine("<Up16Of3To31Of3>" & rs.Fields("Fig_s4").Value.ToString & " </Up16Of3To31Of3> ")
+        Shpw.WriteLine("<Upto15Of9>" & RowFieldVal(rs, "Fig_s1") & "</Upto15Of9> ")
+        Shpw.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs, "Fig_s2") & "</Up16Of9To15Of12> ")
+        Shpw.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs, "Fig_s3") & "</Up16Of12To15Of3> ")
+        Shpw.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs, "Fig_s4") & " </Up16Of3To31Of3> ")
         Shpw.WriteLine("</DateRange>")
         Shpw.WriteLine("</ShortTermUnderAppRate>")
 
         Shpw.WriteLine(" <LongTermUnder10Per>")
         Shpw.WriteLine(" <DateRange>")
-        Shpw.WriteLine("<Upto15Of9>" & rs.Fields("Fig_l1_1").Value.ToString & "</Upto15Of9> ")
-        Shpw.WriteLine("<Up16Of9To15Of12>" & rs.Fields("Fig_l1_2").Value.ToString & "</Up16Of9To15Of12> ")
-        Shpw.WriteLine("<Up16Of12To15Of3>" & rs.Fields("Fig_l1_3").Value.ToString & "</Up16Of12To15Of3> ")
-        Shpw.WriteLine("<Up16Of3To31Of3>" & rs.Fields("Fig_l1_4").Value.ToString & "</Up16Of3To31Of3> ")
+        Shpw.WriteLine("<Upto15Of9>" & RowFieldVal(rs, "Fig_l1_1") & "</Upto15Of9> ")
+        Shpw.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs, "Fig_l1_2") & "</Up16Of9To15Of12> ")
+        Shpw.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs, "Fig_l1_3") & "</Up16Of12To15Of3> ")
+        Shpw.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs, "Fig_l1_4") & "</Up16Of3To31Of3> ")
         Shpw.WriteLine("</DateRange>")
         Shpw.WriteLine("</LongTermUnder10Per>")
 
         Shpw.WriteLine(" <LongTermUnder20Per>")
         Shpw.WriteLine(" <DateRange>")
-        Shpw.WriteLine("<Upto15Of9>" & rs.Fields("Fig_l1").Value.ToString & "</Upto15Of9> ")
-        Shpw.WriteLine("<Up16Of9To15Of12>" & rs.Fields("Fig_l2").Value.ToString & "</Up16Of9To15Of12> ")
-        Shpw.WriteLine("<Up16Of12To15Of3>" & rs.Fields("Fig_l3").Value.ToString & "</Up16Of12To15Of3> ")
-        Shpw.WriteLine("<Up16Of3To31Of3>" & rs.Fields("Fig_l4").Value.ToString & "</Up16Of3To31Of3> ")
+        Shpw.WriteLine("<Upto15Of9>" & RowFieldVal(rs, "Fig_l1") & "</Upto15Of9> ")
+        Shpw.WriteLine("<Up16Of9To15Of12>" & RowFieldVal(rs, "Fig_l2") & "</Up16Of9To15Of12> ")
+        Shpw.WriteLine("<Up16Of12To15Of3>" & RowFieldVal(rs, "Fig_l3") & "</Up16Of12To15Of3> ")
+        Shpw.WriteLine("<Up16Of3To31Of3>" & RowFieldVal(rs, "Fig_l4") & "</Up16Of3To31Of3> ")
         Shpw.WriteLine("</DateRange>")
         Shpw.WriteLine("</LongTermUnder20Per>")
 
@@ -654,4 +654,10 @@ Partial Public Class frmZALVERIX2
         Shpw.Close()
         End Try
     End Sub
+
+    ' Reads a field of the recordset's row as a number; with no row (EOF) it is 0.
+    Private Function RowFieldVal(ByVal Rs As ADODB.Recordset, ByVal FieldName As String) As Double
+        If Rs.EOF Then Return 0
+        Return Val(Rs.Fields(FieldName).Value & "")
+    End Function
 End Class

@@ -5,7 +5,8 @@ Imports Xunit
 
 ' ZALVERIX2.exe (ITR-2 generator) takes no arguments: each test starts it as a user would and works its
 ' forms with xdotool (under Mono every control's X window is named after its text).
-' Clients of sample/Data/MDATempN.mdb.d/031.sql: Z2012016-17 (CCCPZ2016E), Z2022013-14 (DDDPZ2013F).
+' Clients of sample/Data/MDATempN.mdb.d/031.sql: Z2012016-17 (CCCPZ2016E), Z2022013-14 (DDDPZ2013F), and
+' Z2112014-15, Z2112016-17 (copies of Z2012016-17 without a ret_cgain row).
 Public Class ZALVERIX2Tests
     Implements IDisposable
 
@@ -149,6 +150,16 @@ Public Class ZALVERIX2Tests
         Next
         Assert.DoesNotContain("Digest", t)
         Assert.False(File.Exists(xml & "_Dup"))
+    End Sub
+
+    ' Z2112014-15 and Z2112016-17 have no ret_cgain row: each return is written, with a capital gain total of 0.
+    <Fact>
+    Public Sub GeneratesReturnsWithoutACapitalGainRow()
+        For Each ay In {"2014-15", "2016-17"}
+            Assert.Equal(0, Run("Z211" & ay, "Generate", "No"))
+            Dim xml = XDocument.Load(Path.Combine(Data, "xml", ay, "CCCPZ2016E_ZALVERIX2.xml"))
+            Assert.Equal("0", xml.Descendants().Single(Function(e) e.Name.LocalName = "TotScheduleCGFor23").Value)
+        Next
     End Sub
 
     ' Yes, then Without DSC: pjtonline1.exe is started with the login of the assessee and the file.
