@@ -118,7 +118,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
                 Button2.Refresh()
                 System.Windows.Forms.Application.DoEvents()
                 dt = "01-Apr-" & Mid(GLYear, 1, 4) - 1
-                For i = 1 To 365
+                For i = 1 To DateDiff("d", dt, DateAdd("yyyy", 1, dt))
                     dts = Format(dt, "dd-MMM-yyyy")
                     ExecuteSQL("Insert Into AccDateWiseDetail   (Code,AcID,Date1) VALUES ('" & GlCode & "'," & Val(Rs.Rows(loop1)("M_ID").ToString() & "") & ",'" & dts & "')", CnnSQL)
                     dt = DateAdd(DateInterval.Day, 1, dt)
