@@ -62,6 +62,11 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
         xlSheet = xlwbk.ActiveSheet
         xlSheet = xlwbk.Worksheets.Item(1)
+        Dim xlApp_DGV5 As Object
+        Dim xlwbk_DGV5 As Object
+        Dim xlSheet_DGV5 As Object
+        xlApp_DGV5 = CreateObject("Excel.Application")
+        xlApp_DGV5.Workbooks.Open(TxtPath.Text)
         ExecuteSQL("Delete from Maacct Where Code='" & GlCode & "'", CnnSQL)
         ExecuteSQL("Delete from Maacct2 Where Code='" & GlCode & "'", CnnSQL)
         ExecuteSQL("Delete from Maacct22 Where Code='" & GlCode & "'", CnnSQL)
@@ -107,11 +112,6 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
         SetDGV5()
 
-        Dim xlApp_DGV5 As Object
-        Dim xlwbk_DGV5 As Object
-        Dim xlSheet_DGV5 As Object
-        xlApp_DGV5 = CreateObject("Excel.Application")
-        xlApp_DGV5.Workbooks.Open(TxtPath.Text)
         xlwbk_DGV5 = xlApp_DGV5.ActiveWorkbook
 
         xlSheet_DGV5 = xlwbk_DGV5.ActiveSheet

@@ -18,8 +18,10 @@ Partial Public Class FrmImportMaster_Ledger_Day
         Dim grandtotal As Double
 
         Dim ExcelObj4 = CreateObject("Excel.Application")
+        Dim ExcelObj5 = CreateObject("Excel.Application")
         Try
         ExcelObj4.Workbooks.Open(TxtMaster.Text)
+        ExcelObj5.Workbooks.Open(TxtPath.Text)
 
         ' Every table holding data for GlCode is cleared first, so the import always starts from
         ' an empty ledger for this company.
@@ -90,9 +92,7 @@ Partial Public Class FrmImportMaster_Ledger_Day
 
         'ACCOUNT DATA FROM EXCEL INTO DGV5
 
-        Dim ExcelObj5 = CreateObject("Excel.Application")
         Try
-        ExcelObj5.Workbooks.Open(TxtPath.Text)
 
         Dim ExcelWB5 = ExcelObj5.ActiveWorkbook
         Dim ExcelWS5 As Object = ExcelWB5.ActiveSheet
