@@ -142,6 +142,21 @@ Public Class BravoTixTests
     End Sub
 
     <Fact>
+    Public Sub FarVisionLedgerFileThatCannotBeOpenedLeavesTheLedgerAsItWas()
+        OnUi(Sub(f)
+                 SetText(f, "TxtMaster", Sample("farv1_groups.csv"))
+                 SetText(f, "TxtPath", Sample("farv1_ledgers.csv"))
+                 f.Fill_DGV4_DGV5()
+                 Dim before = Rows("select Name, Amount from Maacct where Code='C1' order by M_id")
+                 SetText(f, "TxtPath", Sample("no_such_ledgers.csv"))
+                 Assert.ThrowsAny(Of Exception)(Sub() f.Fill_DGV4_DGV5())
+                 SetText(f, "TxtMaster", Sample("farv_groups.csv"))
+                 Assert.ThrowsAny(Of Exception)(Sub() f.Fill_DGV4_DGV5_NewFarVision())
+                 Assert.Equal(before, Rows("select Name, Amount from Maacct where Code='C1' order by M_id"))
+             End Sub, "FARV")
+    End Sub
+
+    <Fact>
     Public Sub MdaTallyTextFileGivesMastersVouchersBalancesAndCashBook()
         OnUi(Sub(f)
                  f.ReadFiles_TDL(Sample("mda_tally.txt"))
@@ -174,6 +189,17 @@ Public Class BravoTixTests
                  CType(Member(f, "Button7"), Button).PerformClick()
                  Answer = "OK"
                  Assert.Equal({"0|0|0"}, Rows("select (select count(*) from Maacct where Code='C1'), (select count(*) from Trvchr where Code='C1'), (select count(*) from AccDateWiseDetail where Code='C1')"))
+             End Sub, "BUSYXLS")
+    End Sub
+
+    <Fact>
+    Public Sub CashBookOfALeapYearHasItsLastDay()
+        OnUi(Sub(f)
+                 SetText(f, "TxtMaster", Sample("busy_master.csv"))
+                 f.BUSYxlsImport()
+                 f.SetAcSettings()
+                 f.Create_DateWiseCashBankAc()
+                 Assert.Equal({"366|2024-03-31"}, Rows("select count(*), max(cast(Date1 as varchar(11))) from AccDateWiseDetail where Code='C1' and AcID=1"))
              End Sub, "BUSYXLS")
     End Sub
 
