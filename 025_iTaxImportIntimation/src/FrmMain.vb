@@ -145,6 +145,7 @@ KK:
                 GoTo KK
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
 
     End Sub

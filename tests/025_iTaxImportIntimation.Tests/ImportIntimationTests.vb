@@ -138,6 +138,20 @@ Public Class ImportIntimationTests
         End Try
     End Sub
 
+    ' Job 3's mail list with a record that lacks its file name: the failure is shown, not passed over.
+    <Fact>
+    Public Sub AMailRecordThatCannotBeReadIsReported()
+        Setup("MDB")
+        File.WriteAllText(Path.Combine(Install, "RData.txt"), "Notice I143#@#cpc@example.invalid#@#14/12/2025 10:00" & vbCrLf)
+        Dim run = Tasks.Task.Run(Function() RunProgram("iTaxImportIntimation.exe", 90, "ALL"))
+        Try
+            Xdo("key", "--window", Win("iTaxImportIntimation"), "Return")
+            Assert.Equal(0, run.Result)
+        Finally
+            run.Wait() : File.Delete(Path.Combine(Install, "RData1.txt")) ' the list that failed stays for the next run
+        End Try
+    End Sub
+
     ' Job 2: Debian's dovecot on loopback (own configuration) holds a mail with a notice attached.
     <Fact>
     Public Sub EmailFetchesTheAttachedNoticesThenFilesThem()
