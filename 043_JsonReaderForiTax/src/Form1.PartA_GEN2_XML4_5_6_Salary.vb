@@ -260,9 +260,9 @@ Partial Public Class Form1
 
 
         'IncFromOwnHorse For Old and New
-        If getSectionOSA IsNot Nothing Then
+        If getSectionOSA IsNot Nothing AndAlso getSectionOSA.SelectToken("IncFromOwnHorse") IsNot Nothing Then
 
-            ' When ScheduleOS exists, IncFromOwnHorse is read without a null check.
+            ' Read only when ScheduleOS has IncFromOwnHorse: a return without race horse income skips it.
             ReceiptsIncHorceRace = getSectionOSA.SelectToken("IncFromOwnHorse")
             LReceiptsIncHorceRace = ReceiptsIncHorceRace.SelectToken("Receipts")
             LDeductSec57IncHorceRace = ReceiptsIncHorceRace.SelectToken("DeductSec57")

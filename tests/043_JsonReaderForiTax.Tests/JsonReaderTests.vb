@@ -112,4 +112,12 @@ Public Class JsonReaderTests
         Assert.Equal(0, Start("zalverix4.json", Path.Combine(Install, "Data"), "False", "~", "~", "~", code).Item1)
         Assert.Equal("1|1500|1000 2|800|800", Sql("company.mdb", "SELECT group_concat(x, ' ') FROM (SELECT Sno || '|' || TDS || '|' || Cess AS x FROM Misc_Items WHERE Code='" & code & "' AND Type='27D' ORDER BY Sno)"))
     End Sub
+
+    <Fact>
+    Public Sub ImportsAReturnWhoseOtherSourcesHaveNoRaceHorseSection()
+        Dim code = NewCode()
+        Assert.Equal(0, Start("zalverix5b.json", Path.Combine(Install, "Data"), "False", "~", "~", "~", code).Item1)
+        Assert.Equal("INT", Types("company.mdb", "Other1", code))
+        Assert.Equal("1", Sql("company.mdb", "SELECT count(*) FROM Business1 WHERE Code='" & code & "' AND Type='115JBO'"))
+    End Sub
 End Class
