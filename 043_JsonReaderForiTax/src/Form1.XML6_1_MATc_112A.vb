@@ -74,7 +74,7 @@ Partial Public Class Form1
             'Deductions
             DE = SH.SelectToken("Deducts")
             If DE IsNot Nothing Then
-                WRP = DE.SelectToken("ITPaidInclDefTax")
+                WRP = DE.SelectToken("AmtWithdrawFromResvrIfCredPL")
                 If WRP IsNot Nothing Then
                     ExecuteSQL("Insert Into business1 (Code,Name1,amt1,amt2,Type) VALUES ( '" & GlCode & "','" & Mid("Amount withdrawn from reserve or provisions if CR. to P && L", 1, 50) & "'," & Val(WRP) & ",0,'115JBD' )", dCompany)
                 End If

@@ -120,4 +120,11 @@ Public Class JsonReaderTests
         Assert.Equal("INT", Types("company.mdb", "Other1", code))
         Assert.Equal("1", Sql("company.mdb", "SELECT count(*) FROM Business1 WHERE Code='" & code & "' AND Type='115JBO'"))
     End Sub
+
+    <Fact>
+    Public Sub ImportsTheAmountWithdrawnFromReservesAsAMatDeduction()
+        Dim code = NewCode()
+        Assert.Equal(0, Start("zalverix5b.json", Path.Combine(Install, "Data"), "False", "~", "~", "~", code).Item1)
+        Assert.Equal("115JBD|40000", Sql("company.mdb", "SELECT Type || '|' || Amt1 FROM Business1 WHERE Code='" & code & "' AND Type='115JBD'"))
+    End Sub
 End Class
