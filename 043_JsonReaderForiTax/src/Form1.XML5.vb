@@ -155,11 +155,11 @@ Partial Public Class Form1
                                 FrmOthrs = RupeeLoan.SelectToken("FrmOthrs")
                                 TotRupeeLoan = RupeeLoan.SelectToken("TotRupeeLoan")
                                 ExecuteSQL("Insert Into  MDAGeneral ( Amt1,Amt2,Code,Type,Name7,Name8,Name9) " & _
-                                       "VALUES( 98," & Srno & ",'" & GlCode & "','NEWBAL','Balance Sheet - 1','" & _
+                                       "VALUES( 103," & Srno & ",'" & GlCode & "','NEWBAL','Balance Sheet - 1','" & _
                                        Trim$(FrmBank).Replace("'", "''") & "'," & _
                                   "'From Banks')", dBalance)
                                 ExecuteSQL("Insert Into  MDAGeneral ( Amt1,Amt2,Code,Type,Name7,Name8,Name9) " & _
-                                      "VALUES( 99," & Srno & ",'" & GlCode & "','NEWBAL','Balance Sheet - 1','" & _
+                                      "VALUES( 104," & Srno & ",'" & GlCode & "','NEWBAL','Balance Sheet - 1','" & _
                                       Trim$(FrmOthrs).Replace("'", "''") & "'," & _
                                  "'From others')", dBalance)
                                 ExecuteSQL("Insert Into  MDAGeneral ( Amt1,Amt2,Code,Type,Name7,Name8,Name9) " & _

@@ -114,6 +114,13 @@ Public Class JsonReaderTests
     End Sub
 
     <Fact>
+    Public Sub ImportsSecuredAndUnsecuredRupeeLoansUnderCodesOfTheirOwn()
+        Dim code = NewCode()
+        Assert.Equal(0, Start("zalverix5b.json", Path.Combine(Install, "Data"), "False", "~", "~", "~", code).Item1)
+        Assert.Equal("98|300000 99|50000 103|200000 104|50000", Sql("balance.mdb", "SELECT group_concat(x, ' ') FROM (SELECT Amt1 || '|' || Name8 AS x FROM MDAGeneral WHERE Code='" & code & "' AND Type='NEWBAL' AND Amt1 IN (98, 99, 102, 103, 104) ORDER BY Amt1)"))
+    End Sub
+
+    <Fact>
     Public Sub ImportsAReturnWhoseOtherSourcesHaveNoRaceHorseSection()
         Dim code = NewCode()
         Assert.Equal(0, Start("zalverix5b.json", Path.Combine(Install, "Data"), "False", "~", "~", "~", code).Item1)
