@@ -456,9 +456,9 @@ Partial Public Class Form1
                                 TotProvisions = Provisions.SelectToken("TotProvisions")
 
                                 ExecuteSQL("Insert Into  MDAGeneral ( Amt1,Amt2,Code,Type,Name7,Name8,Name9) " & _
-                               "VALUES( 159," & Srno & ",'" & GlCode & "','NEWBAL','Balance Sheet - 1','" & _
+                               "VALUES( 155," & Srno & ",'" & GlCode & "','NEWBAL','Balance Sheet - 1','" & _
                                Trim$(ITProvision).Replace("'", "''") & "'," & _
-                          "'Total (iiA + iiB + iiC + iiD + iiE + iiF + iiG)')", dBalance)
+                          "'Provision for Income Tax')", dBalance)
                                 ExecuteSQL("Insert Into  MDAGeneral ( Amt1,Amt2,Code,Type,Name7,Name8,Name9) " & _
                                 "VALUES( 280," & Srno & ",'" & GlCode & "','NEWBAL','Balance Sheet - 1','" & _
                                 Trim$(FBTProvision).Replace("'", "''") & "'," & _

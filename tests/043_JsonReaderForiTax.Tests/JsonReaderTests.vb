@@ -121,6 +121,13 @@ Public Class JsonReaderTests
     End Sub
 
     <Fact>
+    Public Sub ImportsTheIncomeTaxProvisionApartFromTheTotalOfProvisions()
+        Dim code = NewCode()
+        Assert.Equal(0, Start("zalverix5b.json", Path.Combine(Install, "Data"), "False", "~", "~", "~", code).Item1)
+        Assert.Equal("155|70000|Provision for Income Tax 158|20000|Other Provisions 159|90000|Total (iiA + iiB + iiC + iiD + iiE + iiF + iiG)", Sql("balance.mdb", "SELECT group_concat(x, ' ') FROM (SELECT Amt1 || '|' || Name8 || '|' || Name9 AS x FROM MDAGeneral WHERE Code='" & code & "' AND Type='NEWBAL' AND Amt1 BETWEEN 154 AND 159 AND Name8 <> '' ORDER BY Amt1)"))
+    End Sub
+
+    <Fact>
     Public Sub ImportsAReturnWhoseOtherSourcesHaveNoRaceHorseSection()
         Dim code = NewCode()
         Assert.Equal(0, Start("zalverix5b.json", Path.Combine(Install, "Data"), "False", "~", "~", "~", code).Item1)
