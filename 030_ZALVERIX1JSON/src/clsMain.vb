@@ -319,7 +319,7 @@ Public Class clsMain
             NRowAddr("CityOrTownOrDistrict") = rsTemp1.Fields("add5").Value
             ' An unrecognised state shows a message and ends the program. Rows already added above
             ' stay in the DataSet until then.
-            If Val(GetStateCode(rsTemp1.Fields("add6").Value)) <> 0 Then
+            If Val(GetStateCode(rsTemp1.Fields("add6").Value & "")) <> 0 Then
                 NRowAddr("StateCode") = GetStateCode(rsTemp1.Fields("add6").Value)
             Else
                 MsgBox("Please fill the State of Assessee Address correctly...", MsgBoxStyle.Information, "XML Generator Error :- ZALVERIX-1")

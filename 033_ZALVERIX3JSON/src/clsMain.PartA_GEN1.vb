@@ -145,7 +145,7 @@ Partial Public Class clsMain
       INSERTRow_Address.Item("CityOrTownOrDistrict") = rs("add5").Value
       ' A state that maps to code 0 is treated as unrecognised. End then stops the whole program
       ' after the message, and nothing further is written.
-      If Val(GetStateCode(rs("add6").Value)) <> 0 Then
+      If Val(GetStateCode(rs("add6").Value & "")) <> 0 Then
         INSERTRow_Address.Item("StateCode") = GetStateCode(rs("add6").Value)
       Else
         MsgBox("Please fill the State in Assessee Address correctly...", MsgBoxStyle.Information + MsgBoxStyle.OkOnly, "XML Generator Error :- ZALVERIX-1")

@@ -138,7 +138,7 @@ Partial Public Class clsMain
             newRow3("CityOrTownOrDistrict") = rs1.Fields("add5").Value
             ' A state code that is missing or non-numeric gives 0. End then stops the whole
             ' program, so no XML is produced.
-            If Val(GetStateCode(rs1.Fields("add6").Value)) <> 0 Then
+            If Val(GetStateCode(rs1.Fields("add6").Value & "")) <> 0 Then
                 newRow3("StateCode") = GetStateCode(rs1.Fields("add6").Value)
             Else
                 MsgBox("Please fill the State of Assessee Address correctly...", MsgBoxStyle.Information, "XML Generator Error")

@@ -6,7 +6,8 @@ Imports Xunit
 
 ' ZALVERIX1.exe takes no arguments: each test starts it as a user would and works its form with
 ' xdotool on the test display (under Mono every control's X window is named after its text).
-' Clients of sample/Data/MDATempN.mdb.sql: Z1012020-21 (AAAPL1234C), Z1022016-17 (BBBPM5678D).
+' Clients of sample/Data/MDATempN.mdb.sql: Z1012020-21 (AAAPL1234C), Z1022016-17 (BBBPM5678D), Z1032020-21
+' (CCCPS4321E, no state in the address).
 Public Class GeneratorTests
     Implements IDisposable
 
@@ -102,5 +103,13 @@ Public Class GeneratorTests
             Assert.Contains(s, t)
         Next
         AssertDigest(xml, "<ZALVERIXForm:Digest>", "</ZALVERIXForm:Digest>")
+    End Sub
+
+    <Fact>
+    Public Sub ClientWithoutStateGetsTheStateMessage()
+        Dim prog = Task.Run(Function() Run("Z1032020-21"))
+        Xdo("key --window " & Find("^XML Generator Error :- ZALVERIX-1$") & " Return")
+        Assert.NotEqual(-1, prog.Result) ' ends after OK (End: 0, or 255 when Mono faults at shutdown)
+        Assert.Empty(Directory.GetFiles(Data, "*.xml", SearchOption.AllDirectories))
     End Sub
 End Class
