@@ -102,7 +102,7 @@ Partial Public Class Zalverix7Form
 
         ' A missing or zero state code stops the program. End terminates the application at once,
         ' so nothing after this point is written.
-        If Val(clsMain.GetStateCode(RSa.Fields("add6").Value)) <> 0 Then
+        If Val(clsMain.GetStateCode(RSa.Fields("add6").Value & "")) <> 0 Then
             WriteJSON("""StateCode"":""" & clsMain.GetStateCode(RSa.Fields("add6").Value) & """,")
         Else
             MsgBox("Please fill the State of Assessee Address correctly...", MsgBoxStyle.Information, "JSON Generator Error :- ZALVERIX-1")
