@@ -117,7 +117,7 @@ Partial Public Class frmZALVERIX1
         While sr.Peek > -1
             line = sr.ReadLine()
             If InStr(line, "NewDataSet", vbTextCompare) Then line = Replace(line, "NewDataSet", "ZALVERIX")
-            ' Bare wrapper lines are skipped entirely rather than written.
+            ' The rename above runs first, so no line matches here and the wrapper lines are written, renamed.
             If line = "<NewDataSet>" Or line = "</NewDataSet>" Then GoTo L2
             If InStr(line, LookUP1, vbTextCompare) Then line = Replace(line, LookUP1, "")
             If InStr(line, LookUP2, vbTextCompare) Then line = Replace(line, LookUP2, "")
