@@ -93,6 +93,8 @@ Public Class Form2
             Exit Sub
         End If
 30:     FileReadROFile = Nothing
+        ' Ends the handling of an error that jumped here, so that the next one jumps here too.
+        On Error GoTo -1
         ' FileInfo caches Exists, so a fresh instance is needed to see the file appear.
         FileReadROFile = New System.IO.FileInfo(sROFile)
         GoTo 20
