@@ -112,7 +112,7 @@ Public Class Form1
         DGV1.Rows.Add(row1)
         DGV1.Rows(row).Cells(0).Style.Font = New Font("Arial", 12, FontStyle.Bold)
         row = row + 1
-        row1 = {"City", json.personalInfo.address.localityOrArea, "", "", "", "", "", ""}
+        row1 = {"City", json.personalInfo.address.cityOrTownOrDistrict, "", "", "", "", "", ""}
         DGV1.Rows.Add(row1)
         DGV1.Rows(row).Cells(0).Style.Font = New Font("Arial", 12, FontStyle.Bold)
         row = row + 1

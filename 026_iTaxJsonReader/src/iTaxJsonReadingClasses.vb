@@ -284,6 +284,7 @@ End Class
 Public Class AddDetail
     Public emailAddress As String
     Public localityOrArea As String
+    Public cityOrTownOrDistrict As String
     Public phone As PhData
     Public roadOrStreet As String
     ''' <summary>

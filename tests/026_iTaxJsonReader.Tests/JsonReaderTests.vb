@@ -32,6 +32,13 @@ Public Class JsonReaderTests
     End Sub
 
     <Fact>
+    Public Sub PrefillCityRowTakesTheCityNotTheLocality()
+        Dim l = Convert(Sample("prefill.json"))
+        Assert.Equal("Address Line3|HAZRATGANJ||||||", l(6))
+        Assert.Equal("City|LUCKNOW||||||", l(8))
+    End Sub
+
+    <Fact>
     Public Sub ReturnGivesAssesseePanAndVerifierPanInTheirRows()
         Dim l = Convert(Sample("return.json"))
         Assert.Equal(23, l.Length)
