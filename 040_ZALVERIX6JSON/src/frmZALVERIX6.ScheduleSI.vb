@@ -383,6 +383,10 @@ nxt15:
                 ElseIf SecCode = "2A" And ocmprate = 10 And oLtcg10Per112A > 0 And ocmpamt > 0 Then
                     ocmpamttax = Val(ocmpamttax) - Val(Format(oLtcg10Per112A * 10 / 100, "###0"))
                     ocmpamt = Val(ocmpamt) - oLtcg10Per112A
+                    If ocmpamttax < 0 Then
+                        oSchSILTCG112A = Val(ocmpamttax)
+                        ocmpamttax = 0
+                    End If
                 End If
                 WriteJSON(trmSep & "{")
                 WriteJSON("""SecCode"":""" & oCls.ChkSecCode(rs.Fields("sec_1").Value, Val(rs.Fields("rate_1").Value & "")) & """,")
@@ -407,6 +411,10 @@ nxt17:
                 ElseIf SecCode = "2A" And ocmprate = 10 And oLtcg10Per112A > 0 And ocmpamt > 0 Then
                     ocmpamttax = Val(ocmpamttax) - Val(Format(oLtcg10Per112A * 10 / 100, "###0"))
                     ocmpamt = Val(ocmpamt) - oLtcg10Per112A
+                    If ocmpamttax < 0 Then
+                        oSchSILTCG112A = Val(ocmpamttax)
+                        ocmpamttax = 0
+                    End If
                 End If
 
                 WriteJSON(trmSep & "{")
@@ -432,6 +440,10 @@ nxt18:
                 ElseIf SecCode = "2A" And ocmprate = 10 And oLtcg10Per112A > 0 And ocmpamt > 0 Then
                     ocmpamttax = Val(ocmpamttax) - Val(Format(oLtcg10Per112A * 10 / 100, "###0"))
                     ocmpamt = Val(ocmpamt) - oLtcg10Per112A
+                    If ocmpamttax < 0 Then
+                        oSchSILTCG112A = Val(ocmpamttax)
+                        ocmpamttax = 0
+                    End If
                 End If
 
                 WriteJSON(trmSep & "{")
@@ -457,11 +469,10 @@ nxt19:
                 ElseIf SecCode = "2A" And ocmprate = 10 And oLtcg10Per112A > 0 And ocmpamt > 0 Then
                     ocmpamttax = Val(ocmpamttax) - Val(Format(oLtcg10Per112A * 10 / 100, "###0"))
                     ocmpamt = Val(ocmpamt) - oLtcg10Per112A
-                    ' Only slot 4 carries a negative 112A result forward: the row shows tax 0
-                    ' and the shortfall is added to the PTI_LTCG10P112A tax. Example: amttax_4
-                    ' 500 with oLtcg10Per112A 10000 gives 500 - 1000 = -500, so this row shows
-                    ' 0 and the PTI row shows 1000 + (-500) = 500. Slots 1 to 3 write the
-                    ' result as it stands.
+                    ' A negative 112A result is carried forward, as in slots 1 to 3: the row
+                    ' shows tax 0 and the shortfall is added to the PTI_LTCG10P112A tax. Example:
+                    ' amttax_4 500 with oLtcg10Per112A 10000 gives 500 - 1000 = -500, so this row
+                    ' shows 0 and the PTI row shows 1000 + (-500) = 500.
                     If ocmpamttax < 0 Then
                         oSchSILTCG112A = Val(ocmpamttax)
                         ocmpamttax = 0
@@ -605,8 +616,8 @@ nxtClose:
             WriteJSON("""SecCode"":""" & "PTI_LTCG10P112A" & """,")
             WriteJSON("""SplRatePercent"":" & 10 & ",")
             WriteJSON("""SplRateInc"":" & oLtcg10Per112A & ",")
-            ' The sum is worked out before it is appended. oSchSILTCG112A stays 0 unless slot
-            ' 4 left a negative 112A tax.
+            ' The sum is worked out before it is appended. oSchSILTCG112A stays 0 unless a
+            ' slot left a negative 112A tax.
             WriteJSON("""SplRateIncTax"":" & CDbl(Format((oLtcg10Per112A * 10 / 100), "###0")) + oSchSILTCG112A & "")
 
             WriteJSON("}")

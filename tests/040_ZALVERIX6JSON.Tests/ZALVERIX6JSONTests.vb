@@ -161,6 +161,16 @@ Public Class ZALVERIX6JSONTests
         Assert.Equal("10000", oth(1).Element("OthAmount").Value)
     End Sub
 
+    ' Z6K's 112A entry in the second slot: tax 500 less the pass-through's 1000 is written as 0, and the
+    ' shortfall of 500 comes off the PTI_LTCG10P112A row's tax.
+    <Fact>
+    Public Sub WritesA112AEntryOfAnEarlySlotWithoutNegativeTaxAndCarriesTheShortfallToThePassThroughRow()
+        Dim text = ""
+        Dim rows = Generate("Z6K2024-25", text).Element("ScheduleSI").Element("SplCodeRateTax").Elements()
+        Assert.Equal("0", rows.Single(Function(r) r.Element("SecCode").Value = "2A").Element("SplRateIncTax").Value)
+        Assert.Equal("500", rows.Single(Function(r) r.Element("SecCode").Value = "PTI_LTCG10P112A").Element("SplRateIncTax").Value)
+    End Sub
+
     <Fact>
     Public Sub WritesTheAy2025SpecialRateListWithThe21ciiiRowBesideA112EntryAndABlankSibbjRate()
         Dim text = ""

@@ -245,8 +245,10 @@ INSERT INTO efile (code, type, num20, txt1, txt2, txt3, txt4) VALUES ('Z6K2024-2
 INSERT INTO efile (code, type, num1) VALUES ('Z6K2024-25', 'BCap2014_1', '0');
 INSERT INTO efile (code, type, num1, num2, num3) VALUES ('Z6K2024-25', 'BCap2014_4', '0', '0', '0');
 -- Z6K2024-25 also has a section 112 entry at 10% (ret_misc), and other income of a nature with quotes and of one
--- with no nature (OTHS1 name left empty).
-INSERT INTO ret_misc (code, sec_1, rate_1, amtin_1, amttax_1) VALUES ('Z6K2024-25', '112', '10', '100000', '10000');
+-- with no nature (OTHS1 name left empty); and a 112A entry (second slot) whose tax of 500 is below the 1000 of
+-- its pass-through 112A gain of 10000 (APTIINC num4).
+INSERT INTO ret_misc (code, sec_1, rate_1, amtin_1, amttax_1, sec_2, rate_2, amtin_2, amttax_2) VALUES ('Z6K2024-25', '112', '10', '100000', '10000', '112A', '10', '50000', '500');
+INSERT INTO efile (code, type, num4) VALUES ('Z6K2024-25', 'APTIINC', '10000');
 INSERT INTO ret_other (code) VALUES ('Z6K2024-25');
 INSERT INTO ret_dep1 (code, d_type, slno, name, city, fig_1) VALUES ('Z6K2024-25', 'OTHS1', 1, 'Hire of "Ganesh" hall', '', '40000'),
  ('Z6K2024-25', 'OTHS1', 2, NULL, '', '10000');
