@@ -110,6 +110,19 @@ Partial Public Class frmZALVERIX3
         rs.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATC' order by val(txt1)", Connection2, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
         If rs.RecordCount > 0 Then
             While Not rs.EOF
+                ' A current-year row, wherever it comes, is written only as the CurrAssYr
+                ' elements, and the loop stops.
+                If rs.Fields("txt1").Value & "" = Glyear Then
+                    SW.WriteLine("<CurrAssYr>" & Glyear & "</CurrAssYr>")
+                    SW.WriteLine("<CurrYrAmtCreditFwd>" & Val(rs.Fields("txt3").Value & "") & "</CurrYrAmtCreditFwd>")
+                    SW.WriteLine("<CurrYrCreditCarryFwd>" & Val(rs.Fields("txt3").Value & "") & "</CurrYrCreditCarryFwd>")
+                    ' The current-year carry-forward counts towards both the gross total and the
+                    ' carry-forward total, but not towards the set-off, brought-forward or
+                    ' utilised totals.
+                    GrosstotAMTC = GrosstotAMTC + Val(rs.Fields("txt3").Value & "")
+                    TAMTCCF = TAMTCCF + Val(rs.Fields("txt3").Value & "")
+                    Exit While
+                End If
                 strline = "<ScheduleAMTCDtls>"
                 SW.WriteLine(strline)
                 strline = "<AssYr>" & rs.Fields("txt1").Value & "</AssYr>"
@@ -136,21 +149,6 @@ Partial Public Class frmZALVERIX3
                 TAMTCUTIL = TAMTCUTIL + Val(rs.Fields("num3").Value & "")
                 TAMTCCF = TAMTCCF + Val(rs.Fields("txt3").Value & "")
                 rs.MoveNext()
-                ' The current-year check looks at the row after MoveNext. A current-year row met
-                ' there is written only as the CurrAssYr elements, and the loop stops. A
-                ' current-year row that comes first is written as an ordinary detail row, because
-                ' no check runs before the first row.
-                If Not rs.EOF AndAlso rs.Fields("txt1").Value = Glyear Then
-                    SW.WriteLine("<CurrAssYr>" & Glyear & "</CurrAssYr>")
-                    SW.WriteLine("<CurrYrAmtCreditFwd>" & Val(rs.Fields("txt3").Value & "") & "</CurrYrAmtCreditFwd>")
-                    SW.WriteLine("<CurrYrCreditCarryFwd>" & Val(rs.Fields("txt3").Value & "") & "</CurrYrCreditCarryFwd>")
-                    ' The current-year carry-forward counts towards both the gross total and the
-                    ' carry-forward total, but not towards the set-off, brought-forward or
-                    ' utilised totals.
-                    GrosstotAMTC = GrosstotAMTC + Val(rs.Fields("txt3").Value & "")
-                    TAMTCCF = TAMTCCF + Val(rs.Fields("txt3").Value & "")
-                    Exit While
-                End If
             End While
         End If
         strline = "<TotAMTGross>" & GrosstotAMTC & "</TotAMTGross>"

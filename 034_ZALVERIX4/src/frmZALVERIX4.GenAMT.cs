@@ -139,6 +139,21 @@ namespace ZALVERIX_4
                 {
                     while (!Rs.EOF)
                     {
+                        // A row whose txt1 equals the full GlYear is the current year, wherever
+                        // it comes: its txt3 is written once as both current-year figures, added
+                        // to the gross and carry-forward totals, and ends the loop; any rows after
+                        // it are never written.
+                        if (Operators.ConditionalCompareObjectEqual(Operators.ConcatenateObject(Rs.Fields["txt1"].Value, ""), mdMain.GlYear, false))
+                        {
+                            oStreamWriter.WriteLine("<CurrAssYr>" + mdMain.GlYear + "</CurrAssYr>");
+                            oStreamWriter.WriteLine("<CurrYrAmtCreditFwd>" + Conversions.ToString(Conversion.Val(RuntimeHelpers.GetObjectValue(Operators.ConcatenateObject(Rs.Fields["txt3"].Value, "")))) + "</CurrYrAmtCreditFwd>");
+                            oStreamWriter.WriteLine("<CurrYrCreditCarryFwd>" + Conversions.ToString(Conversion.Val(RuntimeHelpers.GetObjectValue(Operators.ConcatenateObject(Rs.Fields["txt3"].Value, "")))) + "</CurrYrCreditCarryFwd>");
+
+                            EGBM = EGBM + Conversion.Val(RuntimeHelpers.GetObjectValue(Operators.ConcatenateObject(Rs.Fields["txt3"].Value, "")));
+                            ETOU = ETOU + Conversion.Val(RuntimeHelpers.GetObjectValue(Operators.ConcatenateObject(Rs.Fields["txt3"].Value, "")));
+
+                            break;
+                        }
                         // Before 2019 each per-year block reuses the ScheduleAMTC name inside
                         // ZALVERIXScheduleAMTC; from 2019 it is ScheduleAMTCDtls, since the outer
                         // element itself becomes ScheduleAMTC.
@@ -176,21 +191,6 @@ namespace ZALVERIX_4
                         ETOU = ETOU + Conversion.Val(RuntimeHelpers.GetObjectValue(Operators.ConcatenateObject(Rs.Fields["txt3"].Value, "")));
 
                         Rs.MoveNext();
-                        // A row whose txt1 equals the full GlYear is the current year: its txt3 is
-                        // written once as both current-year figures, added to the gross and
-                        // carry-forward totals, and ends the loop; any rows after it are never
-                        // written.
-                        if (!Rs.EOF && Operators.ConditionalCompareObjectEqual(Rs.Fields["txt1"].Value, mdMain.GlYear, false))
-                        {
-                            oStreamWriter.WriteLine("<CurrAssYr>" + mdMain.GlYear + "</CurrAssYr>");
-                            oStreamWriter.WriteLine("<CurrYrAmtCreditFwd>" + Conversions.ToString(Conversion.Val(RuntimeHelpers.GetObjectValue(Operators.ConcatenateObject(Rs.Fields["txt3"].Value, "")))) + "</CurrYrAmtCreditFwd>");
-                            oStreamWriter.WriteLine("<CurrYrCreditCarryFwd>" + Conversions.ToString(Conversion.Val(RuntimeHelpers.GetObjectValue(Operators.ConcatenateObject(Rs.Fields["txt3"].Value, "")))) + "</CurrYrCreditCarryFwd>");
-
-                            EGBM = EGBM + Conversion.Val(RuntimeHelpers.GetObjectValue(Operators.ConcatenateObject(Rs.Fields["txt3"].Value, "")));
-                            ETOU = ETOU + Conversion.Val(RuntimeHelpers.GetObjectValue(Operators.ConcatenateObject(Rs.Fields["txt3"].Value, "")));
-
-                            break;
-                        }
                     }
                 }
                 TextLine = "<TotAMTGross>" + Conversions.ToString(EGBM) + "</TotAMTGross>";

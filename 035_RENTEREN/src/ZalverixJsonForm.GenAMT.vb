@@ -124,6 +124,18 @@ Partial Public Class ZalverixJsonForm
             rsDid.Open("select * from efile where code = '" & Replace(Trim(Glcode), "'", "''") & "' and type = 'MATC' order by val(txt1)", con, CursorTypeEnum.adOpenStatic, LockTypeEnum.adLockOptimistic)
             If rsDid.RecordCount > 0 Then
                 Do While Not rsDid.EOF
+                    ' A row whose txt1 equals GlYear exactly is written as the current-year
+                    ' elements instead of a detail block, wherever it comes. Its txt3 is added to
+                    ' the gross and carry-forward totals, and the loop stops there, so rows after
+                    ' it are not read.
+                    If rsDid.Fields("txt1").Value & "" = GlYear Then
+                        sw.WriteLine("<CurrAssYr>" & GlYear & "</CurrAssYr>")
+                        sw.WriteLine("<CurrYrAmtCreditFwd>" & CStr(Val(rsDid.Fields("txt3").Value & "")) & "</CurrYrAmtCreditFwd>")
+                        sw.WriteLine("<CurrYrCreditCarryFwd>" & CStr(Val(rsDid.Fields("txt3").Value & "")) & "</CurrYrCreditCarryFwd>")
+                        AmtCreditFwd = AmtCreditFwd + Val(rsDid.Fields("txt3").Value & "")
+                        TotLiab = TotLiab + Val(rsDid.Fields("txt3").Value & "")
+                        Exit Do
+                    End If
 
                     xmlstr = "<ScheduleAMTC>"
                     If Val(Mid(GlYear, 1, 4)) >= 2019 Then xmlstr = "<ScheduleAMTCDtls>"
@@ -152,19 +164,6 @@ Partial Public Class ZalverixJsonForm
                     AmtUtil = AmtUtil + Val(rsDid.Fields("num3").Value & "")
                     TotLiab = TotLiab + Val(rsDid.Fields("txt3").Value & "")
                     rsDid.MoveNext()
-                    ' The check runs after MoveNext, so the first row always gets a detail block.
-                    ' A following row whose txt1 equals GlYear exactly is written as the
-                    ' current-year elements instead. Its txt3 is added to the gross and
-                    ' carry-forward totals, and the loop stops there, so rows after it are not
-                    ' read. AndAlso keeps the field from being read past the last row.
-                    If Not rsDid.EOF AndAlso rsDid.Fields("txt1").Value = GlYear Then
-                        sw.WriteLine("<CurrAssYr>" & GlYear & "</CurrAssYr>")
-                        sw.WriteLine("<CurrYrAmtCreditFwd>" & CStr(Val(rsDid.Fields("txt3").Value & "")) & "</CurrYrAmtCreditFwd>")
-                        sw.WriteLine("<CurrYrCreditCarryFwd>" & CStr(Val(rsDid.Fields("txt3").Value & "")) & "</CurrYrCreditCarryFwd>")
-                        AmtCreditFwd = AmtCreditFwd + Val(rsDid.Fields("txt3").Value & "")
-                        TotLiab = TotLiab + Val(rsDid.Fields("txt3").Value & "")
-                        Exit Do
-                    End If
                 Loop
 
             End If

@@ -131,6 +131,14 @@ Public Class RENTERENTests
         Assert.Equal("45000", losses.Element("InLtcg20Per").Element("CurrYrCapGain").Value)
     End Sub
 
+    ' R35F2018-19's only MATC row is the current year's: it is written as the current-year AMT credit.
+    <Fact>
+    Public Sub WritesAnOnlyMatcRowOfTheCurrentYearAsTheCurrentYearCredit()
+        Dim x = XDocument.Parse(Generate("R35F2018-19", ".xml"))
+        Assert.Equal("2018-19", x.Descendants().Single(Function(e) e.Name.LocalName = "CurrAssYr").Value)
+        Assert.Equal("5000", x.Descendants().Single(Function(e) e.Name.LocalName = "CurrYrAmtCreditFwd").Value)
+    End Sub
+
     ' R35E2016-17, R35F2018-19, R35G2019-20 (XML), R35H2024-25 and R35I2025-26 (JSON) have no ret_cgain row (nor
     ' capital-gain or DateCG efile rows): each return is written whole, with a capital gain total of 0.
     <Fact>

@@ -830,3 +830,5 @@ CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_dep1 x JOIN m ON substr(x.
 CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM ret_taxauditnew x JOIN m ON substr(x.code, 1, 11) = m.f; UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO ret_taxauditnew SELECT * FROM z; DROP TABLE z;
 CREATE TEMP TABLE z AS SELECT m.t AS nc, x.* FROM efile x JOIN m ON substr(x.code, 1, 11) = m.f AND x.type NOT IN ('Cap2014_1', 'CAP_H_B', 'BCap2014_1'); UPDATE z SET code = nc || substr(code, 12); ALTER TABLE z DROP COLUMN nc; INSERT INTO efile SELECT * FROM z; DROP TABLE z;
 DROP TABLE m;
+-- R35F2018-19 has AMT credit of the current year only: one MATC row, for 2018-19, carrying 5000 forward.
+INSERT INTO efile (code,type,txt1,txt2,txt3,num2,num3) VALUES ('R35F2018-19','MATC','2018-19','0','5000',0,0);
