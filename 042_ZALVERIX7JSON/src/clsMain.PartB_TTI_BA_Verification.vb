@@ -95,10 +95,9 @@ Partial Public Class clsMain
                     FRTaxPayableOnDeemedTI("Surcharge") = Val(Rs1.Fields("num1").Value & "")
                     FRTaxPayableOnDeemedTI("EducationCess") = Val(Rs1.Fields("num2").Value & "")
                 End If
-                ' Before 2014 the total adds TaxDeemedTISec115JB from this same new row, which
-                ' nothing above sets, so only surcharge and cess count; for 2014 and 2015
-                ' TotalTaxSec115JB stays unset.
-                If Val(Mid(GlYear, 1, 4)) < 2014 Then FRTaxPayableOnDeemedTI("TotalTaxSec115JB") = Val(FRTaxPayableOnDeemedTI("TaxDeemedTISec115JB") & "") + Val(FRTaxPayableOnDeemedTI("Surcharge") & "") + Val(FRTaxPayableOnDeemedTI("EducationCess") & "")
+                ' Before 2014, as from 2016, the total is the MAT tax fig_mattax plus surcharge and
+                ' cess; for 2014 and 2015 TotalTaxSec115JB stays unset.
+                If Val(Mid(GlYear, 1, 4)) < 2014 Then FRTaxPayableOnDeemedTI("TotalTaxSec115JB") = Val(Rs.Fields("fig_mattax").Value & "") + Val(FRTaxPayableOnDeemedTI("Surcharge") & "") + Val(FRTaxPayableOnDeemedTI("EducationCess") & "")
                 If Val(Mid(GlYear, 1, 4)) >= 2016 Then FRTaxPayableOnDeemedTI("TotalTaxSec115JB") = Val(Rs.Fields("fig_mattax").Value & "") + Val(FRTaxPayableOnDeemedTI("Surcharge") & "") + Val(FRTaxPayableOnDeemedTI("EducationCess") & "")
                 FRTaxPayableOnDeemedTI("ComputationOfTaxLiability_Id") = Val("9")
                 FTaxPayableOnDeemedTI.Rows.Add(FRTaxPayableOnDeemedTI)

@@ -4,7 +4,7 @@ Imports System.Threading
 Imports System.Xml.Linq
 Imports Xunit
 
-' ZALVERIX7.exe (ITR-7 generator) on the sample MDATempN.mdb (clients Z7T2018-19, Z7T2019-20, Z7T2021-22 and the copies Z7P2019-20, Z7Q2021-22, Z7R2019-20, Z7R2021-22, Z7S2018-19, Z7U2018-19):
+' ZALVERIX7.exe (ITR-7 generator) on the sample MDATempN.mdb (clients Z7T2018-19, Z7T2019-20, Z7T2021-22 and the copies Z7P2019-20, Z7Q2021-22, Z7R2019-20, Z7R2021-22, Z7S2018-19, Z7U2018-19, Z7V2013-14):
 ' the form is worked with xdotool as a user would (Browse, Save As, Generate, the upload dialog Form2).
 Public Class ZALVERIX7Tests
     Private Shared Function Xdo(ParamArray a() As String) As String
@@ -189,6 +189,14 @@ Public Class ZALVERIX7Tests
         Assert.Equal(0, Generate("Z7U2018-19", xml))
         Dim cm As XNamespace = "http://incometaxindiaefiling.gov.in/Corpmaster"
         Assert.Equal("AAATZ7008H", XDocument.Load(xml).Descendants(cm + "PAN").First().Value)
+    End Sub
+
+    ' Z7V2013-14: an AY 2013-14 trust whose tax on deemed income is the MAT tax 7000 with surcharge 100 and cess 50.
+    <Fact>
+    Public Sub GeneratesTheAy2013XmlReturnWithTheMatTaxInTheTotalTaxOnDeemedIncome()
+        Dim xml = Path.Combine(NewFolder(), "r.xml")
+        Assert.Equal(0, Generate("Z7V2013-14", xml))
+        Assert.Contains(":TotalTaxSec115JB>7150</", File.ReadAllText(xml))
     End Sub
 
     ' Yes, then With DSC (Y) or Without DSC (N): pjtonline1.exe serves the login page and the browser opens it;

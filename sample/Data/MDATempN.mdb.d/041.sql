@@ -311,3 +311,21 @@ UPDATE z7 SET code = CASE code WHEN 'Z7T2018-19' THEN 'Z7U2018-19' ELSE 'Z7R2021
 INSERT INTO ret_curloss SELECT * FROM z7; DROP TABLE z7;
 INSERT INTO ret_taxes (code, d_type, srno, nat_payment, tan, bank_amt, last_amt, circle, amt_recd, year) VALUES ('Z7R2021-22', 'TDS', 5, 'Sale of Property', 'ABCPB1111K', '2000', '2000', '0', '200000', '2021'), ('Z7R2021-22', 'TDS', 6, 'Sale of Property', 'ABCPC2222L', '0', '1500', '1500', '0', '2020');
 INSERT INTO efile (code, type, txt1, txt2) VALUES ('Z7R2021-22', 'SCHJJSON', '0', '0');
+-- Z7V2013-14: a copy of Z7T2018-19 for AY 2013-14 (no permanent establishment in India), with a MAT tax of 7000 and a
+-- MATT row of surcharge 100 and cess 50 on it.
+CREATE TEMP TABLE z7 AS SELECT * FROM ret_1 WHERE code = 'Z7T2018-19';
+UPDATE z7 SET code = 'Z7V2013-14', assyr = '2013-14', q_resi_pe = '2', pan = 'AAATZ7009J';
+INSERT INTO ret_1 SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM zalverix_1 WHERE code = 'Z7T2018-19';
+UPDATE z7 SET code = 'Z7V2013-14', fig_mattax = '7000';
+INSERT INTO zalverix_1 SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM efile WHERE code = 'Z7T2018-19';
+UPDATE z7 SET code = 'Z7V2013-14';
+UPDATE z7 SET num1 = '100', num2 = '50' WHERE type = 'MATT';
+INSERT INTO efile SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM ret_taxes WHERE code = 'Z7T2018-19';
+UPDATE z7 SET code = 'Z7V2013-14';
+INSERT INTO ret_taxes SELECT * FROM z7; DROP TABLE z7;
+CREATE TEMP TABLE z7 AS SELECT * FROM ret_curloss WHERE code = 'Z7T2018-19';
+UPDATE z7 SET code = 'Z7V2013-14';
+INSERT INTO ret_curloss SELECT * FROM z7; DROP TABLE z7;
