@@ -4,7 +4,7 @@ Imports System.Threading
 Imports System.Xml.Linq
 Imports Xunit
 
-' ZALVERIX7.exe (ITR-7 generator) on the sample MDATempN.mdb (clients Z7T2018-19, Z7T2019-20, Z7T2021-22 and the copies Z7P2019-20, Z7Q2021-22, Z7R2019-20, Z7R2021-22, Z7S2018-19, Z7U2018-19, Z7V2013-14):
+' ZALVERIX7.exe (ITR-7 generator) on the sample MDATempN.mdb (clients Z7T2018-19, Z7T2019-20, Z7T2021-22 and the copies Z7P2019-20, Z7Q2021-22, Z7R2019-20, Z7R2021-22, Z7S2018-19, Z7U2018-19, Z7V2013-14, Z7W2021-22):
 ' the form is worked with xdotool as a user would (Browse, Save As, Generate, the upload dialog Form2).
 Public Class ZALVERIX7Tests
     Private Shared Function Xdo(ParamArray a() As String) As String
@@ -32,7 +32,7 @@ Public Class ZALVERIX7Tests
 
     ' Runs the program for the client code, Browse (a typed path or the proposed one), Generate, then in
     ' Form2 clicks No, or Yes and the given button (With DSC / Without DSC). Returns the exit code.
-    Private Shared Function Generate(code As String, typed As String, Optional xmlDir As String = "", Optional upload As String = "") As Integer
+    Private Shared Function Generate(code As String, typed As String, Optional xmlDir As String = "", Optional upload As String = "", Optional reply As String = "JALRIVIA iTAX eReturn Confirmation") As Integer
         Dim dir = NewFolder()
         File.WriteAllText(Path.Combine(dir, "itax.net"), code & vbCrLf)
         File.WriteAllText(Path.Combine(Install, "Drive.txt"), dir & vbCrLf)
@@ -52,8 +52,10 @@ Public Class ZALVERIX7Tests
         Xdo("key", "--window", d, "Return")
         Thread.Sleep(1000)
         Press("Generate")
-        Win("JALRIVIA iTAX eReturn Confirmation")
-        If upload = "" Then
+        Win(reply)
+        If reply <> "JALRIVIA iTAX eReturn Confirmation" Then
+            Press("OK")
+        ElseIf upload = "" Then
             Press("No")
         Else
             Press("Yes")
@@ -197,6 +199,13 @@ Public Class ZALVERIX7Tests
         Dim xml = Path.Combine(NewFolder(), "r.xml")
         Assert.Equal(0, Generate("Z7V2013-14", xml))
         Assert.Contains(":TotalTaxSec115JB>7150</", File.ReadAllText(xml))
+    End Sub
+
+    ' Z7W2021-22: a copy of Z7T2021-22 whose address has no state: the JSON writer asks for it and ends.
+    <Fact>
+    Public Sub AJsonReturnWithoutTheStateGetsTheStateMessage()
+        Dim xmlDir = NewFolder()
+        Assert.NotEqual(-1, Generate("Z7W2021-22", "", xmlDir, , "JSON Generator Error :- ZALVERIX-1")) ' ends after OK (End: 0, or 255 when Mono faults at shutdown)
     End Sub
 
     ' Yes, then With DSC (Y) or Without DSC (N): pjtonline1.exe serves the login page and the browser opens it;
