@@ -66,12 +66,14 @@ Partial Public Class frmZALVERIX5
 		Dim stcgotherrate As Double
 		Dim stcgotherratetax As Double
 		Dim ltcg As Double
+		Dim ltcg112ashort As Double
 		
 		stcg111a = 0
 		stcg111atax = 0
 		stcgotherrate = 0
 		stcgotherratetax = 0
 		ltcg = 0
+		ltcg112ashort = 0
 		cmdCode.CommandText = "select * from efile where code = ? and type = 'APTIINC'"
 		RSEF.Open(cmdCode, , ADODB.CursorTypeEnum.adOpenStatic, ADODB.LockTypeEnum.adLockOptimistic)
 		If RSEF.RecordCount > 0 Then
@@ -456,6 +458,12 @@ NextP8ERow:
 				ElseIf stcg_secaa = "2A" And stcg_raterec = 10 And stcgotherratetax > 0 And stcg_amtinrec > 0 Then 
 					stcg_amttaxrec = Val(stcg_amttaxrec) - Val(Format(stcgotherratetax * 10 / 100, "###0"))
 					stcg_amtinrec = Val(stcg_amtinrec) - stcgotherratetax
+					' A negative tax is written as 0 and the shortfall is carried to the PTI_LTCG10P112A
+					' row's tax: tax 500 less 10% of 10000 gives 0 here and 1000 - 500 = 500 there.
+					If stcg_amttaxrec < 0 Then
+						ltcg112ashort = Val(stcg_amttaxrec)
+						stcg_amttaxrec = 0
+					End If
 				End If
 				WriteJSON(lcomma & "{")
 				WriteJSON("""SecCode"":""" & clsZalverix5.ChkSecCode(RSEF.Fields("sec_1").Value, Val(RSEF.Fields("rate_1").Value & "")) & """,")
@@ -488,6 +496,10 @@ NextP8ERow1:
 				ElseIf stcg_secac = "2A" And stcg_raterec1 = 10 And stcgotherratetax > 0 And stcg_amtinrec1 > 0 Then 
 					stcg_amttaxrec1 = Val(stcg_amttaxrec1) - Val(Format(stcgotherratetax * 10 / 100, "###0"))
 					stcg_amtinrec1 = Val(stcg_amtinrec1) - stcgotherratetax
+					If stcg_amttaxrec1 < 0 Then
+						ltcg112ashort = Val(stcg_amttaxrec1)
+						stcg_amttaxrec1 = 0
+					End If
 				End If
 				WriteJSON(lcomma & "{")
 				WriteJSON("""SecCode"":""" & clsZalverix5.ChkSecCode(RSEF.Fields("sec_2").Value, Val(RSEF.Fields("rate_2").Value & "")) & """,")
@@ -520,6 +532,10 @@ NextP8ERow2:
 				ElseIf stcg_secad = "2A" And stcg_raterec2 = 10 And stcgotherratetax > 0 And stcg_amtinrec2 > 0 Then 
 					stcg_amttaxrec2 = Val(stcg_amttaxrec2) - Val(Format(stcgotherratetax * 10 / 100, "###0"))
 					stcg_amtinrec2 = Val(stcg_amtinrec2) - stcgotherratetax
+					If stcg_amttaxrec2 < 0 Then
+						ltcg112ashort = Val(stcg_amttaxrec2)
+						stcg_amttaxrec2 = 0
+					End If
 				End If
 				WriteJSON(lcomma & "{")
 				WriteJSON("""SecCode"":""" & clsZalverix5.ChkSecCode(RSEF.Fields("sec_3").Value, Val(RSEF.Fields("rate_3").Value & "")) & """,")
@@ -552,6 +568,10 @@ NextP8ERow3:
 				ElseIf stcg_secae = "2A" And stcg_raterec3 = 10 And stcgotherratetax > 0 And stcg_amtinrec3 > 0 Then 
 					stcg_amttaxrec3 = Val(stcg_amttaxrec3) - Val(Format(stcgotherratetax * 10 / 100, "###0"))
 					stcg_amtinrec3 = Val(stcg_amtinrec3) - stcgotherratetax
+					If stcg_amttaxrec3 < 0 Then
+						ltcg112ashort = Val(stcg_amttaxrec3)
+						stcg_amttaxrec3 = 0
+					End If
 				End If
 				
 				WriteJSON(lcomma & "{")
@@ -720,7 +740,8 @@ AddDefaultPt8E:
 			WriteJSON("""SecCode"":""PTI_LTCG10P112A"",")
 			WriteJSON("""SplRatePercent"":10,")
 			WriteJSON("""SplRateInc"":" & stcgotherratetax & ",")
-			WriteJSON("""SplRateIncTax"":" & Format(stcgotherratetax * 10 / 100, "###0") & "")
+			' ltcg112ashort stays 0 unless a 2A slot above left a negative tax.
+			WriteJSON("""SplRateIncTax"":" & CDbl(Format(stcgotherratetax * 10 / 100, "###0")) + ltcg112ashort & "")
 			WriteJSON("}")
 			lcomma = ","
 		End If

@@ -221,6 +221,15 @@ Public Class ZALVERIX5Tests
         Assert.Equal("0", row.Element("AmtUnutilized").Value)
     End Sub
 
+    ' Z5D2021-22's 112A entry in the first slot: tax 500 less the pass-through's 1000 is written as 0, and
+    ' the shortfall of 500 comes off the PTI_LTCG10P112A row's tax.
+    <Fact>
+    Public Sub WritesA112AEntryWithoutNegativeTaxAndCarriesTheShortfallToThePassThroughRow()
+        Dim rows = GeneratedJson("Z5D2021-22", "AAFZD5004D").Element("ScheduleSI").Element("SplCodeRateTax").Elements()
+        Assert.Equal("0", rows.Single(Function(r) r.Element("SecCode").Value = "2A").Element("SplRateIncTax").Value)
+        Assert.Equal("500", rows.Single(Function(r) r.Element("SecCode").Value = "PTI_LTCG10P112A").Element("SplRateIncTax").Value)
+    End Sub
+
     <Fact>
     Public Sub TotalsTheAy2025ShortTermGainWithTheSection94LossAddedBack()
         Dim z = GeneratedJson("Z5F2025-26", "AAFZF5006F")

@@ -182,6 +182,10 @@ INSERT INTO efile (code, type, txt1, txt14) VALUES ('Z5D2021-22', 'SCH80P_1J', '
 INSERT INTO ret_dep1 (code, d_type, slno, name, "add", city, state, pin, descr, fig_1) VALUES
  ('Z5E2021-22', 'PART', 1, 'Ravi "Raju" Rao', '7 Fort Lane', 'Mysuru', 'KARNATAKA', '570001', 'AAAPR3333R', '100');
 INSERT INTO efile (code, type, num1, txt1, txt2, txt3, num2) VALUES ('Z5D2021-22', 'L_2015_DEEM', '1', '2019-20', '54B', '2018', '20000');
+-- Z5D2021-22: a 112A entry (first slot) whose tax of 500 is below the 1000 of its pass-through 112A gain of 10000
+-- (APTIINC num4) (ScheduleSI).
+UPDATE ret_misc SET sec_1 = '112A', rate_1 = '10', amtin_1 = '50000', amttax_1 = '500' WHERE code = 'Z5D2021-22';
+INSERT INTO efile (code, type, num4) VALUES ('Z5D2021-22', 'APTIINC', '10000');
 -- Z5F2025-26 (JSON, AY 2025-26): an STT-paid short-term gain before 23 July 2024 with a loss under section 94(7)
 -- added back (consideration 150000, cost 100000, loss 5000); the DateCG rows and a zero ret_curloss row that
 -- the writers of that year read; no bond sale (no Cap2014_3 row).
