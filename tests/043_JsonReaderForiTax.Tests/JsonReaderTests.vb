@@ -113,32 +113,16 @@ Public Class JsonReaderTests
         Assert.Equal("1|1500|1000 2|800|800", Sql("company.mdb", "SELECT group_concat(x, ' ') FROM (SELECT Sno || '|' || TDS || '|' || Cess AS x FROM Misc_Items WHERE Code='" & code & "' AND Type='27D' ORDER BY Sno)"))
     End Sub
 
+    ' zalverix5b.json, imported once: secured and unsecured rupee loans, an income tax provision, an amount
+    ' withdrawn from reserves among the MAT deductions, and other sources without a race-horse section.
     <Fact>
-    Public Sub ImportsSecuredAndUnsecuredRupeeLoansUnderCodesOfTheirOwn()
+    Public Sub ImportsLoansProvisionsAndMatDeductionsOfAReturnWithoutARaceHorseSection()
         Dim code = NewCode()
         Assert.Equal(0, Start("zalverix5b.json", Path.Combine(Install, "Data"), "False", "~", "~", "~", code).Item1)
         Assert.Equal("98|300000 99|50000 103|200000 104|50000", Sql("balance.mdb", "SELECT group_concat(x, ' ') FROM (SELECT Amt1 || '|' || Name8 AS x FROM MDAGeneral WHERE Code='" & code & "' AND Type='NEWBAL' AND Amt1 IN (98, 99, 102, 103, 104) ORDER BY Amt1)"))
-    End Sub
-
-    <Fact>
-    Public Sub ImportsTheIncomeTaxProvisionApartFromTheTotalOfProvisions()
-        Dim code = NewCode()
-        Assert.Equal(0, Start("zalverix5b.json", Path.Combine(Install, "Data"), "False", "~", "~", "~", code).Item1)
         Assert.Equal("155|70000|Provision for Income Tax 158|20000|Other Provisions 159|90000|Total (iiA + iiB + iiC + iiD + iiE + iiF + iiG)", Sql("balance.mdb", "SELECT group_concat(x, ' ') FROM (SELECT Amt1 || '|' || Name8 || '|' || Name9 AS x FROM MDAGeneral WHERE Code='" & code & "' AND Type='NEWBAL' AND Amt1 BETWEEN 154 AND 159 AND Name8 <> '' ORDER BY Amt1)"))
-    End Sub
-
-    <Fact>
-    Public Sub ImportsAReturnWhoseOtherSourcesHaveNoRaceHorseSection()
-        Dim code = NewCode()
-        Assert.Equal(0, Start("zalverix5b.json", Path.Combine(Install, "Data"), "False", "~", "~", "~", code).Item1)
         Assert.Equal("INT", Types("company.mdb", "Other1", code))
         Assert.Equal("1", Sql("company.mdb", "SELECT count(*) FROM Business1 WHERE Code='" & code & "' AND Type='115JBO'"))
-    End Sub
-
-    <Fact>
-    Public Sub ImportsTheAmountWithdrawnFromReservesAsAMatDeduction()
-        Dim code = NewCode()
-        Assert.Equal(0, Start("zalverix5b.json", Path.Combine(Install, "Data"), "False", "~", "~", "~", code).Item1)
         Assert.Equal("115JBD|40000", Sql("company.mdb", "SELECT Type || '|' || Amt1 FROM Business1 WHERE Code='" & code & "' AND Type='115JBD'"))
     End Sub
 End Class
