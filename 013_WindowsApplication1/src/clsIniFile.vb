@@ -72,7 +72,7 @@ Public Class clsIniFile
                 Return ""
             End If
 
-            objIniFile = New System.IO.FileStream(strFileName, IO.FileMode.Open)
+            objIniFile = New System.IO.FileStream(strFileName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.ReadWrite)
             objIniFileSR = New System.IO.StreamReader(objIniFile)
             Do While objIniFileSR.Peek() > -1
                 strTextLine = objIniFileSR.ReadLine

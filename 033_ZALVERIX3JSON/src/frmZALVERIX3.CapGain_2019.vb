@@ -111,14 +111,14 @@ Partial Public Class frmZALVERIX3
                 SW.WriteLine("<TrnsfImmblPrprty>")
                 Do Until Rs2.EOF
                     SW.WriteLine("<TrnsfImmblPrprtyDtls>")
-                    SW.WriteLine("<NameOfBuyer>" & Rs2.Fields("txt1").Value & "</NameOfBuyer>")
+                    SW.WriteLine("<NameOfBuyer>" & System.Security.SecurityElement.Escape(Rs2.Fields("txt1").Value & "") & "</NameOfBuyer>")
                     ' The PAN tag is left out when blank rather than written empty.
                     If Trim(Rs2.Fields("txt2").Value & "") <> "" Then
                         SW.WriteLine("<PANofBuyer>" & Rs2.Fields("txt2").Value & "</PANofBuyer>")
                     End If
                     SW.WriteLine("<PercentageShare>" & Rs2.Fields("txt3").Value & "</PercentageShare>")
                     SW.WriteLine("<Amount>" & Rs2.Fields("num1").Value & "</Amount>")
-                    SW.WriteLine("<AddressOfProperty>" & Rs2.Fields("txtmem").Value & "</AddressOfProperty>")
+                    SW.WriteLine("<AddressOfProperty>" & System.Security.SecurityElement.Escape(Rs2.Fields("txtmem").Value & "") & "</AddressOfProperty>")
                     SW.WriteLine("<PinCode>" & Rs2.Fields("txt4").Value & "</PinCode>")
                     SW.WriteLine("</TrnsfImmblPrprtyDtls>")
                     Rs2.MoveNext()
@@ -322,13 +322,13 @@ Partial Public Class frmZALVERIX3
                 SW.WriteLine("<TrnsfImmblPrprty>")
                 Do Until Rs2.EOF
                     SW.WriteLine("<TrnsfImmblPrprtyDtls>")
-                    SW.WriteLine("<NameOfBuyer>" & Rs2.Fields("txt1").Value & "</NameOfBuyer>")
+                    SW.WriteLine("<NameOfBuyer>" & System.Security.SecurityElement.Escape(Rs2.Fields("txt1").Value & "") & "</NameOfBuyer>")
                     If Trim(Rs2.Fields("txt2").Value & "") <> "" Then
                         SW.WriteLine("<PANofBuyer>" & Rs2.Fields("txt2").Value & "</PANofBuyer>")
                     End If
                     SW.WriteLine("<PercentageShare>" & Rs2.Fields("txt3").Value & "</PercentageShare>")
                     SW.WriteLine("<Amount>" & Rs2.Fields("num1").Value & "</Amount>")
-                    SW.WriteLine("<AddressOfProperty>" & Rs2.Fields("txtmem").Value & "</AddressOfProperty>")
+                    SW.WriteLine("<AddressOfProperty>" & System.Security.SecurityElement.Escape(Rs2.Fields("txtmem").Value & "") & "</AddressOfProperty>")
                     SW.WriteLine("<PinCode>" & Rs2.Fields("txt4").Value & "</PinCode>")
                     SW.WriteLine("</TrnsfImmblPrprtyDtls>")
                     Rs2.MoveNext()

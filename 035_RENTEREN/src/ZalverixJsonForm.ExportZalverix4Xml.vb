@@ -180,7 +180,7 @@ Partial Public Class ZalverixJsonForm
                         If Val(Mid(Trim(tempn), FIG_SPACE + 1, N_SPACE - FIG_SPACE - 1)) <> 0 Then
                             SW1.WriteLine(tempm & "<OtherOperatingRevenueDtls>")
                             If Trim(rs_head("descr3").Value & "") <> "" And Trim(rs_head("descr3").Value & "") <> "__" Then
-                                SW1.WriteLine(tempm & "<OperatingRevenueName>" & Trim(rs_head("descr3").Value & "") & "</OperatingRevenueName>")
+                                SW1.WriteLine(tempm & "<OperatingRevenueName>" & System.Security.SecurityElement.Escape(Trim(rs_head("descr3").Value & "")) & "</OperatingRevenueName>")
                             Else
                                 SW1.WriteLine(tempm & "<OperatingRevenueName>Others</OperatingRevenueName>")
                             End If
@@ -196,7 +196,7 @@ Partial Public Class ZalverixJsonForm
                         If Val(Mid(Trim(tempn), FIG_SPACE + 1, N_SPACE - FIG_SPACE - 1)) <> 0 Then
                             SW1.WriteLine(tempm & "<OtherIncDtls>")
                             If Trim(rs_head("descr3").Value & "") <> "" And Trim(rs_head("descr3").Value & "") <> "__" Then
-                                SW1.WriteLine(tempm & "<NatureOfIncome>" & Trim(rs_head("descr3").Value & "") & "</NatureOfIncome>")
+                                SW1.WriteLine(tempm & "<NatureOfIncome>" & System.Security.SecurityElement.Escape(Trim(rs_head("descr3").Value & "")) & "</NatureOfIncome>")
                             Else
                                 SW1.WriteLine(tempm & "<NatureOfIncome>Others</NatureOfIncome>")
                             End If
@@ -211,7 +211,7 @@ Partial Public Class ZalverixJsonForm
                         If Val(Mid(Trim(tempn), FIG_SPACE + 1, N_SPACE - FIG_SPACE - 1)) <> 0 Then
                             SW1.WriteLine(tempm & "<OtherExpensesDtls>")
                             If Trim(rs_head("descr2").Value & "") <> "" And Trim(rs_head("descr2").Value & "") <> "__" Then
-                                SW1.WriteLine(tempm & "<ExpenseNature>" & Trim(rs_head("descr2").Value & "") & "</ExpenseNature>")
+                                SW1.WriteLine(tempm & "<ExpenseNature>" & System.Security.SecurityElement.Escape(Trim(rs_head("descr2").Value & "")) & "</ExpenseNature>")
                             Else
                                 SW1.WriteLine(tempm & "<ExpenseNature>Other Expenses</ExpenseNature>")
                             End If

@@ -216,7 +216,7 @@ Partial Public Class clsMain
             cmdScheduleUs100AA.Rows.Add(rowScheduleUs10AA)
 
             rowDeductSEZ = cmdDedSEZ.NewRow
-            rowDeductSEZ("DeductSEZ_Id") = Val("940")
+            rowDeductSEZ("DeductSEZ_Id") = Val("9401")
             rowDeductSEZ("Schedule10AA_Id") = Val("941")
             cmdDedSEZ.Rows.Add(rowDeductSEZ)
 
@@ -225,7 +225,7 @@ Partial Public Class clsMain
             rowDedUs10("TotalDedUs10Sub") = Val(total10AA)
             rsData.MoveFirst()
             rowDedUs10("DedFromUndertaking") = Val(rsData.Fields("fig_1").Value & "")
-            rowDedUs10("DeductSEZ_Id") = Val("940")
+            rowDedUs10("DeductSEZ_Id") = Val("9401")
             cmdDedUs10.Rows.Add(rowDedUs10)
         End If
         rsData.Close()

@@ -444,7 +444,7 @@ Partial Public Class frmZALVERIX5
                         Line = sr.ReadLine
                         Line = Replace(Line, "<", "<ZALVERIXForm:")
                         Line = Replace(Line, "<ZALVERIXForm:ZALVERIXForm:", "<ZALVERIXForm:")
-                        Line = Replace(Line, "</ZALVERIXForm:ZALVERIXForm:", "</ZALVERIXForm:")
+                        Line = Replace(Line, "<ZALVERIXForm:/ZALVERIXForm:", "</ZALVERIXForm:")
                         ' And binds tighter than Or, so this reads (Section80JJA> or (Section80P
                         ' and GLSTATUS not 4)) and year from 2014. Matching lines go only into the
                         ' buffer, so they appear in the DeductUndChapVIA copy and not in the Usr

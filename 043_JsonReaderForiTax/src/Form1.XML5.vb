@@ -597,7 +597,7 @@ Partial Public Class Form1
                         RsBalance.OpenTable("select * from ginfo_mast where code = '" & Trim$(GlCode) & "'", dBalance)
                         If RsBalance.Rows.Count = 0 Then
                             ExecuteSQL("Insert Into ginfo_mast(Sno,Code,Status,Bank,Credit) " & _
-                            "VALUES (1,'" & GlCode & "','COMPANY',True,True)", dBalance)
+                            "VALUES (1,'" & GlCode & "','COMPANY'," & IIf(GlPackage, "1", "True") & "," & IIf(GlPackage, "1", "True") & ")", dBalance)
                         Else
                             ExecuteSQL("update ginfo_mast set bank = " & IIf(GlPackage, "1", "True") & _
                                 ", credit = " & IIf(GlPackage, "1", "True") & _

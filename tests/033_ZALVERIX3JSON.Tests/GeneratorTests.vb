@@ -185,6 +185,21 @@ Public Class GeneratorTests
     End Sub
 
     <Fact>
+    Public Sub ABuyerNamedWithAnAmpersandStaysValidXml()
+        Sql("insert into efile (code, type, num1, num10) values ('Z3012019-20', 'Cap2014_1', '900000', '100000');" &
+            "insert into efile (code, type, new1, txt1, txt3, num1, txtmem, txt4) values ('Z3012019-20', 'CAP_H_B', 'S', 'Rao & Sons', '100', '900000', 'Plot 3 <A> Athwa Lines', '395007');")
+        Try
+            Dim xml = Run("Z3012019-20", "ZALVERIX-2")
+            Dim t = File.ReadAllText(xml)
+            Assert.Contains("<ZALVERIXForm:NameOfBuyer>Rao &amp; Sons</ZALVERIXForm:NameOfBuyer>", t)
+            Assert.Contains("<ZALVERIXForm:AddressOfProperty>Plot 3 &lt;A&gt; Athwa Lines</ZALVERIXForm:AddressOfProperty>", t)
+            XDocument.Load(xml)
+        Finally
+            Sql("delete from efile where code = 'Z3012019-20' and type in ('Cap2014_1', 'CAP_H_B');")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub ABroughtForwardLossWithoutRateBandRowsIsWritten()
         Sql("insert into ret_prevloss (code, fig_1_1, fig_1_5, fig_2_1, fig_2_5, fig_5_1, fig_5_5, fig_8730, fig_sal_1, fig_sal_5, fig_tot_1, fig_tot_2, fig_tot_5, fig_tot_tot) values ('Z3022016-17', '0', '0', '0', '0', '0', '0', '390000', '0', '0', '0', '0', '0', '0');")
         Try

@@ -65,6 +65,12 @@ Public Class RENTERENTests
         Assert.Matches("<ZALVERIXForm:Digest>[A-Za-z0-9+/=]{20,}</ZALVERIXForm:Digest>", x)
     End Sub
 
+    ' R35A's P&L has an operating revenue the user named "Rent & hire".
+    <Fact>
+    Public Sub ARevenueNamedWithAnAmpersandStaysValidXml()
+        Assert.Contains("<ZALVERIXForm:OperatingRevenueName>Rent &amp; hire</ZALVERIXForm:OperatingRevenueName>", Generate("R35A2016-17", ".xml"))
+    End Sub
+
     ' R35C's P&L has no GrossReceipt(Prf) row: the no-books passes must still copy the return to its last line.
     ' R35C has no PGBP_FI row: all of the other income not in the P&L counts as others.
     ' R35C sells land to "Rao & Sons", has a goods vehicle without its holding period and business profits in paise.
